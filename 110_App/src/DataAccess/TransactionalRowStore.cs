@@ -59,7 +59,8 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.ItemInsertError(), ex);
             }
         }
@@ -80,7 +81,8 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.ItemUpdateError(), ex);
             }
         }
@@ -103,7 +105,8 @@ namespace DataAccess
             }
             catch (Exception ex)
             {
-                adapter.Transaction.Rollback();
+                if (adapter != null && adapter.Transaction != null)
+                    adapter.Transaction.Rollback();
                 throw new DataAccessException(StringTable.ItemDeleteError(), ex);
             }
         }
