@@ -306,7 +306,7 @@ namespace DataAccess
                     DbAdapterHelper.AddValueParameter(ac, StringTable.DocumentOwnerParameter(), aa);
                     // Each value is converted with the VB runtime conversion, so the list holds
                     // text even when the column is not a string.
-                    IDataReader ad = ac.ExecuteReader();
+                    using IDataReader ad = ac.ExecuteReader();
                     List<string> ae = new List<string>();
                     while (ad.Read())
                     {
