@@ -347,6 +347,11 @@ namespace DataAccess2
       nr.TaxNumber = dto.F;
       nr.RegistrationNumber = dto.f;
       nr.Email = dto.G;
+      if (!string.IsNullOrEmpty(dto.G))
+      {
+        nr.Email = Regex.Replace(dto.G, StringTable.wC(), string.Empty).Trim();
+        nr.RegistrationDate = this.ExtractDate(dto.G);
+      }
       nr.IsActive = dto.e == this.primaryTypeId;
       nr.Notes = dto.h;
       nr.Representative = dto.k;
@@ -455,7 +460,7 @@ namespace DataAccess2
       {
         DateTime value = n.Member.RegistrationDate.Value;
         string dtString = value.Date.ToString(StringTable.ci());
-        if (!n.Member.Email.Contains(dtString))
+        if (n.Member.Email == null || !n.Member.Email.Contains(dtString))
         {
           dto.H += string.Format(StringTable.Rw(), dtString);
         }
@@ -517,7 +522,7 @@ namespace DataAccess2
       {
         DateTime value = n.RegistrationDate.Value;
         string dtString = value.ToString(StringTable.ci());
-        if (!n.Email.Contains(dtString))
+        if (n.Email == null || !n.Email.Contains(dtString))
         {
           dto.G += string.Format(StringTable.Rw(), dtString);
         }
