@@ -531,19 +531,19 @@ namespace DataAccess2
                 adapter.DeleteCommand = BuildDeleteFilesDownloadedCommand();
                 adapter.DeleteCommand.Transaction = transaction;
 
-                // The added and deleted rows are split into two separate sets. Inserts run before
-                // deletes, and this order must be kept if a link is removed and added again within
+                // The added and deleted rows are split into two separate sets. Deletes run before
+                // inserts, and this order must be kept if a link is removed and added again within
                 // one save.
                 DataSet addedRows = filesDownloadedDataset.GetChanges(DataRowState.Added);
                 DataSet deletedRows = filesDownloadedDataset.GetChanges(DataRowState.Deleted);
 
-                if (addedRows != null)
-                {
-                    adapter.Update(addedRows);
-                }
                 if (deletedRows != null)
                 {
                     adapter.Update(deletedRows);
+                }
+                if (addedRows != null)
+                {
+                    adapter.Update(addedRows);
                 }
             }
             catch (Exception ex)
@@ -565,18 +565,18 @@ namespace DataAccess2
                 adapter.DeleteCommand = BuildDeleteCommand();
                 adapter.DeleteCommand.Transaction = transaction;
 
-                // Added and deleted rows are taken as separate sets. Inserts are applied before
-                // deletes, all inside the caller's transaction.
+                // Added and deleted rows are taken as separate sets. Deletes are applied before
+                // inserts, all inside the caller's transaction.
                 DataSet addedRows = filesEFRSBDataset.GetChanges(DataRowState.Added);
                 DataSet deletedRows = filesEFRSBDataset.GetChanges(DataRowState.Deleted);
 
-                if (addedRows != null)
-                {
-                    adapter.Update(addedRows);
-                }
                 if (deletedRows != null)
                 {
                     adapter.Update(deletedRows);
+                }
+                if (addedRows != null)
+                {
+                    adapter.Update(addedRows);
                 }
             }
             catch (Exception ex)
