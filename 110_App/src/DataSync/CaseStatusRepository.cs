@@ -164,8 +164,8 @@ namespace DataSync
                     // Each unknown code is fetched again on its own, and only the first returned
                     // request is imported.
                     StatusRequests found = AnalyticsClient.GetClient().UploadString(email, request.code);
-                    // found.requests is dereferenced without a null check.
-                    if (found != null && found.requests.Count > 0)
+                    // A result without a request list is skipped.
+                    if (found != null && found.requests != null && found.requests.Count > 0)
                     {
                         Request foundRequest = found.requests[0];
                         StatusRow row = newStatuses.Statuses.NewStatusRow();
