@@ -32,7 +32,7 @@ namespace DataSync
                 {
                     selected.Add(item);
                     if (!item.IsColumn45Null() && item.SupplierId != Guid.Empty)
-                        contractIds.Add(item.SupplierId, item.Identifier);
+                        contractIds[item.SupplierId] = item.Identifier;
                 }
 
                 if (summary.Kind == 3)
@@ -42,7 +42,7 @@ namespace DataSync
                 selected.Add(item);
                 if (item.IsColumn45Null() || !(item.SupplierId != Guid.Empty))
                     continue;
-                contractIds.Add(item.SupplierId, item.Identifier);
+                contractIds[item.SupplierId] = item.Identifier;
             }
 
             if (contractIds.Any<KeyValuePair<Guid, Guid>>())
