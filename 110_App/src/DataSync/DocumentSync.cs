@@ -72,9 +72,10 @@ namespace DataSync
                         if (processedIds.Contains(linkedId))
                             continue;
                         DebtorTable linkedDebtors = DebtorRepository.LoadDebtorDataCore(linkedId, true, connection, (IDbTransaction)null);
-                        // Adds the edited debtor row so the content built for the linked manager
+                        // Adds the edited debtor rows so the content built for the linked manager
                         // includes the unsaved changes.
                         linkedDebtors.Merge(new DataRow[] { debtors.Debtors.FindById(debtor.Id) });
+                        linkedDebtors.Merge(debtors.Debtors.Where(row => row.RowState == DataRowState.Modified && linkedDebtors.Debtors.FindById(row.Id) != null).Cast<DataRow>().ToArray());
                         ManagerDataSet linkedManagers = DebtorRepository2.LoadByDebtor(linkedId, connection);
                         ManagerDataSet.ManagerRow manager = linkedManagers.Managers.FirstOrDefault();
                         if (manager != null)
