@@ -95,13 +95,13 @@ namespace DataSync
 
 		public static void InsertLink(Guid itemId, Guid ownerId)
 		{
-			// This overload runs DeleteLink, not an insert, and it opens and commits a transaction
+			// This overload runs the insert, and it opens and commits a transaction
 			// of its own. It must not be called while another transaction is already open on the
 			// shared connection.
 			global::System.Data.IDbTransaction transaction = DbConnectionManager.Connection.BeginTransaction(global::System.Data.IsolationLevel.ReadCommitted);
 			try
 			{
-				DeleteLink(itemId, ownerId, transaction);
+				InsertLink(itemId, ownerId, ref transaction);
 				transaction.Commit();
 			}
 			catch (global::System.Exception arg)
