@@ -732,9 +732,10 @@ namespace DataSync {
                 throw new ArgumentException(StringTable.InvalidProcedureMessage());
             }
             ManagerProcedureDataSet.ManagerProcedureRow procedureRow = procedure.ManagerProcedureTable[0];
-            // Only a case whose in-memory type is Temporary is accepted. The previous type is read
+            // Only a case whose in-memory type has been set to a type other than Temporary is
+            // accepted. The previous type is read
             // from the stored row inside the transaction to resolve the old folder path.
-            if (procedureRow.ProcedureTypeId != RecordHelper.GetEnumGuid(RecordHelper.OwnershipType2.Temporary)) {
+            if (procedureRow.ProcedureTypeId == RecordHelper.GetEnumGuid(RecordHelper.OwnershipType2.Temporary)) {
                 throw new ArgumentException(StringTable.InvalidProcedureMessage());
             }
             procedureRow.SetColumn49ToNull();
