@@ -176,7 +176,7 @@ namespace DataSync
             // Организатор
             // ФИО
             string org_fio = string.Empty;
-            if (!lotOrganizerData.IsColumn16Null() & !string.IsNullOrEmpty(lotOrganizerData.Column16))
+            if (!lotOrganizerData.IsColumn16Null() && !string.IsNullOrEmpty(lotOrganizerData.Column16))
                 org_fio = TextUtils.DeclinePhrase(lotOrganizerData.Column16, Padezh.Genitive);
 
             // GetRowValueText takes a column key and the text to use when the value is absent.
@@ -546,6 +546,9 @@ namespace DataSync
             if (aa.B != Guid.Empty)
                 lotDto = DebtorRepository.LoadDebtorDefault((aa.B)).A[0];
 
+            if (lotDto == null || ot == null)
+                return sb.ToString();
+
             string lot_campany_info = string.Empty;
 
             DeclensionFIOInfo seller_info_fio;
@@ -740,7 +743,7 @@ namespace DataSync
                 if (!(lotOrganizerData.IsColumn02Null() & lotOrganizerData.IsColumn04Null() & lotOrganizerData.IsColumn03Null()))
                 {
                     special_organization_name =
-                   TextUtils.FormatPersonName(lotOrganizerData.Column02, lotOrganizerData.Column04, lotOrganizerData.Column03);
+                   TextUtils.FormatPersonName(lotOrganizerData.IsColumn02Null() ? string.Empty : lotOrganizerData.Column02, lotOrganizerData.IsColumn04Null() ? string.Empty : lotOrganizerData.Column04, lotOrganizerData.IsColumn03Null() ? string.Empty : lotOrganizerData.Column03);
                 }
 
                 string organizer_ulica = string.Empty;
@@ -1032,16 +1035,16 @@ namespace DataSync
                     string r_f1 = string.Empty, r_f2 = string.Empty, r_f3 = string.Empty, r_f4 = string.Empty;
                     // Each part is taken only when its null flag is false and the value is
                     // non-empty. The join order is F, f, G, g, not the order of the variables.
-                    if (!(sdsd.A[0].ak()) & !string.IsNullOrEmpty(sdsd.A[0].F))
+                    if (!(sdsd.A[0].ak()) && !string.IsNullOrEmpty(sdsd.A[0].F))
                         r_f1 = sdsd.A[0].F;
 
-                    if (!(sdsd.A[0].an()) & !string.IsNullOrEmpty(sdsd.A[0].g))
+                    if (!(sdsd.A[0].an()) && !string.IsNullOrEmpty(sdsd.A[0].g))
                         r_f2 = sdsd.A[0].g;
 
-                    if (!(sdsd.A[0].al()) & !string.IsNullOrEmpty(sdsd.A[0].f))
+                    if (!(sdsd.A[0].al()) && !string.IsNullOrEmpty(sdsd.A[0].f))
                         r_f3 = sdsd.A[0].f;
 
-                    if (!(sdsd.A[0].am()) & !string.IsNullOrEmpty(sdsd.A[0].G))
+                    if (!(sdsd.A[0].am()) && !string.IsNullOrEmpty(sdsd.A[0].G))
                         r_f4 = sdsd.A[0].G;
 
                     fiu = TextUtils.JoinParts(r_f1, r_f3, r_f4, r_f2, TextUtils.JoinMode.Standard);
@@ -1084,16 +1087,16 @@ namespace DataSync
                     id_stanish = sdsd.A[0].A;
 
                     string r_f1 = string.Empty, r_f2 = string.Empty, r_f3 = string.Empty, r_f4 = string.Empty;
-                    if (!(sdsd.A[0].ak()) & !string.IsNullOrEmpty(sdsd.A[0].F))
+                    if (!(sdsd.A[0].ak()) && !string.IsNullOrEmpty(sdsd.A[0].F))
                         r_f1 = sdsd.A[0].F;
 
-                    if (!(sdsd.A[0].an()) & !string.IsNullOrEmpty(sdsd.A[0].g))
+                    if (!(sdsd.A[0].an()) && !string.IsNullOrEmpty(sdsd.A[0].g))
                         r_f2 = sdsd.A[0].g;
 
-                    if (!(sdsd.A[0].al()) & !string.IsNullOrEmpty(sdsd.A[0].f))
+                    if (!(sdsd.A[0].al()) && !string.IsNullOrEmpty(sdsd.A[0].f))
                         r_f3 = sdsd.A[0].f;
 
-                    if (!(sdsd.A[0].am()) & !string.IsNullOrEmpty(sdsd.A[0].G))
+                    if (!(sdsd.A[0].am()) && !string.IsNullOrEmpty(sdsd.A[0].G))
                         r_f4 = sdsd.A[0].G;
 
                     fiu = TextUtils.JoinParts(r_f1, r_f3, r_f4, r_f2, TextUtils.JoinMode.Standard);
