@@ -665,7 +665,10 @@ namespace DataSync {
                 adapter.Transaction = adapter.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 // Only modified rows are sent; added and deleted rows in the set are ignored.
-                adapter.DataAdapter.Update(dataSet.GetChanges(DataRowState.Modified));
+                var changes = dataSet.GetChanges(DataRowState.Modified);
+                if (changes != null) {
+                    adapter.DataAdapter.Update(changes);
+                }
                 adapter.Transaction.Commit();
             } catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
