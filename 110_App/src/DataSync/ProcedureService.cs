@@ -68,7 +68,7 @@ namespace DataSync
                 // refer to a booking row that already exists in the same transaction.
                 adapter.DataAdapter.Update(dataSet);
                 id = added.IdentifierValue4;
-                ActionRepository.InsertProcessActions(adapter.Transaction, processes, first.IdentifierValue4);
+                ActionRepository.InsertProcessActions(adapter.Transaction, processes, id);
                 if (FeatureFlags.IsFeatureEnabled)
                 {
                     // With the feature on, the link row is written only when none exists yet for
@@ -119,7 +119,10 @@ namespace DataSync
                 }
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.Update(dataSet.GetChanges(DataRowState.Modified));
-                adapter.Transaction.Commit();
+                if (transaction == null)
+                {
+                    adapter.Transaction.Commit();
+                }
             }
             catch (Exception ex)
             {
@@ -182,6 +185,7 @@ namespace DataSync
                 adapter = new RegistryAdapter(ref DbConnectionManager.Connection);
                 adapter.DataAdapter.UpdateCommand = adapter.Connection.CreateCommand();
                 IDbCommand command = adapter.DataAdapter.UpdateCommand;
+                command.Transaction = transaction;
                 ManagerProcedureDataSet.ManagerProcedureRow row = dataSet.A[0];
                 StringBuilder sql = new StringBuilder();
                 sql.Append(StringTable.aMs());
@@ -273,7 +277,10 @@ namespace DataSync
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.Update(dataSet.GetChanges(DataRowState.Modified));
                 adapter.DataAdapter.UpdateCommand.ExecuteNonQuery();
-                adapter.Transaction.Commit();
+                if (transaction == null)
+                {
+                    adapter.Transaction.Commit();
+                }
             }
             catch (Exception ex)
             {
@@ -292,6 +299,7 @@ namespace DataSync
             {
                 adapter = new RegistryAdapter(ref DbConnectionManager.Connection);
                 adapter.DataAdapter.UpdateCommand = adapter.Connection.CreateCommand();
+                adapter.DataAdapter.UpdateCommand.Transaction = transaction;
                 StringBuilder sql = new StringBuilder();
                 sql.Append(StringTable.aMs());
                 sql.Append(StringTable.amK());
