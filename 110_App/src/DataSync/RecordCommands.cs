@@ -164,7 +164,11 @@ namespace DataSync
                 ManagerAdapter2 adapter = new ManagerAdapter2(ref activeConnection);
                 adapter.Transaction = transaction;
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
-                adapter.DataAdapter.Update(queryResult.A.GetChanges(DataRowState.Modified));
+                DataTable modified = queryResult.A.GetChanges(DataRowState.Modified);
+                if (modified != null)
+                {
+                    adapter.DataAdapter.Update(modified);
+                }
             }
             catch (Exception exception1)
             {
