@@ -306,7 +306,11 @@ namespace DataSync
             {
                 adapter.Transaction = adapter.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
-                adapter.DataAdapter.Update(recordSet.GetChanges(DataRowState.Modified));
+                var changes = recordSet.GetChanges(DataRowState.Modified);
+                if (changes != null)
+                {
+                    adapter.DataAdapter.Update(changes);
+                }
                 adapter.Transaction.Commit();
             }
             catch (Exception ex)
