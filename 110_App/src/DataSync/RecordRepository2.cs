@@ -41,9 +41,9 @@ namespace DataSync
             }
             catch (Exception ex)
             {
-                // Rollback runs only when the caller supplied the transaction. A transaction
-                // opened here and left uncommitted on failure is not rolled back in this block.
-                if (transaction != null)
+                // Rollback runs only when this method opened the transaction. A transaction
+                // supplied by the caller is left for the caller to roll back.
+                if (transaction == null)
                 {
                     IDbTransaction current = adapter.Transaction;
                     current?.Rollback();
@@ -119,13 +119,15 @@ namespace DataSync
                     adapter.Transaction = transaction;
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 DataSet actualDataSet = (DataSet)dataSet;
-                adapter.DataAdapter.Update(actualDataSet.GetChanges(DataRowState.Modified));
+                DataSet changes = actualDataSet.GetChanges(DataRowState.Modified);
+                if (changes != null)
+                    adapter.DataAdapter.Update(changes);
                 if (transaction == null)
                     adapter.Transaction.Commit();
             }
             catch (Exception ex)
             {
-                if (transaction != null)
+                if (transaction == null)
                 {
                     IDbTransaction current = adapter.Transaction;
                     current?.Rollback();
@@ -157,7 +159,7 @@ namespace DataSync
             }
             catch (Exception ex)
             {
-                if (transaction != null)
+                if (transaction == null)
                 {
                     IDbTransaction current = adapter.Transaction;
                     current?.Rollback();
