@@ -300,7 +300,7 @@ namespace DataSync
 			{
 				// Rollback runs only when the adapter was built; if the failure came before the
 				// transaction was begun, Transaction may still be unset.
-				if (worker != null)
+				if (worker != null && worker.Transaction != null)
 				{
 					worker.Transaction.Rollback();
 				}
@@ -327,7 +327,7 @@ namespace DataSync
 			}
 			catch (Exception ex)
 			{
-				if (worker != null)
+				if (worker != null && worker.Transaction != null)
 				{
 					worker.Transaction.Rollback();
 				}
@@ -368,7 +368,7 @@ namespace DataSync
 			}
 			catch (Exception ex)
 			{
-				if (worker != null)
+				if (worker != null && worker.Transaction != null)
 				{
 					worker.Transaction.Rollback();
 				}
