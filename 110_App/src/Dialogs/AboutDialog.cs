@@ -35,7 +35,8 @@ namespace Dialogs
                 dpiForm = (graphics.DpiX / dpiWindows);
             }
             if (dpiForm == 1f) { return; }
-            // Font auto-scaling is disabled first so the explicit Scale is the only one applied.
+            if (this.AutoScaleMode == AutoScaleMode.Font || this.AutoScaleMode == AutoScaleMode.Dpi) { return; }
+            // Auto-scaling is not active here, so the explicit Scale is the only one applied.
             this.AutoScaleMode = AutoScaleMode.None;
             this.Scale(new SizeF(dpiForm, dpiForm));
         }
