@@ -94,7 +94,7 @@ namespace Dialogs
             var task = Task.Run(() => _picker.GetLastActionDate(DbConnectionManager.Connection, procedureIds));
             task.ContinueWith((t) =>
             {
-                ToggleMouseState(false);
+                BeginInvoke(new Action(() => ToggleMouseState(false)));
                 // A faulted task or a default date both take the second callback. Result is only
                 // read when the task did not fault.
                 if (t.IsFaulted == false && t.Result != default(DateTime))
