@@ -105,11 +105,10 @@ namespace Dialogs
                 entity.Address = item.Address;
                 entity.Type = item.Type;
                 entity.Title = item.Title;
-                // SendCount, Inn and Uid are read without null checks here, unlike the item lookup
-                // below.
-                entity.SetSendCount(item.SendCount);
-                entity.Inn = item.Inn;
-                entity.Uid = item.Uid;
+                // A null send count becomes 0, and a null Inn or Uid becomes an empty string.
+                entity.SetSendCount(item.IsSendCountNull() ? 0 : item.SendCount);
+                entity.Inn = item.IsInnNull() ? string.Empty : item.Inn;
+                entity.Uid = item.IsUidNull() ? string.Empty : item.Uid;
                 // Null owner and debtor columns become Guid.Empty, so callers must treat an empty
                 // Guid as no value.
                 entity.SetOwnerId(item.IsOwnerIdNull() ? Guid.Empty : item.OwnerId);
