@@ -50,18 +50,19 @@ namespace Dialogs
         {
             // Matches an existing record by DebtorId and Type; a match updates it, otherwise a new
             // row is inserted.
+            bool stored;
             if (this.GetOldItem7(item7) != null)
             {
-                this.Replace(item7);
+                stored = this.Replace(item7);
             }
             else
             {
-                this.Add(item7);
+                stored = this.Add(item7);
             }
 
-            // Submission runs after the store whether or not the insert or update succeeded,
-            // because those failures are only logged.
-            if (item7.SendAllowed)
+            // Submission runs only after the insert or update succeeded; a failed store is
+            // only logged.
+            if (stored && item7.SendAllowed)
             {
                 this.AddPublicationHelper(item7, filters, managerInfo);
             }
