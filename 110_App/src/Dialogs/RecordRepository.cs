@@ -810,6 +810,10 @@ namespace Dialogs
 		private static string FormatName(string fullName)
 		{
             string[] parts = fullName.Split(' ');
+            if (parts.Length < 2)
+            {
+                return fullName;
+            }
             string middleName = string.Empty;
             if (parts.Length > 2)
             {
