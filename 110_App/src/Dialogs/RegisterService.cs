@@ -69,12 +69,12 @@ namespace Dialogs
                 int iSkip = iPageNumber * aLimit;
                 List<RegisterEntry> result = new List<RegisterEntry>();
                 List<RegisterEntry> _CaMessages = RecordRepository.GetProfiles();
-                // With both terms, && binds tighter than ||, so the name term only narrows the
-                // debtor-name match, not the procedure-name match.
+                // With both terms, the name term narrows both the procedure-name and the
+                // debtor-name match.
                 if (!string.IsNullOrEmpty(sNumber) && !string.IsNullOrEmpty(sName))
                 {
-                    result = _CaMessages.Where(testTag => testTag.ProcedureName.ToLower().Contains(sNumber.ToLower())
-                    || testTag.DebtorName.ToLower().Contains(sNumber.ToLower())
+                    result = _CaMessages.Where(testTag => (testTag.ProcedureName.ToLower().Contains(sNumber.ToLower())
+                    || testTag.DebtorName.ToLower().Contains(sNumber.ToLower()))
                     && testTag.Appointment.Contains(sName)).ToList();
                 }
                 else if (!string.IsNullOrEmpty(sNumber))
