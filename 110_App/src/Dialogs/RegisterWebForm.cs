@@ -78,10 +78,18 @@ namespace Dialogs
                             // UI thread; the worker thread only schedules it.
                             BeginInvoke(new MethodInvoker(() =>
                             {
-                                RegisterManager.SetCurrentRegister(massProps);
+                                try
+                                {
+                                    RegisterManager.SetCurrentRegister(massProps);
 
-                                PublicationRecord bankruptProps = RegisterManager.OpenPublicationEditor(NewID, OwnerID, bankruptMessages, this, false);
-                                webBrowser.InvokeExternalObjectSuccess(id, JsonConvert.SerializeObject(bankruptProps));
+                                    PublicationRecord bankruptProps = RegisterManager.OpenPublicationEditor(NewID, OwnerID, bankruptMessages, this, false);
+                                    webBrowser.InvokeExternalObjectSuccess(id, JsonConvert.SerializeObject(bankruptProps));
+                                }
+                                catch (Exception uiEx)
+                                {
+                                    _logger.Error("при загрузке реквизитов объявления произошла ошибка", uiEx);
+                                    webBrowser.InvokeExternalObjectFail(id, uiEx.Message);
+                                }
                             }));
                         }
                         catch (Exception ex)
