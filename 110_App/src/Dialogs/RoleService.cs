@@ -37,10 +37,10 @@ namespace Dialogs
             }
             catch (Exception exc)
             {
-                post.ErrorFormat("[Ошибка при получении ролей.]", exc);
-                // exc is not placed into the text, because the format string has no {0}. The new
-                // exception carries no inner exception.
-                throw new Exception(string.Format("[Ошибка при получении ролей.]", exc));
+                post.Error("[Ошибка при получении ролей.]", exc);
+                // exc is passed to the log, and the new exception carries it as the inner
+                // exception.
+                throw new Exception("[Ошибка при получении ролей.]", exc);
             }
         }
     }
