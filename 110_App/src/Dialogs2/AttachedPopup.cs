@@ -131,10 +131,10 @@ namespace Dialogs2
 				this.IsOpen = true;
 				System.Windows.Point point = this.child.PointToScreen(new System.Windows.Point(0.0, 0.0));
 				System.Windows.Point point2 = this.child.PointToScreen(new System.Windows.Point(this.child.ActualWidth, this.child.ActualHeight));
-				// The screen is the one found at initialization, and its Bounds sizes are compared
+				// The screen is the one found at initialization, and its Bounds edges are compared
 				// against screen coordinates. The popup closes if any corner reaches an edge,
-				// including x or y of exactly 0.
-				if (point.X <= 0.0 || point.Y <= 0.0 || point2.X >= (double)this.screen.Bounds.Width || point2.Y >= (double)this.screen.Bounds.Height)
+				// including a corner lying exactly on one.
+				if (point.X <= (double)this.screen.Bounds.Left || point.Y <= (double)this.screen.Bounds.Top || point2.X >= (double)this.screen.Bounds.Right || point2.Y >= (double)this.screen.Bounds.Bottom)
 				{
 					this.IsOpen = false;
 				}
