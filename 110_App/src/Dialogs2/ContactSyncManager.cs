@@ -198,17 +198,22 @@ namespace Dialogs2
                     // Идет получение данных, проверка по периоду прекращена - занято
                     this.RaiseProgress();
 
-                    foreach (var contact in ContactService.GetInstance().SearchContacts(text, query))
+                    try
                     {
-                        // The item is added before the limit is tested, so up to MaxResults + 1
-                        // contacts are returned, e.g. 26 with the default 25.
-                        result.Add(contact); if (count == this.MaxResults()) break;
-                        count = checked(count + 1);
+                        foreach (var contact in ContactService.GetInstance().SearchContacts(text, query))
+                        {
+                            // The item is added before the limit is tested, so up to MaxResults + 1
+                            // contacts are returned, e.g. 26 with the default 25.
+                            result.Add(contact); if (count == this.MaxResults()) break;
+                            count = checked(count + 1);
+                        }
                     }
-
-                    // The flag is reset and state raised only on normal completion; if the search
-                    // throws, isFetching stays true.
-                    this.isFetching = false;
+                    finally
+                    {
+                        // The flag is reset even if the search throws; state is raised only on
+                        // normal completion.
+                        this.isFetching = false;
+                    }
                     // Свободно
                     this.RaiseConnectionState();
                 }
