@@ -526,11 +526,11 @@ namespace Dialogs2
         /// </summary>
         protected override void OnClick(EventArgs e)
         {
-            if (IsMouseOverLeftIcon() || IsMouseOverLeftText())
+            if (GetShowLeftIcon() && (IsMouseOverLeftIcon() || IsMouseOverLeftText()))
             {
                 RaisePrimaryClick();
             }
-            else if (IsMouseOverRightIcon() || IsMouseOverRightText())
+            else if (GetShowRightIcon() && (IsMouseOverRightIcon() || IsMouseOverRightText()))
             {
                 RaiseSecondaryClick();
             }
