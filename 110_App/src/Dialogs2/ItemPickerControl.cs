@@ -56,6 +56,8 @@ public class ItemPickerControl : UserControl
 
 	private int groupFilter;
 
+	private bool filteredBinding;
+
 	public ItemPickerControl()
 	{
 		// -1 means no remembered selection; it is restored when the add form is cancelled.
@@ -238,6 +240,7 @@ public class ItemPickerControl : UserControl
 	/// </summary>
 	public void Bind(ListSource listSource, bool dropDownList, string format, string[] columns, bool withEmptyItem = false, int group = -1)
 	{
+		filteredBinding = false;
 		source = listSource;
 		displayFormat = format;
 		displayColumns = columns;
@@ -311,6 +314,7 @@ public class ItemPickerControl : UserControl
 
 	public void BindFiltered(ListSource listSource, bool dropDownList, string format, string[] columns, bool withEmptyItem = false, int group = -1)
 	{
+		filteredBinding = true;
 		source = listSource;
 		displayFormat = format;
 		displayColumns = columns;
@@ -438,11 +442,18 @@ public class ItemPickerControl : UserControl
 			Form form = source.CreateForm();
 			if (form != null)
 			{
-				// The snapshot must come before LoadItems replaces the entries.
+				// The snapshot must come before the reload replaces the entries.
 				if (form.ShowDialog(this) == DialogResult.OK)
 				{
 					pickedItems = this.GetPickedItems();
-					this.LoadItems();
+					if (filteredBinding)
+					{
+						this.LoadFilteredItems();
+					}
+					else
+					{
+						this.LoadItems();
+					}
 					this.RestoreSelection();
 				}
 				else
