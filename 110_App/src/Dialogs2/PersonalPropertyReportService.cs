@@ -56,13 +56,13 @@ namespace Dialogs2
 
             try
             {
-                // On any failure the method logs the error and returns an empty string, so callers
-                // cannot tell a failure from an empty section.
+                // On any failure the method logs the error and passes it on to the caller.
                 simpleText = global::PersonalPropertyReports.PersonalPropertyReport.BuildReport(itemList, needSignature);
             }
             catch (Exception e)
             {
                 logger.ErrorFormat(App.Resources.StringTable.Boj(), e);
+                throw;
             }
             return simpleText;
         }
@@ -145,6 +145,7 @@ namespace Dialogs2
             catch (Exception e)
             {
                 logger.ErrorFormat(App.Resources.StringTable.BoL(), e);
+                throw;
             }
             return simpleText;
         }
