@@ -95,7 +95,6 @@ namespace Dialogs2
 			mOpenLink = openLink;
 			if (mOpenLink != null)
 			{
-				mOpenLink.Click += this.OpenLink_Click;
 				mOpenLink.LinkClicked += this.OpenLink_LinkClicked;
 				mOpenLink.Paint += this.OpenLink_Paint;
 			}
