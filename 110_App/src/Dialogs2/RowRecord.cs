@@ -143,6 +143,7 @@ namespace Dialogs2
 		/// </summary>
 		public RowRecord()
 		{
+			this.SetEnabled(true);
 			this.SetName(StringTable.AllItemsName());
 			this.SetUniqueId(Guid.Empty);
 			this.SetLabel(string.Empty);
