@@ -46,11 +46,10 @@ namespace Dialogs2
 						{
 							return Assembly.LoadFrom(System.IO.Path.Combine(assPath, StringTable.StyleAssemblyFile()));
 						}
-						// This comparison combines string results from StringTable and converts
-						// them with Conversions.ToBoolean, which throws if the concatenated text
-						// is not a boolean literal.
+						// This comparison combines string results from StringTable and compares
+						// them with the colour name as strings.
 						bool isOtherVersion = excelVersion != StringTable.ThemeColorPrefix().ToUpper() + excelVersion;
-						if ((isOtherVersion != Conversions.ToBoolean(StringTable.ThemeColorPrefix2().ToUpper() + excelVersion)) != Conversions.ToBoolean(StringTable.ThemeColorFlag().ToUpper()))
+						if ((isOtherVersion != (excelVersion == StringTable.ThemeColorPrefix2().ToUpper() + excelVersion)) != (excelVersion == StringTable.ThemeColorFlag().ToUpper()))
 						{
 							return Assembly.LoadFrom(System.IO.Path.Combine(assPath, StringTable.StyleAssemblyFile()));
 						}
