@@ -63,8 +63,8 @@ namespace Dialogs2
         private void ApplyPlaceholderImages(MenuItem menu)
         {
             SmartItem[] items = menu.Items.Cast<SmartItem>().ToArray<SmartItem>();
-            // Max throws on an empty sequence, so a menu with no items must not reach this.
-            int height = items.Max(item => item.ImageSize.Height);
+            // A menu with no items gets a height of 0, so no placeholders are set.
+            int height = items.Select(item => item.ImageSize.Height).DefaultIfEmpty(0).Max();
             if (height > 0)
             {
                 items = items.Where(item => item.Image == null).ToArray<SmartItem>();
@@ -308,9 +308,10 @@ namespace Dialogs2
 
         private Rectangle GetImageBounds(Rectangle bounds)
         {
-            // Only valid when item.Image is set; PaintImage may pass the hover image, but the
-            // bounds still come from item.Image.
-            return new Rectangle(bounds.X + 2, (int)Math.Round(((bounds.Height - this.item.Image.Height) / 2d + 1d)), this.item.Image.Width, this.item.Image.Height);
+            // The bounds come from item.Image, or from the hover image when the item has no image
+            // of its own.
+            Image image = this.item.Image ?? this.ResolveImage;
+            return new Rectangle(bounds.X + 2, (int)Math.Round(((bounds.Height - image.Height) / 2d + 1d)), image.Width, image.Height);
         }
 
         private Rectangle GetTextBounds(Rectangle bounds)
