@@ -125,8 +125,8 @@ namespace Efrsb.Messages
         }
 
         /// <summary>
-        /// Returns the court act path; if the user declines reuse, Link is called and the path is
-        /// resolved again, which may still hit the cached entry in судАктPaths.
+        /// Returns the court act path; if the user declines reuse, Link is called, the cached entry in
+        /// судАктPaths is dropped and the path is resolved again.
         /// </summary>
         protected override string Добавить_Копию_Суд_Акта(Guid заявка_в_ЕФРСБid, Guid ДолжникId,
         Guid? ДелоId = null, DateTime? Дата = null)
@@ -145,6 +145,7 @@ namespace Efrsb.Messages
                     return path;
             }
             newUPDController.Link(заявка_в_ЕФРСБid, ДолжникId);
+            судАктPaths.Remove(заявка_в_ЕФРСБid);
             return Получить_путь_до_судебного_акта(заявка_в_ЕФРСБid, ДелоId, Дата);
         }
 
