@@ -110,9 +110,9 @@ namespace Efrsb.Messages {
                 return;
             }
 
-            // The whole new height is scaled, not just the delta. At 120 DPI the factor is 1.25,
-            // so a height of 400 with a delta of 100 becomes 625.
-            this.Height = ScaleToDpi(this, this.Height + this.Settings.HeightDelta);
+            // Only the delta is scaled, as the form already scales its own height. At 120 DPI the
+            // factor is 1.25, so a height of 400 with a delta of 100 becomes 525.
+            this.Height = this.Height + ScaleToDpi(this, this.Settings.HeightDelta);
         }
 
         /// <summary>
