@@ -37,8 +37,8 @@ namespace Efrsb.Messages
             block.Open("Сохранить созданный документ - настройка", false, f);
             try
             {
-                // The returned path has no extension in the string branch, so Process.Start relies
-                // on the file being found and opened as saved.
+                // The returned path carries the template's extension, so Process.Start opens the
+                // file by its type.
                 var fileName = сохранить_сгенерированный_документ(block, proc, template_path, as_file);
                 if (run_document && !string.IsNullOrEmpty(fileName) && File.Exists(fileName))
                 {
@@ -117,15 +117,13 @@ namespace Efrsb.Messages
                 var filename_all = String.Format("{0}_{1}",
                     template_path_filename,
                     date_ticks);
-                // Same name as filename_all but joined to the directory; no extension is appended
-                // here.
-                var fullfilename = Path.Combine(directory, String.Format("{0}_{1}",
+                // Same name as filename_all but joined to the directory, with the template's
+                // extension appended.
+                var fullfilename = Path.Combine(directory, String.Format("{0}_{1}{2}",
                     template_path_filename,
-                    date_ticks));
-                // Compared against "Htmls" without a dot, while Path.GetExtension returns a
-                // leading dot, so this branch is taken only when the extension text equals that
-                // string exactly.
-                if (string.Equals(Path.GetExtension(template_path), "Htmls",
+                    date_ticks, Path.GetExtension(template_path)));
+                // Compared against ".Htmls" with the leading dot that Path.GetExtension returns.
+                if (string.Equals(Path.GetExtension(template_path), ".Htmls",
                     StringComparison.InvariantCultureIgnoreCase))
                 {
                 // In the archive branch as_file is passed on as text, not decoded from Base64.
