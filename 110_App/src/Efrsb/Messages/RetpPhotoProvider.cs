@@ -220,7 +220,7 @@ namespace Efrsb.Messages
 			dynamic shell = Activator.CreateInstance(shellType);
 			dynamic shortcut = shell.CreateShortcut(shortcutPath);
 			shortcut.TargetPath = targetPath;
-			shortcut.Close();
+			shortcut.Save();
 		}
 
 		private static bool IsShortcutTo(string shortcutPath, string targetPath)
@@ -240,7 +240,7 @@ namespace Efrsb.Messages
 				return false;
 			}
 			string fullPath = Path.GetFullPath(targetPath);
-			foreach (string path in Directory.EnumerateFiles(directory, "*.pdf"))
+			foreach (string path in Directory.EnumerateFiles(directory, "*.lnk"))
 			{
 				string resolvedPath = ResolvePhotoFile(path);
 				if (!string.IsNullOrEmpty(resolvedPath) && string.Equals(Path.GetFullPath(resolvedPath), fullPath, StringComparison.OrdinalIgnoreCase))
