@@ -523,11 +523,11 @@ namespace Efrsb.Messages
             }
             else
             {
-                // This in-place branch stores the account phone without normalization, unlike the
-                // fresh build.
+                // This in-place branch normalizes the account phone the same way as the fresh
+                // build.
                 rosaAssigner.УчетныеДанныеЕЛК.ЕстьЛК = er.Column72;
                 rosaAssigner.УчетныеДанныеЕЛК.Email = !er.Column72 || er.IsColumn73Null() ? string.Empty : er.Column73;
-                rosaAssigner.УчетныеДанныеЕЛК.Телефон = !er.Column72 || er.IsColumn74Null() ? string.Empty : er.Column74;
+                rosaAssigner.УчетныеДанныеЕЛК.Телефон = !er.Column72 || er.IsColumn74Null() ? string.Empty : NormalizePhone(er.Column74);
             }
 
             return rosaAssigner;
