@@ -183,10 +183,9 @@ namespace Efrsb.Messages
                 return string.Equals(fileName, "Htmls", StringComparison.OrdinalIgnoreCase);
             }
 
-            // ".tar" matches with its dot; "Htmls" is compared without a dot, so that part only
-            // matches an extension string equal to it exactly.
+            // ".tar" and ".Htmls" are both compared with their dot, as GetExtension returns it.
             return string.Equals(fileNameExtension, ".tar", StringComparison.OrdinalIgnoreCase) ||
-                   string.Equals(fileNameExtension, "Htmls", StringComparison.OrdinalIgnoreCase);
+                   string.Equals(fileNameExtension, ".Htmls", StringComparison.OrdinalIgnoreCase);
         }
 
         private static void unpacking_archive(IDocumentSession block, string filePath, string data)
