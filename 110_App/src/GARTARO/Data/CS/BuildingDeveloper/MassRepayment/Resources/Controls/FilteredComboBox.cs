@@ -151,7 +151,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Resources.Controls
         }
 
         /// <summary>
-        /// Blanking the text with no selection makes the filter pass every item, then the old index
+        /// Clearing the saved text makes the filter pass every item, then the old index
         /// is restored so the shown text comes from the chosen item again.
         /// </summary>
         protected override void OnPreviewLostKeyboardFocus(KeyboardFocusChangedEventArgs e)
@@ -190,14 +190,19 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Resources.Controls
                 return false;
             }
 
-            if (this.Text.Length == 0)
+            if (this.s_oldText.Length == 0)
             {
                 return true;
             }
 
-            // Throws NullReferenceException if any property on the path returns null.
-            string itemValue = this.GetPropertyValue(item, SearchText).ToString();
-            return itemValue.ToLower().Contains(this.Text.ToLower());
+            // Items whose value on the path is null are hidden; an unset path uses the item itself.
+            object value = string.IsNullOrEmpty(SearchText) ? item : this.GetPropertyValue(item, SearchText);
+            if (value == null)
+            {
+                return false;
+            }
+            string itemValue = value.ToString();
+            return itemValue.ToLower().Contains(this.s_oldText.ToLower());
         }
 
         /// <summary>
@@ -211,6 +216,10 @@ namespace GARTARO.Data.CS.BuildingDeveloper.MassRepayment.Resources.Controls
             Type type = x.GetType();
             foreach (string name in names)
             {
+                if (x == null)
+                {
+                    return null;
+                }
                 PropertyInfo info = type.GetProperty(name);
                 if (info != null)
                 {
