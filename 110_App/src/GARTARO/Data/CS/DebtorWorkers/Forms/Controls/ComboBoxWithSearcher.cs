@@ -59,9 +59,8 @@ namespace GARTARO.Data.CS.DebtorWorkers.Forms.Controls
             {
                 TextBox.Focus();
                 TextBox.CaretIndex = 99999;
-                // SearchValue is read here without a null check, so this throws when no data set
-                // is bound.
-                if (SearchValue.GetDataItems().Count == 0 && !string.IsNullOrEmpty(TextBox.Text))
+                // SearchValue is checked for null here, since no data set may be bound.
+                if (SearchValue != null && SearchValue.GetDataItems().Count == 0 && !string.IsNullOrEmpty(TextBox.Text))
                 {
                     IsDropDownOpen = true;
                 }
