@@ -115,10 +115,11 @@ public partial class WorkerPropsControl
         var phoneNumber =
             (sender as TextBox).Text;
 
-        // Empty or mask-only text is skipped, which also stops the reset below from looping
-        // through this handler.
+        // Empty, mask-only or already "+7"-prefixed text is skipped, which also stops the reset
+        // below from looping through this handler.
         if (phoneNumber.StartsWith("_") ||
             phoneNumber.StartsWith(DefaultPhone) ||
+            phoneNumber.StartsWith("+7") ||
             string.IsNullOrEmpty(phoneNumber))
         {
             return;
