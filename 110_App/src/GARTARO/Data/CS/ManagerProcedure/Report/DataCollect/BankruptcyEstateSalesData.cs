@@ -224,10 +224,10 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 {
                     DebtSaleData debtSaleData = new JavaScriptSerializer().Deserialize<DebtSaleData>(debit.Category);
                     string soldSum = Regex.Replace(debtSaleData.SoldSum, @"\s+", "");
-                    // A debt with no sale date is always listed, even if it is not marked sold; a
+                    // A debt marked sold with no sale date is always listed; a
                     // dated one only if a report date is given and it is not later.
-                    if (string.IsNullOrEmpty(debtSaleData.SoldDate) ||
-                        !string.IsNullOrEmpty(debtSaleData.SoldDate) && dateReport.HasValue && DateTime.Parse(debtSaleData.SoldDate) <= dateReport)
+                    if (debtSaleData.IsSold && (string.IsNullOrEmpty(debtSaleData.SoldDate) ||
+                        !string.IsNullOrEmpty(debtSaleData.SoldDate) && dateReport.HasValue && DateTime.Parse(debtSaleData.SoldDate) <= dateReport))
                     {
                         saleData.Проданные_объекты_КМ.Add(new СведенияОПродажеОбъектаКМ
                         {
