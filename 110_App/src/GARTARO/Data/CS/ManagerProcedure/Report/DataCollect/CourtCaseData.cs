@@ -113,10 +113,10 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 return result.ToArray();
             }
 
-            // Needs a set continuation date that matches one history entry; otherwise this throws.
-            var procContinue = procedureContinue.Value;
-            var procEndProc = procedureContinueHistList.Where(x => x.ProcedureContinueDate == procContinue).ToList()[0];
-            DateTime? procedureEndDate = procEndProc.CourtDocDate;
+            // A set continuation date is looked up in the history; with no date or no matching entry nothing is cleared.
+            var procContinue = procedureContinue;
+            var procEndProc = procContinue.HasValue ? procedureContinueHistList.FirstOrDefault(x => x.ProcedureContinueDate == procContinue.Value) : null;
+            DateTime? procedureEndDate = procEndProc?.CourtDocDate;
             if (procedureEndDate != null && procedureEndDate.Value > dateReport)
             {
                 procedureContinue = null;
