@@ -135,27 +135,29 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 foreach (IList<CreditorRegistryRow> group in groupListVU)
                 {
                     FillGroupAward(manProcRow, group, ref currDebtTotal, ref paymentTotal, listForSorting,
-                        "Вознаграждение временного управляющего", i == groupListVU.Count && (RecordHelper.IsGuidOfType(procTypeId, RecordHelper.OwnershipType2.Observation) || RecordHelper.IsGuidOfType(procTypeId, RecordHelper.OwnershipType2.FinancialRecovery)), dateReport);
+                        "Вознаграждение временного управляющего", i == groupListVU.Count - 1 && (RecordHelper.IsGuidOfType(procTypeId, RecordHelper.OwnershipType2.Observation) || RecordHelper.IsGuidOfType(procTypeId, RecordHelper.OwnershipType2.FinancialRecovery)), dateReport);
                     i++;
                 }
 
+                i = 0;
                 // Конкурсный управляющий
                 var groupListKU = currentClaims.Where(row => row.IsActive && !row.IsReferenceNull() && row.StatusCode == (byte)StatusCode.Pending &&
                                     Regex.IsMatch(row.Title2, awardTextKU, RegexOptions.IgnoreCase)).GroupBy(row => row.ContactId).ToList();
                 foreach (IList<CreditorRegistryRow> group in groupListKU)
                 {
                     FillGroupAward(manProcRow, group, ref currDebtTotal, ref paymentTotal, listForSorting,
-                        "Вознаграждение конкурсного управляющего", i == groupListKU.Count, dateReport);
+                        "Вознаграждение конкурсного управляющего", i == groupListKU.Count - 1, dateReport);
                     i++;
                 }
 
+                i = 0;
                 // Финансовый управляющий
                 var groupListFU = currentClaims.Where(row => row.IsActive && !row.IsReferenceNull() && row.StatusCode == (byte)StatusCode.Pending &&
                                     Regex.IsMatch(row.Title2, awardTextFU, RegexOptions.IgnoreCase)).GroupBy(row => row.ContactId).ToList();
                 foreach (IList<CreditorRegistryRow> group in groupListFU)
                 {
                     FillGroupAward(manProcRow, group, ref currDebtTotal, ref paymentTotal, listForSorting,
-                        "Вознаграждение финансового управляющего", i == groupListFU.Count, dateReport);
+                        "Вознаграждение финансового управляющего", i == groupListFU.Count - 1, dateReport);
                     i++;
                 }
 
