@@ -62,9 +62,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             var debtorDebtRows = OrderDataAccess.FetchByIdFiltered(manProcRow.ManagerProcedure, "in_report").Debtors;
             foreach (DebtorsDataSet.DebtorsRow debtorDebtRow in debtorDebtRows)
             {
-                // Balance is read without a null check here; the share later divides the formatted
+                // Balance counts as 0 when null here; the share later divides the formatted
                 // Сумма, so the divisor applies to every amount before formatting.
-                var debtSum = debtorDebtRow.Balance / dv;
+                var debtSum = (debtorDebtRow.IsBalanceNull() ? 0 : debtorDebtRow.Balance) / dv;
                 var debtPaidSum = GetPaidSum(debtorDebtRow, dv);
                 debtorDebts.Add(new ДебиторскаяЗадолженность
                 {
@@ -245,9 +245,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             if (pretenzion.IsSend)
             {
                 notesText = string.Format("Направлена претензия");
-                // Equals on a null SendDate throws NullReferenceException, unlike the
-                // IsNullOrEmpty checks used elsewhere.
-                if (!pretenzion.SendDate.Equals(string.Empty))
+                // A null or empty SendDate adds no date, like the IsNullOrEmpty checks used
+                // elsewhere.
+                if (!string.IsNullOrEmpty(pretenzion.SendDate))
                 {
                     notesText = string.Format(@"{0} {1} г.", notesText, pretenzion.SendDate);
                 }
