@@ -24,9 +24,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
         public static Мера[] Collect(ManagerProcedureDataSet.ManagerProcedureRow manProcRow, DateTime? dateReport = null)
         {
             List<Мера> measureList = new List<Мера>();
-            // JavaScriptSerializer returns null for a null or empty string, so a procedure with no
+            // A null or empty string yields null here, so a procedure with no
             // stored measures skips this loop instead of failing.
-            List<МераМодель> measureListConvert = new JavaScriptSerializer().Deserialize<List<МераМодель>>(manProcRow.TextValue18);
+            List<МераМодель> measureListConvert = string.IsNullOrEmpty(manProcRow.TextValue18) ? null : new JavaScriptSerializer().Deserialize<List<МераМодель>>(manProcRow.TextValue18);
             if (measureListConvert != null)
             {
                 foreach (var convertedItem in measureListConvert)
