@@ -63,6 +63,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                         if (!(expense.Quantity == 3 && expense.Amount > 0))
                         {
                             string cat = string.Empty;
+                            string description = !expense.IsField06Null() ? expense.Description : string.Empty;
                             // Publication expenses are grouped under a reworded category key;
                             // every other expense groups under its own description.
                             if (!expense.IsField06Null() && expense.Description.Equals("Расходы на опубликование сообщений на ЕФРСБ"))
@@ -81,28 +82,28 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                             }
                             else
                             {
-                                if (ht[expense.Description] != null)
+                                if (ht[description] != null)
                                 {
-                                    CalcObjectAsDecimal(expense.Description, Math.Abs(expense.Amount), ht);
+                                    CalcObjectAsDecimal(description, Math.Abs(expense.Amount), ht);
                                 }
                                 else
                                 {
-                                    ht.Add(expense.Description, Math.Abs(expense.Amount));
+                                    ht.Add(description, Math.Abs(expense.Amount));
                                 }
                             }
                             // A kind keeps its note only while every expense of that kind has the
                             // same note; one differing note blanks it.
-                            if (dict.ContainsKey(cat.Equals(string.Empty) ? expense.Description : cat))
+                            if (dict.ContainsKey(cat.Equals(string.Empty) ? description : cat))
                             {
-                                if (expense.Notes != dict[cat.Equals(string.Empty) ? expense.Description : cat])
+                                if ((!expense.IsField07Null() ? expense.Notes : string.Empty) != dict[cat.Equals(string.Empty) ? description : cat])
                                 {
-                                    dict[cat.Equals(string.Empty) ? expense.Description : cat] = string.Empty;
+                                    dict[cat.Equals(string.Empty) ? description : cat] = string.Empty;
                                 }
                             }
                             else
                             {
-                                if (!expense.IsField07Null()) dict.Add(cat.Equals(string.Empty) ? expense.Description : cat, expense.Notes);
-                                else dict.Add(cat.Equals(string.Empty) ? expense.Description : cat, string.Empty);
+                                if (!expense.IsField07Null()) dict.Add(cat.Equals(string.Empty) ? description : cat, expense.Notes);
+                                else dict.Add(cat.Equals(string.Empty) ? description : cat, string.Empty);
                             }
                         }
                     }
