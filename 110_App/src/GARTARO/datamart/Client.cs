@@ -145,24 +145,24 @@ namespace gartaro.datamart
 			{
 				sb.Append( StringTable.GetString23594() ).Append( info.AmaVersion );
 			}
-			sb.Append( StringTable.GetString23595() ).Append( info.manager.name );
-			sb.Append( StringTable.GetString23596() ).Append( info.manager.surname );
-			sb.Append( StringTable.ManagerPatronymicParam() ).Append( info.manager.patronymic );
-			sb.Append( StringTable.ManagerEfrsbNumberParam() ).Append( info.manager.efrsb_number );
+			sb.Append( StringTable.GetString23595() ).Append( HttpUtility.UrlEncode( info.manager.name ) );
+			sb.Append( StringTable.GetString23596() ).Append( HttpUtility.UrlEncode( info.manager.surname ) );
+			sb.Append( StringTable.ManagerPatronymicParam() ).Append( HttpUtility.UrlEncode( info.manager.patronymic ) );
+			sb.Append( StringTable.ManagerEfrsbNumberParam() ).Append( HttpUtility.UrlEncode( info.manager.efrsb_number ) );
 			if ( !String.IsNullOrEmpty( info.manager.inn ) )
 			{
-				sb.Append( StringTable.ManagerInnParam() ).Append( info.manager.inn );
+				sb.Append( StringTable.ManagerInnParam() ).Append( HttpUtility.UrlEncode( info.manager.inn ) );
 			}
 			if ( info.manager.GalteNorAccount != null )
 			{
 				sb.Append( StringTable.GalteNorAccountParam() ).Append( info.manager.GalteNorAccount.Encrypt() );
 			}
-			sb.Append( StringTable.DebtorNameParam() ).Append( info.debtor.name );
-			sb.Append( StringTable.DebtorInnParam() ).Append( info.debtor.inn );
-			sb.Append( StringTable.DebtorOgrnParam() ).Append( info.debtor.ogrn );
-			sb.Append( StringTable.DebtorSnilsParam() ).Append( info.debtor.snils );
-			sb.Append( StringTable.ProcedureTypeParam() ).Append( info.procedure.type );
-			sb.Append( StringTable.CaseNumberParam() ).Append( info.procedure.case_number );
+			sb.Append( StringTable.DebtorNameParam() ).Append( HttpUtility.UrlEncode( info.debtor.name ) );
+			sb.Append( StringTable.DebtorInnParam() ).Append( HttpUtility.UrlEncode( info.debtor.inn ) );
+			sb.Append( StringTable.DebtorOgrnParam() ).Append( HttpUtility.UrlEncode( info.debtor.ogrn ) );
+			sb.Append( StringTable.DebtorSnilsParam() ).Append( HttpUtility.UrlEncode( info.debtor.snils ) );
+			sb.Append( StringTable.ProcedureTypeParam() ).Append( HttpUtility.UrlEncode( info.procedure.type ) );
+			sb.Append( StringTable.CaseNumberParam() ).Append( HttpUtility.UrlEncode( info.procedure.case_number ) );
 		}
 
 		public UploadResponce Upload( UploadInfo info )
@@ -247,7 +247,7 @@ namespace gartaro.datamart
 			StringBuilder sb = new StringBuilder();
 			sb.Append( BaseUrl ).Append( StringTable.GetString23607() ).Append( id );
 			sb.Append( StringTable.GetString23608() ).Append( document.ID_Object );
-			sb.Append( StringTable.GetString23609() ).Append( document.filename );
+			sb.Append( StringTable.GetString23609() ).Append( HttpUtility.UrlEncode( document.filename ) );
 			string content_type = StringTable.GetString23610();
 			HttpStatusCode http_status_code;
 			string json = this.PostData( sb.ToString(), document.content, out http_status_code, content_type, AuthToken );
@@ -535,6 +535,10 @@ namespace gartaro.datamart
 							break;
 						}
 						offset += read;
+					}
+					if ( offset < length )
+					{
+						throw new EndOfStreamException();
 					}
 					return content;
 				}
