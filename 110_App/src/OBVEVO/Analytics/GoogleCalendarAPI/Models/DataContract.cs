@@ -92,12 +92,18 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Models
         /// </summary>
         public static bool EqualsBySummaryDescriptionAndDate(GoogleEvent first, GoogleEvent second)
         {
-            // Start and end are compared with object.Equals, so the result depends on how
-            // GoogleEventDate defines equality.
+            // Start and end are compared by their date and dateTime strings.
             return string.Equals(first.summary, second.summary)
                 && string.Equals(first.description, second.description)
-                && object.Equals(first.start, second.start)
-                && object.Equals(first.end, second.end);
+                && DatesEqual(first.start, second.start)
+                && DatesEqual(first.end, second.end);
+        }
+
+        private static bool DatesEqual(GoogleEventDate a, GoogleEventDate b)
+        {
+            if (a == null || b == null)
+                return a == b;
+            return string.Equals(a.date, b.date) && string.Equals(a.dateTime, b.dateTime);
         }
     }
     #endregion
@@ -500,16 +506,20 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Models
                 // The UTC value is formatted to the minute with no zone marker, so a reader has to
                 // know it is UTC.
                 if (_efrsbPublishDate != DateTime.MinValue)
-                    return _efrsbPublishDate.ToString("dd.MM.yyyy HH:mm");
+                    return _efrsbPublishDate.ToString("dd.MM.yyyy HH:mm", CultureInfo.InvariantCulture);
                 else
                     return null;
             }
             set 
             {
                 DateTime dt = DateTime.MinValue;
-                // Parsing follows the current culture. A value without an offset is taken as
-                // local, and then ToUniversalTime shifts it.
-                if (DateTime.TryParse(value, out dt))
+                // Text in the getter's own format is read as UTC. Other text follows the current
+                // culture; a value without an offset is taken as local, and then ToUniversalTime shifts it.
+                if (DateTime.TryParseExact(value, "dd.MM.yyyy HH:mm", CultureInfo.InvariantCulture, DateTimeStyles.AssumeUniversal | DateTimeStyles.AdjustToUniversal, out dt))
+                {
+                    _efrsbPublishDate = dt;
+                }
+                else if (DateTime.TryParse(value, out dt))
                 {
                     _efrsbPublishDate = dt.ToUniversalTime();
                 }
