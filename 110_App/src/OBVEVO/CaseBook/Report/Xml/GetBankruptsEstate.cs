@@ -74,8 +74,8 @@ namespace OBVEVO.CaseBook.Report.Xml
                                 included_market.Add(r.MarketValue != 0 ? r.MarketValue : r.Value);
                             }
                             else {
-                                included_balance.Add(r.BalanceValue != 0 ? r.BalanceValue : r.Value);
-                                included_market.Add(r.MarketValue != 0 ? r.MarketValue : r.Value);
+                                excluded_balance.Add(r.BalanceValue != 0 ? r.BalanceValue : r.Value);
+                                excluded_market.Add(r.MarketValue != 0 ? r.MarketValue : r.Value);
                             }
                     }
                 }
