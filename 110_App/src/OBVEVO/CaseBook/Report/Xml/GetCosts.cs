@@ -4,6 +4,7 @@ using Model.Procedures;
 using Providers;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace OBVEVO.CaseBook.Report.Xml
@@ -87,7 +88,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                             var new_cost = new Расход { Получатель = new Получатель { Наименование = nameOrg, ИНН = recInn }, 
                                                         Цель = !cost.IsPurposeNull() ? cost.Purpose : null, 
                                                         Номер = !cost.IsNumberNull() ? cost.Number : null, 
-                                                        Сумма = Convert.ToString(cost.Amount) };
+                                                        Сумма = Convert.ToString(cost.Amount, CultureInfo.InvariantCulture) };
 
                             // The first cost creates the array and each later one copies it with
                             // one more element, so the costs keep their load order within the
@@ -118,7 +119,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                                                                               ИНН = recInn },
                                                 Цель = !cost.IsPurposeNull() ? cost.Purpose : null,
                                                 Номер = !cost.IsNumberNull() ? cost.Number : null,
-                                                Сумма = Convert.ToString(cost.Amount) };
+                                                Сумма = Convert.ToString(cost.Amount, CultureInfo.InvariantCulture) };
                     // "Не выбран" is written as the group kind exactly as shown.
                     var new_group = new Группа_расходов { Вид = "Не выбран", Расходы_группы = new Расход[] { new_cost } };
 
@@ -198,7 +199,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                                 var new_cost = new Расход { Получатель = new Получатель { Наименование = nameOrg, ИНН = recInn },
                                                             Цель = !cost.IsPurposeNull() ? cost.Purpose : null,
                                                             Номер = !cost.IsNumberNull() ? cost.Number : null,
-                                                            Сумма = Convert.ToString(cost.Amount) };
+                                                            Сумма = Convert.ToString(cost.Amount, CultureInfo.InvariantCulture) };
 
                                 // Appending copies the array, which keeps the costs in their load
                                 // order.
@@ -232,7 +233,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                             },
                             Цель = !cost.IsPurposeNull() ? cost.Purpose : null,
                             Номер = !cost.IsNumberNull() ? cost.Number : null,
-                            Сумма = Convert.ToString(cost.Amount)
+                            Сумма = Convert.ToString(cost.Amount, CultureInfo.InvariantCulture)
                         };
                         var new_group = new Группа_расходов { Вид = "Не выбран", Расходы_группы = new Расход[] { new_cost } };
 
