@@ -506,7 +506,7 @@ namespace OBVEVO.CaseBook.Report.Xml
 
       var serializer = new JavaScriptSerializer();
       // The JSON field may be null or empty; an empty result list is returned in that case.
-      var appealsJson = serializer.Deserialize<List<AppealsJson>>(procedureInfo.oppgru);
+      var appealsJson = string.IsNullOrEmpty(procedureInfo.oppgru) ? null : serializer.Deserialize<List<AppealsJson>>(procedureInfo.oppgru);
 
       if (appealsJson != null && appealsJson.Count > 0)
       {
@@ -682,7 +682,7 @@ namespace OBVEVO.CaseBook.Report.Xml
       creditorRegistryInfo.Всего_рассмотрено_заявленных_требований = -1;
       // An empty string keeps -1 here, but a null field or no saved data triggers a live count of
       // reviewed claims as of now.
-      if (row != null && row.TotalReviewedClaim != string.Empty)
+      if (row != null && !string.IsNullOrEmpty(row.TotalReviewedClaim))
       {
         creditorRegistryInfo.Всего_рассмотрено_заявленных_требований = Convert.ToInt32(row.TotalReviewedClaim);
       }
@@ -1024,7 +1024,7 @@ namespace OBVEVO.CaseBook.Report.Xml
               string measResult = "";
               // A leading dd.MM.yyyy date is cut from the reply text and the first letter lowered,
               // so "12.03.2020 Ответ получен" becomes "ответ получен" after the reply date.
-              if (mail.sbh.Length > 1)
+              if (mail.sbh != null && mail.sbh.Length > 1)
               {
                 Regex rgx = new Regex("^\\d\\d\\.\\d\\d\\.\\d\\d\\d\\d");
                 string rawMeasResult = mail.sbh;
@@ -1039,7 +1039,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                   measResult = rawMeasResult;
               }
               else
-                measResult = mail.sbh;
+                measResult = mail.sbh ?? string.Empty;
 
               // Several replies are appended without a separator between them.
               resultStr.AppendFormat("{0} {1}", mail.anubh.ToShortDateString(), measResult.Trim());
