@@ -168,18 +168,17 @@ namespace OBVEVO.CaseBook.Report.Xml
                     {
                         foreach (CasebookCourtDecisionListRow courtRow in courtDT)
                         {
-                            // This appends "; " only while the text is still empty. Any decision
-                            // that has a result then overwrites the whole text, so only the last
-                            // such decision's text and date survive.
-                            if (string.IsNullOrEmpty(resultText))
+                            // This appends "; " before each further decision that has a result text, so
+                            // every such decision's text is kept; the last one's date survives.
+                            if (!string.IsNullOrEmpty(resultText) && courtRow.IsRESULT_0Null() != true && courtRow.IsRESULTNull() == false)
                                 resultText += "; ";
 
                             // Если решение вынесено - мы пишем это как результат
                             if (courtRow.IsRESULT_0Null() != true)
                             {
                                 // A decision with a result date but no result text still sets the
-                                // date and clears the text to null.
-                                resultText = courtRow.IsRESULTNull() == false ? courtRow.RESULT : null;
+                                // date and adds no text.
+                                resultText = courtRow.IsRESULTNull() == false ? resultText + courtRow.RESULT : resultText;
                                 resultDate = courtRow.IsRESULT_0Null() == false ? XMLModelDateHelper.GetDateString(courtRow.RESULT_0) : null;
                             }
                         }
