@@ -365,7 +365,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                 DebtorDebtInfo debtorDebtInfo = new DebtorDebtInfo();
 
                 debtorDebtInfo.IsPersonalItem = false;
-                debtorDebtInfo.DebtorName = debtRow.DEBTOR_NAME;
+                debtorDebtInfo.DebtorName = debtRow.IsDEBTOR_NAMENull() ? string.Empty : debtRow.DEBTOR_NAME;
                 debtorDebtInfo.DebtorINN = debtRow.IsDEBTOR_INNNull() ? string.Empty : debtRow.DEBTOR_INN;
                 debtorDebtInfo.DebtSum = debtRow.IsDEBT_SUMNull() ? 0 : debtRow.DEBT_SUM;
                 debtorDebtInfo.RepaidSum = debtRow.IsREPAID_SUMNull() ? 0 : debtRow.REPAID_SUM;
