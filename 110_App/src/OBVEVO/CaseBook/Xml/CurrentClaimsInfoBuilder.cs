@@ -89,8 +89,7 @@ namespace OBVEVO.CaseBook.Xml {
           if (!creditors.ContainsKey(registryRow.TemplateId)) {
             var contact = SomeData.data.TableCre_Contact_Get(registryRow.TemplateId);
 
-            // When the contact has no rows, creditor stays null and the Требования access below
-            // throws.
+            // When the contact has no rows, creditor stays null and the registry row is skipped.
             if (contact.Rows.Count > 0) {
               creditor = GetCreditorContact(contact[0]);
               creditor.ID_Кредитора = registryRow.TemplateId;
@@ -99,6 +98,8 @@ namespace OBVEVO.CaseBook.Xml {
           } else {
             creditor = creditors[registryRow.TemplateId];
           }
+          if (creditor == null)
+            continue;
           var claims = GetClaims(registryRow, dictAccTransConfirms);
           if (creditor.Требования != null) {
             var creditorClaims = creditor.Требования.ToList();
