@@ -267,6 +267,8 @@ namespace OBVEVO.Common.CS.UI.Controls
       // Every edit key is handled here against the provider and then marked Handled, so the
       // TextBox never edits Text on its own and Text stays a rendering of the provider.
       base.OnPreviewKeyDown(EventArgs);
+      if( this.IsReadOnly )
+        return;
       // Сохраняем позиции курсора и выделения.
       int TextCoordinate = this.SelectionStart;
       int TextSelectionLength = this.SelectionLength;
@@ -469,7 +471,7 @@ namespace OBVEVO.Common.CS.UI.Controls
       // RawValue holds text only when the mask is complete and no validation errors exist on this
       // element or its logical children; otherwise it is empty.
       if( this.GetProvider().MaskCompleted && this.IsValid() )
-        this.SetRawValue(Text);
+        this.SetRawValue(GetProvider().ToString(GetProvider().IncludePrompt, GetProvider().IncludeLiterals));
       else
         this.SetRawValue(string.Empty);
       SelectionStart = Position;
