@@ -116,7 +116,7 @@ namespace OBVEVO.DataExchange.Xml
                 {
                     var creditorContactRow = AddressRepository.LoadByKey(регистровоеЗаписьКредитора.Counterparty, null, null);
                     // When the counterparty row is missing, creditorContact stays null and the
-                    // Требования access below throws.
+                    // registry row is skipped below.
                     if (creditorContactRow.esbInstructCounterparty.Rows.Count > 0)
                     {
                         creditorContact = GetCreditorContact(creditorContactRow.esbInstructCounterparty[0]);
@@ -131,6 +131,9 @@ namespace OBVEVO.DataExchange.Xml
                     creditorContact = dictContacts[регистровоеЗаписьКредитора.Counterparty];
                 }
                 
+                if (creditorContact == null)
+                    continue;
+
                 var claims = GetClaims(регистровоеЗаписьКредитора, accTransConfirms);
                 if (creditorContact.Требования != null)
                 {
