@@ -173,13 +173,16 @@ namespace OBVEVO.DataExchange.Xml
                                 
                                 if (!esbObject.IsIDMoneyFlowNull())
                                 {
-                                    // FirstOrDefault may return null here, and the next statement
-                                    // dereferences it without a check.
+                                    // FirstOrDefault may return null here, so the counterparty is
+                                    // loaded only when an entry was found.
                                     mfitem = EntryRepository.LoadWithTransaction(esbObject.IDMoneyFlow, null).esbMoneyFlow.FirstOrDefault();
+                                    if (mfitem != null)
+                                    {
                                     
                                         BankContactCollection package =
                                             AddressRepository.LoadByKey(mfitem.IDinstrctrp, null, null);
                                         flow = package.esbInstructCounterparty.Rows.Count > 0 ? package.esbInstructCounterparty[0] : null;
+                                    }
                                     
                                 }
 
@@ -415,7 +418,7 @@ namespace OBVEVO.DataExchange.Xml
                 return res;
 
             Double repaymentToDebtor = debt.IsCeilingNull() ? Convert.ToDouble(null) : Convert.ToDouble(debt.Ceiling);
-            Double recoveredFromEnforcement = debt.IsRateNull() ? Convert.ToDouble(null) : Convert.ToDouble(debt.Rate);
+            Double recoveredFromEnforcement = debt.IsInterestNull() ? Convert.ToDouble(null) : Convert.ToDouble(debt.Interest);
             Double writtenOff = debt.IsLimitNull() ? Convert.ToDouble(null) : Convert.ToDouble(debt.Limit);
 
             res = fullsum - repaymentToDebtor - recoveredFromEnforcement - writtenOff;
