@@ -56,10 +56,11 @@ namespace OBVEVO.Domain.CreditorMeetings.Member
             if (comp == null) return -1;
 
             // Compares array and object references, not contents, so two equal copies still count
-            // as different; Court is not compared.
+            // as different.
             if (Creditors != comp.Creditors ||
                 Representatives != comp.Representatives ||
                 SRO != comp.SRO ||
+                Court != comp.Court ||
                 Rosreestr != comp.Rosreestr ||
                 AnyMembers != comp.AnyMembers) {
                 return -1;
