@@ -90,7 +90,7 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
                             System.Reflection.FieldInfo fieldInfo = item.GetType().GetField(DisplayMemberPath);
                             if (fieldInfo != null)
                             {
-                                return fieldInfo.GetValue(item).ToString();
+                                return fieldInfo.GetValue(item)?.ToString() ?? string.Empty;
                             }
                             break;
                         case System.Reflection.MemberTypes.Property:
@@ -98,7 +98,7 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
                             System.Reflection.PropertyInfo propertyInfo = item.GetType().GetProperty(DisplayMemberPath);
                             if (propertyInfo != null)
                             {
-                                return propertyInfo.GetValue(item, null).ToString();
+                                return propertyInfo.GetValue(item, null)?.ToString() ?? string.Empty;
                             }
                             break;
                     }
@@ -164,7 +164,7 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
             {
                 if (m_itemSourcePresentations[i] == presentation)
                 {
-                    SearchBox.SelectedIndex = i;
+                    SearchBox.SelectedItem = m_itemSource[i];
                     return;
                 }
             }
@@ -271,10 +271,14 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
 
         private void DelaySearch(string text)
         {
-            m_queuedText.Enqueue(text);
-            if (!m_isSearching)
+            lock (m_lock)
             {
-                ThreadPool.QueueUserWorkItem(o => { QueueProcessing(); });
+                m_queuedText.Enqueue(text);
+                if (!m_isSearching)
+                {
+                    m_isSearching = true;
+                    ThreadPool.QueueUserWorkItem(o => { QueueProcessing(); });
+                }
             }
         }
 
@@ -318,7 +322,11 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
 
             lock (m_lock)
             {
-                m_isSearching = false;
+                m_isSearching = m_queuedText.Count > 0;
+                if (m_isSearching)
+                {
+                    ThreadPool.QueueUserWorkItem(o => { QueueProcessing(); });
+                }
             }
         }
 
@@ -335,7 +343,7 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
         /// </summary>
         private List<object> FilterItems(string searchPattern)
         {
-            if (string.IsNullOrEmpty(searchPattern))
+            if (string.IsNullOrEmpty(searchPattern) || m_itemSourcePresentations == null)
                 return m_itemSource;
 
             var fitItems = new List<object>();
@@ -378,7 +386,7 @@ namespace OBVEVO.UIBase.Lookup.FilterableLookup
             {
                 ResetSearch();
             }
-            else if (SearchBox.SelectedIndex != -1 && m_itemSourcePresentations[SearchBox.SelectedIndex] != SearchBox.Text)
+            else if (SearchBox.SelectedIndex != -1 && GetItemValue(SearchBox.SelectedItem) != SearchBox.Text)
             {
                 ResetSearch();
             }
