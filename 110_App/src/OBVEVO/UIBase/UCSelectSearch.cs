@@ -130,6 +130,7 @@ namespace OBVEVO.UIBase
 		private void FillCBoxSearch()
 		{
 			GetSearchBox().Items.Clear();
+			oItems.Clear();
 			System.Data.DataView vw = olDS.Tables[0].DefaultView;
 			vw.Sort = oStrPro[0] + Constants.vbCrLf;
 			foreach (System.Data.DataRowView rw in vw)
@@ -288,7 +289,7 @@ namespace OBVEVO.UIBase
 		/// <param name="ID">Идентификатор выделяемого элемента</param>
 		public void SelectById(System.Guid ID)
 		{
-			var item = GetSearchBox().Items.Cast<RowDisplayItem>().FirstOrDefault(a => (a.GetRow()[oStrRef] == null ? System.Guid.Empty : (System.Guid) a.GetRow()[oStrRef]) == ID);
+			var item = GetSearchBox().Items.Cast<RowDisplayItem>().FirstOrDefault(a => ((a.GetRow()[oStrRef] == null || a.GetRow()[oStrRef] is System.DBNull) ? System.Guid.Empty : (System.Guid) a.GetRow()[oStrRef]) == ID);
 			if (Information.TypeName(item) != "Nothing")
 			{
 				GetSearchBox().SelectedItem = item;
