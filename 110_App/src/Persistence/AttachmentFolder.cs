@@ -234,6 +234,9 @@ namespace Persistence {
                 return;
             }
             MoveContents(target);
+            if (!Directory.Exists) {
+                directory = target;
+            }
         }
 
         /// <summary>
