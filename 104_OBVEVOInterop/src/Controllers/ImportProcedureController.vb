@@ -922,7 +922,7 @@ Namespace OBVEVO.Interop.Controllers
 				Next
 			End If
 
-			If importProcedureSetting.ImportCreditorRegistry Then
+			If importProcedureSetting.ImportCreditorRegistry OrElse importProcedureSetting.ImportCurrentCreditorRegistry Then
 				For Each row In importProcedureData.ACAPStatementDS.acap_statement
 
 					Dim origId As Guid = row.id_statement
@@ -988,7 +988,7 @@ Namespace OBVEVO.Interop.Controllers
 						item.group_id = importProcedureData.ItemGroupOld(item.group_id).group_id
 					End If
 					' Claim links are remapped only when some registry was imported. Otherwise the
-					' old id stays.
+					' link is cleared.
 					If Not item.Isclaim_idNull Then
 						If importProcedureSetting.ImportCreditorRegistry OrElse importProcedureSetting.ImportCurrentCreditorRegistry Then
 							Dim claimRow = importProcedureData.CreditorRegistryDS.CreditorClaim.FirstOrDefault(Function(row)
@@ -999,6 +999,8 @@ Namespace OBVEVO.Interop.Controllers
 							Else
 								item.claim_id = claimRow.claim_id
 							End If
+						Else
+							item.Setclaim_idNull()
 						End If
 					End If
 					If Not item.IsbankNull Then
@@ -1156,6 +1158,8 @@ Namespace OBVEVO.Interop.Controllers
 							item.claim_id = newClaimRow.claim_id
 						End If
 					Next
+				Else
+					importProcedureData.ItemListCreditorClaimDS.ItemListCreditorClaimTable.Clear()
 				End If
 			End If
 
