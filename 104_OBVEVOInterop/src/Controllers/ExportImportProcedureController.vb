@@ -375,9 +375,10 @@ Namespace OBVEVO.Interop.Controllers
         Friend Shared Function RemoveControlCharacters(text As String) As String
             Dim result = New StringBuilder()
             For Each c In text
-                ' Control characters that count as whitespace, such as tab, LF and CR, are kept.
+                ' Control characters that count as whitespace and that XML can hold, such as tab, LF
+                ' and CR, are kept.
                 ' Example: "a" & Chr(1) & "b" & vbTab & "c" becomes "ab" & vbTab & "c".
-                If Not Char.IsControl(c) OrElse Char.IsWhiteSpace(c) Then
+                If Not Char.IsControl(c) OrElse (Char.IsWhiteSpace(c) AndAlso XmlConvert.IsXmlChar(c)) Then
                     result.Append(c)
                 End If
             Next
@@ -454,9 +455,9 @@ Namespace OBVEVO.Interop.Controllers
                         listColumns.Remove(FoundColumn)
                     End If
                     ' After a matched value the reader sits on the text node, and Skip moves to
-                    ' the closing tag. For an unmatched element, Skip passes over it together with
-                    ' all its children.
-                    reader.Skip()
+                    ' the closing tag. An unmatched element is read through to its closing tag,
+                    ' together with all its children.
+                    If FoundColumn IsNot Nothing Then reader.Skip() Else reader.ReadSubtree().Close()
                 End If
             End While
         End Sub
@@ -519,7 +520,7 @@ Namespace OBVEVO.Interop.Controllers
 
                         listColumns.Remove(FoundColumn)
                     End If
-                    reader.Skip()
+                    If FoundColumn IsNot Nothing Then reader.Skip() Else reader.ReadSubtree().Close()
                 End If
             End While
         End Sub
