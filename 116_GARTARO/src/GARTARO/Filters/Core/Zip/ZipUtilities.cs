@@ -82,7 +82,7 @@ namespace GARTARO.Filters.Core.Zip
 					}
 				}
 				msZIP.Close();
-				return msZIP.GetBuffer();
+				return msZIP.ToArray();
 			}catch(Exception ex){
 				Alert.Warning(UserFilter.FormForAlert, ex.ToString());
 				return null;
