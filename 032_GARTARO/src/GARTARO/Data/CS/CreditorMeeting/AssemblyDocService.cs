@@ -2640,7 +2640,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
 
                 // The five characters are replaced with entities so the value is safe both as XML
                 // text and in a later AppendFormat. Control characters are dropped unless they are
-                // whitespace such as a tab or a newline.
+                // whitespace that XML can hold, such as a tab or a newline.
                 if (c.ToString() == "&")
                 {
                     result.Append("&amp;");
@@ -2661,7 +2661,7 @@ namespace GARTARO.Data.CS.CreditorMeeting
                 {
                     result.Append("&#125;");
                 }
-                else if (!Char.IsControl(c) || Char.IsWhiteSpace(c))
+                else if (!Char.IsControl(c) || (Char.IsWhiteSpace(c) && XmlConvert.IsXmlChar(c)))
                 {
                     result.Append(c);
                 }
