@@ -2691,7 +2691,7 @@ namespace OBVEVO.Model.Assembly
                 {
                     result.Append("&#125;");
                 }
-                else if (!char.IsControl(currentChar) || char.IsWhiteSpace(currentChar))
+                else if (!char.IsControl(currentChar) || (char.IsWhiteSpace(currentChar) && XmlConvert.IsXmlChar(currentChar)))
                 {
                     result.Append(currentChar);
                 }
