@@ -349,7 +349,7 @@ Public Module XmlUtils
             Else
                 'если символ не управляющий 
                 'для читабельности обязательно добавляем пробельные символы
-                If Not Char.IsControl(ch) Or Char.IsWhiteSpace(ch) Then
+                If Not Char.IsControl(ch) Or (Char.IsWhiteSpace(ch) AndAlso XmlConvert.IsXmlChar(ch)) Then
                     builder.Append(ch)
                 End If
             End If
