@@ -290,8 +290,8 @@ namespace Reports
 
 		/// <summary>
 		/// Five characters are replaced with their own strings. Other control characters are
-		/// dropped unless they are also whitespace, so tabs and line breaks survive. An empty input
-		/// returns an empty string.
+		/// dropped unless they are also whitespace that XML can hold, so tabs and line breaks
+		/// survive. An empty input returns an empty string.
 		/// </summary>
 		internal static string EscapeText(string text)
 		{
@@ -320,7 +320,7 @@ namespace Reports
 				{
 					stringBuilder.Append(StringTable.bnh());
 				}
-				else if (!char.IsControl(c) | char.IsWhiteSpace(c))
+				else if (!char.IsControl(c) | (char.IsWhiteSpace(c) && XmlConvert.IsXmlChar(c)))
 				{
 					stringBuilder.Append(c);
 				}
