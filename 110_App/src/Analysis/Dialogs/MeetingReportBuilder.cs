@@ -2179,7 +2179,7 @@ namespace Analysis.Dialogs
                 {
                     result.Append(StringTable.bnh());
                 }
-                else if (!char.IsControl(symbol) || char.IsWhiteSpace(symbol))
+                else if (!char.IsControl(symbol) || (char.IsWhiteSpace(symbol) && XmlConvert.IsXmlChar(symbol)))
                 {
                     result.Append(symbol);
                 }
