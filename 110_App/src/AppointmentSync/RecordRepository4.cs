@@ -186,9 +186,9 @@ namespace AppointmentSync
             {
                 ProjectData.SetProjectError(ex);
                 Exception ae = ex;
-                // ad is still null if the adapter constructor threw, so there is no transaction to
-                // roll back.
-                if (ad != null)
+                // ad is still null if the adapter constructor threw, and its Transaction is null if
+                // BeginTransaction threw, so there is no transaction to roll back.
+                if (ad != null && ad.Transaction != null)
                 {
                     ad.Transaction.Rollback();
                 }
