@@ -78,8 +78,7 @@ namespace AppointmentSync
                 adapter.DataAdapter.UpdateCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.InsertCommand.Transaction = adapter.Transaction;
                 adapter.DataAdapter.DeleteCommand.Transaction = adapter.Transaction;
-                // GetChanges returns null when the set holds no changes.
-                adapter.DataAdapter.Update(recordSet.GetChanges());
+                adapter.DataAdapter.Update(recordSet);
                 adapter.Transaction.Commit();
             }
             catch (Exception ex)
