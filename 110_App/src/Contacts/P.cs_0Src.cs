@@ -104,7 +104,7 @@ namespace Contacts
             var commandText = @"INSERT INTO act1986license("
                           + @"act1986license_id, person_id, " + columnList
                           + @") SELECT @act1986license_id, @person_id_new, " + columnList
-                          + @" FROM act1986license WHERE person_id = @person_id_old";
+                          + @" FROM act1986license WHERE act1986license_id = @person_id_old";
 
             insertCommandText = commandText;
         }
