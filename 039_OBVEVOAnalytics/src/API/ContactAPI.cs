@@ -90,6 +90,8 @@ namespace OBVEVO.Analytics.API
                     var strResult = GetResponse(url);
 
                     result = serializer.Deserialize<SimpleRequest<QueryContacts>>(strResult);
+                    if (result == null || !result.status || result.data == null || result.data.items == null)
+                        throw new System.IO.InvalidDataException();
                 }
                 catch (Exception ex)
                 {
