@@ -123,8 +123,9 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.OS
 				}
 				catch( Exception e )
 				{
-					// Any error is logged, and the partly filled item is still added.
+					// Any error is logged, and the partly filled item is left out.
 					log.Error( "Import has error.", e );
+					continue;
 				}
 				AddKmItem( Kmitem );
 				OnAppendKmItem( Kmitem );
