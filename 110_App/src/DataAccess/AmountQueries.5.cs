@@ -711,7 +711,7 @@ namespace DataAccess
 
                     long entryNumber = row2.Number;
                     tab1.Clear();
-                    DataSetLoader2.LinkEntriesByType(guid1, accountRow.StatusCode, accountRow.Priority, accountRow.ContactId, tab1, true, (IDbTransaction)null);
+                    DataSetLoader2.LinkEntriesByType(guid1, accountRow.StatusCode, (byte)1, accountRow.ContactId, tab1, true, (IDbTransaction)null);
                     var claimRow = tab1.Claims.First(r => r.RowState != DataRowState.Deleted);
 
                     string kindText = StringTable.PaymentKindText();
