@@ -373,9 +373,8 @@ namespace GARTARO.Subsidiary.Data.BO
 			contactInfo.Inn = row.inn;
 			contactInfo.PassportSeries = row.passport_series;
 			contactInfo.PassportNumber = row.passport_number;
-			// This path keeps passport_given with its appended date and does not split out
-			// PassportGivenDate, unlike GetControlPersonFromRow.
-			contactInfo.PassportGiven = row.passport_given;
+			contactInfo.PassportGiven = Regex.Replace(row.passport_given, @"\d\d\.\d\d\.\d\d\d\d", string.Empty).Trim();
+			contactInfo.PassportGivenDate = GetPassportGivenDate(row.passport_given);
 			contactInfo.IsPhysical = row.type_id == physicalPersonId;
 			contactInfo.Ogrn = row.ogrn;
 			contactInfo.Phone = row.phone;
@@ -480,7 +479,7 @@ namespace GARTARO.Subsidiary.Data.BO
 				string passportGivenDateStr = controlPerson.Contact.PassportGivenDate.Value.Date.ToString("dd.MM.yyyy");
 				// The date is appended only when the text does not already contain it. This stops
 				// repeated saves from adding it again after a load that did not strip it.
-				if (!controlPerson.Contact.PassportGiven.Contains(passportGivenDateStr))
+				if (controlPerson.Contact.PassportGiven == null || !controlPerson.Contact.PassportGiven.Contains(passportGivenDateStr))
 				{
 					row.passport_given += string.Format(" {0}", passportGivenDateStr);
 				}
@@ -547,7 +546,7 @@ namespace GARTARO.Subsidiary.Data.BO
 			if (contactInfo.PassportGivenDate.HasValue)
 			{
 				string passportGivenDateStr = contactInfo.PassportGivenDate.Value.Date.ToString("dd.MM.yyyy");
-				if (!contactInfo.PassportGiven.Contains(passportGivenDateStr))
+				if (contactInfo.PassportGiven == null || !contactInfo.PassportGiven.Contains(passportGivenDateStr))
 				{
 					row.passport_given += string.Format(" {0}", passportGivenDateStr);
 				}
