@@ -21,4 +21,16 @@ public class ContactSearchTests : IClassFixture<SchemaDatabase>
             Assert.Equal("Олег", Assert.Single(bo.FindPhysicalContactsByName("смирнов олег")).Firstname);
         }
     }
+
+    [Fact]
+    public void A_contact_with_an_issue_date_and_no_issuing_text_is_saved_and_read_back_with_that_date()
+    {
+        using (var conn = _db.Open())
+        {
+            var bo = new ControlPersonBO(conn, Guid.NewGuid());
+            var id = bo.AddContact(new ContactInfo { Lastname = "Кузнецов", Firstname = "Иван", IsPhysical = true, PassportGivenDate = new DateTime(2003, 2, 1) });
+
+            Assert.Equal(new DateTime(2003, 2, 1), bo.GetContactById(id).PassportGivenDate);
+        }
+    }
 }
