@@ -39,7 +39,7 @@ namespace Dialogs
         }
         /// <summary>
         /// Scales the dialog by the screen DPI over 96. For example, 120 DPI gives 1.25.
-        /// Auto-scaling is turned off before Scale so the dialog is not scaled twice.
+        /// A dialog already auto-scaled by font or DPI is not scaled again.
         /// </summary>
         private void ApplyDpiScaling()
         {
@@ -50,6 +50,7 @@ namespace Dialogs
                 dpiForm = (graphics.DpiX / dpiWindows);
             }
             if (dpiForm == 1f) { return; } //100%
+            if (this.AutoScaleMode == AutoScaleMode.Font || this.AutoScaleMode == AutoScaleMode.Dpi) { return; }
 
             this.AutoScaleMode = AutoScaleMode.None;
             this.Scale(new System.Drawing.SizeF(dpiForm, dpiForm));
