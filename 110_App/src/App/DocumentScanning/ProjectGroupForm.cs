@@ -201,7 +201,8 @@ namespace App.DocumentScanning
                 dpiForm = (graphics.DpiX / dpiWindows);
             }
             if (dpiForm == 1f) { return; }
-            // Font auto-scaling is switched off first so the form is not scaled twice.
+            if (this.AutoScaleMode == AutoScaleMode.Font || this.AutoScaleMode == AutoScaleMode.Dpi) { return; }
+            // Auto-scaling is not active here, so the explicit Scale is the only one applied.
             this.AutoScaleMode = AutoScaleMode.None;
             this.Scale(new System.Drawing.SizeF(dpiForm, dpiForm));
         }
