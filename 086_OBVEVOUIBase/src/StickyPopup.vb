@@ -120,7 +120,7 @@ Public Class StickyPopup
             Dim r As System.Windows.Point = mPopupChild.PointToScreen(New System.Windows.Point(mPopupChild.ActualWidth, mPopupChild.ActualHeight))
 
             '' check the bounds and close if necessary 
-            If l.X > 0 AndAlso l.Y > 0 AndAlso r.X < mScreen.Bounds.Width AndAlso r.Y < mScreen.Bounds.Height Then
+            If l.X > mScreen.Bounds.Left AndAlso l.Y > mScreen.Bounds.Top AndAlso r.X < mScreen.Bounds.Right AndAlso r.Y < mScreen.Bounds.Bottom Then
             Else
                 Me.IsOpen = False
             End If
