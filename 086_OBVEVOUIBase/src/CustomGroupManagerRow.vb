@@ -449,12 +449,11 @@ Public Class CustomGroupManagerRow
     ''' On Click Row
     ''' </summary>
     Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
-        ' Uses the current mouse position, not the event. Info is tested before done. The
-        ' tests do not check IsInfoVisible or IsDoneVisible. A click anywhere else on the row
-        ' toggles collapse when enabled.
-        If IsInfoHover OrElse IsTitleInfoHover Then
+        ' Uses the current mouse position, not the event. Info is tested before done; a hidden
+        ' action is not clicked. A click anywhere else on the row toggles collapse when enabled.
+        If IsInfoVisible AndAlso (IsInfoHover OrElse IsTitleInfoHover) Then
             RaiseClickInfo()
-        ElseIf IsDoneHover OrElse IsTitleDoneHover Then
+        ElseIf IsDoneVisible AndAlso (IsDoneHover OrElse IsTitleDoneHover) Then
             RaiseClickDone()
         Else
             If _isEnableGroupsCollapsed Then ParentGroup.Collapsed = Not ParentGroup.Collapsed
