@@ -19,6 +19,7 @@ Public Class UCListLookup
     ''' -1 means rows are not filtered by account type.
     ''' </summary>
     Dim accountType As Integer = -1
+    Dim _withOutClose As Boolean
 
     Public Sub New()
         MyBase.New()
@@ -58,6 +59,7 @@ Public Class UCListLookup
         _columnsFormatTitle = columnsFormatTitle
         _addEmptyItem = addEmptyItem
         Me.accountType = accountType
+        _withOutClose = False
         If read_only Then
             Me.cbItemsList.DropDownStyle = ComboBoxStyle.DropDownList
         Else
@@ -112,6 +114,7 @@ Public Class UCListLookup
         _columnsFormatTitle = columnsFormatTitle
         _addEmptyItem = addEmptyItem
         Me.accountType = accountType
+        _withOutClose = True
         If read_only Then
             Me.cbItemsList.DropDownStyle = ComboBoxStyle.DropDownList
         Else
@@ -202,7 +205,7 @@ Public Class UCListLookup
                 If frm IsNot Nothing Then
                     If frm.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
                         _ItemsList = GetList()
-                        RefreshData()
+                        If _withOutClose Then RefreshData_Deptor() Else RefreshData()
                         SetPreviousValue()
                     Else
                         cbItemsList.SelectedIndex = prevItemIndex
