@@ -86,10 +86,6 @@ Partial Public Class UCObjectPicker
         End If
     End Sub
 
-    Private Sub lnkOpen_Click(sender As Object, e As EventArgs) Handles lnkOpen.Click
-        OnOpenLookupForm()
-    End Sub
-
     Private Sub lnkOpen_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkOpen.LinkClicked
         OnOpenLookupForm()
     End Sub
