@@ -35,6 +35,7 @@ Public Class SelectCommitment
     ''' set True.
     ''' </summary>
     Sub New()
+        IsNewObject = True
         CommitmentName = "Создать..."
         CommitmentID = Guid.Empty
         VoteText = String.Empty
