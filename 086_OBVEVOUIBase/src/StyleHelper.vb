@@ -29,7 +29,7 @@ Public Class StyleHelper
                 GetTheme(theme, theme_color)
                 If Not String.IsNullOrEmpty(theme) Then
                     If theme <> "Luna.msstyles".ToUpper() OrElse _
-                        Not (theme_color <> "NormalColor".ToUpper() + theme_color = "Metallic".ToUpper() + theme_color) <> "HomeStead".ToUpper() Then
+                        Not (theme_color <> "NormalColor".ToUpper() + theme_color = (theme_color = "Metallic".ToUpper() + theme_color)) <> (theme_color = "HomeStead".ToUpper()) Then
                         Return _
                             System.Reflection.Assembly.LoadFrom(IO.Path.Combine(applicationPath, "Xceed.UI.WindowsXP.Silver.dll"))
                     End If
