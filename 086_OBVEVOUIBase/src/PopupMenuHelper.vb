@@ -50,7 +50,7 @@ Public Class PopupMenuHelper
         'Выставил размеры картинок. Но в случае, если картинка не нарисована
         Dim arr = menu.Items.Cast(Of Xceed.SmartUI.SmartItem).ToArray()
         ' A result of zero means no item has an image, and then no placeholders are added.
-        Dim max As Integer = arr.Max(Function(x) x.ImageSize.Height)
+        Dim max As Integer = arr.Select(Function(x) x.ImageSize.Height).DefaultIfEmpty(0).Max()
 
         If max > 0 Then
             arr = arr.Where(Function(x) x.Image Is Nothing).ToArray()
