@@ -80,7 +80,8 @@ Public Class CustomToolSettings
     Private Function GetImageRectangle(ByVal bounds As Rectangle) As Rectangle
         ' The image sits 2 pixels from the left and is centred vertically, plus 1 pixel. With
         ' height 36 and a 16-pixel image, Y is 11.
-        Return New Rectangle(bounds.X + 2, CInt((bounds.Height - _smart.Image.Height) / 2 + 1), _smart.Image.Width, _smart.Image.Height)
+        Dim img As Image = If(_smart.Image, ImgHover)
+        Return New Rectangle(bounds.X + 2, CInt((bounds.Height - img.Height) / 2 + 1), img.Width, img.Height)
     End Function
 
     Private Function GetTextRectangle(ByVal bounds As Rectangle) As Rectangle
