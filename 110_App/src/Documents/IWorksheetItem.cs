@@ -5,13 +5,13 @@ using System.Runtime.InteropServices;
 namespace Documents
 {
 	/// <summary>
-	/// Dual Excel interface; DispIds must match the type library because late-bound calls resolve
+	/// Excel dispatch interface; DispIds must match the type library because late-bound calls resolve
 	/// members by these numbers.
 	/// </summary>
 	[ComImport]
 	[TypeIdentifier]
 	[Guid("000208B9-0000-0000-C000-000000000046")]
-	[InterfaceType(ComInterfaceType.InterfaceIsDual)]
+	[InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
 	[DefaultMember("_Default")]
 	public interface IWorksheetItem
 	{
