@@ -61,9 +61,9 @@ namespace GARTARO.AutomationEFRSB.Forms
         {
             // Zero means no extra height, so the form keeps its designer size.
             if (FormSettings.AdditionalFormHeight == 0) return;
-            // Adds the extra height and scales the total by DPI. At 120 DPI, height 426 plus 100
-            // gives 526 × 1.25 = 657.
-            this.Height = GetScaledValue(this, this.Height + FormSettings.AdditionalFormHeight);
+            // Adds the extra height scaled by DPI, as the form already scales its own height. At
+            // 120 DPI an extra 100 adds 125.
+            this.Height = this.Height + GetScaledValue(this, FormSettings.AdditionalFormHeight);
         }
 
         /// <summary>
