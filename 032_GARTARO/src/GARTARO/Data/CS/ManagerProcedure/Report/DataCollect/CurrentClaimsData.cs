@@ -121,8 +121,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 var creditorClaimRows = copiedClaims
                     .Where(g => g.include && !g.Isclaim_dateNull() && g._queue == 11 &&
                                 Regex.IsMatch(g.commitment, временныйУправляющий, RegexOptions.IgnoreCase));
-                // The counter is shared by all three fee kinds and never reset. Each "last group"
-                // check compares the count of its own kind with this running total.
+                // The counter is reset for each fee kind, so each "last group" check compares
+                // the count of its own kind with that kind's index.
                 int aCounter = 0;
                 var creditorClaimRowsGroups = creditorClaimRows
                     .GroupBy(j => j._contact_id).ToList();
@@ -133,11 +133,12 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 {
                     // The period suffix is requested only for temporary-manager fees, and only in
                     // ВП or РС procedures.
-                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение временного управляющего", creditorClaimRowsGroups.Count == aCounter && (DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.Observation)), dateReport);
+                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение временного управляющего", creditorClaimRowsGroups.Count - 1 == aCounter && (DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(manProcId, DBCommon.ManagerProcedureType.Observation)), dateReport);
                     aCounter++;
                 }
 
 
+                aCounter = 0;
                 var creditorClaimRowsK = copiedClaims
                     .Where(g => g.include && !g.Isclaim_dateNull() && g._queue == 11 &&
                                 Regex.IsMatch(g.commitment, конкурсный, RegexOptions.IgnoreCase));
@@ -146,10 +147,11 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     .GroupBy(j => j._contact_id).ToList();
                 foreach (IList<CreditorRegistryDS.CreditorClaimRow> group in creditorClaimRowsGroupsK)
                 {
-                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение конкурсного управляющего", creditorClaimRowsGroupsK.Count == aCounter, dateReport);
+                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение конкурсного управляющего", creditorClaimRowsGroupsK.Count - 1 == aCounter, dateReport);
                     aCounter++;
                 }
 
+                aCounter = 0;
                 var creditorClaimRowsF = copiedClaims
                     .Where(g => g.include && !g.Isclaim_dateNull() && g._queue == 11 &&
                                 Regex.IsMatch(g.commitment, финансовый, RegexOptions.IgnoreCase));
@@ -158,7 +160,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     .GroupBy(j => j._contact_id).ToList();
                 foreach (IList<CreditorRegistryDS.CreditorClaimRow> group in creditorClaimRowsGroupsF)
                 {
-                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение финансового управляющего", creditorClaimRowsGroupsF.Count == aCounter, dateReport);
+                    FillSenirorDebtsList(manProcRow, group, ref claimsSum, ref paidSum, resultRows, "Вознаграждение финансового управляющего", creditorClaimRowsGroupsF.Count - 1 == aCounter, dateReport);
                     aCounter++;
                 }
 
