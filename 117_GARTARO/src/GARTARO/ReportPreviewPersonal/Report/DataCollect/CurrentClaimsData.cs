@@ -100,10 +100,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // to notOutComeSumClaims come from the copy.
                     var PartnersData = (CreditorRegistryDS.CreditorClaimDataTable)dsClaimHistory.CreditorClaim.Copy();
 
-                    // The counter i is shared by all three loops and only grows. The isLast test
-                    // compares the group count with i before the increment, so in the first loop
-                    // it is never true. In a later loop it is true only when earlier groups have
-                    // pushed i up to that loop's own group count.
+                    // The counter i is reset for each loop, so the isLast test is true for the
+                    // last group of that loop.
                     int i = 0;
 
                     List<IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow>> groupTime = PartnersData.Where(
@@ -117,19 +115,21 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     {
                         // In this loop the period suffix depends on isLast. isLast also requires
                         // the procedure to be of a Fiz type.
-                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение временного управляющего", (groupTime.Count == i && (DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.Observation))),dateReport);
+                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение временного управляющего", (groupTime.Count - 1 == i && (DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(procedureId, DBCommon.ManagerProcedureType.Observation))),dateReport);
                         ++i;
                     }
 
+                    i = 0;
                     foreach (IList<CreditorRegistryDS.CreditorClaimRow> part in groupConcurs)
                     {
-                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение конкурсного управляющего", groupConcurs.Count == i,dateReport);
+                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение конкурсного управляющего", groupConcurs.Count - 1 == i,dateReport);
                         ++i;
                     }
 
+                    i = 0;
                     foreach (IList<CreditorRegistryDS.CreditorClaimRow> part in groupFinan)
                     {
-                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение финансового управляющего", groupFinan.Count == i,dateReport);
+                        AddCurrentClaims(manProcRow, part, ref sum, ref sumPaid, ref notOutComeSumClaims, "Вознаграждение финансового управляющего", groupFinan.Count - 1 == i,dateReport);
                         ++i;
                     }
 
