@@ -274,28 +274,30 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
                 {
                     // Award rows are matched by regex on the commitment text, in either
                     // grammatical case, and grouped per contact into a single row carrying
-                    // standard wording. The isLast check compares the count with a counter shared
-                    // across all three award lists.
-                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение временного управляющего", list.Count == num3 && (DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.Observation)));
+                    // standard wording. The isLast check compares the count with the counter of
+                    // this award list.
+                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение временного управляющего", list.Count - 1 == num3 && (DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.ObservationNew) || DBCommon.CheckProcedureType(_procType, DBCommon.ManagerProcedureType.Observation)));
                     num3++;
                 }
+                num3 = 0;
                 var list2 = (from f in table
                              where f.include && !f.Isclaim_dateNull() && f._queue == (byte)QueueRegistryCur.Q11th && Regex.IsMatch(f.commitment, str3, RegexOptions.IgnoreCase)
                              group f by f._contact_id into f
                              select f).ToList();
                 foreach (var row in list2)
                 {
-                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение конкурсного управляющего", list2.Count == num3);
+                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение конкурсного управляющего", list2.Count - 1 == num3);
                     num3++;
                 }
 
+                num3 = 0;
                 var list3 = (from f in table
                              where f.include && !f.Isclaim_dateNull() && f._queue == (byte)QueueRegistryCur.Q11th && Regex.IsMatch(f.commitment, str4, RegexOptions.IgnoreCase)
                              group f by f._contact_id into f
                              select f).ToList();
                 foreach (var row in list3)
                 {
-                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение финансового управляющего", list3.Count == num3);
+                    getSumClaim(row.ToList(), ref num, ref num2, retDataTable, "Вознаграждение финансового управляющего", list3.Count - 1 == num3);
                     num3++;
                 }
 
