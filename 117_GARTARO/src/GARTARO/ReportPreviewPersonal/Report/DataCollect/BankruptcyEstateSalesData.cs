@@ -147,11 +147,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // Whitespace is removed first so amounts typed with spaced digit groups, e.g.
                     // "1 500 000", parse as 1500000.
                     string SoldSum = Regex.Replace(dSale.SoldSum, @"\s+", "");
-                    // A debt sale with no date is always included; a dated one is included only
+                    // A sold debt with no date is always included; a dated one is included only
                     // when reportDate is given and the date is on or before it. DateTime.Parse
                     // uses the current culture and throws on text it cannot read, which aborts the
                     // whole section.
-                    if (string.IsNullOrEmpty(dSale.SoldDate) || (!string.IsNullOrEmpty(dSale.SoldDate) && reportDate.HasValue && DateTime.Parse(dSale.SoldDate) <= reportDate.Value))
+                    if (dSale.IsSold && (string.IsNullOrEmpty(dSale.SoldDate) || (!string.IsNullOrEmpty(dSale.SoldDate) && reportDate.HasValue && DateTime.Parse(dSale.SoldDate) <= reportDate.Value)))
                     {
                         СведенияОПродажеОбъектаКМ seledet = new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
                         {
@@ -377,7 +377,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     var serializer = new JavaScriptSerializer();
                     DebtSaleData dSale = serializer.Deserialize<DebtSaleData>(deptorsDebtRow.debt_sale);
                     string SoldSum = Regex.Replace(dSale.SoldSum, @"\s+", "");
-                    if (string.IsNullOrEmpty(dSale.SoldDate) || (!string.IsNullOrEmpty(dSale.SoldDate) && reportDate.HasValue && DateTime.Parse(dSale.SoldDate) <= reportDate.Value))
+                    if (dSale.IsSold && (string.IsNullOrEmpty(dSale.SoldDate) || (!string.IsNullOrEmpty(dSale.SoldDate) && reportDate.HasValue && DateTime.Parse(dSale.SoldDate) <= reportDate.Value)))
                     {
                         СведенияОПродажеОбъектаКМ seledet = new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
                         {
