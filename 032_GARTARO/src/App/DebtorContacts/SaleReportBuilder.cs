@@ -236,9 +236,9 @@ namespace App.DebtorContacts
                     var debtSale = new System.Web.Script.Serialization.JavaScriptSerializer().Deserialize<DebtSaleData>(debt.debt_sale);
 
                     string summToDouble = Regex.Replace(debtSale.SoldSum, @"\s+", "");
-                    // A debt sale is listed when its date is empty or falls on or before sortDate.
-                    // IsSold is not checked here. DateTime.Parse throws on a malformed date.
-                    if (string.IsNullOrEmpty(debtSale.SoldDate) || (!string.IsNullOrEmpty(debtSale.SoldDate) && sortDate.HasValue && DateTime.Parse(debtSale.SoldDate) <= sortDate.Value))
+                    // A sold debt is listed when its date is empty or falls on or before sortDate.
+                    // DateTime.Parse throws on a malformed date.
+                    if (debtSale.IsSold && (string.IsNullOrEmpty(debtSale.SoldDate) || (!string.IsNullOrEmpty(debtSale.SoldDate) && sortDate.HasValue && DateTime.Parse(debtSale.SoldDate) <= sortDate.Value)))
                     {
                         itemsSolds.Проданные_объекты_КМ.Add(new СведенияОПродажеОбъектаКМ
                         {
