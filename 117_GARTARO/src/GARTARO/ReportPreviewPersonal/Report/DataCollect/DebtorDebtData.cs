@@ -75,9 +75,9 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             foreach (DeptorsDebtRow dr in dtDeptorsDebt)
             {
-                // Summ is a double, so this division stays fractional. The "in_report" filter
-                // decides which rows appear here.
-                double d = dr.Summ / eColumn;
+                // Summ is a double, so this division stays fractional; a null Summ counts as 0.
+                // The "in_report" filter decides which rows appear here.
+                double d = (dr.IsSummNull() ? 0 : dr.Summ) / eColumn;
                 double ExecListSum = GetDebitorSumFormCollecting(dr, eColumn);
 
                 // The share is left empty here because it depends on the grand total, which is
@@ -265,9 +265,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             if (pretenzion.IsSend)
             {
                 result = $"Направлена претензия";
-                // Equals throws when SendDate is null. The check on AnswerReceivedDate below uses
-                // IsNullOrEmpty instead.
-                if (!pretenzion.SendDate.Equals(string.Empty))
+                // A null or empty SendDate adds no date, as for AnswerReceivedDate below.
+                if (!string.IsNullOrEmpty(pretenzion.SendDate))
                 {
                     result = $"{result} {pretenzion.SendDate} г.";
                 }
