@@ -317,26 +317,26 @@ namespace gartaro.datamart
       { // Content-independent
         url_fmt.Append("&gartaro-version=").Append(u.GartaroVersion);
       }
-      url_fmt.Append(@"&manager[name]=").Append(u.manager.name);
-      url_fmt.Append(@"&manager[surname]=").Append(u.manager.surname);
-      url_fmt.Append(@"&manager[patronymic]=").Append(u.manager.patronymic);
-      url_fmt.Append(@"&manager[efrsb_number]=").Append(u.manager.efrsb_number);
+      url_fmt.Append(@"&manager[name]=").Append(HttpUtility.UrlEncode(u.manager.name));
+      url_fmt.Append(@"&manager[surname]=").Append(HttpUtility.UrlEncode(u.manager.surname));
+      url_fmt.Append(@"&manager[patronymic]=").Append(HttpUtility.UrlEncode(u.manager.patronymic));
+      url_fmt.Append(@"&manager[efrsb_number]=").Append(HttpUtility.UrlEncode(u.manager.efrsb_number));
       if (!string.IsNullOrEmpty(u.manager.inn))
       {
-        url_fmt.Append(@"&manager[inn]=").Append(u.manager.inn);
+        url_fmt.Append(@"&manager[inn]=").Append(HttpUtility.UrlEncode(u.manager.inn));
       }
       if (u.manager.GalteNorAccount != null)
       {
         url_fmt.Append(@"&manager[bt]=").Append(u.manager.GalteNorAccount.Encrypt());
       }
 
-      url_fmt.Append(@"&debtor[name]=").Append(u.debtor.name);
-      url_fmt.Append(@"&debtor[inn]=").Append(u.debtor.inn);
-      url_fmt.Append(@"&debtor[ogrn]=").Append(u.debtor.ogrn);
-      url_fmt.Append(@"&debtor[snils]=").Append(u.debtor.snils);
+      url_fmt.Append(@"&debtor[name]=").Append(HttpUtility.UrlEncode(u.debtor.name));
+      url_fmt.Append(@"&debtor[inn]=").Append(HttpUtility.UrlEncode(u.debtor.inn));
+      url_fmt.Append(@"&debtor[ogrn]=").Append(HttpUtility.UrlEncode(u.debtor.ogrn));
+      url_fmt.Append(@"&debtor[snils]=").Append(HttpUtility.UrlEncode(u.debtor.snils));
 
-      url_fmt.Append(@"&procedure[type]=").Append(u.procedure.type);
-      url_fmt.Append(@"&procedure[case_number]=").Append(u.procedure.case_number);
+      url_fmt.Append(@"&procedure[type]=").Append(HttpUtility.UrlEncode(u.procedure.type));
+      url_fmt.Append(@"&procedure[case_number]=").Append(HttpUtility.UrlEncode(u.procedure.case_number));
     }
 
     #region Загрузка протокола
@@ -503,6 +503,7 @@ namespace gartaro.datamart
                   if (n <= 0) break;
                   offset += n;
                 }
+                if (offset < hsz) throw new EndOfStreamException();
                 return B;
               }
             }
@@ -654,7 +655,7 @@ namespace gartaro.datamart
       StringBuilder url_fmt = new StringBuilder();
       url_fmt.Append(base_url).Append("/StoreExposureDocument?id_MProcedure=").Append(id_MProcedure);
       url_fmt.Append("&ID_Object=").Append(документ.ID_Object);
-      url_fmt.Append("&FileName=").Append(документ.filename);
+      url_fmt.Append("&FileName=").Append(HttpUtility.UrlEncode(документ.filename));
       string mime_type = @"application/x-binary";
       HttpStatusCode status;
       string body = post_prepared(url_fmt.ToString(), документ.content, out status, mime_type, access_token);
