@@ -113,14 +113,18 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Models {
 
         /// <summary>
         /// Throws if either event is null. Id, status and the other fields are ignored; start and
-        /// end go through object.Equals, where two nulls are equal and otherwise GoogleEventDate's
-        /// Equals decides.
+        /// end are compared by their date and dateTime strings, where two nulls are equal.
         /// </summary>
         public static bool EqualsBySummaryDescriptionAndDate(GoogleEvent first, GoogleEvent second) {
             return string.Equals(first.summary, second.summary)
                    && string.Equals(first.description, second.description)
-                   && Equals(first.start, second.start)
-                   && Equals(first.end, second.end);
+                   && DatesEqual(first.start, second.start)
+                   && DatesEqual(first.end, second.end);
+        }
+
+        private static bool DatesEqual(GoogleEventDate a, GoogleEventDate b) {
+            if (a == null || b == null) return a == b;
+            return string.Equals(a.date, b.date) && string.Equals(a.dateTime, b.dateTime);
         }
     }
 }
