@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data.SqlClient;
+using System.Globalization;
 using System.Linq;
 
 using OBVEVO.Data;
@@ -78,7 +79,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                                 },
                                 Цель = !rowAccount.Is_subcategoryNull() ? rowAccount._subcategory : null,
                                 Номер = !rowAccount.IsdocnumNull() ? rowAccount.docnum : null,
-                                Сумма = Convert.ToString(rowAccount.amount),
+                                Сумма = Convert.ToString(rowAccount.amount, CultureInfo.InvariantCulture),
                                 
                             };
                             var props1 = group.Расходы_группы;
@@ -123,7 +124,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                         },
                         Цель = !rowAccount.Is_subcategoryNull() ? rowAccount._subcategory : null,
                         Номер = !rowAccount.IsdocnumNull() ? rowAccount.docnum : null,
-                        Сумма = Convert.ToString(rowAccount.amount),
+                        Сумма = Convert.ToString(rowAccount.amount, CultureInfo.InvariantCulture),
                     };
                     // These groups are added after all categorised groups already exist. A later
                     // row's inner loop also walks them, matching only if a row's category
@@ -196,7 +197,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                                },
                                Цель = !rowAccount.Is_subcategoryNull() ? rowAccount._subcategory : null,
                                Номер = !rowAccount.IsdocnumNull() ? rowAccount.docnum : null,
-                               Сумма = Convert.ToString(rowAccount.amount),
+                               Сумма = Convert.ToString(rowAccount.amount, CultureInfo.InvariantCulture),
 
                            };
                            var props1 = group.Расходы_группы;
@@ -240,7 +241,7 @@ namespace OBVEVO.CaseBook.Report.Xml
                            },
                            Цель = !rowAccount.Is_subcategoryNull() ? rowAccount._subcategory : null,
                            Номер = !rowAccount.IsdocnumNull() ? rowAccount.docnum : null,
-                           Сумма = Convert.ToString(rowAccount.amount),
+                           Сумма = Convert.ToString(rowAccount.amount, CultureInfo.InvariantCulture),
                        };
                        Группа_расходов group = new Группа_расходов {Вид = "Не выбран", Расходы_группы = new[] {cost}};
                        listCost.Add(group);
