@@ -132,9 +132,11 @@ namespace OBVEVO.DataExchange.Xml
                     cr = crList[registryRow.contact_id];
                 }
 
+                // If the contact row was not found, cr stays null and the registry row is skipped.
+                if (cr == null)
+                    continue;
+
                 claims = GetClaims(registryRow, dictAccTransConfirms);
-                // If the contact row was not found, cr stays null and this line throws; the
-                // exception is then wrapped by CreateXml.
                 if (cr.Требования != null)
                 {
                     List<Требование> t = cr.Требования.ToList();
