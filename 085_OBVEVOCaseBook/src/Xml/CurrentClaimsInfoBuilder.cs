@@ -467,9 +467,7 @@ namespace OBVEVO.CaseBook.Xml
                 return summCurrent;
 
             double repaid = !dr.Issum_repaid_debtorNull() ? dr.sum_repaid_debtor : 0;   //погашено дебитором
-            // This reads sum_exacted, while the reported Взыскано_по_исполнительному_листу field
-            // is taken from ExactSumm, so the two figures come from different columns.
-            double exacted = !dr.Issum_exactedNull() ? dr.sum_exacted : 0;              //взыскано по исп. листу
+            double exacted = !dr.IsExactSummNull() ? dr.ExactSumm : 0;                  //взыскано по исп. листу
             double debited = !dr.Issum_debitedNull() ? dr.sum_debited : 0;              //списано
 
             // The current debt is the face sum less repaid, exacted and debited amounts, e.g. 1000
