@@ -138,6 +138,8 @@ namespace OBVEVO.Common.CS.UI.Controls
         protected override void OnPreviewKeyDown(KeyEventArgs e)
         {
             base.OnPreviewKeyDown(e);
+            if (this.IsReadOnly)
+                return;
             var selStart = this.SelectionStart;
             var selLength = this.SelectionLength;
             switch (e.Key)
