@@ -250,7 +250,7 @@ namespace OBVEVO.Domain.CreditorMeetings.Member
             }
             // Compares the array and member references rather than their contents, so equal data
             // held in different instances gives -1.
-            if (Creditors != m.Creditors || Representatives != m.Representatives || SRO != m.SRO || Rosreestr != m.Rosreestr || AnyMembers != m.AnyMembers)
+            if (Creditors != m.Creditors || Representatives != m.Representatives || SRO != m.SRO || Court != m.Court || Rosreestr != m.Rosreestr || AnyMembers != m.AnyMembers)
             {
                 return -1;
             }
