@@ -81,12 +81,12 @@ Namespace Lookup.FilterableLookup
             Case Reflection.MemberTypes.Property
               Dim info = o.GetType.GetProperty(DisplayMember)
               If info Is Nothing Then Exit Select
-              Return info.GetValue(o, Nothing).ToString
+              Return Convert.ToString(info.GetValue(o, Nothing))
 
             Case Reflection.MemberTypes.Field
               Dim info = o.GetType.GetField(DisplayMember)
               If info Is Nothing Then Exit Select
-              Return info.GetValue(o).ToString
+              Return Convert.ToString(info.GetValue(o))
           End Select
         End If
       End If
@@ -141,7 +141,7 @@ Namespace Lookup.FilterableLookup
       Dim iDx As Integer
       For iDx = 0 To length
         If _dataSourceDisplayMemberPath.Item(iDx) = text Then
-          cmbSearch.SelectedIndex = iDx
+          cmbSearch.SelectedItem = _dataSource.Item(iDx)
           Exit For
         End If
       Next
@@ -225,9 +225,12 @@ Namespace Lookup.FilterableLookup
     End Sub
 
     Private Sub SetFilterText(text As String)
-      _requests.Enqueue(text)
-      ' A running worker picks this request up in its loop, so a second worker is not queued.
-      If _lock = True Then Exit Sub
+      SyncLock dataSourceLocker
+        _requests.Enqueue(text)
+        ' A running worker picks this request up in its loop, so a second worker is not queued.
+        If _lock = True Then Exit Sub
+        _lock = True
+      End SyncLock
       ThreadPool.QueueUserWorkItem(AddressOf ApplyFilter)
     End Sub
 
@@ -257,7 +260,8 @@ Namespace Lookup.FilterableLookup
       Loop While HasRequests()
 
       SyncLock dataSourceLocker
-        _lock = False
+        _lock = _requests.Count > 0
+        If _lock Then ThreadPool.QueueUserWorkItem(AddressOf ApplyFilter)
       End SyncLock
     End Sub
 
@@ -271,7 +275,7 @@ Namespace Lookup.FilterableLookup
     ''' Matching is a case-insensitive substring test, so "an" matches "Banana" and "ANT".
     ''' </summary>
     Private Function ReadFilteredDataSource(ByVal [pattern] As String) As List(Of Object)
-      If String.IsNullOrEmpty([pattern]) Then
+      If String.IsNullOrEmpty([pattern]) OrElse _dataSourceDisplayMemberPath Is Nothing Then
         Return _dataSource
       End If
 
@@ -303,7 +307,7 @@ Namespace Lookup.FilterableLookup
       If cmbSearch.SelectedItem Is Nothing Then
         SetFilterText()
       ElseIf cmbSearch.SelectedIndex <> -1 Then
-        If _dataSourceDisplayMemberPath.Item(cmbSearch.SelectedIndex) <> cmbSearch.Text Then
+        If GetObjectDisplayMemberValue(cmbSearch.SelectedItem) <> cmbSearch.Text Then
           SetFilterText()
         End If
       End If
