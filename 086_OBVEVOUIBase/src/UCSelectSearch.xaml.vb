@@ -56,6 +56,7 @@ Public Class UCSelectSearch
 
     Private Sub FillList()
         cbSearch.Items.Clear()
+        m_source.Clear()
 
         Dim dv As DataView = m_AllData.Tables(0).DefaultView
         ' The first entry of columnsTitle must name a column of Tables(0); it sets the list order.
