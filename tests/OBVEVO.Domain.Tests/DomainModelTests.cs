@@ -37,6 +37,19 @@ namespace OBVEVO.Domain.Tests
             Assert.Equal("[]", back["уведомления"].ToString(Formatting.None));
         }
 
+        // A meeting whose notified members hold only the court keeps the court when stored.
+        [Fact]
+        public void NotifiedCourtAloneSurvivesJson()
+        {
+            var court = Guid.NewGuid();
+            var meeting = new Meeting { NotifyMembers = new OBVEVO.Domain.CreditorMeetings.Member.SortedNotifyMembers
+                { Court = new OBVEVO.Domain.CreditorMeetings.Member.ShortNotifyMember { Id = court, IsChecked = true } } };
+
+            var back = JsonConvert.DeserializeObject<Meeting>(JsonConvert.SerializeObject(meeting));
+
+            Assert.Equal(court, back.NotifyMembers.Court.Id);
+        }
+
         // A vote's candidates are stored with the meeting; only an empty candidate map is written
         // as the empty default.
         [Fact]
