@@ -51,8 +51,8 @@ namespace DebtorAccountsData
 
             foreach (DeptorsDebtRow dr in dtDeptorsDebt)
             {
-                // Summ is a double, so this division stays fractional; a null Summ counts as 0.
-                // The "in_report" filter decides which rows appear here.
+                // Summ is a double, so this division stays fractional. The "in_report" filter
+                // decides which rows appear here.
                 double d = (dr.IsSummNull() ? 0 : dr.Summ) / eColumn;
                 double ExecListSum = GetDebitorSumFormCollecting(dr, eColumn);
 
@@ -244,7 +244,6 @@ namespace DebtorAccountsData
             if (pretenzion.IsSend)
             {
                 result = $"Направлена претензия";
-                // A null or empty SendDate adds no date, as for AnswerReceivedDate below.
                 if (!string.IsNullOrEmpty(pretenzion.SendDate))
                 {
                     result = $"{result} {pretenzion.SendDate} г.";

@@ -132,7 +132,6 @@ namespace OBVEVO.DataExchange.Xml
                     cr = crList[registryRow.contact_id];
                 }
 
-                // If the contact row was not found, cr stays null and the registry row is skipped.
                 if (cr == null)
                     continue;
 
