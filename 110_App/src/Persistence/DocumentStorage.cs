@@ -58,11 +58,10 @@ namespace Persistence {
         /// <param name="transaction">Объект транзакции</param>
         /// <returns>Название папки</returns>
         public string GetFolderName(Guid id, IDbTransaction transaction = null) {
-            // A non-empty title is returned as is, without SanitizeFileName, unlike the label
-            // fallback below and unlike GetFileName.
+            // A non-empty title is sanitized, like the label fallback below and like GetFileName.
             string name = repository.GetTitleByRecord(id, transaction);
             if (!string.IsNullOrEmpty(name)) {
-                return name;
+                return SanitizeFileName(name);
             }
             name = repository.GetPersonLabelByRecord(id, transaction);
             // GetPersonLabelByRecord never returns null, so Trim inside SanitizeFileName is safe
