@@ -147,7 +147,7 @@ namespace Persistence
             var sqlText = new StringBuilder();
             sqlText.Append("Select ");
             sqlText.Append(
-                "m.cbdid_message,m.cbdid_debtor,m.crevnumber,m.cmessagebody,m.dmessagedate,m.cmessagetype,m.cmessagenumber,m.bisadditional, m.nmessagearbitraltype, d.cshortname,m.cguidp ");
+                "m.cbdid_message,m.cdbid_debtor,m.crevnumber,m.cmessagebody,m.dmessagedate,m.cmessagetype,m.cmessagenumber,m.bisadditional, m.nmessagearbitraltype, d.cshortname,m.cguidp ");
             // This is an inner join, so messages whose debtor has no row in tbl_debtor are not
             // returned.
             sqlText.Append(" from dbo.tbl_efrsb_message m join tbl_debtor d on m.cdbid_debtor=d.cdbid");
