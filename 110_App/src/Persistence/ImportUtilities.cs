@@ -241,10 +241,10 @@ namespace Persistence
         private static void ApplyFoundBanks(this PaymentRepository repository, ImportResult result)
         {
             // Keys come from one entry per group, so names do not repeat here.
-            var foundBanks = result.NotFoundBanks.ToDictionary(entry => entry.ImportBankName, entry => entry.Account);
-            foreach (var group in repository.A(Permissions2.Write).GroupBy(record => record.e.Name))
+            var foundBanks = result.NotFoundBanks.Where(entry => entry.ImportBankName != null).ToDictionary(entry => entry.ImportBankName, entry => entry.Account);
+            foreach (var group in repository.A(Permissions2.Write).GroupBy(record => record.e?.Name))
             {
-                if (foundBanks.ContainsKey(group.Key))
+                if (group.Key != null && foundBanks.ContainsKey(group.Key))
                 {
                     // The same BankInfo instances are assigned to every record of the group rather
                     // than copies.
