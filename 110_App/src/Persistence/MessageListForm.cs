@@ -103,10 +103,21 @@ namespace Persistence
                 // Each step runs on a pool thread while this loop pumps messages so the window
                 // stays responsive. The loops are sequential, so loading starts only after sync
                 // has finished.
-                IAsyncResult asyncResult = new Action(this.SyncMessages).BeginInvoke(null, null);
+                var sync = new Action(this.SyncMessages);
+                IAsyncResult asyncResult = sync.BeginInvoke(null, null);
                 while (!asyncResult.IsCompleted)
                 {
                     Application.DoEvents();
+                }
+                try
+                {
+                    sync.EndInvoke(asyncResult);
+                }
+                catch (Exception ex)
+                {
+                    Cursor = Cursors.Arrow;
+                    MessageDisplay.LogAndShowError(this, ex.Message, ex);
+                    return;
                 }
                 // LoadMessages marshals its results back through Invoke, which is served by the
                 // DoEvents pump in this loop.
@@ -198,7 +209,7 @@ namespace Persistence
             Cursor = Cursors.WaitCursor;
             try
             {
-                context = repository.FindContext(context.CaseId());
+                context = repository.FindContext(context.CaseId()) ?? context;
             }
             catch (Exception ex)
             {
@@ -207,8 +218,8 @@ namespace Persistence
                 MessageDisplay.LogAndShowError(this, ex.Message, ex);
                 Close();
             }
-            // FindContext returns null when the case has no row, and FillContext would then fail
-            // on it.
+            // FindContext returns null when the case has no row; the constructor context is then
+            // kept.
             FillContext(context);
 
             // Same pump-while-waiting pattern as in syncButton_Click.
