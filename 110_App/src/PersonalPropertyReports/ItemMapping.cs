@@ -26,6 +26,8 @@ namespace PersonalPropertyReports
                 MethodImplementation = row.MethodImplementation,
                 IsSalePaid = row.IsSalePaid,
             };
+            if (!row.IsClaimIdNull())
+                item.ClaimId = row.ClaimId;
 
             // Each price stays at the domain default when its column is null; a value that fails
             // to convert becomes 0 rather than aborting the whole mapping.
@@ -94,6 +96,8 @@ namespace PersonalPropertyReports
             row.ReasonForExcluded = item.ReasonForExcluded;
             row.SortOrder = 0;
             row.HasPinnedFile = item.HasPinnedFile;
+            row.MethodImplementation = item.MethodImplementation;
+            row.IsSalePaid = item.IsSalePaid;
             // Both pledge columns are filled from the same domain flag, so they never differ after
             // this call.
             row.IsPledged = item.OwnedByMortgagee;
