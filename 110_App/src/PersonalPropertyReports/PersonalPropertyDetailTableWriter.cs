@@ -57,8 +57,10 @@ namespace PersonalPropertyReports
             }
             else
             {
+                var rowNumber = 0;
                 foreach (var item in items)
                 {
+                    rowNumber++;
                     var info = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
                     var balanceValue = info.GetDouble(StringTable.BQe());
                     var cadastralNumber = info.GetString(StringTable.BQF());
@@ -68,6 +70,7 @@ namespace PersonalPropertyReports
                     var name = string.IsNullOrEmpty(item.Name)
                         ? info.GetString(StringTable.BQG()) : item.Name;
                     builder.Append(StringTable.BoU()); // строитель: начало строки
+                    builder.Append(StringTable.BPC()).Append(rowNumber).Append(StringTable.BoV()); // Номер п.п.
                     builder.Append(StringTable.BPC()).Append(name).Append(StringTable.BoV()); // Наименование
                     builder.Append(StringTable.BPC()).Append(GetIndividualFeatures(info)).Append(StringTable.BoV()); // Индивидуальные признаки
                     // A zero book value gives an empty cell. The format string here is a different
