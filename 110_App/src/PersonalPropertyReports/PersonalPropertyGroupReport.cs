@@ -20,7 +20,7 @@ namespace PersonalPropertyReports
 
             foreach (var item in personalPropertyItems.GroupBy(i => i.GroupId))
             {
-                string groupName = personalPropertyGroups.FirstOrDefault(g => g.GroupId == item.Key).Title;
+                string groupName = personalPropertyGroups.FirstOrDefault(g => g.GroupId == item.Key)?.Title ?? string.Empty;
                 htmlBuilder.Append(BuildGroupTable(groupName, item.Select(i => i)));
             }
 
