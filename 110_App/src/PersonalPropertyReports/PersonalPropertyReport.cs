@@ -150,7 +150,7 @@ namespace PersonalPropertyReports
                     object value;
                     // The currency suffix is added only when the currency key is present and
                     // non-empty. The value is compared lowercase.
-                    if (info.ContainsKey(StringTable.aky()) && info.TryGetValue(StringTable.aky(), out value) && !string.IsNullOrEmpty(value.ToString()))
+                    if (info.ContainsKey(StringTable.aky()) && info.TryGetValue(StringTable.aky(), out value) && value != null && !string.IsNullOrEmpty(value.ToString()))
                     {
                         currency = value.ToString().ToLower();
                         // One specific currency value gets no suffix. This is the same value
@@ -315,7 +315,7 @@ namespace PersonalPropertyReports
                         object value;
                         // Account items with a missing or empty currency are excluded from the
                         // total, as are those in any other currency.
-                        if (info.ContainsKey(StringTable.aky()) && info.TryGetValue(StringTable.aky(), out value) && !string.IsNullOrEmpty(value.ToString()) && value.ToString().ToLower() == StringTable.CachedString993())
+                        if (info.ContainsKey(StringTable.aky()) && info.TryGetValue(StringTable.aky(), out value) && value != null && !string.IsNullOrEmpty(value.ToString()) && value.ToString().ToLower() == StringTable.CachedString993())
                         {
                             total += item.PriceByManager; // Суммируем значение PriceByManager
                         }
