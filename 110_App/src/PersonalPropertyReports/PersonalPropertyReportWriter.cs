@@ -112,7 +112,7 @@ namespace PersonalPropertyReports
                     propertyFullAddresses = App.Resources.StringTable.BpC() + WebUtility.HtmlEncode(altDesc);
 
                 if (!string.IsNullOrEmpty(otherAddressDescription))
-                    propertyFullAddresses = (string.IsNullOrEmpty(propertyFullAddresses) ? App.Resources.StringTable.BpD() : App.Resources.StringTable.Bpc()) + WebUtility.HtmlEncode(otherAddressDescription);
+                    propertyFullAddresses += (string.IsNullOrEmpty(propertyFullAddresses) ? App.Resources.StringTable.BpD() : App.Resources.StringTable.Bpc()) + WebUtility.HtmlEncode(otherAddressDescription);
             }
             catch (Exception ex)
             {
