@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 using System.Text;
 using log4net;
 using Newtonsoft.Json;
@@ -61,6 +62,7 @@ namespace PersonalPropertyReports
                 }
                 else
                 {
+                    int rowNumber = 0;
                     foreach (var item in items)
                     {
                         // ItemInfo is parsed as a flat key/value map per item. A null, empty or
@@ -71,10 +73,11 @@ namespace PersonalPropertyReports
                         var estimatedValue = info.GetString(StringTable.Bpz());
                         var features = info.GetString(StringTable.BQA());
                         builder.Append(StringTable.BoU()); // строитель: начало строки
-                        // Item name and features are appended as they are, with no escaping, so
-                        // markup inside them reaches the table unchanged.
-                        builder.Append(StringTable.BPC()).Append(item.Name).Append(StringTable.BoV()); // Наименование
-                        builder.Append(StringTable.BPC()).Append(features).Append(StringTable.BoV()); // Индивидуальные признаки
+                        builder.Append(StringTable.BPC()).Append(++rowNumber).Append(StringTable.BoV()); // Номер п. п.
+                        // Item name and features are HTML-encoded before they are appended to the
+                        // table.
+                        builder.Append(StringTable.BPC()).Append(WebUtility.HtmlEncode(item.Name)).Append(StringTable.BoV()); // Наименование
+                        builder.Append(StringTable.BPC()).Append(WebUtility.HtmlEncode(features)).Append(StringTable.BoV()); // Индивидуальные признаки
                         // A zero book value prints as an empty cell rather than a formatted zero;
                         // any nonzero value, negatives included, goes through the format string.
                         builder.Append(StringTable.BPe()).Append(balanceValue != 0 ? string.Format(StringTable.BQa(), balanceValue) : string.Empty).Append(StringTable.BoV()); // Балансовая стоимость
