@@ -128,7 +128,7 @@ namespace Reporting
             foreach (var line in data.A)
             {
                 // Only lines that have at least one loaded entry are kept.
-                if (data.a.Where(entry => entry.CreditorId == line.SessionId).Count() > 0)
+                if (data.a.Where(entry => entry.CreditorId == line.A).Count() > 0)
                 {
                     lines.Add(line);
                 }
@@ -198,7 +198,7 @@ namespace Reporting
                         externalEntries.Add(loaded.a[0]);
                     }
                 }
-                else if (entry.IsVerified && !suppliers.Contains(entry.SupplierId) && externalEntries.FirstOrDefault(other => other.Identifier == entry.ProfileId) == null && data.a.Where(other => !other.IsColumn45Null() && other.SupplierId == entry.SupplierId).Count() == 0)
+                else if (entry.IsVerified && !suppliers.Contains(entry.SupplierId) && externalEntries.FirstOrDefault(other => other.Identifier == entry.ProfileId) == null && data.a.Where(other => other.Identifier != entry.Identifier && !other.IsColumn45Null() && other.SupplierId == entry.SupplierId).Count() == 0)
                 {
                     var loadedItem = new CreditorRegistryDataSet();
                     AmountQueries.FillLogged(entry.Identifier, loadedItem, transaction, null);
