@@ -137,7 +137,7 @@ namespace Reporting
 			ArrayList arr = GetStore().GetList(GetTitle());
 
 			// если нет
-			if(arr == null && localEntries == null)
+			if((arr == null || arr.Count == 0) && (localEntries == null || localEntries.Count == 0))
 			{
 				openButton.Enabled = false;
 				deleteButton.Enabled = false;
