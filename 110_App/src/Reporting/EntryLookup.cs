@@ -146,7 +146,7 @@ namespace Reporting
                 // including its prefix and any trailing dot or comma, goes to ResolveLabel, which
                 // compares exactly. A fragment that is matched but not listed resolves to an empty
                 // string and then finds no entry.
-                var objMatch = Regex.Match(objStruct.Address, @"((г\.|п\.|п\.г\.т\.|р\.п\.|с\. |с\.п\.|х\.|ст\.|уч\.)[\s]?[а-я|[\s|\-]{0,1}]{1,}[\.]{0,1}[,]{0,1})", RegexOptions.IgnoreCase);
+                var objMatch = Regex.Match(objStruct.Address, @"((г\.|п\.|п\.г\.т\.|р\.п\.|с\. |с\.п\.|х\.|ст\.|уч\.)[\s]?[а-я|\s|\-]{1,}[\.]{0,1}[,]{0,1})", RegexOptions.IgnoreCase);
 
                 if (objMatch.Success)
                 {
