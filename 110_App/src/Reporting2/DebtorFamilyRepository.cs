@@ -113,9 +113,9 @@ namespace Reporting2
                     }
                     else
                     {
-                        // The enum value is narrowed to Byte. Any value above 255 wraps around
-                        // instead of throwing, because the cast is unchecked by default.
-                        this.AddParameter(command, StringTable.LivingWageTypeParam(), (isAccess ? DbType.Byte : DbType.Int16), (Byte)item.LivingWageType);
+                        // On Access the enum value is narrowed to Byte. Elsewhere it is bound as
+                        // Int16, so negative values such as -1 keep their sign.
+                        this.AddParameter(command, StringTable.LivingWageTypeParam(), (isAccess ? DbType.Byte : DbType.Int16), (isAccess ? (object)(Byte)item.LivingWageType : (short)item.LivingWageType));
                     }
                     this.AddParameter(command, StringTable.NoPayReasonParam(), DbType.String, this.ToDbValue(item.NoPayReason));
 
@@ -251,10 +251,9 @@ namespace Reporting2
             // An empty or whitespace certificates string gives an empty dictionary rather than
             // null.
             model.Certificates = DeserializeCertificates(row.CertificatesJson);
-            // Unlike ReadItem, this calls JsonConvert directly. A null JSON value therefore passes
-            // straight into the deserializer, with no empty-list fallback.
-            model.MarriageContracts = JsonConvert.DeserializeObject<IList<MarriageContract>>(row.MarriageContractsJson);
-            model.PreviousData = JsonConvert.DeserializeObject<IList<PrevPersonData>>(row.PreviousDataJson);
+            // As in ReadItem, a null or empty JSON value gives an empty list.
+            model.MarriageContracts = string.IsNullOrEmpty(row.MarriageContractsJson) ? new List<MarriageContract>() : JsonConvert.DeserializeObject<IList<MarriageContract>>(row.MarriageContractsJson);
+            model.PreviousData = string.IsNullOrEmpty(row.PreviousDataJson) ? new List<PrevPersonData>() : JsonConvert.DeserializeObject<IList<PrevPersonData>>(row.PreviousDataJson);
             if(!row.IsRelationshipNull())
             {
                 model.Relationship = (RelationshipType)row.Relationship;
@@ -611,7 +610,7 @@ debtor_id = @debtor_id
                     }
                     else
                     {
-                        this.AddParameter(command, StringTable.LivingWageTypeParam(), (isAccess ? DbType.Byte : DbType.Int16), (Byte)item.LivingWageType);
+                        this.AddParameter(command, StringTable.LivingWageTypeParam(), (isAccess ? DbType.Byte : DbType.Int16), (isAccess ? (object)(Byte)item.LivingWageType : (short)item.LivingWageType));
                     }
                     this.AddParameter(command, StringTable.NoPayReasonParam(), DbType.String, this.ToDbValue(item.NoPayReason));
 
@@ -639,8 +638,8 @@ debtor_id = @debtor_id
                         // The id parameter is added last, after every SET value. Positional
                         // providers such as OleDb bind parameters by order, so moving this line
                         // would shift every value into the wrong column. The id argument itself is
-                        // only checked for Empty, and item.Id is the value that is bound.
-                        this.AddParameter(command, StringTable.LocalText644(), DbType.Guid, item.Id);
+                        // checked for Empty and is the value that is bound.
+                        this.AddParameter(command, StringTable.LocalText644(), DbType.Guid, id);
                         command.ExecuteNonQuery();
                     }
                 }
