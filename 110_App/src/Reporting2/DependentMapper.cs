@@ -224,10 +224,10 @@ namespace Reporting2
             dependent.Relationship = familyModel.Relationship;
 
             // Birth takes priority when both certificates exist. The stored certificate object is
-            // shared, not copied, and a null Certificates dictionary would throw here.
-            if (familyModel.Certificates.ContainsKey(CertificateType.Birth))
+            // shared, not copied, and a null Certificates dictionary leaves no certificate.
+            if (familyModel.Certificates?.ContainsKey(CertificateType.Birth) == true)
                 dependent.Certificate = familyModel.Certificates[CertificateType.Birth];
-            else if (familyModel.Certificates.ContainsKey(CertificateType.Adoption))
+            else if (familyModel.Certificates?.ContainsKey(CertificateType.Adoption) == true)
                 dependent.Certificate = familyModel.Certificates[CertificateType.Adoption];
 
             dependent.RequestFoundation = new RequestFoundationInfo();
