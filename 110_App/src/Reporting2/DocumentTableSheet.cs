@@ -67,13 +67,17 @@ namespace Reporting2
             columnWidths = aa;
         }
 
+        private readonly Guid ownProcedureId;
+
         public DocumentTableSheet(Guid aa)
         {
+            ownProcedureId = aa;
             DocumentTableSheet.ProcedureId(aa);
         }
 
         public CellGrid BuildSheet()
         {
+            DocumentTableSheet.ProcedureId(ownProcedureId);
             DocumentTableSheet.CellFont(new System.Drawing.Font(StringTable.ReportFontName(), 10f));
             DocumentTableSheet.Grid(new CellGrid());
             Grid().RowCount(5);
