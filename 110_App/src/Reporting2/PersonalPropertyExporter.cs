@@ -367,6 +367,10 @@ namespace Reporting2
 			{
 				list.Add(text3);
 			}
+			else if (!string.IsNullOrEmpty(text2))
+			{
+				list.Add(text2);
+			}
 			Dictionary<string, string> dictionary = new Dictionary<string, string>();
 			dictionary.Add(StringTable.CCr(), aa.INN);
 			dictionary.Add(StringTable.CCS(), aa.Address?.FullAddress);
