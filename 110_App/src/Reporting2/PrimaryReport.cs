@@ -29,8 +29,8 @@ namespace Reporting2
         /// </summary>
         private CellGrid m_erc;
         /// <summary>
-        /// Running totals are filled while rows are rendered and never reset in BuildDocument, so a
-        /// second call on the same instance adds onto the first call's sums.
+        /// Running totals are filled while rows are rendered and reset at the start of each
+        /// BuildDocument call.
         /// </summary>
         private double m_totalDebt;
         private double m_totalCredit;
@@ -69,6 +69,8 @@ namespace Reporting2
             m_font = new Font(StringTable.FontName(), 10);
             m_erc = new CellGrid();
             m_erc.RowCount = 8;
+            TotalDebt = 0;
+            TotalCredit = 0;
 
             // The result of this load is discarded; the next statement loads the same record again
             // and filters it.
