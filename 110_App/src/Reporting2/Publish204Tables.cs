@@ -626,14 +626,14 @@ namespace Reporting2
                 // rangeStart and ends on or after rangeEnd. Sorting by end date, then start date,
                 // prints the earliest-ending covering policy first.
                 IEnumerable<OBVEVO.Domain.Manager.DataInsurance> enumerable = from a in OBVEVO.Domain.Manager.DataInsurance.GetList(str)
-                                                                               where DateTime.Compare(a.StartDate, rangeStart) <= 0 & DateTime.Compare(a.EndDate, rangeEnd) >= 0
+                                                                               where DateTime.Compare(a.StartDate, rangeStart) <= 0 & DateTime.Compare(a.EndDate, rangeEnd) >= 0 & DateTime.Compare(a.EndDate, DateTime.MinValue) != 0 & DateTime.Compare(a.StartDate, DateTime.MinValue) != 0
                                                                                orderby a.EndDate, a.StartDate
                                                                                select a;
                 List<OBVEVO.Domain.Manager.DataInsurance> list = enumerable.ToList<OBVEVO.Domain.Manager.DataInsurance>();
                 // This second list is built from the full policy list, not from the filtered one.
                 // It holds policies whose start or end date is DateTime.MinValue, i.e. undated
-                // ones. Such a policy can still reach the first list when its dates happen to
-                // cover the range, and then it is printed twice.
+                // ones. Such a policy is kept out of the first list, so it is printed only
+                // once.
                 List<OBVEVO.Domain.Manager.DataInsurance> list2 = (from a in OBVEVO.Domain.Manager.DataInsurance.GetList(str)
                                                                     where DateTime.Compare(a.EndDate, DateTime.MinValue) == 0 | DateTime.Compare(a.StartDate, DateTime.MinValue) == 0
                                                                     select a).ToList<OBVEVO.Domain.Manager.DataInsurance>();
