@@ -15,10 +15,12 @@ namespace Reporting2
     public class ReceiptBuilder
     {
         /// <summary>
-        /// These fields are static, so every instance shares them. Constructing another builder
-        /// replaces ProcedureId and IsEfrsb for all instances, and BuildReport resets the flags,
+        /// These fields are static, so every instance shares them. BuildReport copies this
+        /// instance's procedure id and flag into ProcedureId and IsEfrsb, and resets the flags,
         /// font, grid and widths on each call.
         /// </summary>
+        private readonly Guid procedureId;
+        private readonly bool isEfrsb;
         private static Guid ProcedureId;
         private static bool IsEfrsb;
         private static Int32 RowNumber;
@@ -29,12 +31,14 @@ namespace Reporting2
         private static bool HasThirdSectionRows;
         public ReceiptBuilder(Guid argDebtRspmID, Boolean argIndEFRSB)
         {
-            ProcedureId = argDebtRspmID;
-            IsEfrsb = argIndEFRSB;
+            procedureId = argDebtRspmID;
+            isEfrsb = argIndEFRSB;
 
         }
         public CellGrid BuildReport()
         {
+            ProcedureId = procedureId;
+            IsEfrsb = isEfrsb;
             // Reset here because AddSecondSection and AddThirdSection read these flags after
             // AddRows may have set them.
             HasSecondSectionRows = false;
