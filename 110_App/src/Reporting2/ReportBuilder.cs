@@ -287,7 +287,7 @@ namespace Reporting2
                             // The suffix is empty for the base currency and holds the separator
                             // plus the code otherwise. The empty value is what selects the scaling
                             // and totalling below.
-                            string currencySuffix = Conversions.ToString(Interaction.IIf(currencyGroup.Key.Equals(StringTable.bIb()), string.Empty, StringTable.d() + currencyGroup.Key.ToString()));
+                            string currencySuffix = Conversions.ToString(Interaction.IIf(object.Equals(currencyGroup.Key, StringTable.bIb()), string.Empty, StringTable.d() + Conversions.ToString(currencyGroup.Key)));
                             foreach (IGrouping<object, object> nameGroup in from el in currencyGroup
                                                                            group el by NewLateBinding.LateIndexGet(el, new object[] { StringTable.bHa() }, null))
                             {
@@ -1023,9 +1023,9 @@ namespace Reporting2
                                 }
                                 index++;
                             }
-                            // The second currency's summed line is formatted without dividing by
-                            // scale and is never added to mainTotal. With scale 1000, a sum of
-                            // 5000 prints as 5000.
+                            // The second currency's summed line is divided by scale for display
+                            // and is never added to mainTotal. With scale 1000, a sum of
+                            // 5000 prints as 5.
                             if (secondSummed.Count > 0) {
                                 stringBuilder.Append(StringTable.bqL() + Conversions.ToString(index) + StringTable.CDr());
                                 double secondSum = 0.0;
@@ -1036,7 +1036,7 @@ namespace Reporting2
                                     }
                                 }
                                 if (secondSum != 0.0) {
-                                    stringBuilder.Append(StringTable.Boz() + string.Format(this.amountFormat, secondSum) + StringTable.CDS());
+                                    stringBuilder.Append(StringTable.Boz() + string.Format(this.amountFormat, secondSum / (double)this.scale) + StringTable.CDS());
                                 }
                                 else {
                                     stringBuilder.Append(StringTable.bRH());
@@ -1128,8 +1128,7 @@ namespace Reporting2
             this.AppendNumbered(ref stringBuilder, ref index, ref this.mainTotal, intellectual, false);
 
             // Other kinds are matched to categories only through the first key, unlike Render,
-            // which also checks a second key. The row's label is read from the link key, not from
-            // the name key.
+            // which also checks a second key. The row's label is read from the name key.
             foreach (ItemGroup.AssetCategoryRow category in categories.A) {
                 foreach (object item12 in otherItems) {
                     if (!Conversions.ToBoolean(NewLateBinding.LateIndexGet(item12, new object[] { StringTable.bgv() }, null))) {
@@ -1143,7 +1142,7 @@ namespace Reporting2
                         if (matches) {
                             stringBuilder.AppendFormat(StringTable.CDV(), index, RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(item12, new object[]
                             {
-                                StringTable.Ks()
+                                StringTable.bHa()
                             }, null)), RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(item12, new object[]
                             {
                                 StringTable.CDi()
