@@ -591,8 +591,8 @@ namespace Reports
 			}
 			else if (Operators.CompareString(key, StringTable.bOw(), false) == 0)
 			{
-				// This branch tests K but divides by t, so it is not guarded against t being zero.
-				num = ((row.K != 0.0) ? Math.Round(row.R / row.t, 4) : 0.0);
+				// This branch divides by t and returns 0 when t is zero.
+				num = ((row.t != 0.0) ? Math.Round(row.R / row.t, 4) : 0.0);
 			}
 			else if (Operators.CompareString(key, StringTable.bOX(), false) == 0)
 			{
