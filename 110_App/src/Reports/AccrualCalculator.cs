@@ -196,7 +196,7 @@ namespace Reports
             {
 				// Accrual runs from procDateStart to the earlier of the payment date and the end
 				// date. Nothing accrues when the payment date is before procedureStart.
-				var dateNoInterestDateStart = PeriodAllocator.Earlier(startingPaymentDate, endingDate);
+				var dateNoInterestDateStart = PeriodAllocator.Later(PeriodAllocator.Earlier(startingPaymentDate, endingDate), procDateStart);
 				// Сумма продолжительности процентного периода
 				var termDifTimeSpam = dateNoInterestDateStart.Subtract(procDateStart);
                 
