@@ -363,9 +363,9 @@ namespace Reports
                     // exactly 20 out of 1000 is folded into the remainder.
                     if ((numArray1[num2] * num7) > num9)
                     {
-                        // The fill is chosen by the value's index in the ascending sort, not by
-                        // its rank among the slices. Names are cut to 30 characters.
-                        series.AddPie(numArray1[num2], 3.0, TruncateText(textArray1[num2], 30), CreateFillEffect(num2, IsLegend));
+                        // The fill is chosen by the value's rank from the largest value down.
+                        // Names are cut to 30 characters.
+                        series.AddPie(numArray1[num2], 3.0, TruncateText(textArray1[num2], 30), CreateFillEffect(num4 - num2, IsLegend));
                     }
                     else
                     {
@@ -1117,6 +1117,7 @@ namespace Reports
                 System.Drawing.SizeF sizef2 = graphics.MeasureString(xymax.ToString(), font);
 
                 int num = (int)System.Math.Ceiling((sizef.Height * 1.6));
+                graphics.DrawString(Title, TitleFont, TitleBrush, (float)System.Math.Ceiling((double)((Width - sizef.Width) / 2f)), (float)System.Math.Ceiling((double)((num - sizef.Height) / 2f)));
                 int num2 = (int)System.Math.Ceiling((double)(sizef2.Height * 3f));
                 int num3 = (int)System.Math.Ceiling((double)sizef2.Width) + 8;
                 int num5 = (int)System.Math.Ceiling((double)sizef2.Width) + 8;
