@@ -89,9 +89,9 @@ namespace Reports
                     {
                         sb.Append(StringTable.RowStart());
                         sb.Append(StringTable.AdditionalContractCellStart());
-                        string contractText = $"{StringTable.ContractNumberPrefix()}{contract.NumberContract}";
+                        string contractText = $"{StringTable.ContractNumberPrefix()}{HttpUtility.HtmlEncode(contract.NumberContract)}";
                         contractText += StringTable.ContractDatePrefix();
-                        contractText += contract.DateContract;
+                        contractText += HttpUtility.HtmlEncode(contract.DateContract);
                         contractText += BuildAdditionalContractText(contract, row);
                         sb.Append(contractText);
                         sb.Append(StringTable.CellEnd());
@@ -235,9 +235,9 @@ namespace Reports
                 // Grouping works on a copy of the table. The result below is still taken from the
                 // original rows, which is safe because it excludes the three pattern titles.
                 CreditorRegistryDataSet.CreditorTable table = (CreditorRegistryDataSet.CreditorTable)data.Creditors.Copy();
-                // One counter runs through all three group loops without being reset. The isLast
-                // test compares it with each loop's own group count, so it reaches the same
-                // numbers across the loops.
+                // One counter runs through the three group loops and is reset before each. The
+                // isLast test compares it with each loop's own group count, so only the last
+                // group of each loop is flagged.
                 int index = 0;
 
                 // Each group is keyed by a different column: profile for the first pattern, owner
@@ -245,21 +245,23 @@ namespace Reports
                 List<IGrouping<Guid, CreditorRow>> firstGroups = table.Where(r => r.Title2 == firstPattern).GroupBy(r => r.ProfileId).ToList();
                 foreach (IList<CreditorRow> group in firstGroups)
                 {
-                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.FirstGroupLabel(), firstGroups.Count == index && (RecordHelper.IsGuidOfType(GetPrimaryGuid(), RecordHelper.OwnershipType2.First) || RecordHelper.IsGuidOfType(GetPrimaryGuid(), RecordHelper.OwnershipType2.Fifth)));
+                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.FirstGroupLabel(), firstGroups.Count == checked(index + 1) && (RecordHelper.IsGuidOfType(GetPrimaryGuid(), RecordHelper.OwnershipType2.First) || RecordHelper.IsGuidOfType(GetPrimaryGuid(), RecordHelper.OwnershipType2.Fifth)));
                     index = checked(index + 1);
                 }
 
+                index = 0;
                 List<IGrouping<Guid, CreditorRow>> secondGroups = table.Where(r => r.Title2 == secondPattern).GroupBy(r => r.OwnerId).ToList();
                 foreach (IList<CreditorRow> group in secondGroups)
                 {
-                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.SecondGroupLabel(), secondGroups.Count == index);
+                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.SecondGroupLabel(), secondGroups.Count == checked(index + 1));
                     index = checked(index + 1);
                 }
 
+                index = 0;
                 List<IGrouping<Guid, CreditorRow>> thirdGroups = table.Where(r => r.Title2 == thirdPattern).GroupBy(r => r.ReferenceId3).ToList();
                 foreach (IList<CreditorRow> group in thirdGroups)
                 {
-                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.ThirdGroupLabel(), thirdGroups.Count == index);
+                    AppendSortedPayments(group, ref totalAmount, ref totalPaid, rows, StringTable.ThirdGroupLabel(), thirdGroups.Count == checked(index + 1));
                     index = checked(index + 1);
                 }
 
@@ -286,6 +288,7 @@ namespace Reports
                 // from the remaining list, so a later record with the same label finds them gone
                 // and adds no duplicates.
                 List<IGrouping<Guid, CreditorRow>> groups = remaining.Where(c => GetDecisionLabel(procedure, c) == label).GroupBy(c => c.ContactId).ToList();
+                index = 0;
                 foreach (IList<CreditorRow> group in groups)
                 {
                     string header = group[0].Address;
@@ -293,11 +296,11 @@ namespace Reports
                     // Otherwise it shows the mixed-values text.
                     if (group.All(f => f.Address == header))
                     {
-                        AppendPaymentRows(group, ref totalAmount, ref totalPaid, rows, record.Title2, groups.Count == index, header);
+                        AppendPaymentRows(group, ref totalAmount, ref totalPaid, rows, record.Title2, groups.Count == checked(index + 1), header);
                     }
                     else
                     {
-                        AppendPaymentRows(group, ref totalAmount, ref totalPaid, rows, record.Title2, groups.Count == index, StringTable.MixedValuesText());
+                        AppendPaymentRows(group, ref totalAmount, ref totalPaid, rows, record.Title2, groups.Count == checked(index + 1), StringTable.MixedValuesText());
                     }
 
                     index = checked(index + 1);
