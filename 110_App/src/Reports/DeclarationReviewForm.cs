@@ -30,20 +30,20 @@ namespace Reports
         private string outputFormat;
 
         /// <summary>
-        /// These are static, so every instance shares them. Constructing a second builder replaces
+        /// Each instance holds its own rows. Constructing a second builder does not change
         /// the rows that any earlier instance uses in BuildHeader.
         /// </summary>
-        private static ManagerProcedureDataSet.ManagerProcedureRow Procedure { get; set; }
+        private ManagerProcedureDataSet.ManagerProcedureRow Procedure { get; set; }
 
-        private static ManagerDataSet.ManagerRow Manager { get; set; }
+        private ManagerDataSet.ManagerRow Manager { get; set; }
 
-        private static DebtorTable.DebtorRow Debtor { get; set; }
+        private DebtorTable.DebtorRow Debtor { get; set; }
 
-        private static RecordSet2.ProcedureTypeRecord ProcedureType { get; set; }
+        private RecordSet2.ProcedureTypeRecord ProcedureType { get; set; }
 
-        private static Guid PageId { get; set; }
+        private Guid PageId { get; set; }
 
-        private static DocumentDataSet.DocumentRow Page { get; set; }
+        private DocumentDataSet.DocumentRow Page { get; set; }
 
         private string OutputFormat
         {
