@@ -313,7 +313,7 @@ namespace Reports
 					// path is returned and the source HTML is deleted below.
 					text = Conversions.ToString(Interaction.IIf(AppConfig.k().UseMailSsl, text, WordDocumentHelper.ExportPdf(text, false, false)));
 				}
-				if (!AppConfig.k().UseMailSsl)
+				if (exportPdf && !AppConfig.k().UseMailSsl)
 				{
 					new FileInfo(text2).Delete();
 				}
@@ -342,7 +342,7 @@ namespace Reports
 				{
 					text = Conversions.ToString(Interaction.IIf(AppConfig.k().UseMailSsl, text, WordDocumentHelper.ExportPdfWithApp(text, false, false, RuntimeHelpers.GetObjectValue(wordApplication))));
 				}
-				if (!AppConfig.k().UseMailSsl)
+				if (exportPdf && !AppConfig.k().UseMailSsl)
 				{
 					new FileInfo(text2).Delete();
 				}
