@@ -80,7 +80,7 @@ namespace Reports
 					var newTempFile = ResolveUniqueName(fileName);
 
 					// Копия файла
-					CopyFile(AppConfig.k().ReportsFolder(), GetFullPath(newTempFile, true));
+					CopyFile(fileName, GetFullPath(newTempFile, true));
 
 					return newTempFile;
 				}
