@@ -53,9 +53,8 @@ namespace Reports
             if (records.A.g > 0)
             {
                 CreditorRegistry.P.eun record = records.A[0];
-                // The third argument false makes CompareString a binary, case-sensitive
-                // comparison.
-                if (Operators.CompareString(PageGateway.LoadPagesById(record.b).DocumentTable[0].Path, StringTable.bkh(), false) == 0)
+                // The template path's ending selects the spreadsheet branch.
+                if (PageGateway.LoadPagesById(record.b).DocumentTable[0].Path.EndsWith(StringTable.bkh()))
                 {
                     // Spreadsheet templates are only exported to the destination and are not
                     // written to the audit log.
@@ -677,11 +676,9 @@ namespace Reports
                     string fname = FormatDocumentTitle(page.Title, text2);
                     string destFileName = DocumentExporter.BuildTypedFilePath(fname, true, DocumentExporter.FileKind.Temporary);
 
-                    // The range starts at the group index times this group's size and takes this
-                    // group's size. With groups of 2 files each, the second group (num = 1) takes
-                    // entries 2 and 3 of arrayList. num only advances when the group is stored, so
-                    // the offset follows stored groups, not all groups.
-                    destFileName = WordDocumentHelper.MergeDocuments(destFileName, arrayList.GetRange(checked(num * current.Value.Count), current.Value.Count));
+                    // The range takes this group's files, which are the last entries added to
+                    // arrayList.
+                    destFileName = WordDocumentHelper.MergeDocuments(destFileName, arrayList.GetRange(checked(arrayList.Count - current.Value.Count), current.Value.Count));
                     FileStream fileStream = new FileStream(destFileName, FileMode.Open, FileAccess.Read);
                     byte[] array5 = new BinaryReader(fileStream).ReadBytes((int)fileStream.Length);
                     array5 = ZipHelper.Compress(array5);
@@ -733,16 +730,15 @@ namespace Reports
                         // many entries as titles.
                         if (titles.Count == 1)
                         {
-                            // .Value throws InvalidOperationException when SaveDocument returns
-                            // null. That happens after a generation failure or a caught I/O or
-                            // access error.
-                            item = SaveDocument(parentId, pageId, report, documentDate, (FlagTable)fieldTables[tableIndex], saveToFolder, accountId, Conversions.ToString(titles[0]), false, StringTable.ao()).Value;
+                            // A null result from SaveDocument, after a generation failure, a
+                            // caught I/O or access error or a folder save, becomes Guid.Empty.
+                            item = SaveDocument(parentId, pageId, report, documentDate, (FlagTable)fieldTables[tableIndex], saveToFolder, accountId, Conversions.ToString(titles[0]), false, StringTable.ao()).GetValueOrDefault();
                         }
                         else
                         {
                             item = SaveDocument(parentId, pageId, report, documentDate, (FlagTable)fieldTables[i], saveToFolder, accountId, 
                                 Conversions.ToString(titles[i]), 
-                                false, StringTable.ao()).Value;
+                                false, StringTable.ao()).GetValueOrDefault();
                         }
                         if (!saveToFolder)
                         {
@@ -1299,15 +1295,15 @@ namespace Reports
             ref ArrayList tables, 
             ref ArrayList texts)
         {
-            // One working copy is shared by all participants. Each pass overwrites its fields, and
-            // the Copy() below snapshots the result, so every entry in tables reflects exactly one
-            // participant.
+            // Each participant gets a fresh working copy, and the Copy() below snapshots the
+            // result, so every entry in tables reflects exactly one participant.
             InternalDataSet participantFields = (InternalDataSet)fields.Copy();
             checked
             {
                 foreach (object obj in participantIds)
                 {
                     Guid participantId = (obj == null) ? default(Guid) : ((Guid)obj);
+                    participantFields = (InternalDataSet)fields.Copy();
                     // texts and tables grow in step, one entry per participant, in participantIds
                     // order.
                     texts.Add(BuildMeetingXml(participantId, participantFields.amdi));
