@@ -840,7 +840,7 @@ namespace Reports
                     {
                         contactId = value == null ? Guid.Empty : (Guid)value;
                     }
-                    catch (FormatException ex2)
+                    catch (InvalidCastException ex2)
                     {
                         ProjectData.SetProjectError(ex2);
                         this.Log.Error(StringTable.MessageInvalidId(), ex2);
@@ -1179,11 +1179,10 @@ namespace Reports
             {
                 string text2 = this.GetRowCode(dataRow);
                 string[] array2 = text2.Split(new char[] { '.' });
-                // The loop stops completely, not just this row, at the first row without a suffix
-                // marker or a second segment.
+                // A row without a suffix marker or a second segment is skipped.
                 if (!text2.Contains(StringTable.SuffixMarker()) || array2.Length < 2)
                 {
-                    return;
+                    continue;
                 }
                 string text3 = array2[1];
                 if (Operators.CompareString(text3, StringTable.KeyEntry(), false) == 0)
