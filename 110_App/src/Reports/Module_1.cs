@@ -908,8 +908,32 @@ namespace Reports
 				result.Payment = 25000.0 + 0.01 * (amount - 1000000.0);
 				return;
 			}
-			result.Formula = string.Format(StringTable.bnT(), 45000.0.ToString(StringTable.bgZ()), 0.005.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 3000000.0.ToString(StringTable.bgZ()));
-			result.Payment = 45000.0 + 0.005 * (amount - 3000000.0);
+			if (amount < 10000000.0)
+			{
+				result.Formula = string.Format(StringTable.bnT(), 45000.0.ToString(StringTable.bgZ()), 0.005.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 3000000.0.ToString(StringTable.bgZ()));
+				result.Payment = 45000.0 + 0.005 * (amount - 3000000.0);
+				return;
+			}
+			if (amount < 100000000.0)
+			{
+				result.Formula = string.Format(StringTable.bnT(), 80000.0.ToString(StringTable.bgZ()), 0.003.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 10000000.0.ToString(StringTable.bgZ()));
+				result.Payment = 80000.0 + 0.003 * (amount - 10000000.0);
+				return;
+			}
+			if (amount < 300000000.0)
+			{
+				result.Formula = string.Format(StringTable.bnT(), 350000.0.ToString(StringTable.bgZ()), 0.002.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 100000000.0.ToString(StringTable.bgZ()));
+				result.Payment = 350000.0 + 0.002 * (amount - 100000000.0);
+				return;
+			}
+			if (amount < 1000000000.0)
+			{
+				result.Formula = string.Format(StringTable.bnT(), 750000.0.ToString(StringTable.bgZ()), 0.0001.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 300000000.0.ToString(StringTable.bgZ()));
+				result.Payment = 750000.0 + 0.0001 * (amount - 300000000.0);
+				return;
+			}
+			result.Formula = string.Format(StringTable.bnT(), 820000.0.ToString(StringTable.bgZ()), 1E-05.ToString(StringTable.bnI()), amount.ToString(StringTable.bgZ()), 1000000000.0.ToString(StringTable.bgZ()));
+			result.Payment = 820000.0 + 1E-05 * (amount - 1000000000.0);
 		}
 
 		private void ApplyShareRate(BenefitRequest request, BenefitResult result)
