@@ -159,8 +159,9 @@ namespace Reports
 					value = eoi.F;
 				}
 				// The short form aiB plus e is used only when the row's az() check is false and G
-				// equals 2. In the other branch the prefix is built and then replaced by the
-				// formatted person name, so QForRegister does not change the returned value.
+				// equals 2. In the other branch the prefix is built and then the
+				// formatted person name is appended to it, so the prefix appears only when
+				// QForRegister is false.
 				if (!eoi.az() && eoi.G == 2)
 				{
 					text = global::App.Resources.StringTable.aiB() + text2;
@@ -171,7 +172,7 @@ namespace Reports
 					{
 						text = text + global::App.Resources.StringTable.aiB() + this.GetFirstItemName() + global::App.Resources.StringTable.d();
 					}
-					text = global::AmaCore.TextUtils.FormatPersonName(text2, eoi.f, value);
+					text = text + global::AmaCore.TextUtils.FormatPersonName(text2, eoi.f, value);
 				}
 				eoi = null;
 				result = text;
@@ -739,13 +740,16 @@ namespace Reports
 		/// Produces one notice for each entry in the creditor register for legalCaseId. When the
 		/// register is empty it produces a single fallback notice. The method returns an empty
 		/// string when no contact exists for legalCaseId or when no procedure rows exist. The
-		/// ProcedureService result is read at index 0 before its count is checked, so an empty
-		/// procedure set throws at that point.
+		/// ProcedureService result is checked for rows before index 0 is read.
 		/// </summary>
 		public string BuildPaymentDetailsReport(Guid legalCaseId)
 		{
 			StringBuilder stringBuilder = new StringBuilder();
 			global::CreditorRegistry.ManagerProcedureDataSet val = global::DataSync.ProcedureService.LoadByIdentifier(this.abjx);
+			if (val.A.au == 0)
+			{
+				return string.Empty;
+			}
 			string contractCode = this.GetContractCode().ToLower();
 			global::CreditorRegistry.BankContactCollection val2 = global::DataAccess.AddressRepository.LoadByKey(val.A[0].IdentifierValue2, (IDbTransaction)null, (IDbConnection)null);
 			string text2 = string.Empty;
