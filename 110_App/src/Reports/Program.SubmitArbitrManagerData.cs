@@ -97,15 +97,15 @@ namespace Reports
                             SalesReport msgGenerator = new SalesReport(SubmissionDataSet);
                             message.Total = msgGenerator.GetAllocationShare(message, MessageKind, AmountQueries.MapCodeToLevel(MessageKind, MessageCode));
                         }
-                        // The lot date is filled on the last kept message only. A skipped fee
-                        // message still counts in MessagesForExclude.Count but not in the counter,
-                        // so when one is skipped this branch is never reached.
-                        if (countSubmittingMessages == MessagesForExclude.Count - 1)
-                        {
-                            ReportBuilder.TryFillLotDate(ref message, Delivery_DS, ExcludingState_ReportDate, ExcludedContract.ProfileId, MersBelay.ToList<CreditorRegistryDataSet.CreditorRegistryRow>());
-                        }
                         currentSubmissionRows.Add(message);
                         countSubmittingMessages++;
+                    }
+                    // The lot date is filled on the last kept message only.
+                    if (countSubmittingMessages > 0)
+                    {
+                        CreditorRegistryDataSet.CreditorRow2 lastKept = currentSubmissionRows[currentSubmissionRows.Count - 1];
+                        ReportBuilder.TryFillLotDate(ref lastKept, Delivery_DS, ExcludingState_ReportDate, ExcludedContract.ProfileId, MersBelay.ToList<CreditorRegistryDataSet.CreditorRegistryRow>());
+                        currentSubmissionRows[currentSubmissionRows.Count - 1] = lastKept;
                     }
                     // Requery from the rows built so far, so the balance calculation below sees
                     // the adjusted rows rather than the raw ledger set.
