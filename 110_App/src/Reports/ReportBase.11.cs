@@ -72,8 +72,8 @@
 							text += StringTable.aaT();
 						}
 					}
-					// An empty item list still gets a placeholder line, but the sections below
-					// that read item 0 when the count is not 1 will throw on an empty list.
+					// An empty item list still gets a placeholder line, and the sections below
+					// then list no items.
 					if (CountOf(items) == 0)
 					{
 						text += StringTable.BFa();
@@ -215,10 +215,10 @@
 					else
 					{
 						// Both flags stay false when there is only the first item, but the count
-						// here is never 1. With zero items, ItemAt(items, 0) throws.
+						// here is never 1. With zero items, there is no first item to compare.
 						bool sameKind = false;
 						bool sameValue = false;
-						Dictionary<string, object> firstItem = ItemAt(items, 0);
+						Dictionary<string, object> firstItem = CountOf(items) > 0 ? ItemAt(items, 0) : null;
 
 
 						// Stops at the first item whose kind or value differs from item 0, so one
@@ -354,7 +354,7 @@
 					{
 						bool sameKind = false;
 						bool sameValue = false;
-						Dictionary<string, object> firstItem = ItemAt(items, 0);
+						Dictionary<string, object> firstItem = CountOf(items) > 0 ? ItemAt(items, 0) : null;
 
 
 						for (int last = CountOf(items) - 1, i = 1; i <= last; i++)
@@ -494,17 +494,17 @@
 					}
 					else
 					{
-						// Only the second field is compared here, not the first. A shared
-						// first-field value can therefore still be listed per item, and differing
-						// first-field values are hidden behind item 0's.
+						// Both the first and second fields are compared, so differing first-field
+						// values are listed per item rather than hidden behind item 0's.
 						bool sameValue = false;
 
-						Dictionary<string, object> firstItem = ItemAt(items, 0);
+						Dictionary<string, object> firstItem = CountOf(items) > 0 ? ItemAt(items, 0) : null;
 
 
 						for (int last = CountOf(items) - 1, i = 1; i <= last; i++)
 						{
-							if (ItemAt(items, i)[StringTable.BFP()].Equals(firstItem[StringTable.BFP()]))
+							if (ItemAt(items, i)[StringTable.BFP()].Equals(firstItem[StringTable.BFP()])
+								&& ItemAt(items, i)[StringTable.BFO()].Equals(firstItem[StringTable.BFO()]))
 							{
 								sameValue = true;
 							}
@@ -516,7 +516,7 @@
 
 						}
 
-						// True only if every later item's second field equals item 0's.
+						// True only if every later item's first and second fields equal item 0's.
 						if (sameValue)
 						{
 							text += StringTable.buN();
