@@ -313,7 +313,7 @@ namespace Reports
 			// Passing null asks Export to create its own stream, and the cast expects a
 			// MemoryStream back.
 			MemoryStream memoryStream = (MemoryStream)Export(null, ref instanceFileName);
-			return memoryStream.GetBuffer();
+			return memoryStream.ToArray();
 		}
 
 		public string CopyTemporaryFile()
@@ -708,7 +708,10 @@ namespace Reports
 			{
 				// Only type 223 takes its value from ComputeLatestValue. Type 224 passes 0.0, and
 				// type 225 passes num, which is still 0.0 at that point.
-				num = global::DataAccess.RecordRepository2.ComputeLatestValue(r.IdentifierValue4);
+				if (r != null)
+				{
+					num = global::DataAccess.RecordRepository2.ComputeLatestValue(r.IdentifierValue4);
+				}
 				result = BenefitCalculator.GetInstance().BuildXmlReport(new BenefitCalculator.BenefitRequest(num, global::App.Data4.RecordHelper.GetEnumGuid(global::App.Data4.RecordHelper.OwnershipType2.C), r)
 				{
 					abet = TimeSource.GetTimestamp()
