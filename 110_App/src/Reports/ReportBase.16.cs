@@ -132,10 +132,10 @@ namespace Reports
 				}
 				// UpperBound is a DateTime value type, so the IsNothing check is always false here
 				// and the expression does not depend on it. Both bounds are exclusive: a date
-				// equal to LowerBound or UpperBound gives false.
+				// equal to LowerBound or UpperBound gives true.
 				return !Information.IsNothing(UpperBound)
-					&& DateTime.Compare(ParsedContractDate, LowerBound) > 0
-					&& DateTime.Compare(ParsedContractDate, UpperBound) < 0;
+					&& (DateTime.Compare(ParsedContractDate, LowerBound) <= 0
+					|| DateTime.Compare(ParsedContractDate, UpperBound) >= 0);
 			}
 		}
 
