@@ -270,8 +270,8 @@ namespace Reports
                     text = StringTable.CachedString974();
                 }
             }
-            // Total balance over all debtor rows, skipping null balances; it is the denominator
-            // for every share below.
+            // Total balance over all debtor rows, skipping null balances; together with the
+            // property prices it is the denominator for every share below.
             double num3 = 0.0;
             foreach (DebtorsDataSet.DebtorsRow item in ctx.Debtors)
             {
@@ -280,6 +280,7 @@ namespace Reports
                     num3 += item.Balance;
                 }
             }
+            double num17 = num3 + SumPropertyPrices(personalPropertyItems, propertyGroup);
             long num4 = 0L;
             double num5 = 0.0;
             // Decimal places for every share cell start at 3 and only grow, to the largest
@@ -299,7 +300,7 @@ namespace Reports
                     // the total balance is zero (a zero total then yields a huge share instead of
                     // an exception). Example: balance 250, total 1000, num2 1000 gives 0.25 / 1000
                     // * 100 * 1000 = 25.
-                    decimal num7 = new decimal(num5 / (num3 + double.Epsilon) * 100.0 * (double)num2);
+                    decimal num7 = new decimal(num5 / (num17 + double.Epsilon) * 100.0 * (double)num2);
                     int num8 = CountFractionDigits(num7);
                     if (num8 > num6)
                     {
@@ -353,7 +354,7 @@ namespace Reports
                         }
                         else
                         {
-                            num13 = new decimal(num5 / (num3 + double.Epsilon) * 100.0 * (double)num2);
+                            num13 = new decimal(num5 / (num17 + double.Epsilon) * 100.0 * (double)num2);
                         }
                         strBuilder.AppendFormat("<td align='center' class='no_normal_proc_{{0}}'>{0}</td>", Math.Round(num13, num6));
                         if (!current2.IsCeilingNull())
@@ -380,9 +381,8 @@ namespace Reports
                         // scaling; a missing column or an unsold record contributes 0. Example:
                         // 100 + 20 + 0 with num2 1000 gives 0.12.
                         num12 = (num10 + num9 + num11) / (double)num2;
-                        // num accumulates already-scaled values from debtor rows, but the property
-                        // loop adds unscaled SalePrice values to it, so the footer mixes the two
-                        // scales when num2 is 1000.
+                        // num accumulates scaled values from debtor rows and scaled SalePrice
+                        // values from the property loop, so the footer uses one scale.
                         num += num12;
                         strBuilder.AppendFormat("<td class='noprint' align='center'>{0}</td>", string.Format(text, num12));
                         // The second argument tells the summary whether amounts are shown in
@@ -418,10 +418,9 @@ namespace Reports
                         {
                             if (Conversions.ToBoolean(Operators.NotObject(Operators.CompareObjectEqual(dictionary["Price"], string.Empty, TextCompare: false))))
                             {
-                                // num3 has already been used for the debtor shares above; adding
-                                // property prices here means the property shares and the footer
-                                // total are taken against debtors plus property, while the debtor
-                                // rows shown earlier used the debtor-only total.
+                                // Adding property prices here means the property shares and the
+                                // footer total are taken against debtors plus property, the same
+                                // total num17 that the debtor rows used.
                                 num3 = Conversions.ToDouble(Operators.AddObject(num3, dictionary["Price"]));
                             }
                             // Sale prices count only when WaySale is 1 or 3 and SalePrice is not
@@ -429,7 +428,7 @@ namespace Reports
                             // footer sum matches the printed cells.
                             if (Conversions.ToBoolean(Operators.OrObject(Operators.CompareObjectEqual(dictionary["WaySale"], 1, TextCompare: false), Operators.CompareObjectEqual(dictionary["WaySale"], 3, TextCompare: false))) && Conversions.ToBoolean(Operators.NotObject(Operators.CompareObjectEqual(dictionary["SalePrice"], string.Empty, TextCompare: false))))
                             {
-                                num = Conversions.ToDouble(Operators.AddObject(num, dictionary["SalePrice"]));
+                                num += Conversions.ToDouble(dictionary["SalePrice"]) / (double)num2;
                             }
                         }
                     }
@@ -500,18 +499,14 @@ namespace Reports
             }
             try
             {
-                // The footer opening cell is written only when the grand total is zero; colspan is
-                // 7 with extendedColumns and 5 otherwise.
-                if (num3 == 0.0)
+                // The footer opening cell has colspan 7 with extendedColumns and 5 otherwise.
+                if (extendedColumns)
                 {
-                    if (extendedColumns)
-                    {
-                        strBuilder.Append("<tfoot><tr><td align='center' colspan='7'>Всего по объектам оценки");
-                    }
-                    else
-                    {
-                        strBuilder.Append("<tfoot><tr><td align='center' colspan='5'>Всего по объектам оценки");
-                    }
+                    strBuilder.Append("<tfoot><tr><td align='center' colspan='7'>Всего по объектам оценки");
+                }
+                else
+                {
+                    strBuilder.Append("<tfoot><tr><td align='center' colspan='5'>Всего по объектам оценки");
                 }
                 strBuilder.Append(":</td>");
                 strBuilder.AppendFormat("<td class='noprint' align='center'>{0}</td>", string.Format(text, num3 / (double)num2));
@@ -521,7 +516,7 @@ namespace Reports
                 }
                 else
                 {
-                    strBuilder.Append("<td align='center'>{0}</td>");
+                    strBuilder.AppendFormat("<td align='center'>{0}</td>", Math.Round(new decimal(num3 / (num3 + double.Epsilon) * 100.0), num6));
                 }
                 strBuilder.AppendFormat("<td align='center'>{0}</td></tr></tfoot>", string.Format(text, num));
             }
@@ -531,6 +526,21 @@ namespace Reports
                 ProjectData.ClearProjectError();
             }
             return strBuilder.ToString();
+        }
+        // Sums the non-empty Price values of the used property items in the group.
+        private double SumPropertyPrices(IList<PersonalPropertyItem> items, PersonalPropertyGroup group)
+        {
+            JavaScriptSerializer serializer = new JavaScriptSerializer();
+            double sum = 0.0;
+            foreach (PersonalPropertyItem item in items.Where(entry => gartaro.inst.seed.ejw.erw.D(group, entry.A(), out _)))
+            {
+                IDictionary<string, object> dictionary = serializer.Deserialize<IDictionary<string, object>>(item.ItemInfo);
+                if (Conversions.ToBoolean(dictionary["PropertyVUse"]) && Conversions.ToBoolean(Operators.NotObject(Operators.CompareObjectEqual(dictionary["Price"], string.Empty, TextCompare: false))))
+                {
+                    sum = Conversions.ToDouble(Operators.AddObject(sum, dictionary["Price"]));
+                }
+            }
+            return sum;
         }
         /// <summary>
         /// Builds one main row per team row plus one row per additional contract in the Phone JSON
@@ -567,9 +577,9 @@ namespace Reports
                         {
                             num = checked(num + 1);
                         }
-                        // The span wrapper is used only when the record occupies more than one
+                        // The row span is used only when the record occupies more than one
                         // row.
-                        string str2 = Conversions.ToString(Interaction.IIf(num == 1, string.Empty, "<span rowspan='" + num + "'>"));
+                        string str2 = Conversions.ToString(Interaction.IIf(num == 1, string.Empty, " rowspan='" + num + "'"));
                         string str8 = string.Empty;
                         // The "came into force" header is added only when CreatedAt is null and
                         // markEffective is requested.
@@ -581,16 +591,16 @@ namespace Reports
                             }
                         }
                         strBuilder.Append("<tr>");
-                        strBuilder.AppendFormat("{0}<td align=\"center\">{1}", str2, str8);
+                        strBuilder.AppendFormat("<td align=\"center\"{0}>{1}", str2, str8);
                         strBuilder.Append(HttpUtility.HtmlEncode(current.Status));
                         strBuilder.Append("</td>");
                         if (showCategory)
                         {
-                            strBuilder.AppendFormat("{0}<td align=\"center\">{1}", str2, str8);
+                            strBuilder.AppendFormat("<td align=\"center\"{0}>{1}", str2, str8);
                             strBuilder.Append(HttpUtility.HtmlEncode(current.Category));
                             strBuilder.Append("</td>");
                         }
-                        strBuilder.AppendFormat("{0}<td align=\"center\">{1}", str2, str8);
+                        strBuilder.AppendFormat("<td align=\"center\"{0}>{1}", str2, str8);
                         strBuilder.Append(HttpUtility.HtmlEncode(TextUtils.FormatPersonName(current.Title, current.Description, current.Name)));
                         strBuilder.Append("</td>");
                         // Address and payment text are appended without HTML encoding here, so
@@ -603,7 +613,7 @@ namespace Reports
                         strBuilder.AppendFormat("{0}<td align=\"center\" class='w-150px'>", str8);
                         strBuilder.Append(s2);
                         strBuilder.Append("</td>");
-                        strBuilder.AppendFormat("{0}<td align=\"center\">{1}", str2, str8);
+                        strBuilder.AppendFormat("<td align=\"center\"{0}>{1}", str2, str8);
                         strBuilder.Append(HttpUtility.HtmlEncode(ContractRepository.BuildShortName(current)));
                         strBuilder.Append("</td>");
                         strBuilder.Append("</tr>");
