@@ -143,15 +143,18 @@ namespace Reports
 				string courtName = TextUtils.DeclinePhrase(AddressRepository.LoadByKey(procedure.IdentifierValue2, null, null).Addresses[0].Name, Padezh.Genitive);
 				bool isGroupOne = this.IsGroupOneProduct(documentTypeId);
 				bool skipAddress = this.IsGroupTwoProduct(documentTypeId) && (!isGroupOne || (!isPersonalFirst && !isSeparate));
-				if (procedure.ShortValue1 != 0)
+				if (procedure.ShortValue1 == 2)
 				{
-					stringBuilder.Append(StringTable.CourtRulingPrefix());
+					stringBuilder.Append(StringTable.AuthorityActPrefix()).Append(TextUtils.DeclinePhrase(procedure.FirstAuthorityName, Padezh.Genitive));
+				}
+				else if (procedure.ShortValue1 != 0)
+				{
+					stringBuilder.Append(StringTable.CourtRulingPrefix()).Append(courtName);
 				}
 				else
 				{
-					stringBuilder.Append(StringTable.CourtDecisionPrefix());
+					stringBuilder.Append(StringTable.CourtDecisionPrefix()).Append(courtName);
 				}
-				stringBuilder.Append(courtName);
 				stringBuilder.Append(StringTable.CaseDatePrefix()).Append(procedure.DateValue1.ToShortDateString() + StringTable.CaseDateSuffix());
 				if (!procedure.IsDateValue13Null())
 				{
