@@ -95,7 +95,7 @@ namespace Reports
 
                     // The date element always carries the tag Получено and falls back to Передано
                     // when Получено is empty. The ТаблицаСправочника_ДатаДокументаСведений element
-                    // opened here is never closed inside this loop.
+                    // opened here is closed right after the branch.
                     if (!string.IsNullOrEmpty(исполнение.Получено))
                     {
                         xml.Append(
@@ -112,6 +112,8 @@ namespace Reports
                             @"<Получено>{0}</Получено>",
                             doc.CreateCDataSection(исполнение.Передано).OuterXml);
                     }
+                    xml.Append(
+                        @"</ТаблицаСправочника_ДатаДокументаСведений>");
 
                     xml.AppendFormat(
                         @"<ТипДокумента>{0}</ТипДокумента>",
