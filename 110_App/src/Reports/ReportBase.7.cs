@@ -250,9 +250,9 @@ namespace Reports
                 {
                     TextUtils.RemoveControlCharacters(ref regData.NotificationCreditorsText);
                 }
-                // The assembled text is passed as a format string, so any brace in the
-                // notification text makes AppendFormat throw a FormatException.
-                strb.AppendFormat(string.Concat(StringTable.bTN(), regData.NotificationCreditorsText, StringTable.bTn()));
+                // The notification text is passed as a format argument, so braces in it are
+                // written as they are.
+                strb.AppendFormat(string.Concat(StringTable.bTN(), "{0}", StringTable.bTn()), regData.NotificationCreditorsText);
                 // A count of -1 means none was known and prints as an empty string; zero is
                 // printed.
                 strb.AppendFormat(StringTable.bTO() + (totalReviewedClaim > -1 ? totalReviewedClaim.ToString() : string.Empty) + StringTable.bTo());
@@ -664,9 +664,13 @@ namespace Reports
                 propertyReportSquareMetersNode.AppendChild(accountTag);
             }
 
-            // Runs even when no history record was found and no account id was resolved; in that
-            // case Records is empty and indexing [0] throws, so callers rely on the debtor report
-            // data yielding at least one record.
+            // When no history record was found and no account id was resolved, Records is empty
+            // and the report date is "now", as for the synthetic record above.
+            if (ограничениеДатыФормированияОтчета.Records.Count == 0)
+            {
+                reportCreateDatetime = System.DateTime.Now;
+                return;
+            }
             reportCreateDatetime = ограничениеДатыФормированияОтчета.Records[0].ReportDate;
             if (!ограничениеДатыФормированияОтчета.Records[0].IsEstablishedDateNull())
             {
