@@ -671,8 +671,7 @@ namespace Reports {
             var str = string.Empty;
             var str2 = string.Empty;
             var claimdatestr = string.Empty;
-            DateTime dt = Conversions.ToDate(dateString);
-            if (DateTime.TryParse(dt.ToString(), out var dateField))
+            if (DateTime.TryParse(dateString, out var dateField))
             {
                 if (IsSpecialProduct())
                 {
