@@ -368,7 +368,7 @@ namespace Reports
                             // A repeated creditor is marked in the cell but its amount is left out
                             // of the total below, so outside sbak mode the total holds only
                             // creditors that appear once; in sbak mode every amount is counted.
-                            if (!sbak && countOfCreditor.ContainsKey(item2.Notes) && countOfCreditor[item2.Notes] > 1)
+                            if (!sbak && !item2.IsNotesNull() && countOfCreditor.ContainsKey(item2.Notes) && countOfCreditor[item2.Notes] > 1)
                             {
                                     stringBuilder.Append(StringTable.Oc());
                             }
@@ -376,7 +376,7 @@ namespace Reports
                             stringBuilder.Append(StringTable.bqB());
                             // This test must stay the exact opposite of the marker test above, so
                             // each amount is either marked or added, never both.
-                            if (sbak || !countOfCreditor.ContainsKey(item2.Notes) || countOfCreditor[item2.Notes] <= 1)
+                            if (sbak || item2.IsNotesNull() || !countOfCreditor.ContainsKey(item2.Notes) || countOfCreditor[item2.Notes] <= 1)
                             {
                                 a = decimal.Add(a, item2.Discount);
                             }
@@ -408,12 +408,12 @@ namespace Reports
                         stringBuilder.Append(StringTable.bqB());
                         stringBuilder.Append(StringTable.bQZ());
                             stringBuilder.Append(string.Format(formatter, Convert.ToDouble(decimal.Divide(item2.Total, rate))));
-                            if (!sbak && countOfCreditor.ContainsKey(item2.Notes) && countOfCreditor[item2.Notes] > 1)
+                            if (!sbak && !item2.IsNotesNull() && countOfCreditor.ContainsKey(item2.Notes) && countOfCreditor[item2.Notes] > 1)
                             {
                                     stringBuilder.Append(StringTable.Oc());
                             }
                             stringBuilder.Append(StringTable.bQy());
-                            if (sbak || !countOfCreditor.ContainsKey(item2.Notes) || countOfCreditor[item2.Notes] <= 1)
+                            if (sbak || item2.IsNotesNull() || !countOfCreditor.ContainsKey(item2.Notes) || countOfCreditor[item2.Notes] <= 1)
                             {
                                 d = decimal.Add(d, item2.Total);
                             }
