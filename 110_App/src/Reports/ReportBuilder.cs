@@ -12,24 +12,24 @@ namespace Reports
 	public class ReportBuilder
 	{
 		/// <summary>
-		/// The row is held in a static field, so every ReportBuilder shares it and constructing a
-		/// new one replaces the row used by any earlier instance.
+		/// The row is held in an instance field, so each ReportBuilder keeps the row it was
+		/// constructed with.
 		/// </summary>
-		private static ManagerProcedureDataSet.ManagerProcedureRow contractorRow;
-		private static ManagerProcedureDataSet.ManagerProcedureRow ContractorRow
+		private ManagerProcedureDataSet.ManagerProcedureRow contractorRow;
+		private ManagerProcedureDataSet.ManagerProcedureRow ContractorRow
 		{
 			get
 			{
-				return ReportBuilder.contractorRow;
+				return this.contractorRow;
 			}
 			set
 			{
-				ReportBuilder.contractorRow = value;
+				this.contractorRow = value;
 			}
 		}
 		public ReportBuilder(ManagerProcedureDataSet.ManagerProcedureRow contractor)
 		{
-			ReportBuilder.ContractorRow = contractor;
+			this.ContractorRow = contractor;
 		}
 		public string BuildReport(string representativeFIO, string representativeFIO_RP)
 		{
@@ -38,12 +38,12 @@ namespace Reports
 			// A nonzero ShortValue1 selects the charter wording, zero selects the
 			// power-of-attorney wording; the representative name is declined to the genitive
 			// before it is inserted.
-			stringBuilder.AppendFormat(StringTable.ContractorBasisFormat(), RuntimeHelpers.GetObjectValue(Interaction.IIf(ReportBuilder.ContractorRow.ShortValue1 != 0, "на основании устава", "по доверенности")), m_This);
-			stringBuilder.AppendFormat(StringTable.ContractorDocumentFormat(), CommonHelpers.FormatDate(ReportBuilder.ContractorRow.DateValue1, CommonHelpers.DateMode.Long), ReportBuilder.ContractorRow.DocumentNumber);
+			stringBuilder.AppendFormat(StringTable.ContractorBasisFormat(), RuntimeHelpers.GetObjectValue(Interaction.IIf(this.ContractorRow.ShortValue1 != 0, "на основании устава", "по доверенности")), m_This);
+			stringBuilder.AppendFormat(StringTable.ContractorDocumentFormat(), CommonHelpers.FormatDate(this.ContractorRow.DateValue1, CommonHelpers.DateMode.Long), this.ContractorRow.DocumentNumber);
 			stringBuilder.AppendFormat(StringTable.ContractorRepresentativeFormat(), representativeFIO_RP);
 			// The long bank details block is used when the column is null or TextValue7 is empty;
 			// otherwise the short three-part text is emitted instead.
-			if (ReportBuilder.ContractorRow.IsColumn21Null() || string.IsNullOrEmpty(ReportBuilder.ContractorRow.TextValue7))
+			if (this.ContractorRow.IsColumn21Null() || string.IsNullOrEmpty(this.ContractorRow.TextValue7))
 			{
 				stringBuilder.Append(StringTable.BankDetailsHeader());
 				// Line breaks are literal HTML tags, so the result is meant to be rendered as HTML
