@@ -484,7 +484,9 @@ namespace Reports
          {
             new ArrayList();
             this.CustomList.BeginUpdate();
+            this.values.Add(EnumTitles.a(BankruptcyOutcome.Terminated));
             this.CustomList.Items.Add(EnumTitles.a(BankruptcyOutcome.Terminated));
+            this.values.Add(EnumTitles.a(BankruptcyOutcome.Declared));
             this.CustomList.Items.Add(EnumTitles.a(BankruptcyOutcome.Declared));
             this.CustomList.EndUpdate();
             this.pendingAction = StringTable.bPf();
