@@ -86,11 +86,11 @@ namespace Reports
                     if (showProgress) ProgressDialog.LogMessage(string.Format(StringTable.bKD(), StringTable.CachedString745() + path));
                     // With transform, the conversion is done by TryTransformPair, not by this Word
                     // instance. The result is opened with the shell default handler, and
-                    // targetPath is returned even if TryTransformPair reported a failure and
-                    // returned false.
+                    // targetPath is returned only if TryTransformPair reported success;
+                    // otherwise an empty string is returned.
                     if (transform)
                     {
-                        TryTransformPair(path, targetPath);
+                        if (!TryTransformPair(path, targetPath)) return string.Empty;
                         // Process.Start throws if targetPath is empty (its default) or the file
                         // was not produced. That exception is caught by the inner catch and shown
                         // to the user, and the method then returns an empty string.
