@@ -584,19 +584,19 @@ namespace Reports
 					{
 						// The four sums are added up independently, so a null in one column does
 						// not stop the row from counting in the others.
-						if (!Information.IsDBNull(item.E))
+						if (!item.aj())
 						{
 							sumFirst = sumFirst + item.E;
 						}
-						if (!Information.IsDBNull(item.F))
+						if (!item.al())
 						{
 							sumSecond = sumSecond + item.F;
 						}
-						if (!Information.IsDBNull(item.e))
+						if (!item.ak())
 						{
 							sumThird = sumThird + item.e;
 						}
-						if (!Information.IsDBNull(item.f))
+						if (!item.am())
 						{
 							sumFourth = sumFourth + item.f;
 						}
@@ -700,9 +700,9 @@ namespace Reports
 		/// <param name="items"></param>
 		public static void WriteProcedureReport(List<CreditorRegistry.z.ext> items)
 		{
-			// Only the first element is checked for null, and an empty list throws here. Note that
+			// An empty list or a null first element shows a warning. Note that
 			// this check is outside the try block.
-			if (Information.IsNothing(items[0]))
+			if (items.Count == 0 || Information.IsNothing(items[0]))
 			{
 				AmaCore.MessageDisplay.ShowWarning(null, StringTable.blL());
 				return;
@@ -1609,7 +1609,10 @@ namespace Reports
 					// Size is filled from the number at the start of Subject before sorting, so a
 					// sortExpression on Size sees these parsed values and not whatever was stored.
 					// A subject like "12/3" gives 12.
-					letter.Size = App.Permissions.ConversionHelper.ParseLeadingLong(letter.Subject);
+					if (!letter.IsSubjectNull())
+					{
+						letter.Size = App.Permissions.ConversionHelper.ParseLeadingLong(letter.Subject);
+					}
 				}
 				if (Operators.CompareString(sortExpression, string.Empty, false) == 0)
 				{
@@ -1677,9 +1680,12 @@ namespace Reports
 				sbNumPages = Число.Пропись(new decimal(number - 1), РодЧисло.Женский, sbNumPages);
 				AppendCData(ref doc, ref root, StringTable.bmJ(), string.Format(StringTable.aLU(), number - 1, sbNumPages.ToString()));
 
-				// This reads the first debtor without the row-count check used above, so a
-				// procedure with no debtor row throws here.
-				AppendCData(ref doc, ref root, StringTable.bmj(), debtors.A[0].h);
+				// This reads the first debtor only when the row-count check used above finds
+				// one.
+				if (debtors.A.ao > 0)
+				{
+					AppendCData(ref doc, ref root, StringTable.bmj(), debtors.A[0].h);
+				}
 				string FileName = AmaCore.CommonHelpers.SanitizeFileName(fileName);
 				if (promptForPath)
 				{
@@ -1776,7 +1782,10 @@ namespace Reports
 				CreditorRegistry.MailOutDataSet letters = DataAccess.RecordRepository3.LoadByGuidAndRelated(procedure.IdentifierValue4, recordId);
                 foreach (CreditorRegistry.MailOutDataSet.MailOutRow letter in letters.MailOutTable)
 				{
-					letter.Size = App.Permissions.ConversionHelper.ParseLeadingLong(letter.Subject);
+					if (!letter.IsSubjectNull())
+					{
+						letter.Size = App.Permissions.ConversionHelper.ParseLeadingLong(letter.Subject);
+					}
 				}
 				int number = 1;
 				// Unlike WritePaymentSchedule, an empty sortExpression is passed straight to
@@ -2322,10 +2331,12 @@ namespace Reports
 						var ExBFiz = root.AppendChild(doc.CreateElement(StringTable.bNI()));
 						var depFIO = AmaCore.TextUtils.FormatPersonName(ExBankrotS.Firstname, ExBankrotS.Middlename, ExBankrotS.Lastname);
 						AppendCData(ref doc, ref ExBFiz, StringTable.bNi(), depFIO);
-						// Unlike the spouse block, this dereferences Passport and BirthDate.Value
-						// with no null check, so a dependent without a passport or birth date
-						// throws here and the whole debtor summary is not produced.
-						AppendCData(ref doc, ref ExBFiz, StringTable.bNJ(), Conversions.ToString(ExBankrotS.Passport.BirthDate.Value));
+						// Like the spouse block, the birth date is written only when the passport
+						// and its birth date are present.
+						if (ExBankrotS.Passport != null && ExBankrotS.Passport.BirthDate != null)
+						{
+							AppendCData(ref doc, ref ExBFiz, StringTable.bNJ(), Conversions.ToString(ExBankrotS.Passport.BirthDate.Value));
+						}
 					}
 				}
 			}
