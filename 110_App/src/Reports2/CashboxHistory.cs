@@ -26,7 +26,7 @@ namespace Reports2
             {
                 // This descending order is overridden by the final sort below, so it only affects
                 // the order of items with equal dates.
-                foreach (var Item in AccountRepository2.LoadRowsForOwner(WorkId, Cashboxs.Accounts[0].AccountId).Records.ToList().OrderByDescending(i => i.UpdatedAt))
+                foreach (var Item in AccountRepository2.LoadRowsForOwner(WorkId, Cashboxs.Accounts[0].AccountId).Records.ToList().OrderByDescending(i => i.IsUpdatedAtNull() ? (DateTime?)null : i.UpdatedAt))
                 {
                     if (!Item.IsUpdatedAtNull() && dateEnd.HasValue && Item.UpdatedAt > dateEnd)
                     {
@@ -69,7 +69,7 @@ namespace Reports2
             {
                 return dtos.ToArray();
             }
-            foreach (var Item in request.GetPolicyItemsForRecord(Cashboxes.AccountId).ToList().OrderByDescending(i => i.UpdatedAt))
+            foreach (var Item in request.GetPolicyItemsForRecord(Cashboxes.AccountId).ToList().OrderByDescending(i => i.IsUpdatedAtNull() ? (DateTime?)null : i.UpdatedAt))
             {
                 if (!Item.IsUpdatedAtNull() && dateEnd.HasValue && Item.UpdatedAt > dateEnd)
                 {
