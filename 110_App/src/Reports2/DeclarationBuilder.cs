@@ -483,7 +483,7 @@ namespace Reports2
             // Null or malformed history JSON yields an empty list, so no earlier names are shown.
             try
             {
-                history = JsonConvert.DeserializeObject<List<DebtorFIO>>(debtorRow.NameHistory);
+                history = JsonConvert.DeserializeObject<List<DebtorFIO>>(debtorRow.NameHistory) ?? new List<DebtorFIO>();
             }
             catch
             {
@@ -541,8 +541,10 @@ namespace Reports2
 
         private static string FormatRegistrationAddressText(DebtorTable.DebtorRow debtorRow)
         {
-            string address = TextUtils.JoinParts(debtorRow.RegistrationRegion, debtorRow.RegistrationCity,
-                debtorRow.RegistrationStreet, debtorRow.RegistrationHouse, TextUtils.JoinMode.Standard);
+            string address = TextUtils.JoinParts(debtorRow.IsRegistrationRegionNull() ? string.Empty : debtorRow.RegistrationRegion,
+                debtorRow.IsRegistrationCityNull() ? string.Empty : debtorRow.RegistrationCity,
+                debtorRow.IsRegistrationStreetNull() ? string.Empty : debtorRow.RegistrationStreet,
+                debtorRow.IsRegistrationHouseNull() ? string.Empty : debtorRow.RegistrationHouse, TextUtils.JoinMode.Standard);
 
             if (string.IsNullOrEmpty(address))
             {
@@ -838,7 +840,7 @@ namespace Reports2
                 }
             }
 
-            foreach (var account in accountSet.Entries.Where(a => a.IsOpenDateNull() || toDate.HasValue && a.OpenDate <= toDate.Value))
+            foreach (var account in accountSet.Entries.Where(a => a.IsOpenDateNull() || !toDate.HasValue || a.OpenDate <= toDate.Value))
             {
                 // Takes the first contact row, so a bank contact id with no row throws here.
                 var contact = AddressRepository.LoadByKey(account.BankContactId, null, null).Contacts[0];
@@ -914,7 +916,7 @@ namespace Reports2
                 }
             }
 
-            foreach (var account in accountSet.Entries.Where(a => a.IsOpenDateNull() || toDate.HasValue && a.OpenDate <= toDate.Value))
+            foreach (var account in accountSet.Entries.Where(a => a.IsOpenDateNull() || !toDate.HasValue || a.OpenDate <= toDate.Value))
             {
                 var contact = context.FindSchedule(account.BankContactId);
 
