@@ -32,7 +32,7 @@ namespace Reports2
                 // befD, the current local time is used.
                 var ych = befD ?? DateTime.Now;
                 var docsDates = ha.Transactions.Where(d => d.IsDateNull() || (d.IsDateNull() == false && d.Date <= ych))
-                    .OrderBy(x => x.Date);
+                    .OrderBy(x => x.IsDateNull() ? DateTime.MinValue : x.Date);
 
                 foreach (AccountDataSet.TransactionRow a in docsDates)
                 {
@@ -76,7 +76,7 @@ namespace Reports2
                 // UpdatedAt plays the role Date has in ExportByGuid, with the same inclusive
                 // cutoff.
                 var docsDates = e.Where(d => d.IsUpdatedAtNull() || (d.IsUpdatedAtNull() == false && d.UpdatedAt <= ych))
-                    .OrderBy(x => x.UpdatedAt);
+                    .OrderBy(x => x.IsUpdatedAtNull() ? DateTime.MinValue : x.UpdatedAt);
 
                 foreach (InternalDataSet.InternalDataRow an in docsDates)
                 {
