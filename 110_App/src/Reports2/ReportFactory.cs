@@ -338,8 +338,8 @@ namespace Reports2
         private static long CountCreditors(PersonalPropertyContext context, DateTime? date = null)
         {
             byte[] typeCodes = new byte[] { 1, 2, 3, 10 };
-            // A null date makes every "<= date" comparison false, so this filter then returns no
-            // creditors.
+            // Creditors are counted as of the given date, or as of now when no date is given.
+            date = date ?? DateTime.Now;
             List<CreditorRegistryDataSet.CreditorRow> creditors = context.Statements.Creditors
                 .Where(c => c.SessionId == c.PrimaryId && !c.IsValue5Null() && c.EntryDate <= date && typeCodes.Contains(c.TypeCode))
                 .ToList();
