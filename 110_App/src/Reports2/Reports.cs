@@ -132,7 +132,7 @@ namespace Reports2
                 // Without print preview, every qualifying row becomes its own claim, numbered in
                 // CreatedDate order.
                 foreach (InternalDataSet.FlagRow item in data.FlagTable
-                    .Where(r => r.CreatedDate >= startDate && r.IsPublished && (r.IsField15Null() || r.ModifiedDate <= date))
+                    .Where(r => r.CreatedDate >= startDate && r.IsPublished && (r.IsField15Null() || r.ModifiedDate <= effectiveDate))
                     .OrderBy(r => r.CreatedDate))
                 {
                     if (item.IsField13Null() || item.IsActive)
@@ -254,7 +254,7 @@ namespace Reports2
             else
             {
                 foreach (InternalDataSet.InternalDataRow item in items
-                    .Where(r => r.OrderDate >= startDate && r.IsLocked && (r.IsUpdatedAtNull() || r.UpdatedAt <= date))
+                    .Where(r => r.OrderDate >= startDate && r.IsLocked && (r.IsUpdatedAtNull() || r.UpdatedAt <= effectiveDate))
                     .OrderBy(r => r.OrderDate))
                 {
                     if (item.IsVisibleNull() || item.IsVisible)
