@@ -126,8 +126,8 @@ namespace Reports2
             Task<bool> task = Task.Run(() => RestructuringPlanService.ConfirmText(text, Owner));
             task.ContinueWith(finished =>
             {
-                // The continuation runs on a thread-pool thread; SetEnabled changes the form from
-                // that thread.
+                // The continuation runs on a thread-pool thread; SetEnabled marshals the change back
+                // to the UI thread.
                 SetEnabled(true);
                 if (!finished.IsFaulted)
                 {
@@ -214,6 +214,11 @@ namespace Reports2
 
         private void SetEnabled(bool enabled)
         {
+            if (this.InvokeRequired)
+            {
+                this.BeginInvoke((MethodInvoker)(() => SetEnabled(enabled)));
+                return;
+            }
             this.Cursor = enabled ? Cursors.Default : Cursors.WaitCursor;
             this.Enabled = enabled;
         }
