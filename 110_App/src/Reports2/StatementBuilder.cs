@@ -143,7 +143,7 @@ namespace Reports2
 
                     // Only the received total grows here. A protected amount never reaches the
                     // returned total.
-                    TotalDebitReceived = AddAmounts(TotalDebitReceived, (decimal)_debtItem.ProtectedAmount);
+                    TotalDebitReceived = AddAmounts(TotalDebitReceived, _debtItem.IsProtectedAmountNull() ? (decimal?)null : (decimal)_debtItem.ProtectedAmount);
                 }
             }
 
@@ -416,7 +416,7 @@ namespace Reports2
 
                     retVal.items.Add(_itemInfofull);
 
-                    TotalDebitReceived = AddAmounts(TotalDebitReceived, (decimal)_debtItem.ProtectedAmount);
+                    TotalDebitReceived = AddAmounts(TotalDebitReceived, _debtItem.IsProtectedAmountNull() ? (decimal?)null : (decimal)_debtItem.ProtectedAmount);
                 }
             }
 
