@@ -54,7 +54,7 @@ namespace Reports2
                     string description = !contract.IsDescriptionNull() ? contract.Description : string.Empty;
                     // Inactive contracts show name, title and description joined by the separator.
                     // Missing title or description leaves empty slots, but the separators remain.
-                    name = contract.Name + StringTable.ContractNameSeparator() + title + StringTable.ContractNameSeparator() + description;
+                    name = (!contract.IsNameNull() ? contract.Name : string.Empty) + StringTable.ContractNameSeparator() + title + StringTable.ContractNameSeparator() + description;
                 }
                 else
                 {
@@ -81,9 +81,9 @@ namespace Reports2
                     // Zero-sequence contracts are bucketed by quantity: 2 goes to the annual
                     // total, 1 to the quarterly total, and any other value to the general regular
                     // total. Sequences other than 0 or 1 add nothing to any total.
-                    if (contract.Quantity == 2)
+                    if (!contract.IsQuantityNull() && contract.Quantity == 2)
                         annualTotal += amount;
-                    else if (contract.Quantity == 1)
+                    else if (!contract.IsQuantityNull() && contract.Quantity == 1)
                         quarterlyTotal += amount;
                     else
                         otherTotal += amount;
