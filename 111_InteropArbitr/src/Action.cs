@@ -40,7 +40,7 @@ namespace Interop.Arbitr
         {
             List<NamedParam> buf = ParamsVault.Instance.GetParamsByNames(ScriptParamsNames);
 
-            return buf.Any(b => b.value != null);
+            return buf.All(b => b.value != null);
         }
     }
 }
