@@ -74,8 +74,7 @@ namespace Interop.Arbitr
                 case ScriptTypes.CheckScript:
                     return Utils.Instance.LoadFileFromAssmblyByFName(this._SystemAssembly,
                                                                      actionName + "_chk");
-                // EmptyType looks up the bare action name; because lookup matches substrings,
-                // "Login" can also hit "Login_p" if that comes first.
+                // EmptyType looks up the bare action name.
                 case ScriptTypes.EmptyType:
                     return Utils.Instance.LoadFileFromAssmblyByFName(this._SystemAssembly,
                                                                      actionName);

@@ -62,7 +62,16 @@ namespace Interop.Arbitr
         {
             foreach (string asmFileName in Asmbly.GetManifestResourceNames())
             {
-                // Case-insensitive substring match: "calc" matches "Scripts.Calc.js" and also
+                // A resource whose full name is fileName, or holds it as a whole dotted segment, is preferred.
+                string lowerAsmName = asmFileName.ToLower();
+                if (lowerAsmName == fileName.ToLower() || lowerAsmName.EndsWith("." + fileName.ToLower()) || lowerAsmName.Contains("." + fileName.ToLower() + "."))
+                {
+                    return new System.IO.StreamReader(Asmbly.GetManifestResourceStream(asmFileName)).ReadToEnd();
+                }
+            }
+            foreach (string asmFileName in Asmbly.GetManifestResourceNames())
+            {
+                // Otherwise a case-insensitive substring match: "calc" matches "Scripts.Calc.js" and also
                 // "Scripts.recalc.js"; the first name in manifest order wins.
                 if (asmFileName.ToLower().IndexOf(fileName.ToLower()) != -1)
                 {
