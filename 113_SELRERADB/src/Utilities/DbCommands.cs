@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.Data.Common;
 using System.Data.OleDb;
+using System.Globalization;
 using System.Linq;
 using System.Linq.Expressions;
 using System.Reflection;
@@ -264,10 +265,10 @@ namespace SELRERA.DB.Utilities {
                 string valueSet = null;
 
                 foreach (var propertiesInfo in propertiesInfos) {
-                    var value = propertiesInfo.GetValue(model)?.ToString()?.Replace("'", "''");
+                    var value = (propertiesInfo.GetValue(model) is DateTime date ? date.ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture) : Convert.ToString(propertiesInfo.GetValue(model), CultureInfo.InvariantCulture))?.Replace("'", "''");
 
                     if (string.IsNullOrEmpty(value))
-                        continue;
+                        value = null;
 
                     var mapToFieldAttribute = GetDeepAttribute<MapToFieldAttribute>(propertiesInfo);
 
@@ -286,7 +287,7 @@ namespace SELRERA.DB.Utilities {
                     if (valueSet != null)
                         valueSet += ",";
 
-                    valueSet += $"'{value}'";
+                    valueSet += value == null ? "DEFAULT" : $"'{value}'";
                 }
 
                 if (values != null)
@@ -417,7 +418,7 @@ namespace SELRERA.DB.Utilities {
                     if (setArgs != null)
                         setArgs += ", ";
 
-                    setArgs += mapToFieldAttribute.PropertyName + " = '" + value + "'";
+                    setArgs += mapToFieldAttribute.PropertyName + (value == null ? " = NULL" : " = '" + value + "'");
                 }
             }
 
