@@ -42,8 +42,16 @@ namespace SELRERA.DB.Utilities
                     var classType = expression.Member.DeclaringType;
                     var classProp = expression.Member.Name;
 
+                    if (IsCaptured(expression.Expression))
+                    {
+                        var value = Expression.Lambda(expression).Compile().DynamicInvoke();
+                        if (!(value is Guid) || isSet)
+                            body.Add(value?.ToString().Replace("'", "''"));
+                        else
+                            body.Add("{" + value + "}");
+                    }
                     // сравниваем источник по аттрибуту
-                    if (classType != null && classType.IsDefined(typeof(MapToTableAttribute), true))
+                    else if (classType != null && classType.IsDefined(typeof(MapToTableAttribute), true))
                     {
                         if (((PropertyInfo) expression.Member).IsDefined(typeof(MapToFieldAttribute), true))
                             body.Add(classType.ColumnByPropertyName(classProp));
@@ -70,7 +78,7 @@ namespace SELRERA.DB.Utilities
                                                           ((ConstantExpression) expression.Expression)
                                                          .Value
                                                          )
-                                                .ToString()
+                                                ?.ToString()
                                                 .Replace("'", "''")
                                 );
                     else
@@ -89,6 +97,18 @@ namespace SELRERA.DB.Utilities
         {
             // извлечение левой части выражения
             if (expression.NodeType == ExpressionType.Convert) body.ExtractExpression(expression.Operand, isSet);
+            else if (expression.NodeType == ExpressionType.Not)
+            {
+                body.Add(")");
+                body.ExtractExpression(expression.Operand, isSet);
+                body.Add("NOT (");
+            }
+        }
+
+        private static bool IsCaptured(Expression expression)
+        {
+            while (expression is MemberExpression member) expression = member.Expression;
+            return expression == null || expression is ConstantExpression;
         }
 
         private static void BinaryToString(this List<string> body, BinaryExpression expression, bool isSet = false)
