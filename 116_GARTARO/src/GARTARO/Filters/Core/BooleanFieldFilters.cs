@@ -64,8 +64,8 @@ namespace GARTARO.Filters.Core
 
 			// Uses TableName, not GetTableName(table_number), so a numbered table alias is ignored
 			// here.
-			text.Append("(").Append(fFieldSpec.TableName).Append(".").Append(fFieldSpec.FieldName).Append(" is ");
-			text.Append("null)");
+			text.Append("cast((case when (").Append(fFieldSpec.TableName).Append(".").Append(fFieldSpec.FieldName).Append(" is ");
+			text.Append("null) then 1 else 0 end) as bit)");
 			text.Append(" = ");
 			text.Append(fFieldSpec.ParamName).Append(number);
 		}
@@ -101,10 +101,10 @@ namespace GARTARO.Filters.Core
 		{
 			FFilterItemSpec fFieldSpec = (FFilterItemSpec)FieldSpec;
 
-			text.Append("(");
+			text.Append("cast((case when (");
 			text.Append(fFieldSpec.TableName).Append(".").Append(fFieldSpec.FieldName);
 			text.Append(" is not null");
-			text.Append(")");
+			text.Append(") then 1 else 0 end) as bit)");
 			text.Append(" = ");
 			text.Append(fFieldSpec.ParamName).Append(number);
 		}
@@ -143,7 +143,7 @@ namespace GARTARO.Filters.Core
             // case/cast turns the null test into a bit so it can be compared with the boolean
             // parameter; e.g. "cast((case when (Orders.Closed is null) then 1 else 0 end) as bit)
             // = @fClosed2".
-            string tmpQuery = String.Format("cast((case when ({0}.{1} is null) then 1 else 0 end) as bit) = ", fFieldSpec.TableName, fFieldSpec.FieldName);
+            string tmpQuery = String.Format("cast((case when ({0}.{1} is null) then 1 else 0 end) as bit) = ", fFieldSpec.GetTableName(table_number), fFieldSpec.FieldName);
             text.Append(tmpQuery).Append(fFieldSpec.ParamName).Append(number);
 		}
         public override object Clone()
@@ -205,6 +205,9 @@ namespace GARTARO.Filters.Core
             filter.ValueToCompareWith = ValueToCompareWith;
             return filter;
         }
+        protected LinkIsExistFilter(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context)
+        {
+        }
     }
     //================================================
     [System.Serializable]
@@ -233,6 +236,9 @@ namespace GARTARO.Filters.Core
             SimpleTextFilter filter = new SimpleTextFilter((SimpleTextFSpec)FieldSpec, this.IsFilled);
             filter.ValueToCompareWith = ValueToCompareWith;
             return filter;
+        }
+        protected SimpleTextFilter(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context) : base(info, context)
+        {
         }
     }
 }
