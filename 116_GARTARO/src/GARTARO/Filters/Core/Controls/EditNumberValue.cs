@@ -80,6 +80,7 @@ namespace GARTARO.Filters.Core.Controls
 			this.txtValue.Size = new System.Drawing.Size(90, 21);
 			this.txtValue.TabIndex = 2;
 			this.txtValue.Text = "";
+			this.txtValue.TextChanged += new System.EventHandler(this.txtValue_TextChanged);
 			// 
 			// txtValue2
 			// 
@@ -89,6 +90,7 @@ namespace GARTARO.Filters.Core.Controls
 			this.txtValue2.Size = new System.Drawing.Size(90, 21);
 			this.txtValue2.TabIndex = 3;
 			this.txtValue2.Text = "";
+			this.txtValue2.TextChanged += new System.EventHandler(this.txtValue2_TextChanged);
 			// 
 			// label1
 			// 
