@@ -93,6 +93,7 @@ namespace GARTARO.Filters.Core.Controls
 			this.comboBoxCompareVariants.Name = "comboBoxCompareVariants";
 			this.comboBoxCompareVariants.Size = new System.Drawing.Size(150, 21);
 			this.comboBoxCompareVariants.TabIndex = 0;
+			this.comboBoxCompareVariants.SelectedIndexChanged += new System.EventHandler(this.comboBoxCompareVariants_SelectedIndexChanged);
 			// 
 			// EditStringValue
 			// 
