@@ -69,9 +69,8 @@ namespace GARTARO.Filters.Core
 		}
 
 		/// <summary>
-		/// Numbers simple items first and ISubFilterItem items after; this must match the order
-		/// used in the WHERE text, which numbers items in list order, so mixing both kinds can pair
-		/// a condition with the wrong number.
+		/// Adds simple items first and ISubFilterItem items after; each item keeps the number of
+		/// its position in the list, matching the WHERE text, which numbers items in list order.
 		/// </summary>
 		public void PrepareParameters(ITableD table, ArrayList parameters)
 		{
@@ -79,12 +78,15 @@ namespace GARTARO.Filters.Core
 			foreach(IFilterItem item in FieldFilters)
 			{
 				if (!(typeof(ISubFilterItem).IsAssignableFrom(item.GetType())))
-					item.PrepareParameters(number++, parameters);
+					item.PrepareParameters(number, parameters);
+				number++;
 			}
+			number = 0;
 			foreach (IFilterItem item in FieldFilters)
 			{
 				if (typeof(ISubFilterItem).IsAssignableFrom(item.GetType()))
-					item.PrepareParameters(number++, parameters);
+					item.PrepareParameters(number, parameters);
+				number++;
 			}
 		}
 		public void PrepareParameters(ITableD table, Hashtable parameters)
@@ -93,12 +95,15 @@ namespace GARTARO.Filters.Core
 			foreach(IFilterItem item in FieldFilters)
 			{
 				if (!(typeof(ISubFilterItem).IsAssignableFrom(item.GetType())))
-					item.PrepareParameters(number++, parameters);
+					item.PrepareParameters(number, parameters);
+				number++;
 			}
+			number = 0;
 			foreach (IFilterItem item in FieldFilters)
 			{
 				if (typeof(ISubFilterItem).IsAssignableFrom(item.GetType()))
-					item.PrepareParameters(number++, parameters);
+					item.PrepareParameters(number, parameters);
+				number++;
 			}
 		}
 
