@@ -150,7 +150,7 @@ namespace GARTARO.Filters.Core
 				if(spec.map.Table.LName==table.LName)
 					return PrepareFilter(spec);
 			}
-			return null;
+			return Filter();
 		}
 		private IFilterItem Filter()
 		{
