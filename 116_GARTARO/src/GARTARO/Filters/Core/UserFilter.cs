@@ -211,8 +211,7 @@ namespace GARTARO.Filters.Core
 				init_filter();
 				return false;
 			}
-			_stream = new MemoryStream(ZipUtilities.ExtractBytes("userfilters.xml", buffer));
-			return Deserialize();
+			return FillStreamFromBytes(ZipUtilities.ExtractBytes("userfilters.xml", buffer));
 		}
 
 		/// <summary>
@@ -222,10 +221,11 @@ namespace GARTARO.Filters.Core
 		{
 			try
 			{
-				_stream = new MemoryStream();
+				MemoryStream ms = new MemoryStream();
 				SoapFormatter sf = new SoapFormatter();
 				sf.AssemblyFormat = FormatterAssemblyStyle.Simple;
-				sf.Serialize(_stream, UserFilterTypes);
+				sf.Serialize(ms, UserFilterTypes);
+				_stream = ms;
 			}
 			catch (Exception ex)
 			{
@@ -235,7 +235,7 @@ namespace GARTARO.Filters.Core
 
 		private void do_init_filter()
 		{
-			if (_formForAlert.InvokeRequired)
+			if (_formForAlert != null && _formForAlert.InvokeRequired)
 			{
 				OnInitFilter init = new OnInitFilter(do_init_filter);
 				_formForAlert.Invoke(init);
@@ -281,7 +281,9 @@ namespace GARTARO.Filters.Core
 			FileStream fs = null;
 			try
 			{
+				MemoryStream previous = _stream;
 				Serialize();
+				if (_stream == null || _stream == previous) return;
 				fs = new FileStream(UserFilterFileName, System.IO.FileMode.Create);
 				fs.Write(_stream.ToArray(), 0, (int) _stream.Length);
 			}
