@@ -271,8 +271,7 @@ namespace GARTARO.Filters.GUI
 			this.gridFilterValues.ScrollBars = Xceed.Grid.GridScrollBars.Vertical;
 			this.gridFilterValues.SelectionMode = System.Windows.Forms.SelectionMode.One;
 			this.gridFilterValues.Size = new System.Drawing.Size(480, 287);
-			this.gridFilterValues.SortedColumns.AddRange(new Xceed.Grid.Column[] {
-																					 this.gridColumn});
+			this.gridFilterValues.SortedColumns.AddRange(new Xceed.Grid.Column[] {});
 			this.gridFilterValues.TabIndex = 5;
 			this.gridFilterValues.Title = "";
 			this.gridFilterValues.TreeLineColor = System.Drawing.SystemColors.ControlDark;
@@ -281,7 +280,7 @@ namespace GARTARO.Filters.GUI
 			// 
 			// gridColumn
 			// 
-			this.gridColumn.SortDirection = Xceed.Grid.SortDirection.Ascending;
+			this.gridColumn.SortDirection = Xceed.Grid.SortDirection.None;
 			this.gridColumn.Title = "Поле";
 			this.gridColumn.VisibleIndex = 1;
 			this.gridColumn.Width = 257;
