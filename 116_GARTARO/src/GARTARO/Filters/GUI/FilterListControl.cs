@@ -293,9 +293,8 @@ namespace GARTARO.Filters.GUI
 
 			ArrayList filterList = UserFilter.GetNamedCustomDBFilters(UserFilterType);
 			
-			// Once DataLoad has run, standartFilterNames is never null, so this branch is reached
-			// only if it was set to null elsewhere.
-			if (filterList == null && standartFilterNames == null)
+			// This branch is reached when there are neither built-in nor user filters to show.
+			if ((filterList == null || filterList.Count == 0) && (standartFilterNames == null || standartFilterNames.Count == 0))
 			{
 				ChangeFilterButton.Enabled = false;
 				DeleteFilterButton.Enabled = false;
@@ -331,8 +330,7 @@ namespace GARTARO.Filters.GUI
 			// Sorting puts "*"-prefixed built-ins ahead of plain names in ordinal order.
 			listBoxFilters.Sorted = true;
 			int index = listBoxFilters.Items.IndexOf(selectedName);
-			// An unknown name falls back to the first row. With an empty list, setting index 0
-			// throws.
+			// An unknown name falls back to the first row.
 			listBoxFilters.SelectedIndex = (index == -1) ? 0 : index;
 			int itemIndex = FindFilterIndex(selectedName);
 			// A non-empty name that is missing from the list also ends up on the first row. Only
