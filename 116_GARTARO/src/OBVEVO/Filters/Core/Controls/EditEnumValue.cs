@@ -120,7 +120,7 @@ namespace OBVEVO.Filters.Core.Controls
                 // The declaring field is found by member name so its attributes can be read.
                 FieldInfo fieldInfo = enumItem.GetType().GetField(enumItem.ToString());
                 DescriptionAttribute description = fieldInfo?.GetCustomAttribute<DescriptionAttribute>();
-                if (!String.IsNullOrEmpty(description.Description))
+                if (!String.IsNullOrEmpty(description?.Description))
                 {
                     descriptions.Add(description.Description);
                 } 
