@@ -51,8 +51,8 @@ namespace OBVEVO.Filters.Core.Filters
 
         public override object Clone()
         {
-            // The copy always compares with Equal, whatever this instance holds.
-            return new EnumFieldFilter(this.FieldSpec, this.IsFilled) { CompareNumberVariant = CompareNumberVariants.Equal, ValueToCompareWith = this.ValueToCompareWith };
+            // The copy compares with the same variant as this instance.
+            return new EnumFieldFilter(this.FieldSpec, this.IsFilled) { CompareNumberVariant = this.CompareNumberVariant, ValueToCompareWith = this.ValueToCompareWith };
         }
 
         public override void PrepareDescription(StringBuilder text)
@@ -97,14 +97,14 @@ namespace OBVEVO.Filters.Core.Filters
         }
 
         /// <summary>
-        /// Keys read here must match those written in GetObjectData. The comparison is always
-        /// restored as Equal.
+        /// Keys read here must match those written in GetObjectData. The comparison is
+        /// restored from its stored value.
         /// </summary>
         protected EnumFieldFilter(SerializationInfo info, StreamingContext context)
             : base(info, context)
         {
             this.FieldSpec = (EFISpec)info.GetValue("FieldSpec", typeof(EFISpec));
-            this._CompareNumberVariant = CompareNumberVariants.Equal;
+            this._CompareNumberVariant = (CompareNumberVariants)info.GetValue("_CompareStringVariant", typeof(CompareNumberVariants));
             this._ValueToCompareWith = info.GetInt16("_ValueToCompareWith");
         }
 
