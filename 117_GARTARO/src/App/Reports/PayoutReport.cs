@@ -44,7 +44,7 @@ namespace App.Reports
 				// cutoff. The comparison includes the time of day.
 				var outcomeRows = ds.AccountTransaction.Where(iage => iage.Ispayment_dateNull() || !iage.Ispayment_dateNull() && iage.payment_date <= dateFilter);
 				//сортируем записи по дате выплаты
-				foreach (var outcome in outcomeRows.OrderBy(outcome => outcome.payment_date))
+				foreach (var outcome in outcomeRows.OrderBy(outcome => outcome.Ispayment_dateNull() ? DateTime.MinValue : outcome.payment_date))
 				{
 					// Each row is converted inside its own try, so one bad row is logged and
 					// skipped while the others still appear.
