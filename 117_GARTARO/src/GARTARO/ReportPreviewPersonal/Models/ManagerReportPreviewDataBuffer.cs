@@ -396,10 +396,11 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     using (var conn = DbConnectionUtils.GetAndOpenConnectionByConfig())
                     {
                         _spItemGroupDS = new ItemGroupDS();
-                        // All groups are loaded and then filtered in memory. CopyToDataTable
-                        // throws InvalidOperationException when no row passes the filter, so an
-                        // empty result fails the load instead of producing an empty table.
-                        _spItemGroupDS.ItemGroup.Merge(ItemGroupBO.GetAllList(conn).ItemGroup.Where(IsAfterManProcId).CopyToDataTable());
+                        // All groups are loaded and then filtered in memory. When no row passes
+                        // the filter, nothing is merged and the table stays empty.
+                        var groupRows = ItemGroupBO.GetAllList(conn).ItemGroup.Where(IsAfterManProcId).ToList();
+                        if (groupRows.Count > 0)
+                            _spItemGroupDS.ItemGroup.Merge(groupRows.CopyToDataTable());
                     }
 
                     return _spItemGroupDS;
