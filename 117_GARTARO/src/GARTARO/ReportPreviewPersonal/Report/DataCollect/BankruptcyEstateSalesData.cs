@@ -134,7 +134,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // The creditor's price is added to the sold total but never to the paid total.
                     // The Цена text is left blank for a zero price, but zero still adds nothing
                     // here, so the two agree.
-                    iw = Plus(iw, (decimal)itemListRow.owned_by_price);
+                    iw = Plus(iw, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
                 }
             }
 
@@ -366,7 +366,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         Сумма = null,
                         СведенияОбОставлении = pledgeInfo,
                     });
-                    i = Plus(i, (decimal)itemListRow.owned_by_price);
+                    i = Plus(i, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
                 }
             }
 
