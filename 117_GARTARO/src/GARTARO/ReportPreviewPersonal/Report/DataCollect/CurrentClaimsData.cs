@@ -426,9 +426,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             IList<CreditorRegistryDS.CreditorClaimRow> claims, ref decimal sum, ref decimal sumPaid,
             ref List<CreditorRegistryDS.CreditorClaimRow> notOutComeSumClaims, string commitment, bool isLast, DateTime dateReport)
         {
-            // The rows are filtered against the current moment, while payments are read as of
-            // dateReport.
-            var filtered = claims.Where(iageCert => iageCert.claim_date <= System.DateTime.Now).OrderBy(iageCert => iageCert.claim_date).ToList();
+            // The rows are filtered against dateReport, and payments are read as of dateReport.
+            var filtered = claims.Where(iageCert => iageCert.claim_date <= dateReport).OrderBy(iageCert => iageCert.claim_date).ToList();
 
             if (filtered.Count > 0)
             {
@@ -439,8 +438,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     var sumPaidTable = new CreditorRegistryDS();
 
                     BO.CreditorClaimHistoryBO.GetListByClaimID(row.claim_id, dateReport, sumPaidTable);
-                    // newPaid sums every payment of every row in the group, confirmed or not.
-                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, iageCert) => current + iageCert.sum_paid);
+                    BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(sumPaidTable);
+                    // newPaid sums the payments of every row in the group that have no outcome or a confirmed one.
+                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, iageCert) =>
+                        iageCert.Isoutcome_idNull() || iageCert._outcome_is_confirmed ? current + iageCert.sum_paid : current);
                 }
 
                 // The latest row stands for the whole group. Its claim_sum is overwritten with the
