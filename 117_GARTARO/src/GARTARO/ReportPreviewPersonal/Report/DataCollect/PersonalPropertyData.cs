@@ -622,6 +622,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         case DBCommon.SystemItemGroups.OtherSecurities:
             category = "Движимое имущество"; break;
         case DBCommon.SystemItemGroups.CashAssets:
+        case DBCommon.SystemItemGroups.BankDepositeAccounts:
             category = "Денежные средства"; break;// Денежные средства
         default: category = "Иное имущество"; break; // Иное имущество
       }
