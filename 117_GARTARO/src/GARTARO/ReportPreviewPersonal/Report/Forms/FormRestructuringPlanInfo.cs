@@ -210,6 +210,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.Forms
 
         private void SetControlEnabled(bool enabled)
         {
+            if (InvokeRequired)
+            {
+                BeginInvoke(new MethodInvoker(() => SetControlEnabled(enabled)));
+                return;
+            }
             var ctrl = this;
             if (ctrl != null)
             {
