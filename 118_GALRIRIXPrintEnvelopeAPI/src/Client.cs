@@ -103,10 +103,17 @@ namespace GALRIRIX.PrintEnvelopeAPI
 
 		public int GetVersion(string version)
 		{
-			version = version.Replace(".", "");
-			if (version.Length < 4)
-				version = string.Format("{0}{1}", version, (version.Length == 3 ? "0" : "00"));
-			return int.Parse(version);
+			string[] parts = version.Split('.');
+			int[] weights = new int[] {1000, 100, 10, 1};
+			int result = 0;
+			for (int i = 0; i < parts.Length && i < weights.Length; i++)
+			{
+				int n = int.Parse(parts[i]);
+				if (i > 0 && n > 9)
+					n = 9;
+				result += n * weights[i];
+			}
+			return result;
 		}
 
 		/// <summary>
