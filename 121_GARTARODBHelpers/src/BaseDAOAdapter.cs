@@ -71,7 +71,8 @@ namespace GARTARO.DBHelpers
                                     if (table is DataTable dataTable)
                                     {
                                         DataTable changesTable = dataTable.GetChanges(DataRowState.Modified);
-                                        (adapter as DbDataAdapter)?.Update(changesTable);
+                                        if (changesTable != null)
+                                            (adapter as DbDataAdapter)?.Update(changesTable);
                                     }
                                 }
 
