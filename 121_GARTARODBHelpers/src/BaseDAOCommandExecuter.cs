@@ -75,9 +75,10 @@ namespace GARTARO.DBHelpers
                 foreach (var pair in sqlExpressionParamsPairs)
                     result += ExecuteNonQuery(pair.Key, pair.Value, trans);
 
-                // Commit is also called on a transaction passed in by the caller, so that
-                // transaction is finished by this method.
-                trans.Commit();
+                // Commit is done only for a transaction begun here; a caller's transaction is
+                // left to the caller.
+                if (transaction == null)
+                    trans.Commit();
             }
             catch (Exception ex)
             {
