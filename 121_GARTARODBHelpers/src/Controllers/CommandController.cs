@@ -293,8 +293,8 @@ namespace GARTARO.DBHelpers.Controllers
                 foreach (string whereColumnName in whereParams.Keys)
                 {
                     var tableColumn = columns.FirstOrDefault(c => c.ColumnName == whereColumnName);
-                    // A WHERE key with no matching column is skipped silently, unlike an edited
-                    // key; if every key is skipped, the text ends with a bare "WHERE ".
+                    // A WHERE key must exist in the column array, like an edited key, otherwise an
+                    // ArgumentException is thrown.
                     if (tableColumn != null)
                     {
                         var prmName = "@" + whereColumnName;
@@ -306,6 +306,8 @@ namespace GARTARO.DBHelpers.Controllers
                         var value = whereParams[whereColumnName];
                         DBCommandsHelper.AddParameterWithValue(cmd, prmName, colType, DBCommandsHelper.DbValue(value));
                     }
+                    else
+                        throw new ArgumentException("Не найдена колонка " + whereColumnName + " в таблице " + tableName + ".");
                 }
                 sbCommand.Append(sbWhere.ToString());
             }
