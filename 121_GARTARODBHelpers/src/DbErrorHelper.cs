@@ -76,7 +76,7 @@ namespace GARTARO.DBHelpers
             return IsPGInternetConnectionLost(ex) ||
                    IsPGBackendNotRecognizedResponse(ex) ||
                    IsPGBufferShouldBeCleaned(ex) ||
-                   IsPGBufferShouldBeCleaned(ex);
+                   IsPGDataReaderOpenedByAnotherThread(ex);
         }
 
         /// <summary>
