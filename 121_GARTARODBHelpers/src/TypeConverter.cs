@@ -32,6 +32,9 @@ namespace GARTARO.DBHelpers
                 if (tp == typeof(double))
                     return DbType.Double;
 
+                if (tp == typeof(float))
+                    return DbType.Single;
+
                 if (tp == typeof(short))
                     return DbType.Int16;
 
@@ -79,7 +82,7 @@ namespace GARTARO.DBHelpers
                     return typeof(byte[]);
 
                 case "float4":
-                    // float4 gives float, which GetDbTypeByType does not accept.
+                    // float4 gives float, which GetDbTypeByType sends back as Single.
                     return typeof(float);
 
                 case "float8":
