@@ -203,7 +203,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 
 		~BaseObject()
 		{
-			Dispose(this._disposed);
+			Dispose(!this._disposed);
 		}
 
 		protected log4net.ILog m_Log = log4net.LogManager.GetLogger("Interop.1C");
