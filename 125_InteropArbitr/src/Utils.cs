@@ -48,17 +48,24 @@ namespace Interop.Arbitr
         /// <returns>Содержимое файла или пустая строка</returns>
         public string LoadFileFromAssmblyByFName(Assembly Asmbly, string fileName)
         {
+            string match = null;
             foreach (string s in Asmbly.GetManifestResourceNames())
             {
-                // Case-insensitive substring match: the first resource whose name contains
-                // fileName wins, so "Login" also matches "Login_p" if that one is listed first.
-                if (s.ToLower().IndexOf(fileName.ToLower()) != -1)
+                // Case-insensitive match: a resource holding fileName as a whole dotted segment wins;
+                // otherwise the first resource whose name contains fileName is used.
+                string name = s.ToLower(), fn = fileName.ToLower();
+                if (name.IndexOf(fn) != -1)
                 {
-                    // The reader and stream are not disposed after reading.
-                    System.IO.Stream stream = Asmbly.GetManifestResourceStream(s);
-                    StreamReader reader = new StreamReader(stream);
-                    return reader.ReadToEnd();
+                    if (match == null) match = s;
+                    if (name == fn || name.EndsWith("." + fn) || name.Contains("." + fn + ".")) { match = s; break; }
                 }
+            }
+            if (match != null)
+            {
+                // The reader and stream are not disposed after reading.
+                System.IO.Stream stream = Asmbly.GetManifestResourceStream(match);
+                StreamReader reader = new StreamReader(stream);
+                return reader.ReadToEnd();
             }
             return string.Empty;
         }//end of LoadFileFromAssmblyByFName
@@ -71,7 +78,7 @@ namespace Interop.Arbitr
         /// <returns>Поток чтения файла проекта или null</returns>
         public Stream GetFStreamFromAssmblyByFName(Assembly Asmbly, string fileName)
         {
-            // Same substring match as above; the caller owns and must close the returned stream.
+            // First substring match wins here; the caller owns and must close the returned stream.
             foreach (string s in Asmbly.GetManifestResourceNames())
                 if (s.ToLower().IndexOf(fileName.ToLower()) != -1)
                     return Asmbly.GetManifestResourceStream(s);
