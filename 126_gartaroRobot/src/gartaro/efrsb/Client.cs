@@ -100,7 +100,17 @@ namespace gartaro.efrsb
         private static string ReadResponce(HttpWebRequest request, out HttpStatusCode status)
         {
             // Gets the Responce and the corresponding Stream     
-            using (var response = (HttpWebResponse)request.GetResponse())
+            HttpWebResponse resp;
+            try
+            {
+                resp = (HttpWebResponse)request.GetResponse();
+            }
+            catch (WebException ex)
+            {
+                if (ex.Status != WebExceptionStatus.ProtocolError || ex.Response == null) throw;
+                resp = (HttpWebResponse)ex.Response;
+            }
+            using (var response = resp)
             {                
                 using (var stream = response.GetResponseStream())
                 using (var readStream = new StreamReader(stream, Encoding.UTF8))
