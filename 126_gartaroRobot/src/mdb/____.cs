@@ -650,10 +650,10 @@ namespace GARTARO.Robot.mdb
                                                     корреспонденция.Тип = тип_шаблона_исходящего(0);
                                                     break;
                                                 case "Запрос в Ростехнадзор":
-                                                    корреспонденция.Тип= тип_шаблона_исходящего(19);
+                                                    корреспонденция.Тип= тип_шаблона_исходящего(22);
                                                     break;
                                                 case "Запрос в Росавиацию":
-                                                    корреспонденция.Тип = тип_шаблона_исходящего(20);
+                                                    корреспонденция.Тип = тип_шаблона_исходящего(23);
                                                     break;
                                             }
                                         }
@@ -999,7 +999,10 @@ namespace GARTARO.Robot.mdb
                             собрание.ID = dr.GetGuid(0).ToString();
                             собрание.Дата = dr.GetDateTime(3);
                             собрание.Проведено = dr.GetBoolean(4);
-                            собрание.ДатаНазначения = dr.GetDateTime(3);
+                            if (!dr.IsDBNull(7))
+                            {
+                                собрание.ДатаНазначения = dr.GetDateTime(7);
+                            }
                             if (собрание.ДатаНазначения >= dr.GetDateTime(8))
                             {
                                 return собрание;
@@ -1285,7 +1288,7 @@ namespace GARTARO.Robot.mdb
                             TasksDB задача = new TasksDB();
                             задача.Формулировка = dr.GetString(0);
                             задача.Статус = Статус.Завершена;
-                            if (!DBNull.Value.Equals(dr.GetDateTime(1)))
+                            if (!dr.IsDBNull(1))
                             {
                                 задача.ДатаРешения = dr.GetDateTime(1);
                             }
@@ -1565,7 +1568,7 @@ namespace GARTARO.Robot.mdb
 
             // Four account groups are created for every new procedure after the procedure row is
             // committed. They are inserted outside any transaction.
-            string[] accounts = new string[] { "Основной", "Собственные средства АУ", "Залог", "Задаток" };
+            string[] accounts = new string[] { "Основной", "Собственные средства АУ", "Залоговый", "Задатки" };
 
             for (int i = 0; i < 4; i++)
             {
@@ -1653,7 +1656,7 @@ namespace GARTARO.Robot.mdb
                     // stored outgoing message, which is read through its own retry transaction.
                     var child = Исходящее(ответ.ЗапросID);
                     cmd.AddWithValue("@reply_id", child.ID);
-                    cmd.AddWithValue("@type_reply", child.Тип);
+                    cmd.AddWithValue("@type_reply", type_request(child.Тип));
                 }
                 else
                 {
@@ -1676,9 +1679,10 @@ namespace GARTARO.Robot.mdb
         {
             using (var cmd = connection.CreateCommand())
             {
-                cmd.CommandText = "UPDATE ManagerProcedure SET newspaper_contact_id=@newspaper_contact_id, publication_date=@publication_date ";
+                cmd.CommandText = "UPDATE ManagerProcedure SET newspaper_contact_id=@newspaper_contact_id, publication_date=@publication_date WHERE manproc_id=@manproc_id";
                 cmd.AddWithValue("@newspaper_contact_id", new System.Guid("{00000095-0000-0000-0000-000000000000}"));
                 cmd.AddWithValue("@publication_date", pub.Дата);
+                cmd.AddWithValue("@manproc_id", new System.Guid(pub.ПроцедураID));
                 using (var tr = connection.BeginTransaction())
                 {
                     cmd.Transaction = tr;
@@ -1892,8 +1896,9 @@ namespace GARTARO.Robot.mdb
         {
             using (var cmd = connection.CreateCommand())
             {
-                cmd.CommandText = "UPDATE ManagerProcedure SET inventory_data=@inventory_data";
+                cmd.CommandText = "UPDATE ManagerProcedure SET inventory_data=@inventory_data WHERE manproc_id=@manproc_id";
                 cmd.AddWithValue("@inventory_data", sale.ДатаОткрытия);
+                cmd.AddWithValue("@manproc_id", new System.Guid(sale.ПроцедураID));
                 cmd.ExecuteNonQuery();
                 return sale.ПроцедураID;
             }
@@ -1903,8 +1908,9 @@ namespace GARTARO.Robot.mdb
         {
             using (var cmd = connection.CreateCommand())
             {
-                cmd.CommandText = "UPDATE ManagerProcedure SET declaration_date=@declaration_date";
+                cmd.CommandText = "UPDATE ManagerProcedure SET declaration_date=@declaration_date WHERE manproc_id=@manproc_id";
                 cmd.AddWithValue("@declaration_date", sale.ДатаЗавершения);
+                cmd.AddWithValue("@manproc_id", new System.Guid(sale.ПроцедураID));
                 cmd.ExecuteNonQuery();
             }
         }
@@ -2112,20 +2118,27 @@ namespace GARTARO.Robot.mdb
 
 		/// <summary>
 		/// Logs the error and always rolls back the current attempt before deciding. It returns
-		/// true, meaning retry, only for ErrorCode 3997, 3988 or 3983. Any other code makes the
+		/// true, meaning retry, only for native error 3997, 3988 or 3983. Any other code makes the
 		/// caller rethrow the original exception.
 		/// </summary>
 		private bool ProcessDeadlockMysqlException(OleDbException e, OleDbTransaction tr, ref DeadlockLogger dlog)
 		{
 			_log.Error(e);
 			_log.ErrorFormat("MySqlException.Number={0}", e.ErrorCode);
-			tr.Rollback();
+			try
+			{
+				tr.Rollback();
+			}
+			catch (InvalidOperationException)
+			{
+			}
 
 			// 3996   проблема MSSQL. Смоделировать: запросы с включенное зеркало и отключить принима порты сервера
 			// 3997   Конвертация в тип rowversion была остановлена, так как значение DBTYPE ( 128 - binary) не поддерживается.
 			// 3988   Ошибка при передаче данных, исключение время ожидания
 			// 3983   Время ожидания истекло.
-			if ((3997 == e.ErrorCode || 3988 == e.ErrorCode) || (3983 == e.ErrorCode))
+			int nativeError = (e.Errors.Count > 0) ? e.Errors[0].NativeError : e.ErrorCode;
+			if ((3997 == nativeError || 3988 == nativeError) || (3983 == nativeError))
 			{
 				// The logger is created lazily on the first retryable error and shared through ref
 				// across all attempts of one RepeatIfDeadlock call, so count is the number of
