@@ -53,10 +53,10 @@ namespace GARTARO.Settings.Implementation {
 						var content = File.ReadAllText(_pauProfileTxtPath);
 						if (!string.IsNullOrEmpty(content)) {
 							try {
-								// If the file lacks "AppSettings", this caches null. The next
-								// access then retries instead of using the defaults.
+								// If the file lacks "AppSettings", the defaults below are used.
 								_pauProfileDataCache = JsonConvert.DeserializeObject<PauProfileModel>(content).AppSettings;
-								return _pauProfileDataCache;
+								if (_pauProfileDataCache != null)
+									return _pauProfileDataCache;
 							}
 							catch (Exception ex) {
 								_log.Error("Не удалось прочитать данные из файла pauProfile.txt!", ex);
