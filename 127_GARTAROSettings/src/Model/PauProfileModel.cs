@@ -41,7 +41,7 @@ namespace GARTARO.Settings.Model
 		public Dictionary<string, ElrolorPairCost> ElrolorOutcomesCost {
 			get {
 				try {
-					return _elrolorOutcomesCost ?? (_elrolorOutcomesCost = JsonConvert.DeserializeObject<Dictionary<string, ElrolorPairCost>>(ElrolorOutcomesCostData));
+					return _elrolorOutcomesCost ?? (ElrolorOutcomesCostData == null ? null : (_elrolorOutcomesCost = JsonConvert.DeserializeObject<Dictionary<string, ElrolorPairCost>>(ElrolorOutcomesCostData)));
 				}
 				catch (Exception e) {
 					// Rethrowing with "throw e" resets the stack trace to this getter.
