@@ -4,6 +4,7 @@ using System.Data.SqlClient;
 using System.Data.Odbc;
 using System.Data.OleDb;
 using System.Collections;
+using System.Text.RegularExpressions;
 
 namespace GALRIRIX.Common
 {
@@ -41,7 +42,7 @@ namespace GALRIRIX.Common
 			string strOut = where;
 			foreach(SqlParameter sqlprm in sqlparams)
 			{
-				strOut = strOut.Replace(sqlprm.ParameterName.ToString() , "?");
+				strOut = Regex.Replace(strOut, Regex.Escape(sqlprm.ParameterName.ToString()) + @"(?![\w@#$])", "?");
 			}
 			return strOut;
 		}
