@@ -137,11 +137,13 @@ namespace GARTARO.WebView2Adapter
 		{ 
 			// The object initializer runs after the constructor, so Text here replaces the
 			// formatted default message.
-			return new UCWebView2RuntimeNotFound
+			var control = new UCWebView2RuntimeNotFound
 			{ 
 				Title = title,
 				Text = message
 			};
+			control.lnkWebViewRuntime.Links.Clear();
+			return control;
 		}
 
 		/// <summary>
