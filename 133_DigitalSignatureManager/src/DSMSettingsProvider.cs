@@ -138,16 +138,15 @@ namespace DigitalSignatureManager
                 // ищем элемент в документе по имени настройки
                 var settingNode = doc.DocumentElement.SelectSingleNode(setting.Name);
 
-                // если элемент не найден, то значением настройки будет пустая строка
-                var settingValue = string.Empty;
+                // если элемент не найден, то значением настройки будет значение по умолчанию
+                object settingValue = setting.DefaultValue;
 
                 if (settingNode != null)
                 {
                     settingValue = settingNode.InnerText;
                 }
 
-                // A missing element reads back as an empty string, not as the DefaultSettingValue
-                // declared on the setting.
+                // A missing element reads back as the DefaultSettingValue declared on the setting.
                 value.SerializedValue = settingValue;
 
                 values.Add(value);
