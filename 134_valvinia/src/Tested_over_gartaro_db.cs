@@ -150,7 +150,12 @@ o.deptor_ogrn ,
 debtor_kpp =
 o.deptor_kpp ,
 debtor_address =
-o.deptor_region1 ,
+string . Join (
+", " ,
+new object [] { o.deptor_region1 , o.deptor_city1 , o.deptor_address1 }
+. Select ( x => x?.ToString () )
+. Where ( x => ! string . IsNullOrWhiteSpace ( x ) )
+) ,
 debtor_post_index =
 o.deptor_post_index1 ,
 debtor_category =
