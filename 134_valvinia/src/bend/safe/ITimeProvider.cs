@@ -5,6 +5,6 @@ namespace valvinia.bend.safe {
 	/// Lets callers substitute the current time, for example in tests.
 	/// </summary>
 	public interface ITimeProvider {
-		DateTime Now();
+		System.DateTime Now();
 	}
 }
