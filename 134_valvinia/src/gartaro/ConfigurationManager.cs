@@ -59,7 +59,7 @@ namespace gartaro
                 // the same key, and keys found only in the profile are added.
                 if (_settings == null)
                 {
-                    _settings = System.Configuration.ConfigurationManager.AppSettings;
+                    _settings = new NameValueCollection(System.Configuration.ConfigurationManager.AppSettings);
                     safe_read_amap_AppSettings();
                     if(_amap_options != null) {
                         foreach (var x in _amap_options)
