@@ -200,7 +200,9 @@ namespace valvinia.mod
             var seed = m_byName[name];
             lock(seed.gate)
             {
-                return GetOrCreate(seed);
+                var module = GetOrCreate(seed);
+                seed.useCount++;
+                return module;
             }
         }
 
