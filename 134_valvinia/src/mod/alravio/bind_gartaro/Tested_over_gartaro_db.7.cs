@@ -162,8 +162,8 @@ namespace valvinia.mod.alravio.bind_gartaro
                     var shortcut_path = Path.Combine(lot_photos_folder, file_name + ".lnk");
                     if (File.Exists(shortcut_path))
                     {
-                        var existing_target = ResolveShortcutTarget(shortcut_path);
-                        if (string.Equals(existing_target, source_photo_path, StringComparison.OrdinalIgnoreCase))
+                        if (Directory.GetFiles(lot_photos_folder, "*.lnk").Any(existing_shortcut =>
+                                string.Equals(ResolveShortcutTarget(existing_shortcut), source_photo_path, StringComparison.OrdinalIgnoreCase)))
                             continue;
 
                         shortcut_path = GetUniqueDestinationPath(lot_photos_folder, file_name + ".lnk");
