@@ -21,7 +21,7 @@ namespace valvinia.mod.obledor.bind_gartaro
                 ama_managerId = GetStringValue(row.manager_id),  //Идентификатор АУ из ЕФРСБ
                 ama_debtorId = GetStringValue(row.deptor_id), //Идентификатор должника из ЕФРСБ
 
-                НомерДела = GetStringValue(row.verdict_id, row.verdict_def_id), // Номер дела
+                НомерДела = GetStringValue((object)row.verdict_id, (object)row.verdict_def_id), // Номер дела
 
                 ДатаПризнанияБанкротом = GetDateValue(row.proc_start_resolute, row.procedure_start),
 
@@ -59,7 +59,7 @@ namespace valvinia.mod.obledor.bind_gartaro
                 РеквизитыДолжника = new РеквизитыДолжника
                 {
                     ama_id = GetStringValue(row.deptor_id),
-                    Фамилия = GetStringValue(row.last_name, row.fullname),
+                    Фамилия = GetStringValue((object)row.last_name, (object)row.fullname),
                     Имя = GetStringValue(row.first_name),
                     Отчество = GetStringValue(row.middle_name),
                     Пол = GetBoolValue(row.sex, defaultValue: false),
@@ -105,8 +105,8 @@ namespace valvinia.mod.obledor.bind_gartaro
         }
 
         /// <summary>
-        /// Second value is used when the first is null, DBNull, or empty after trimming. Because
-        /// the callers pass dynamic members, the overload is picked at run time. When the second
+        /// Second value is used when the first is null, DBNull, or empty after trimming.
+        /// If a caller passes dynamic members without casting them to object, the overload is picked at run time. When the second
         /// value is a string at run time, the (object, string) overload is chosen instead. That
         /// overload falls back only on null or DBNull, not on an empty first value.
         /// </summary>
