@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Text;
 
@@ -74,9 +75,9 @@ namespace valvinia.retp
             json.TryGetValue("cost", out value);
             if (value is String || value is Int32 ||  value is Double)
             {
-                // Any string, int or double whose text is not a plain Int32, such as "12.5" or
-                // "abc", parses to 0, so it is reported as a zero cost.
-                Int32 n, result = Int32.TryParse(value.ToString(), out n) ? n : 0;
+                // Any string, int or double whose text is not a number, such as "abc", parses to
+                // 0, so it is reported as a zero cost.
+                Decimal n, result = Decimal.TryParse(Convert.ToString(value, CultureInfo.InvariantCulture), NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out n) ? n : 0;
                 return (result == 0 ? " (текущая стоимость 0 рублей)" : String.Empty) + полностью_взыскана_сумма_долга(json);
             }
             return String.Empty;
