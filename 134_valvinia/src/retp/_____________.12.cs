@@ -36,7 +36,7 @@ namespace valvinia.retp
 						object status_value; dict.TryGetValue("accounts_receivable_status", out status_value);
 						// A value that does not parse leaves status at 0, so item_sold becomes
 						// false rather than throwing.
-						int status; int.TryParse(status_value.ToString(), out status);
+						int status; int.TryParse(Convert.ToString(status_value), out status);
 						
 						item.item_sold = (status == 3);
 					}
