@@ -32,7 +32,7 @@ namespace valvinia.retp
 
                 // A non-string placeholder, so a missing key falls through to the empty result.
                 object formIncorporation = new object();
-                if (json.ContainsKey("form_incorporation"))
+                if (json != null && json.ContainsKey("form_incorporation"))
                 {
                     json.TryGetValue("form_incorporation", out formIncorporation);
                 }
