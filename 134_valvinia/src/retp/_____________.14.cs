@@ -136,6 +136,10 @@ namespace valvinia.retp
                     {
                         name.Add(fullnametxt);
                     }
+                    else if (!string.IsNullOrEmpty(prefnametxt))
+                    {
+                        name.Add(prefnametxt);
+                    }
 
                     if (proportion_portion is string)
                     {
