@@ -22,8 +22,8 @@ namespace valvinia.retp
                 НДС.Append(itemListRow.name);
             else
                 return String.Empty;
-            // The price line is skipped only when item_sum renders as empty text.
-            if ( !string.IsNullOrEmpty(itemListRow.item_sum.ToString()) )
+            // The price line is skipped when item_sum is missing or renders as empty text.
+            if ( !string.IsNullOrEmpty(itemListRow.item_sum?.ToString()) )
                 НДС.AppendFormat(@"
 Начальная цена {0}", FormatCurrency( ((double) itemListRow.item_sum) ));
             return НДС.ToString() + продан_ли_объект(itemListRow) + оставлен_ли_за_залоговым_кредитором(itemListRow);
