@@ -35,7 +35,7 @@ namespace valvinia.retp
 
             // The sum part is left out only when item_sum renders as empty text, such as null; a
             // zero sum still prints.
-            if (!string.IsNullOrEmpty(itemListRow.item_sum.ToString()))
+            if (!string.IsNullOrEmpty(Convert.ToString((object)itemListRow.item_sum)))
             {
                 double itemSum = itemListRow.item_sum;
                 string itemSumText = FormatCurrency(in itemSum);
