@@ -36,7 +36,7 @@ namespace valvinia.retp
                 }
                 // The sum part is added only when item_sum renders to non-empty text; the currency
                 // is written only alongside a sum.
-                if (!string.IsNullOrEmpty(itemListRow.item_sum.ToString()))
+                if (!string.IsNullOrEmpty(Convert.ToString(itemListRow.item_sum)))
                 {
                     var sum = (double)itemListRow.item_sum;
                     s_b.AppendFormat(", сумма: {0}", FormatCurrency(in sum));
