@@ -317,6 +317,10 @@ namespace valvinia.soldebex.test.bind
 
       var transactionId = Guid.NewGuid();
       var claimId = расход.add_to_claims ? Guid.NewGuid() : (Guid?)null;
+      if (claimId.HasValue && !(isDebtorAccount ? GetContactIdByInn(KommersantInn) : GetManagerContactId(procedureId)).HasValue)
+      {
+        throw new Exception(isDebtorAccount ? "Не найден контрагент Коммерсантъ" : "Не найден контрагент АУ");
+      }
       // The transaction is always stored with a negative amount (e.g. 1500 becomes -1500), while
       // the claim and its history below get the positive value; the same claim id links the two,
       // so it is generated before the insert.
@@ -331,6 +335,15 @@ namespace valvinia.soldebex.test.bind
           deptorAccountId: deptorAccountId,
           outcomeIsConfirmed: расход.outcome_is_confirmed,
           curClaimId: claimId);
+      c.execute_query_get_affected_rows(
+        @"UPDATE AccountTransaction
+                  SET notes = @notes
+                  WHERE transaction_id = @transaction_id",
+        new
+        {
+          notes,
+          transaction_id = transactionId
+        });
 
       if (claimId.HasValue)
       {
@@ -498,8 +511,8 @@ namespace valvinia.soldebex.test.bind
     private void CreateCurrentClaim(Guid procedureId, Guid transactionId, Guid claimId, DateTime date, decimal amount, string category, string notes, bool isDebtorAccount)
     {
       // The creditor is the newspaper publisher when the debtor's account paid, otherwise the
-      // administrator's own contact; without a contact the claim is not created, but the
-      // transaction is already inserted by then.
+      // administrator's own contact; without a contact the claim is not created, and the caller
+      // checks this before the transaction is inserted.
       var contactId = isDebtorAccount ? GetContactIdByInn(KommersantInn) : GetManagerContactId(procedureId);
       if (!contactId.HasValue)
       {
