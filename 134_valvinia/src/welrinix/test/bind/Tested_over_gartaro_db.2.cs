@@ -157,14 +157,14 @@ namespace valvinia.welrinix.test.bind
 
 				ExtraParams = new torlavan.models.procedure.ProcedureExtraParams()
 				{
-					begin_foundation = GetFoundation((int)debtor_rec.begin_foundation),
+					begin_foundation = debtor_rec.begin_foundation == null ? null : GetFoundation((int)debtor_rec.begin_foundation),
 					procedure_start = GetDateString(debtor_rec.procedure_start),
 					procedure_start_resulte = GetDateString(debtor_rec.proc_start_resolute),
 				}
 			};
 
-			// begin_foundation above is cast to int without a null check, so a case with no value
-			// in that column throws there. Revision is cast to int?, so an empty revision stays
+			// begin_foundation above is left null when that column has no value, and is otherwise
+			// cast to int. Revision is cast to int?, so an empty revision stays
 			// null. The court's Address is built without NormalizeString, unlike the debtor's
 			// addresses.
 			return result;
