@@ -6,9 +6,9 @@ namespace GALRIRIX.Economic.Subjects.Import
   {
     public static Match Series(string txt)
     {
-      // Returns the first run of four digits anywhere in the text, so in a longer number it
-      // matches the leading four digits of the six-digit number.
-      return Regex.Match(txt, @"(\d{4})");
+      // Returns the first run of four digits anywhere in the text, which may be written as
+      // two two-digit groups separated by a space.
+      return Regex.Match(txt, @"(\d{2} ?\d{2})");
     }
 
     public static Match Number(string txt)
