@@ -27,6 +27,7 @@ namespace GALRIRIX.Economic.Subjects
 				// encoding is not what picks the text decoding here.
 				rd = new StreamReader( m_FileName, System.Text.Encoding.Default );
 				xmlReader = new XmlTextReader( rd );
+				xmlReader.XmlResolver = null;
 				BaseStream = rd.BaseStream;
 
 				// The byte length of the file is the full scale for progress; errors and the
