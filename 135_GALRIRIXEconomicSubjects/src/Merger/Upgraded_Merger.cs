@@ -664,9 +664,9 @@ namespace GALRIRIX.Economic.Subjects.Merger
                         IResolver resolver;
                         if (cresolver != null) resolver = cresolver;
                         else resolver = DefaultResover.Instance;
-                        // Merge passes m_New, not m_Merged, to the resolver, so the default
-                        // resolver copies the incoming record over the old one.
-                        Res = (ISubject)resolver.ResolveMerge(t, conflict.m_Old, conflict.m_New);
+                        // Merge passes m_Merged to the resolver, so the default
+                        // resolver copies the merged record over the old one.
+                        Res = (ISubject)resolver.ResolveMerge(t, conflict.m_Old, conflict.m_Merged);
                         break;
                 }
                 if (Res != null && added != null) added.Add(Res);
