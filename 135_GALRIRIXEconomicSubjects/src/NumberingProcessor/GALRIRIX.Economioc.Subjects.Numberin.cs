@@ -214,7 +214,7 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 		
 		protected override void BuildNextNumber() 
 		{
-			// Restarts when the year differs from the last saved generation. After 37 in an
+			// Restarts when the year differs from the previous generation. After 37 in an
 			// earlier year this gives 1; in the same year it gives 38. Without Load the previous
 			// time is DateTime.MinValue, so numbering starts at 1.
 			if(PreviousGenerationTime.Year != m_GenerationTime.Year) 
@@ -225,6 +225,7 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 			{
 				Number ++;
 			}
+			PreviousGenerationTime = m_GenerationTime;
 		}
 	}
 
