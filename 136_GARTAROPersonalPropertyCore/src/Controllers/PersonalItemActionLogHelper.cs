@@ -1405,9 +1405,23 @@ namespace GARTARO.PersonalProperty.Core.Controllers
             {
                 decimal.TryParse(oldPersonalPropertySales.SaleAmount, out decimal oldSaleAmount);
                 decimal.TryParse(newPersonalPropertySales.SaleAmount, out decimal newSaleAmount);
-                if (oldSaleAmount != newSaleAmount)
+                if (oldSaleAmount != newSaleAmount && !newPersonalPropertySales.IsSold)
                 {
                     modificationInfo.AppendFormatWithSeparator(FORMAT_CHANGES_CURRENCY, "цена продажи", oldSaleAmount, newSaleAmount);
+                }
+
+                string oldMortgageeName = oldPersonalPropertySales.MortgageeItem.Name;
+                string newMortgageeName = newPersonalPropertySales.MortgageeItem.Name;
+                if (oldMortgageeName != newMortgageeName)
+                {
+                    modificationInfo.AppendFormatWithSeparator(FORMAT_CHANGES, "залоговый кредитор", oldMortgageeName, newMortgageeName);
+                }
+
+                string oldAgreement = string.IsNullOrEmpty(oldPersonalPropertySales.MortgageeItem.Agreement) ? string.Empty : oldPersonalPropertySales.MortgageeItem.Agreement;
+                string newAgreement = string.IsNullOrEmpty(newPersonalPropertySales.MortgageeItem.Agreement) ? string.Empty : newPersonalPropertySales.MortgageeItem.Agreement;
+                if (oldAgreement != newAgreement)
+                {
+                    modificationInfo.AppendFormatWithSeparator(FORMAT_CHANGES, "договор залога", oldAgreement, newAgreement);
                 }
 
                 // A change in whether the item was left with the mortgagee is reported as a
