@@ -23,7 +23,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 										 group item by item.GroupId;
 			foreach (var item in itemsByGroupEnumerable)
 			{
-				string tableName = customGroups.FirstOrDefault(g => g.GroupId == item.Key).Title;
+				string tableName = customGroups.FirstOrDefault(g => g.GroupId == item.Key)?.Title ?? string.Empty;
 				result.Append(GenerateTable(tableName, from g in item
 													   select g));
 			}
