@@ -437,9 +437,9 @@ namespace GARTARO.Subsidiary.Forms.Controllers
                 // Result is read only when the task did not fault; otherwise fail is sent with
                 // "FALSE". Success passes "TRUE".
                 if (!t.IsFaulted && t.IsCompleted && t.Result)
-                    _webBrowser.InvokeScript("window.externalObj.success", callBackId, t.Result.ToString().ToUpper());
+                    _webBrowser.Invoke((Action)(() => _webBrowser.InvokeScript("window.externalObj.success", callBackId, t.Result.ToString().ToUpper())));
                 else
-                    _webBrowser.InvokeScript("window.externalObj.fail", callBackId, false.ToString().ToUpper());
+                    _webBrowser.Invoke((Action)(() => _webBrowser.InvokeScript("window.externalObj.fail", callBackId, false.ToString().ToUpper())));
             });
         }
 
@@ -474,9 +474,9 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             }).ContinueWith(t =>
             {
                 if (!t.IsFaulted && t.IsCompleted && t.Result)
-                    _webBrowser.InvokeScript("window.externalObj.success", callBackId, t.Result.ToString().ToUpper());
+                    _webBrowser.Invoke((Action)(() => _webBrowser.InvokeScript("window.externalObj.success", callBackId, t.Result.ToString().ToUpper())));
                 else
-                    _webBrowser.InvokeScript("window.externalObj.fail", callBackId, false.ToString().ToUpper());
+                    _webBrowser.Invoke((Action)(() => _webBrowser.InvokeScript("window.externalObj.fail", callBackId, false.ToString().ToUpper())));
             });
         }
     }
