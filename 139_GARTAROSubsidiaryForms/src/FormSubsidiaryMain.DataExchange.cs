@@ -3,6 +3,7 @@ using OBVEVO.WebForms;
 using OBVEVO.WebForms.Browsers;
 using OBVEVO.WebForms.Model;
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
 
@@ -10,6 +11,7 @@ namespace GARTARO.Subsidiary.Forms
 {
     public partial class FormSubsidiaryMain : WebBrowserFormBase
     {
+        private readonly Dictionary<BackgroundWorker, BwArgs> _controlPersonsWorkerArgs = new Dictionary<BackgroundWorker, BwArgs>();
         /// <summary>
         /// Метод, вызываемый из браузера. Инициирует обмен данными о КДЛ с внешним приложением
         /// </summary>
@@ -23,7 +25,9 @@ namespace GARTARO.Subsidiary.Forms
             worker.DoWork += LoadControlPersonsByDataExchange_Work;
             worker.RunWorkerCompleted += LoadControlPersonsByDataExchange_RunWorkerCompleted;
             // Data is null here, so the page receives a null payload with both success and fail.
-            worker.RunWorkerAsync(new BwArgs(callbackId, null));
+            BwArgs workerArgs = new BwArgs(callbackId, null);
+            _controlPersonsWorkerArgs[worker] = workerArgs;
+            worker.RunWorkerAsync(workerArgs);
 
             return callbackId.ToString();
         }
@@ -118,9 +122,8 @@ namespace GARTARO.Subsidiary.Forms
             if (e.Error != null)
             {
                 string errorMessage = e.Error.Message;
-                // Result is read again on failure; this relies on DoWork having assigned it before
-                // the exception.
-                var arguments = (BwArgs)e.Result;
+                // Result cannot be read on failure, so the arguments passed to the worker are used.
+                var arguments = _controlPersonsWorkerArgs[worker];
 
                 Alert.Warning(this, $"Необработанная ошибка во время загрузки списка КДЛ. Причина: \"{errorMessage}\".");
                 BrowserExtension.InvokeScript(WebBrowser, "window.externalObj.fail", arguments.CallbackId, arguments.Data);
@@ -135,6 +138,7 @@ namespace GARTARO.Subsidiary.Forms
             // this one-shot worker.
             worker.DoWork -= LoadControlPersonsByDataExchange_Work;
             worker.RunWorkerCompleted -= LoadControlPersonsByDataExchange_RunWorkerCompleted;
+            _controlPersonsWorkerArgs.Remove(worker);
             worker.Dispose();
         }
     }
