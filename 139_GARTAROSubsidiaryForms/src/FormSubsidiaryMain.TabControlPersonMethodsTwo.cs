@@ -9,6 +9,7 @@ using OBVEVO.Common;
 using OBVEVO.WebForms.Browsers;
 using OBVEVO.WebForms.Model;
 using System;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Diagnostics;
 using System.IO;
@@ -27,6 +28,11 @@ namespace GARTARO.Subsidiary.Forms
         #region КДЛ Document
 
         /// <summary>
+        /// Аргументы запущенных выгрузок справки о КДЛ
+        /// </summary>
+        private readonly Dictionary<BackgroundWorker, BwArgs> _controlPersonDocumentArgs = new Dictionary<BackgroundWorker, BwArgs>();
+
+        /// <summary>
         /// Метод, вызываемый из браузера. Выгружает справку о КДЛ
         /// </summary>
         /// <param name="docSettingsJson"></param>
@@ -40,7 +46,9 @@ namespace GARTARO.Subsidiary.Forms
             worker.RunWorkerCompleted += DownloadControlPersonDocument_Completed;
             // Unlike the other workers, the page's settings JSON travels in Data and is returned
             // unchanged in both callbacks.
-            worker.RunWorkerAsync(new BwArgs(callbackId, docSettingsJson));
+            BwArgs args = new BwArgs(callbackId, docSettingsJson);
+            _controlPersonDocumentArgs[worker] = args;
+            worker.RunWorkerAsync(args);
 
             return callbackId.ToString();
         }
@@ -67,8 +75,8 @@ namespace GARTARO.Subsidiary.Forms
              **/
             ControlPersonAPI cpDocumentDownloader = null;
 
-            // Parsed before e.Result is set, so invalid settings JSON leaves Result null and the
-            // completion cast gives null.
+            // Parsed before e.Result is set; on invalid settings JSON the completion handler
+            // answers the page with the arguments stored at the start.
             var docSettings = JsonConvert.DeserializeObject<ControlPersonDocSettings>(arguments.Data);
             e.Result = arguments;
 
@@ -296,11 +304,15 @@ namespace GARTARO.Subsidiary.Forms
         {
             BackgroundWorker worker = sender as BackgroundWorker;
 
+            BwArgs startArgs;
+            _controlPersonDocumentArgs.TryGetValue(worker, out startArgs);
+            _controlPersonDocumentArgs.Remove(worker);
+
             if (e.Error != null)
             {
                 string errorMessage = e.Error.Message;
 
-                var arguments = (BwArgs)e.Result;
+                var arguments = startArgs;
 
                 Alert.Warning(this, $"Необработанная ошибка во время загрузки справки о КДЛ. Причина: \"{errorMessage}\".");
                 BrowserExtension.InvokeScript(WebBrowser, "window.externalObj.fail", arguments.CallbackId, arguments.Data);
