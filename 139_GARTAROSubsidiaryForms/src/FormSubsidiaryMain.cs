@@ -51,6 +51,7 @@ namespace GARTARO.Subsidiary.Forms
         private readonly DeptorContactsBO _deptorContactsBO = null;
         private readonly ControlPersonCheck _controlPersonCheck = null;
         private readonly MimelioControlPersonBO _mimelioControlPersonDocumentBO = null;
+        private readonly Dictionary<BackgroundWorker, Guid> _contentModelCallbacks = new Dictionary<BackgroundWorker, Guid>();
         public FormSubsidiaryMain(
             IDbConnection conn,
             Guid manprocId,
@@ -171,6 +172,7 @@ namespace GARTARO.Subsidiary.Forms
             BackgroundWorker worker = new BackgroundWorker();
             worker.DoWork += GetContentModel_Work;
             worker.RunWorkerCompleted += GetContentModel_RunWorkerCompleted;
+            _contentModelCallbacks[worker] = callbackId;
             worker.RunWorkerAsync(new BwArgs(callbackId, null));
             
             return callbackId.ToString();
@@ -259,13 +261,14 @@ namespace GARTARO.Subsidiary.Forms
             {
                 string errorMessage = e.Error.Message;
 
-                // The error JSON is built but not sent; the page receives arguments.Data from the
-                // worker, which is still null when DoWork fails before assigning it.
+                // The error JSON is sent to the page as the failure data.
                 var jsonErrorObject = GetErrorObjectJson(errorMessage);
 
-                // If DoWork threw, e.Result was never set, so this cast gives null rather than
-                // BwArgs.
-                var arguments = (BwArgs)e.Result;
+                // If DoWork threw, e.Result cannot be read, so the callback id is taken from the
+                // id stored when the worker was started.
+                Guid callbackId;
+                _contentModelCallbacks.TryGetValue(worker, out callbackId);
+                var arguments = new BwArgs(callbackId, jsonErrorObject);
                 BrowserExtension.InvokeScript(this.WebBrowser, "window.externalObj.fail", arguments.CallbackId, arguments.Data);
             }
             else
@@ -278,6 +281,7 @@ namespace GARTARO.Subsidiary.Forms
             {
                 worker.DoWork -= GetContentModel_Work;
                 worker.RunWorkerCompleted -= GetContentModel_RunWorkerCompleted;
+                _contentModelCallbacks.Remove(worker);
 
                 worker.Dispose();
             }
