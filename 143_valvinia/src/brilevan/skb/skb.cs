@@ -235,17 +235,17 @@ namespace valvinia.brilevan.skb
         public string Выписка;
 
         /// <summary>
-        /// Error and id come from the nested account, so a response with no account element throws
-        /// NullReferenceException here. Success is derived only from there being no account error,
+        /// Error and id come from the nested account, and are null when the response has no account
+        /// element. Success is derived only from there being no account error,
         /// not from status.
         /// </summary>
         public void CopyTo(О_выписке to)
         {
             to.состояние=состояние;
-            to.Пояснение=string.IsNullOrEmpty(Банковский_счёт.ошибка)? null : Банковский_счёт.ошибка;
-            to.id=Банковский_счёт.id;
+            to.Пояснение=Банковский_счёт==null || string.IsNullOrEmpty(Банковский_счёт.ошибка)? null : Банковский_счёт.ошибка;
+            to.id=Банковский_счёт==null ? null : Банковский_счёт.id;
             // The account is kept only when it has a number; otherwise the model gets null.
-            to.Банковский_счёт= string.IsNullOrEmpty(Банковский_счёт.Номер) ? null: format.CopyTo<Счёт>.From(Банковский_счёт);
+            to.Банковский_счёт= Банковский_счёт==null || string.IsNullOrEmpty(Банковский_счёт.Номер) ? null: format.CopyTo<Счёт>.From(Банковский_счёт);
             to.Выписка=Выписка;
             to.успешно=to.Пояснение==null;
         }
