@@ -467,8 +467,8 @@ namespace valvinia.rmyf {
                     , d.id_Debtor as {dialect.e("id_Debtor")}
                     , be.AccountNumber as {dialect.e("Номер_счёта")}
 
-                    , d.INN as {dialect.e("debtor_INN")}
-                    , d.OGRN as {dialect.e("debtor_OGRN")}
+                    , d.INN as {dialect.e("debtor_ИНН")}
+                    , d.OGRN as {dialect.e("debtor_ОГРН")}
                     , d.LastName as {dialect.e("debtor_Фамилия")}
                     , d.FirstName as {dialect.e("debtor_Имя")}
                     , d.MiddleName as {dialect.e("debtor_Отчество")}
