@@ -18,9 +18,9 @@ namespace valvinia.rmyf
         {
             valvinia.rmyf.sync.row_ordered строка = не_заказанный(ответ_по_счёту);
             строка.id_BExtract = заказ_по_счёту.id_BExtract;
-            // Initials take the first char of first and middle names; a null name leaves that
-            // initial empty, but an empty string throws on [0].
-            строка.Должник = $"{заказ_по_счёту.debtor_Фамилия} {заказ_по_счёту.debtor_Имя?[0]}.{заказ_по_счёту.debtor_Отчество?[0]}.";
+            // Initials take the first char of first and middle names; a null or empty name leaves
+            // that initial empty.
+            строка.Должник = $"{заказ_по_счёту.debtor_Фамилия} {(string.IsNullOrEmpty(заказ_по_счёту.debtor_Имя) ? "" : заказ_по_счёту.debtor_Имя.Substring(0, 1))}.{(string.IsNullOrEmpty(заказ_по_счёту.debtor_Отчество) ? "" : заказ_по_счёту.debtor_Отчество.Substring(0, 1))}.";
             // Dates use the current culture's default ToString, so the text format follows the
             // machine's settings.
             строка.С_даты = заказ_по_счёту.DateStart.ToString();
