@@ -354,15 +354,16 @@ namespace Docum.Controllers
             {
                 var htmlFileInfo = new FileInfo(htmlPath);
                 var directoryInfo = new DirectoryInfo(htmlFileInfo.DirectoryName);
-                // Side files are named by replacing ".html" in the source name, e.g. "a.html"
+                // Side files are named by replacing the extension of the source name, e.g. "a.html"
                 // gives "a-2.css", "a-3-ConvertedByHtmlToWml.docx" and "a-4-Annotated.txt" in the
                 // same folder.
+                var baseName = Path.GetFileNameWithoutExtension(htmlFileInfo.Name);
                 var cssFileInfo = new FileInfo(Path.Combine(directoryInfo.FullName,
-                    htmlFileInfo.Name.Replace(".html", "-2.css")));
+                    baseName + "-2.css"));
                 var outDocFileInfo = new FileInfo(Path.Combine(directoryInfo.FullName,
-                    htmlFileInfo.Name.Replace(".html", "-3-ConvertedByHtmlToWml.docx")));
+                    baseName + "-3-ConvertedByHtmlToWml.docx"));
                 var annotatedInfo = new FileInfo(Path.Combine(directoryInfo.FullName,
-                    htmlFileInfo.Name.Replace(".html", "-4-Annotated.txt")));
+                    baseName + "-4-Annotated.txt"));
 
                 var htmlElement = HtmlToWmlReadAsXElement.ReadAsXElement(htmlFileInfo);
                 // Only the first style element supplies CSS; its text is cleaned and also written
@@ -568,9 +569,10 @@ namespace Docum.Controllers
                     }
                 }
             }
-            catch
+            catch (Exception e)
             {
-                return "The file is either open, please close it or contains corrupt data";
+                Logger.Error("The file is either open, please close it or contains corrupt data", e);
+                throw new Exception("The file is either open, please close it or contains corrupt data", e);
             }
 
         }
