@@ -193,10 +193,11 @@ namespace Docum.Extensions
             {
                 var newTable = DocumParser.CreateNewTableElement(dataTable, DocumParser.GetPageWidth(doc));
                 // A table cannot sit inside a paragraph, so the whole paragraph holding the field
-                // is replaced. This only works when the paragraph is a direct child of the body;
-                // in a header, footer or table cell the cast gives null.
-                var parent = fieldPPR.Parent as Body;
+                // is replaced in whatever element holds it: the body, a header, a footer or a
+                // table cell. A table cell must still end with a paragraph.
+                var parent = fieldPPR.Parent;
                 parent.ReplaceChild(newTable, fieldPPR);
+                if (parent is TableCell && newTable.NextSibling() == null) parent.AppendChild(new Paragraph());
             }
         }
 
