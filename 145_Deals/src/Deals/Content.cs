@@ -15,7 +15,7 @@ namespace Deals
         public string FileName
         {
             get { return m_FileName; }
-            protected set { m_FileName = value; }
+            protected set { if (m_FileName == value) return; m_FileName = value; EventHandler h = CurrentFileNameChange; if (h != null) h(this, EventArgs.Empty); }
         }
     }
 
@@ -60,6 +60,7 @@ namespace Deals
             {
 
                 SetUiContent(content);
+                FileName = file_Name;
                 log.Debug(String.Format("content from {0} file , compleetly loaded", file_Name, content));
 
             }
