@@ -52,7 +52,7 @@ namespace Interop.Arbitr
         }
 
 		public bool CheckParams() => ParamsVault.Instance.GetParamsByNames(this.ScriptParamsNames)
-            .Any(b => b.value != null);
+            .All(b => b.value != null);
     }
 
     public sealed class ActionChain : ActionList
