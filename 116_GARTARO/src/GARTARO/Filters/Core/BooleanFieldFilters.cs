@@ -62,9 +62,7 @@ namespace GARTARO.Filters.Core
 		{
 			FFilterItemSpec fFieldSpec = (FFilterItemSpec)FieldSpec;
 
-			// Uses TableName, not GetTableName(table_number), so a numbered table alias is ignored
-			// here.
-			text.Append("cast((case when (").Append(fFieldSpec.TableName).Append(".").Append(fFieldSpec.FieldName).Append(" is ");
+			text.Append("cast((case when (").Append(fFieldSpec.GetTableName(table_number)).Append(".").Append(fFieldSpec.FieldName).Append(" is ");
 			text.Append("null) then 1 else 0 end) as bit)");
 			text.Append(" = ");
 			text.Append(fFieldSpec.ParamName).Append(number);
@@ -102,7 +100,7 @@ namespace GARTARO.Filters.Core
 			FFilterItemSpec fFieldSpec = (FFilterItemSpec)FieldSpec;
 
 			text.Append("cast((case when (");
-			text.Append(fFieldSpec.TableName).Append(".").Append(fFieldSpec.FieldName);
+			text.Append(fFieldSpec.GetTableName(table_number)).Append(".").Append(fFieldSpec.FieldName);
 			text.Append(" is not null");
 			text.Append(") then 1 else 0 end) as bit)");
 			text.Append(" = ");
