@@ -211,7 +211,7 @@ namespace GARTARO.PersonalProperty.Core.PersonalPropertyDocTables
 				object ownershipType;
 				if (jsonObj.TryGetValue("ownership", out ownershipType) && !string.IsNullOrEmpty(ownershipType.ToString()))
 				{
-					switch (ownershipType.ToString().ToLower())
+					switch (code.ToString().ToLower())
 					{
 						// 2 Совместная
 						case "совместная":
