@@ -1222,14 +1222,13 @@ namespace PersonalPropertyReports
             }
             else if (!string.IsNullOrEmpty(saleAfter.MortgageeItem.Name))
             {
-                // While a mortgagee stays set, SaleAmount is compared again with the same label as
-                // on line 1030. If the asset also stayed sold, a single amount change can appear
-                // twice.
+                // While a mortgagee stays set, SaleAmount is compared here only when the asset is not
+                // sold; a sold asset's amount change is logged above.
                 decimal saleAmountBefore, saleAmountAfter;
                 decimal.TryParse(saleBefore.SaleAmount, out saleAmountBefore);
                 decimal.TryParse(saleAfter.SaleAmount, out saleAmountAfter);
 
-                if (saleAmountBefore != saleAmountAfter)
+                if (saleAmountBefore != saleAmountAfter && !saleAfter.IsSold)
                     DebtorStatusExtensions.AppendSeparated(sbChange, StringTable.BqI(), StringTable.BRK(), saleAmountBefore, saleAmountAfter);
 
                 // Ownership by the mortgagee is tracked only while a mortgagee name is present, on
