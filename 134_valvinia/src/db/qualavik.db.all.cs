@@ -231,7 +231,7 @@ namespace valvinia.db
         }
 
         /// <summary>
-        /// A bool target expects the value to box a short; any other boxed type throws an
+        /// A bool target expects the value to box a bool or a short; any other boxed type throws an
         /// InvalidCastException.
         /// </summary>
         protected virtual object dbvalue_to_field_type(object dbvalue, Type t)
@@ -239,7 +239,7 @@ namespace valvinia.db
             // PG BIT -> C# bool
             if (typeof(bool) == t)
             {
-                return (short) dbvalue != 0;
+                return dbvalue is bool ? (bool) dbvalue : (short) dbvalue != 0;
             }
             // PG BLOB or PG BYTEA -> C# string
             if (typeof(string) == t  && typeof(byte[]) == dbvalue.GetType())
