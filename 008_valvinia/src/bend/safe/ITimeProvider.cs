@@ -4,6 +4,6 @@ namespace valvinia.bend.safe {
 	/// Lets callers get the current time through an interface, so tests can supply a fixed time.
 	/// </summary>
 	public interface ITimeProvider {
-		DateTime Now();
+		System.DateTime Now();
 	}
 }
