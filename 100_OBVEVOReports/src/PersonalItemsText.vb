@@ -340,6 +340,8 @@ Public Class PersonalItemsText
             items.Add(name & String.Format(" ({0})", short_name))
         ElseIf Not String.IsNullOrEmpty(short_name) Then
             items.Add(short_name)
+        ElseIf Not String.IsNullOrEmpty(name) Then
+            items.Add(name)
         End If
 
         ' Empty sums leave a bare " руб.", which GetTextFromStructure drops as unit-only.
