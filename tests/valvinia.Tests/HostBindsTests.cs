@@ -95,6 +95,20 @@ namespace valvinia.Tests
             Assert.ThrowsAny<Exception>(() => resk.browser_external_ajax("GET", "man-debtor-ui.php?action=manager.info&inn=000000000000", null));
         }
 
+        [Fact]
+        public void Publication_expense_sent_twice_is_booked_once()
+        {
+            m_db.Execute("delete from AccountTransaction; delete from Account; insert into Account (account_id, manproc_id, account_group) values ('ac000000-0000-0000-0000-000000000001', 'a0000000-0000-0000-0000-000000000001', 0);");
+            var expense = new torlavan.models.PublicationExpense { procedure_id = "a0000000-0000-0000-0000-000000000001", amount = 1500, newspaper_no = "12", advertisement_no = "345" };
+            using (var connection = valvinia.db.Connection.Create(m_db.ConnectionString))
+            {
+                var bind = new host::valvinia.soldebex.test.bind.Tested_over_gartaro_db(connection, null, null, null, null);
+                bind.AddPublicationExpense(expense);
+                bind.AddPublicationExpense(expense);
+            }
+            Assert.Equal(1L, m_db.Scalar("select count(*) from AccountTransaction"));
+        }
+
         sealed class Page : GARTARO.MonitoringProcedures.Seed.IWebScriptExecutor
         {
             public readonly System.Collections.Concurrent.BlockingCollection<string> Scripts = new System.Collections.Concurrent.BlockingCollection<string>();
