@@ -109,6 +109,17 @@ namespace valvinia.Tests
             Assert.Equal(1L, m_db.Scalar("select count(*) from AccountTransaction"));
         }
 
+        [Fact]
+        public void Procedure_info_is_found_for_a_case_without_a_begin_foundation()
+        {
+            m_db.Execute("delete from Contact where contact_id = 'c0000000-0000-0000-0000-000000000001'; insert into Contact (contact_id, lastname) values ('c0000000-0000-0000-0000-000000000001', 'Арбитражный суд города Москвы'); update ManagerProcedure set contact_id = 'c0000000-0000-0000-0000-000000000001' where manproc_id = 'a0000000-0000-0000-0000-000000000001';");
+            using (var connection = valvinia.db.Connection.Create(m_db.ConnectionString))
+            {
+                var bind = new host::valvinia.welrinix.test.bind.Tested_over_gartaro_db(connection, null, new valvinia.mod.welrinix.binded.AddressProvider(), new valvinia.mod.welrinix.binded.FunctionMarker(new Sender { Sent = m_sent }));
+                Assert.Equal("Арбитражный суд города Москвы", bind.GetProcedureInfo("500100732259", null, null).court.Name);
+            }
+        }
+
         sealed class Page : GARTARO.MonitoringProcedures.Seed.IWebScriptExecutor
         {
             public readonly System.Collections.Concurrent.BlockingCollection<string> Scripts = new System.Collections.Concurrent.BlockingCollection<string>();
