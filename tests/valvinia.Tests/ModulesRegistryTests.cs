@@ -46,6 +46,22 @@ namespace valvinia.Tests
         }
 
         [Fact]
+        public void Module_handed_out_by_the_registry_stays_loaded_through_a_scoped_use()
+        {
+            var held = Modules.Instance.SafeCreateOrGetModule("rsks");
+            try
+            {
+                using (new Modules.disposable("rsks")) { }
+                using (var d = new Modules.disposable("rsks"))
+                    Assert.Same(held, d.module);
+            }
+            finally
+            {
+                Modules.Instance.Dispose(held);
+            }
+        }
+
+        [Fact]
         public void Unknown_seed_is_refused()
         {
             Assert.Throws<System.Collections.Generic.KeyNotFoundException>(() => new Modules.disposable("welrinix"));
