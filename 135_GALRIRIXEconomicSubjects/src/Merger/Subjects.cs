@@ -526,12 +526,11 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 // если полю присвоена пустота - пустота преобразуетс€ в обнуленный список
                 if (((System.Collections.IList)ot).Count == 0)
                 {
-                    // Padding happens only when the list is empty. With Index 2, the same IsNull
-                    // object is added three times, so all padded slots share one instance. A
-                    // non-empty list shorter than Index+1 still throws.
+                    // Padding happens only when the list is empty. With Index 2, three copies of
+                    // IsNull are added. A non-empty list shorter than Index+1 still throws.
                     for (int i = 0; i < tree.Index.Value + 1; i++)
                     {
-                        ((System.Collections.IList)ot).Add(tree.IsNull);
+                        ((System.Collections.IList)ot).Add(CopyPlaceholder(tree.IsNull));
                     }
                 }
                 result = ((System.Collections.IList)ot)[tree.Index.Value];
@@ -541,22 +540,30 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 result = ot;
             }
 
-            // A null value is replaced by writing IsNull into the property (or the list element)
-            // and reading it back. Reading therefore mutates the object.
+            // A null value is replaced by writing a copy of IsNull into the property (or the list
+            // element) and reading it back. Reading therefore mutates the object.
             if (result == null)
             {
                 if (tree.Index != null)
                 {
-                    ((System.Collections.IList)ot)[tree.Index.Value] = tree.IsNull;
+                    ((System.Collections.IList)ot)[tree.Index.Value] = CopyPlaceholder(tree.IsNull);
                     result = ((System.Collections.IList)ot)[tree.Index.Value];
                 }
                 else
                 {
-                    t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
+                    t.GetProperty(tree.Name).SetValue(o, CopyPlaceholder(tree.IsNull), null);
                     result = t.GetProperty(tree.Name).GetValue(o, null);
                 }
             }
             return result;
+        }
+
+        private static object CopyPlaceholder(object value)
+        {
+            if (value == null || value is string || value.GetType().IsValueType)
+                return value;
+            return typeof(object).GetMethod("MemberwiseClone",
+                System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).Invoke(value, null);
         }
 
 
