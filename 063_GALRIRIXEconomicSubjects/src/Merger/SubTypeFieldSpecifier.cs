@@ -329,7 +329,7 @@ namespace GALRIRIX.Economic.Subjects.Merger
                 {
                     for (int i = 0; i < tree.Index.Value + 1; i++)
                     {
-                        (info as IList).Add(tree.IsNull);
+                        (info as IList).Add(CopyPlaceholder(tree.IsNull));
                     }
                 }
                 obj = (info as IList)[(int)tree.Index];
@@ -337,22 +337,30 @@ namespace GALRIRIX.Economic.Subjects.Merger
             else
                 obj = info;
 
-            // A missing value is replaced by IsNull and written back to the parent (or to the list
-            // element), so the next read and a later SetValue see a real object.
+            // A missing value is replaced by a copy of IsNull and written back to the parent (or to
+            // the list element), so the next read and a later SetValue see a real object.
             if (obj == null)
             {
                 if (tree.Index != null)
                 {
-                    (info as IList)[(int)tree.Index] = tree.IsNull;
+                    (info as IList)[(int)tree.Index] = CopyPlaceholder(tree.IsNull);
                     obj = (info as IList)[(int)tree.Index];
                 }
                 else
                 {
-                    t.GetProperty(tree.Name).SetValue(o, tree.IsNull, null);
+                    t.GetProperty(tree.Name).SetValue(o, CopyPlaceholder(tree.IsNull), null);
                     obj = t.GetProperty(tree.Name).GetValue(o, null);
                 }
             }
             return obj;
+        }
+
+        private static object CopyPlaceholder(object value)
+        {
+            if (value == null || value is string || value.GetType().IsValueType)
+                return value;
+            return typeof(object).GetMethod("MemberwiseClone",
+                BindingFlags.Instance | BindingFlags.NonPublic).Invoke(value, null);
         }
 
         ///<summary>
