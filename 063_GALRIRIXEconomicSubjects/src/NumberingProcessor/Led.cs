@@ -256,6 +256,7 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 			{
 				Number++;
 			}
+			PreviousGenerationTime = m_GenerationTime;
 		}
 	}
 
