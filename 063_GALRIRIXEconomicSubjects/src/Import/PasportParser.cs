@@ -14,8 +14,9 @@ namespace GALRIRIX.Economic.Subjects.Import
         /// <returns>Возвращает серию паспорта.</returns>
         public static Match Series(string txt)
         {
-            // Matches the first four digits in a row, even when they begin a longer run.
-            return Regex.Match(txt, @"(\d{4})");
+            // Matches the first four digits in a row, which may be written as two two-digit
+            // groups separated by a space.
+            return Regex.Match(txt, @"(\d{2} ?\d{2})");
         }
 
         /// <summary>
