@@ -100,7 +100,7 @@ Public Class ManagerInfoTable
       ' Keeps policies whose term overlaps the procedure period: a policy must start on or
       ' before procActivationDate and end on or after procterminationDate. Rows come out ordered
       ' by end date, then start date.
-      Dim manInsuranceList = Domain.Manager.DataInsurance.GetList(insuranceJson).Where(Function(i) i.StartDate <= procActivationDate And i.EndDate >= procterminationDate).OrderBy(Function(i) i.EndDate).ThenBy(Function(i) i.StartDate).ToList
+      Dim manInsuranceList = Domain.Manager.DataInsurance.GetList(insuranceJson).Where(Function(i) i.StartDate <= procActivationDate And i.EndDate >= procterminationDate And i.EndDate <> Nothing And i.StartDate <> Nothing).OrderBy(Function(i) i.EndDate).ThenBy(Function(i) i.StartDate).ToList
       ' Policies with an unset start or end date are listed on every report, regardless of the
       ' period. They show the bare number with no validity dates and follow the dated ones.
       Dim manInsKeysActive = Domain.Manager.DataInsurance.GetList(insuranceJson).Where(Function(i) i.EndDate = Nothing Or i.StartDate = Nothing).ToList
