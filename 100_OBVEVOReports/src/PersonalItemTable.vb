@@ -306,7 +306,7 @@ Public Class PersonalItemTable
                     For Each groupByValuta In moneyHomeItems.GroupBy(Function(x) x("valuta"))
                         ' An empty suffix marks the rouble group. The check at the next level
                         ' depends on this.
-                        Dim currencyString As String = IIf(groupByValuta.Key.Equals("Рубль"), [String].Empty,
+                        Dim currencyString As String = IIf(Object.Equals(groupByValuta.Key, "Рубль"), [String].Empty,
                                                  [String].Concat(" ", HtmlText(groupByValuta.Key)))
                         For Each groupbyreportstring In _
                             groupByValuta.GroupBy(
