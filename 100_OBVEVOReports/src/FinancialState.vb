@@ -228,7 +228,7 @@ Public Class FinancialState
                     End With
                 Case "ShorttermDebtsFraction"
                     param = 0
-                    If _datarow.b1600 <> 0 Then
+                    If _datarow.b1700 <> 0 Then
                         param = Math.Round(_datarow.b1520 / _datarow.b1700, 4)
                     End If
                 Case "BankruptEstate"
