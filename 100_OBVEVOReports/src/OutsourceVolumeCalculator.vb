@@ -127,7 +127,7 @@ Public Class OutsourceVolumeCalculator
     Private Function CalcValue(ByVal starting As Date, ByVal toDate As Date, ByVal expiration As Date, ByVal amount As Decimal) As Decimal
         ' An expiration before the procedure start gives 0 for the row.
         If (expiration >= Me._starting) Then
-            Dim interval As TimeSpan = Data.BO.PlannedManagerFeeCalculator.AMIN1(expiration, toDate).Subtract(starting)
+            Dim interval As TimeSpan = Data.BO.PlannedManagerFeeCalculator.AMAX1(Data.BO.PlannedManagerFeeCalculator.AMIN1(expiration, toDate), starting).Subtract(starting)
             Return Math.Round((interval.TotalDays * Convert.ToDouble(amount)) / 30.0, 2)
         Else
             Return 0
