@@ -393,7 +393,7 @@ Public NotInheritable Class ImageUtils
         For i As Integer = Data.Count - 1 To IndexToAccumulateOtherAfter + 1 Step -1
             If (Data_Index(i) * PercentPerOneSum) > PieThresholdPercent Then
                 'Добавляем круг, помеченный меткой и заполненный
-                m_Series.AddPie(Data_Index(i), 3, TrimedString(Data_Name(i), 30), Fill(i, IsColor))
+                m_Series.AddPie(Data_Index(i), 3, TrimedString(Data_Name(i), 30), Fill(Data.Count - 1 - i, IsColor))
             Else
                 ' Суммируем мелкие доли в категорию "Другое".
                 AccumulativeOther += Data_Index(i)
@@ -1317,6 +1317,7 @@ Public NotInheritable Class ImageUtils
 
         ' * Устанавливаем левый и нижний отступы
         Dim BottomMargin As Integer = CInt(Math.Ceiling(TitleSize.Height * 1.6))
+        g.DrawString(Title, TitleFont, br_GridLegendBrush, CSng(Math.Ceiling((ImageWidth - TitleSize.Width) / 2)), CSng(Math.Ceiling((BottomMargin - TitleSize.Height) / 2)))
         Dim LeftMargin As Integer = CInt(Math.Ceiling(TextSize.Height * 3))
         Dim RightMargin As Integer = CInt(Math.Ceiling(TextSize.Width)) + 8
         Dim LeftData2Margin As Integer = CInt(Math.Ceiling(TextSize.Width)) + 8
