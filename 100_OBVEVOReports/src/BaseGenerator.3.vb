@@ -229,30 +229,32 @@ Partial Public MustInherit Class BaseGenerator
 
             'Объединение расходов по вознаграждению ВУ.
             Dim tmpAct = creditorClaims_copy.Where(Function(item) item.commitment IsNot Nothing AndAlso Regex.IsMatch(item.commitment, regexTmpAward))
-            ' The counter is not reset between the three award loops. Each group's count is
-            ' compared with the running total of groups already processed across all three.
+            ' The counter is reset before each award loop, so only the last group of each loop
+            ' gets the period.
             Dim tmpGroups As IList = tmpAct.GroupBy(Function(i) i.claim_kdl_id).ToList()
             For Each tmpGroup As IList(Of CreditorClaimRow) In tmpGroups
                 AggregateSum(tmpGroup, claimSumInt, confirmedSumInt, creditorClaims, "Вознаграждение временного управляющего",
-                             tmpGroups.Count = counter AndAlso (DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.ObservationNew) OrElse DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.Observation)))
+                             tmpGroups.Count = counter + 1 AndAlso (DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.ObservationNew) OrElse DBCommon.CheckProcedureType(ProcedureID, DBCommon.ManagerProcedureType.Observation)))
                 counter += 1
             Next
 
             'Объединение расходов по вознаграждению КУ.
+            counter = 0
             Dim auctAct = creditorClaims_copy.Where(Function(item) item.commitment IsNot Nothing AndAlso Regex.IsMatch(item.commitment, regexAuctAward))
             Dim auctGroups As IList = auctAct.GroupBy(Function(i) i.claim_kdl_id).ToList()
             For Each auctGroup As IList(Of CreditorClaimRow) In auctGroups
                 AggregateSum(auctGroup, claimSumInt, confirmedSumInt, creditorClaims, "Вознаграждение конкурсного управляющего",
-                             auctGroups.Count = counter)
+                             auctGroups.Count = counter + 1)
                 counter += 1
             Next
 
             'Объединение расходов по вознаграждению ФУ.
+            counter = 0
             Dim finAct = creditorClaims_copy.Where(Function(item) item.commitment IsNot Nothing AndAlso Regex.IsMatch(item.commitment, regexFinAward))
             Dim finGroups As IList = finAct.GroupBy(Function(i) i.claim_kdl_id).ToList()
             For Each finGroup As IList(Of CreditorClaimRow) In finGroups
                 AggregateSum(finGroup, claimSumInt, confirmedSumInt, creditorClaims, "Вознаграждение финансового управляющего",
-                             finGroups.Count = counter)
+                             finGroups.Count = counter + 1)
                 counter += 1
             Next
 
@@ -278,7 +280,7 @@ Partial Public MustInherit Class BaseGenerator
                                       ByRef creditorClaims As List(Of CreditorClaimRow),
                                       ByRef claimSumInt As Decimal, ByRef confirmedSumInt As Decimal)
         Dim remainingClaims = bindCreditCraims
-        ' The counter is shared across all queues and is never reset.
+        ' The counter is reset for each queue's groups.
         Dim counter As Integer = 0
 
         For Each row In bindCreditCraims
@@ -287,15 +289,16 @@ Partial Public MustInherit Class BaseGenerator
             ' commitment becomes the label for every group in the queue.
             Dim sameQueueClaims = remainingClaims.Where(Function(item) GetClaimQueue(mp, item) = queue)
             Dim groups As IList = sameQueueClaims.GroupBy(Function(i) i.claim_kdl_id).ToList()
+            counter = 0
 
             For Each group As IList(Of CreditorClaimRow) In groups
                 Dim claimName = group(0).claim
                 ' The claim name is passed on only when every row in the group has the same one;
                 ' otherwise an empty name is passed.
                 If group.All(Function(item) item.claim = claimName) Then
-                    AggregateSum(group, claimSumInt, confirmedSumInt, creditorClaims, row.commitment, groups.Count = counter, claimName)
+                    AggregateSum(group, claimSumInt, confirmedSumInt, creditorClaims, row.commitment, groups.Count = counter + 1, claimName)
                 Else
-                    AggregateSum(group, claimSumInt, confirmedSumInt, creditorClaims, row.commitment, groups.Count = counter, "")
+                    AggregateSum(group, claimSumInt, confirmedSumInt, creditorClaims, row.commitment, groups.Count = counter + 1, "")
                 End If
                 counter += 1
 
