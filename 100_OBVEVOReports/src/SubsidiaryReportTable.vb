@@ -5,11 +5,13 @@ Imports OBVEVO.Reports.CS.ReportLib
 Imports OBVEVO.Reports.CS.ReportLib.Office
 
 ''' <summary>
-''' All state is Shared, so each new instance overwrites _manProcId and _isBuilder for every
-''' other instance, and concurrent report builds share one table, row counter and set of flags.
+''' All state is Shared, so concurrent report builds share one table, row counter and set of
+''' flags. Each build copies its own instance's procedure id and flag into _manProcId and _isBuilder.
 ''' </summary>
 Public Class SubsidiaryReportTable
 
+    Private ReadOnly manProcId As Guid
+    Private ReadOnly isBuilder As Boolean
     Private Shared Property _manProcId As Guid
     Private Shared Property _isBuilder As Boolean
     Private Shared Property _numberRow As Integer
@@ -20,11 +22,13 @@ Public Class SubsidiaryReportTable
     Private Shared Property _currentRegistryHasRows As Boolean
 
     Public Sub New(manprocId As Guid, isBuilder As Boolean)
-        _manProcId = manprocId
-        _isBuilder = isBuilder
+        Me.manProcId = manprocId
+        Me.isBuilder = isBuilder
     End Sub
 
     Public Function GetTableRegistryCreditorSubsidiary() As CS.ReportLib.DataTable
+        _manProcId = manProcId
+        _isBuilder = isBuilder
         ' Both flags are Shared and only ever set to True while rows are added, so they must
         ' be cleared here or the previous report's result would decide which sections are
         ' appended.
