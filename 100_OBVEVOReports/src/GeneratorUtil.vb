@@ -498,7 +498,7 @@ Public Module GeneratorUtil
 
             ' Only the HTML file is deleted. The folder with the images and filelist.xml stays
             ' on disk.
-            If Not Settings.Instance.AGenerateDocsInHtml Then
+            If isWordDoc AndAlso Not Settings.Instance.AGenerateDocsInHtml Then
                 Dim fi As New FileInfo(old_html_file_name)
                 fi.Delete()
             End If
@@ -537,7 +537,7 @@ Public Module GeneratorUtil
                 text_file_name = IIf(Settings.Instance.AGenerateDocsInHtml, text_file_name, BO.ComBO.HtmlToWord2(text_file_name, False, False, wordObj))
             End If
 
-            If Not Settings.Instance.AGenerateDocsInHtml Then
+            If isWordDoc AndAlso Not Settings.Instance.AGenerateDocsInHtml Then
                 Dim fi As New FileInfo(old_html_file_name)
                 fi.Delete()
             End If
