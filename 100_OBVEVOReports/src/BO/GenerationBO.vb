@@ -707,14 +707,14 @@ Namespace BO
             ByVal document_id As Guid, _
             ByRef params As ArrayList, _
             ByRef contactsName As ArrayList)
-            ' One copy of props is shared by all contacts. Each contact's values overwrite the
-            ' previous ones, and a snapshot is added to params. A contact that ContactBO does not
-            ' find leaves the previous contact's creditor values in place and adds an empty name.
+            ' Each contact gets a fresh copy of props, and a snapshot is added to params. A
+            ' contact that ContactBO does not find adds an empty name.
             ' params and contactsName line up with contactsId by index.
             Dim paramCacheTemp As InternalDS = props.Copy()
 
             For Each ctr As Object In contactsId
                 Dim contact As Guid = CType(ctr, Guid)
+                paramCacheTemp = props.Copy()
                 contactsName.Add(SetParamsForCreditor(contact, paramCacheTemp.Props))
                 SetParamsForAgendaAndRepr(_ManProcID, contact, paramCacheTemp.Props, agenda, document_id)
                 params.Add(paramCacheTemp.Props.Copy())
