@@ -713,7 +713,7 @@ Public Class MasterDialogs
                 Dim contactId As Guid = Guid.Empty
                 Try
                     contactId = CType(selectedId, Guid)
-                Catch exFormat As FormatException
+                Catch exFormat As InvalidCastException
                     _log.Error("Ошибка при конвертации выбранного элемента к идентификатору контрагента, в параметре почтовый адрес банка.", exFormat)
                     SetNull(dr1)
                     ' Moves to the next props row, and nothing more is done with this one.
@@ -1022,9 +1022,8 @@ Public Class MasterDialogs
                 Dim dn As String = GetDataName(dr1)
                 Dim dnSplit As String() = dn.Split(New Char() {"."c})
 
-                ' A row without a second segment ends the whole loop, and the rows after it are
-                ' left unchanged.
-                If (Not dn.Contains(".")) OrElse (dnSplit.Length < 2) Then Return
+                ' A row without a second segment is skipped.
+                If (Not dn.Contains(".")) OrElse (dnSplit.Length < 2) Then Continue For
 
                 Select Case dnSplit(1)
 
