@@ -127,7 +127,7 @@ Partial Public MustInherit Class BaseGenerator
                 Dim is_same_value_for_all = False
                 Dim is_same_unit_for_all = False
 
-                Dim lot_0 As Dictionary(Of String, Object) = lots(0)
+                Dim lot_0 As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 For i As Integer = 1 To lots.Length - 1
                     Dim lot_i As Dictionary(Of String, Object) = lots(i)
                     If lot_i("Размер_задатка_ед").Equals(lot_0("Размер_задатка_ед")) Then
@@ -204,7 +204,7 @@ Partial Public MustInherit Class BaseGenerator
                 Dim is_same_value_for_all = False
                 Dim is_same_unit_for_all = False
 
-                Dim lot_0 As Dictionary(Of String, Object) = lots(0)
+                Dim lot_0 As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 For i As Integer = 1 To lots.Length - 1
                     Dim lot_i As Dictionary(Of String, Object) = lots(i)
                     If lot_i("Шаг_аукциона_ед").Equals(lot_0("Шаг_аукциона_ед")) Then
@@ -298,14 +298,13 @@ Partial Public MustInherit Class BaseGenerator
                 End If
 
             Else
-                ' Only Точный_адрес is compared across lots. When all match, lot 0's
-                ' Порядок_ознакомления and its first object stand for every lot, even if other
-                ' lots have a different viewing order. Two lots with empty addresses also count as
-                ' matching.
+                ' Точный_адрес and Порядок_ознакомления are compared across lots. When all match,
+                ' lot 0's values and its first object stand for every lot. Two lots with empty
+                ' addresses and viewing orders also count as matching.
                 Dim is_same_value_for_all = False
-                Dim lot_0 As Dictionary(Of String, Object) = lots(0)
+                Dim lot_0 As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 For i As Integer = 1 To lots.Length - 1
-                    If CType(lots(i), Dictionary(Of String, Object))("Точный_адрес").Equals(lot_0("Точный_адрес")) Then
+                    If CType(lots(i), Dictionary(Of String, Object))("Точный_адрес").Equals(lot_0("Точный_адрес")) AndAlso CType(lots(i), Dictionary(Of String, Object))("Порядок_ознакомления").Equals(lot_0("Порядок_ознакомления")) Then
                         is_same_value_for_all = True
                     Else
                         is_same_value_for_all = False
