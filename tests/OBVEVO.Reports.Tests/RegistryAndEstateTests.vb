@@ -180,6 +180,17 @@ Public Class RegistryAndEstateTests
         Assert.Contains("составит " & 8644.48.ToString(".00") & " рублей", xml)
     End Sub
 
+    <Fact>
+    Public Sub CashWithoutCurrencyIsListedInThePropertyTable()
+        SchemaDatabase.Execute("INSERT INTO ItemList (item_id, manproc_id, group_id, name, is_personal, json) VALUES (@p0, @p1, @p2, 'Наличные', true, @p3)",
+                Guid.NewGuid(), _manProcId, DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.Cash),
+                "{""vid"":1,""valuta"":null,""report_string"":""Cash desk"",""balance"":""500"",""object_not_in_KM"":false}")
+
+        Dim table = New PersonalItemTable(_manProcId).GetPersonalItemTable()
+
+        Assert.Contains("<td>Cash desk</td>", table)
+    End Sub
+
     Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
         Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
     End Function
