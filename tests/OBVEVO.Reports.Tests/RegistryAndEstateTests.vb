@@ -191,6 +191,15 @@ Public Class RegistryAndEstateTests
         Assert.Contains("<td>Cash desk</td>", table)
     End Sub
 
+    <Fact>
+    Public Sub DocumentSavedForASpreadsheetKeepsTheHtmlFileItReturns()
+        Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+
+        Dim html = GeneratorUtil.SaveDataDocumentToFolder(Guid.Empty, Guid.NewGuid(), folder, Encoding.UTF8.GetBytes("<html><body>Опись</body></html>"), False, False)
+
+        Assert.True(File.Exists(html))
+    End Sub
+
     Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
         Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
     End Function
