@@ -200,6 +200,16 @@ Public Class RegistryAndEstateTests
         Assert.True(File.Exists(html))
     End Sub
 
+    <Fact>
+    Public Sub TeamRowEndingBeforeItStartsAddsNothingToTheOutsourceTotal()
+        Dim categoryId = Guid.NewGuid()
+        SchemaDatabase.Execute("INSERT INTO ManagerProcedureTeam (team_id, manproc_id, category_id, amount, regularity, starting_date, expiration_type, expiration_date) VALUES (@p0, @p1, @p2, 3000, 1, @p3, 0, @p4)",
+                Guid.NewGuid(), _manProcId, categoryId, New Date(2024, 3, 1), New Date(2024, 2, 1))
+        Dim calculator As New OutsourceVolumeCalculator(Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0))
+
+        Assert.Equal(0D, calculator.CalcTotalAtDate(New Date(2024, 6, 1), {categoryId}, New Date(2024, 12, 31)))
+    End Sub
+
     Private Shared Function Attr(element As CS.ReportLib.Element, name As String) As Object
         Return element.GetAttributes().Cast(Of CS.ReportLib.IAttribute)().First(Function(a) a.Name = name).Value
     End Function
