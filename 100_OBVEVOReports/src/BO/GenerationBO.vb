@@ -1119,13 +1119,13 @@ Namespace BO
                 ' file instead of going through GenerateDocument.
                 If Not isSomeContactInPackage AndAlso isShowOpenWindow Then
                     If contacts.Count = 1 Then
-                        ' Value throws InvalidOperationException when GenerateDocument returns
-                        ' Nothing, that is, when generation is aborted or an IO or access error
-                        ' was caught. With one contact, numDoc picks which entry of params is
-                        ' used; with several, params lines up with contacts by index.
-                        doc_id = GenerationBO.GenerateDocument(action_id, document_id, gen, date_created, params(numDoc), copy_flag, author_id, CStr(contacts(0)), False, "").Value
+                        ' Nothing from GenerateDocument, when generation is aborted or an IO or
+                        ' access error was caught, becomes Guid.Empty. With one contact, numDoc
+                        ' picks which entry of params is used; with several, params lines up with
+                        ' contacts by index.
+                        doc_id = GenerationBO.GenerateDocument(action_id, document_id, gen, date_created, params(numDoc), copy_flag, author_id, CStr(contacts(0)), False, "").GetValueOrDefault()
                     Else
-                        doc_id = GenerationBO.GenerateDocument(action_id, document_id, gen, date_created, params(index), copy_flag, author_id, CStr(contacts(index)), False, "").Value
+                        doc_id = GenerationBO.GenerateDocument(action_id, document_id, gen, date_created, params(index), copy_flag, author_id, CStr(contacts(index)), False, "").GetValueOrDefault()
                     End If
                     If Not copy_flag Then
                         If isOpen Then
