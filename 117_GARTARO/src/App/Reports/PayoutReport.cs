@@ -98,7 +98,7 @@ namespace App.Reports
 				// produce matching lists.
 				var outcomeRows = manTransactions.Where(iage => iage.Ispayment_dateNull() || !iage.Ispayment_dateNull() && iage.payment_date <= dateFilter);
 				//сортируем записи по дате выплаты
-				foreach (var outcome in outcomeRows.OrderBy(outcome => outcome.payment_date))
+				foreach (var outcome in outcomeRows.OrderBy(outcome => outcome.Ispayment_dateNull() ? DateTime.MinValue : outcome.payment_date))
 				{
 					try
 					{
