@@ -34,7 +34,7 @@ namespace App.Procedures
                 }
                 foreach (var e in outcomes.AccountTransaction
                     .Where(x => x.Ispayment_dateNull() || (!x.Ispayment_dateNull() && x.payment_date <= date))
-                    .OrderBy(t => t.payment_date))
+                    .OrderBy(t => t.Ispayment_dateNull() ? DateTime.MinValue : t.payment_date))
                 {
                     try
                     {
