@@ -50,7 +50,7 @@ namespace OBVEVO.CaseBook.Report.Xml
 
                 // Sorted here because the report lists payments by date regardless of the order
                 // the data layer returns.
-                foreach (var transactionRow in outcomeForManProcId.AccountTransaction.OrderBy(x => x.payment_date))
+                foreach (var transactionRow in outcomeForManProcId.AccountTransaction.OrderBy(x => x.Ispayment_dateNull() ? DateTime.MinValue : x.payment_date))
                 {
                     // A bad row is logged and skipped so one broken transaction does not drop the
                     // whole list.
