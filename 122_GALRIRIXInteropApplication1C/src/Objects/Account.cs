@@ -284,9 +284,12 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		/// <returns>Родительский счет. Если указанный уровень равен нулю, вернет текущий счет. Если найденный родительский счет является корнем, вернет Неопределено</returns>
 		public Interfaces.IAccount Parent (int Level)
 		{
-			// Each call creates a new child wrapper. A null result from the object fails in
-			// Update.
-			return (Interfaces.IAccount)new Account(this).Update(InvokeMethod("Parent", Level));
+			// Each call creates a new child wrapper. A null result from the object (Undefined)
+			// returns null.
+			object result = InvokeMethod("Parent", Level);
+			if (result == null)
+				return null;
+			return (Interfaces.IAccount)new Account(this).Update(result);
 		}
 
 		/// <summary>
