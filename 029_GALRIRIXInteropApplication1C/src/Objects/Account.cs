@@ -190,7 +190,10 @@ namespace GALRIRIX.Interop.Application1C.Objects {
 		}
 
 		public IAccount Parent(int Level) {
-			return (IAccount)new Account(this).Update(InvokeMethod("Parent",Level));
+			object result = InvokeMethod("Parent",Level);
+			if (result == null)
+				return null;
+			return (IAccount)new Account(this).Update(result);
 		}
 
 		public IAccount UseParent(IAccount Parent, bool Flag) {
