@@ -225,9 +225,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             string commitment,
             bool addPeriod, DateTime dateReport)
         {
-            // Filters on the current clock rather than dateReport, so claims dated after today are
-            // dropped even if the report date is later.
-            claims = claims.Where(j => j.claim_date <= DateTime.Now).OrderBy(j => j.claim_date).ToList();
+            // Filters on dateReport, as the payments below are read as of dateReport.
+            claims = claims.Where(j => j.claim_date <= dateReport).OrderBy(j => j.claim_date).ToList();
             if (claims.Count > 0)
             {
                 decimal result = 0;
@@ -235,7 +234,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 {
                     CreditorRegistryDS creditorClaimHistoryDS = new CreditorRegistryDS();
                     CreditorClaimHistoryBO.GetListByClaimID(claim.claim_id, dateReport, creditorClaimHistoryDS);
-                    result = creditorClaimHistoryDS.CreditorClaimHistory.Aggregate(result, (j, k) => j + k.sum_paid);
+                    CreditorClaimHistoryBO.FillOutcomeIsConfirmed(creditorClaimHistoryDS);
+                    result = creditorClaimHistoryDS.CreditorClaimHistory.Aggregate(result, (j, k) => k.Isoutcome_idNull() || k._outcome_is_confirmed ? j + k.sum_paid : j);
                 }
                 // The list is sorted ascending, so this is the latest claim, despite the variable
                 // name.
