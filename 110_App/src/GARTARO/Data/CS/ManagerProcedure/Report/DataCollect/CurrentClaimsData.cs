@@ -203,12 +203,12 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
         /// <summary>
         /// Collapses one manager's fee claims into the latest of them. Fee2 becomes the group sum
-        /// and CreditLimit the summed ledger amounts up to dateReport. Rows dated after the current
-        /// clock time are dropped before merging.
+        /// and CreditLimit the summed ledger amounts up to dateReport. Rows dated after dateReport
+        /// are dropped before merging.
         /// </summary>
         private static void FillGroupAward(ManagerProcedureRow manProcRow, IList<CreditorRegistryRow> group, ref decimal currDebtTotal, ref decimal paymentTotal, IList<CreditorRegistryRow> listForSorting, string awardText, bool printPeriod, DateTime dateReport)
         {
-            group = group.Where(r => r.EndDate <= DateTime.Now).OrderBy(row => row.EndDate).ToList();
+            group = group.Where(r => r.EndDate <= dateReport).OrderBy(row => row.EndDate).ToList();
             if (group.Count > 0)
             {
                 decimal payments = 0;
@@ -216,7 +216,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 {
                     var claimDS = new CreditorRegistryDataSet();
                     LedgerRepository.FillByGuidAndDate(claim1.Identifier, dateReport, claimDS, null);
-                    payments = claimDS.ClaimHistory.Aggregate(payments, (current, histRow) => current + histRow.Amount);
+                    LedgerRepository.RefreshMarks(claimDS);
+                    payments = claimDS.ClaimHistory.Aggregate(payments, (current, histRow) => !histRow.IsParentIdNull() && !histRow.IsActive ? current : current + histRow.Amount);
                 }
 
                 // The last row after ordering by EndDate carries the merged values, and the other
