@@ -88,7 +88,8 @@ namespace GARTARO.DBHelpers
                                     if (table is DataTable dataTable)
                                     {
                                         DataTable changesTable = dataTable.GetChanges(DataRowState.Added);
-                                        (adapter as DbDataAdapter)?.Update(changesTable);
+                                        if (changesTable != null)
+                                            (adapter as DbDataAdapter)?.Update(changesTable);
                                     }
                                 }
 
@@ -104,7 +105,8 @@ namespace GARTARO.DBHelpers
                                     if (table is DataTable dataTable)
                                     {
                                         DataTable changesTable = dataTable.GetChanges(DataRowState.Deleted);
-                                        (adapter as DbDataAdapter)?.Update(changesTable);
+                                        if (changesTable != null)
+                                            (adapter as DbDataAdapter)?.Update(changesTable);
                                     }
                                 }
 
