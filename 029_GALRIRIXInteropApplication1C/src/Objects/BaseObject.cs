@@ -206,7 +206,7 @@ namespace GALRIRIX.Interop.Application1C.Objects {
 		//-------------------------
 
 		~BaseObject() {
-			Dispose(_disposed);
+			Dispose(!_disposed);
 		}
 	}
 }
