@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Data.Common;
+using System.Linq;
 using GARTARO.ActionLog.Controllers;
 using GARTARO.ActionLog.DAO;
 using GARTARO.DBHelpers;
@@ -65,6 +67,67 @@ public class DatabaseJobTests : IClassFixture<SchemaDatabase>
             Assert.Equal(id, sameId);
             Assert.Equal("Петровых", dao.GetById(id).Genitive.Lastname);
             Assert.Null(dao.GetById(Guid.NewGuid()));
+        }
+    }
+
+    class Executer : BaseDAOCommandExecuter<object>
+    {
+        protected override IDbConnection GetConnection() => DbConnectionUtils.GetConnectionByConfig();
+        public int Run(IDbTransaction transaction, params string[] sql) =>
+            ExecuteNonQuery(sql.Select(s => new KeyValuePair<string, IEnumerable<ParameterInfo>>(s, null)), transaction);
+    }
+
+    class Adapter : BaseDAOAdapter<DataSet>
+    {
+        protected override IDbConnection GetConnection() => DbConnectionUtils.GetConnectionByConfig();
+        protected override IDbDataAdapter GetAdapter(IDbConnection connection) => DbProviderFactories.GetFactory((DbConnection)connection).CreateDataAdapter();
+        public DataSet Run(DataSet ds, string sql, IEnumerable<ParameterInfo> parameters, IDbTransaction transaction) => ExecuteSqlForDS(ds, sql, parameters, transaction);
+    }
+
+    static object Scalar(IDbConnection conn, string sql)
+    {
+        using (var cmd = conn.CreateCommand())
+        {
+            cmd.CommandText = sql;
+            return cmd.ExecuteScalar();
+        }
+    }
+
+    [Fact]
+    public void Statements_run_in_the_callers_transaction_are_rolled_back_with_it()
+    {
+        using (var conn = DbConnectionUtils.GetAndOpenConnectionByConfig())
+        {
+            Scalar(conn, "CREATE TEMP TABLE batch_rows (n int)");
+            var transaction = conn.BeginTransaction();
+            Assert.Equal(2, new Executer().Run(transaction, "INSERT INTO batch_rows VALUES (1)", "INSERT INTO batch_rows VALUES (2)"));
+            transaction.Rollback();
+            Assert.Equal(0L, Convert.ToInt64(Scalar(conn, "SELECT count(*) FROM batch_rows")));
+        }
+    }
+
+    [Fact]
+    public void Update_sends_the_modified_rows_when_another_table_has_none()
+    {
+        using (var conn = DbConnectionUtils.GetAndOpenConnectionByConfig())
+        {
+            Scalar(conn, "CREATE TEMP TABLE upd_rows (id int PRIMARY KEY, name text); INSERT INTO upd_rows VALUES (1, 'a')");
+            var ds = new DataSet();
+            var rows = ds.Tables.Add("upd_rows");
+            rows.Columns.Add("id", typeof(int));
+            rows.Columns.Add("name", typeof(string));
+            rows.Rows.Add(1, "a").AcceptChanges();
+            ds.Tables.Add("untouched").Columns.Add("id", typeof(int));
+            rows.Rows[0]["name"] = "b";
+            var parameters = new[]
+            {
+                new ParameterInfo { Name = "@name", DbType = DbType.String, SourceColumn = "name" },
+                new ParameterInfo { Name = "@id", DbType = DbType.Int32, SourceColumn = "id" },
+            };
+            var transaction = conn.BeginTransaction();
+            new Adapter().Run(ds, "UPDATE upd_rows SET name = @name WHERE id = @id", parameters, transaction);
+            transaction.Commit();
+            Assert.Equal("b", Scalar(conn, "SELECT name FROM upd_rows WHERE id = 1"));
         }
     }
 }
