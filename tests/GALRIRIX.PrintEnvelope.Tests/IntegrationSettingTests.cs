@@ -31,5 +31,13 @@ namespace GALRIRIX.PrintEnvelope.Tests
                 Directory.Delete(appData, true);
             }
         }
+
+        [Fact]
+        public void VersionsWithTwoDigitPartsMeetTheGatesByTheirOrder()
+        {
+            var client = new Client();
+            Assert.True(client.GetVersion("2.0.15.0") < 2100);
+            Assert.True(client.GetVersion("10.0.0.0") >= 2200);
+        }
     }
 }
