@@ -35,8 +35,8 @@ namespace GARTARO.Data.CS.FileStorage.BO
         }
 
         /// <summary>
-        /// A saved folder is returned as stored, while the built one is normalized. The lookup by
-        /// manager id below normalizes both.
+        /// A saved folder and the built one are both normalized, as in the lookup by manager id
+        /// below.
         /// </summary>
         public string GetManagerFolderByManprocId(Guid manprocId, IDbTransaction tr = null)
         {
@@ -44,7 +44,7 @@ namespace GARTARO.Data.CS.FileStorage.BO
 
             if (!string.IsNullOrEmpty(folder))
             {
-                return folder;
+                return NormalizeFilePath(folder);
             }
 
             folder = _FileStorageDAO.GetManagerFolderFromFullnameByManprocId(manprocId, tr);
