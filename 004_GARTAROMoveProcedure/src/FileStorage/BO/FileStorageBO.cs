@@ -37,12 +37,11 @@ namespace GARTARO.MoveProcedure.FileStorage.BO
 
     public string GetManagerFolderByManprocId(Guid manprocId, IDbTransaction tr = null)
     {
-      // A saved folder is returned as stored here, without NormalizeFilePath, whereas the
-      // by-manager-id variant normalizes it.
+      // A saved folder is normalized here, as in the by-manager-id variant.
       string result = _dao.GetSavedManagerFolderByManprocId(manprocId, tr);
       if (!string.IsNullOrEmpty(result))
       {
-        return result;
+        return NormalizeFilePath(result);
       }
       result = _dao.GetManagerFolderFromFullnameByManprocId(manprocId, tr);
       return NormalizeFilePath(result);
