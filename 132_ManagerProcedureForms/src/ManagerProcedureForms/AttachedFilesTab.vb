@@ -207,7 +207,7 @@ Public Class AttachedFilesTab
                 Using pdSetup = New PrintDialog()
                     If pdSetup.ShowDialog() = DialogResult.OK Then
                         If AvalaibleExtensions.FindIndex(AddressOf GetSelectedFileInfoExtension) >= 0 Then
-                            pdSetup.Document = New System.Drawing.Printing.PrintDocument()
+                            pdSetup.Document = New System.Drawing.Printing.PrintDocument() With {.PrinterSettings = pdSetup.PrinterSettings}
                             AddHandler pdSetup.Document.PrintPage, AddressOf PrintImageTask
                             pdSetup.Document.Print()
                         Else
