@@ -978,7 +978,7 @@ Public Class PersonalItemPage
                         ' to the shell "PrintTo" verb with the quoted printer name, which needs an
                         ' application registered for that file type.
                         If (AttachedFileInfo2.GetFileExtensions.FindIndex(Function(ext) ext = _fileInfoForPrint.Extension.ToLower()) >= 0) Then
-                            Dim pDoc = New Drawing.Printing.PrintDocument()
+                            Dim pDoc = New Drawing.Printing.PrintDocument() With {.PrinterSettings = printDialogBox.PrinterSettings}
                             printDialogBox.Document = pDoc
                             AddHandler pDoc.PrintPage, AddressOf pDoc_PrintPage
                             pDoc.Print()
