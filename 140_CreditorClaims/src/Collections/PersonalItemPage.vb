@@ -863,7 +863,7 @@ Public Class PersonalItemPage
             Using dialog = New PrintDialog()
                 If dialog.ShowDialog() = DialogResult.OK Then
                     If AttachedFile2.GetFileExtensions.FindIndex(Function(extension) extension = PictureToPrint.Extension.ToLower()) >= 0 Then
-                        dialog.Document = New System.Drawing.Printing.PrintDocument()
+                        dialog.Document = New System.Drawing.Printing.PrintDocument() With {.PrinterSettings = dialog.PrinterSettings}
                         AddHandler dialog.Document.PrintPage, AddressOf PrintPage
                         dialog.Document.Print()
                     Else
