@@ -235,7 +235,7 @@ Namespace CreditorClaims
                             ' their associated application with the shell "PrintTo" verb, and the
                             ' chosen printer name is quoted as its argument.
                             If AvailableImageExtensions.FindIndex(AddressOf ImageExtensionPredicate) >= 0 Then
-                                dlg.Document = New PrintDocument()
+                                dlg.Document = New PrintDocument() With {.PrinterSettings = dlg.PrinterSettings}
                                 AddHandler dlg.Document.PrintPage, AddressOf PrintImage
                                 dlg.Document.Print()
                             Else
