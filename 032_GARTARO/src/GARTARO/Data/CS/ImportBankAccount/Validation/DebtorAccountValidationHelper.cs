@@ -143,13 +143,13 @@ namespace GARTARO.Data.CS.ImportBankAccount.Validation
 
         private static void ApplyFormInfo(this DebtorAccountSortedByValidationCollection validationCollection, InvalidateAccountsData model)
         {
-            // Throws if two dialog rows have the same bank name, or if a name is null. Grouping by
-            // MainBank.Name normally keeps the names unique.
-            var bankInformation = model.NotFoundBanks.ToDictionary(g => g.ImportBankName, g => g.AccountInfo);
+            // Throws if two dialog rows have the same bank name. Grouping by MainBank.Name
+            // normally keeps the names unique; an account without a bank keeps its state.
+            var bankInformation = model.NotFoundBanks.Where(g => g.ImportBankName != null).ToDictionary(g => g.ImportBankName, g => g.AccountInfo);
             // Bank names that are not in the dialog result keep their current banks.
-            foreach (var modelsByBank in validationCollection[ValidationStatus.BankNotFound].GroupBy(g => g.MainBank.Name))
+            foreach (var modelsByBank in validationCollection[ValidationStatus.BankNotFound].GroupBy(g => g.MainBank?.Name))
             {
-                if (bankInformation.ContainsKey(modelsByBank.Key))
+                if (modelsByBank.Key != null && bankInformation.ContainsKey(modelsByBank.Key))
                 {
                     var mainBank = bankInformation[modelsByBank.Key].MainBank;
                     var branchBank = bankInformation[modelsByBank.Key].BranchBank;
