@@ -34,6 +34,8 @@ namespace GARTARO.PersonalProperty.Data
                 MethodImplementation = row.method_implementation,
                 IsSalePaid = row.is_sale_paid
             };
+            if (!row.Isclaim_idNull())
+                entity.ClaimId = row.claim_id;
 
             // A null price leaves the entity's default in place; a value that cannot convert
             // becomes 0.
