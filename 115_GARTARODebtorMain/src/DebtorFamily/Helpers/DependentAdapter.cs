@@ -189,9 +189,9 @@ namespace GARTARO.Debtor.Main.DebtorFamily.Helpers
             dependent.Address.Street = debtorFamilyModel.AAddress;
             dependent.Relationship = debtorFamilyModel.Relationship;
             // A birth certificate takes precedence over a NoData one when both are stored.
-            if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Birth))
+            if (debtorFamilyModel.Certificates?.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.Birth) == true)
                 dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.Birth];
-            else if (debtorFamilyModel.Certificates.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.None))
+            else if (debtorFamilyModel.Certificates?.ContainsKey(OBVEVO.Domain.PassportDocument.CertificateType.None) == true)
                 dependent.Certificate = debtorFamilyModel.Certificates[OBVEVO.Domain.PassportDocument.CertificateType.None];
             // A request-foundation object is always created, even if the stored record has none.
             dependent.RequestFoundation = new OBVEVO.Domain.DebtorFamily.RequestFoundationInfo();
