@@ -4,7 +4,7 @@ Imports OBVEVO.Reports.CS.ReportLib.Office
 Public Class DebtorCardsTable
 
     ''' <summary>
-    ''' All state is Shared. A new instance overwrites the debtor for every instance, and two tables
+    ''' All state is Shared. Each build sets the debtor back to its own instance's, but two tables
     ''' built concurrently would share _dt and the row counter.
     ''' </summary>
     Private Shared Property _debtorId As Guid
@@ -13,13 +13,16 @@ Public Class DebtorCardsTable
     Private Shared Property _dt As CS.ReportLib.DataTable
     Private Shared Property _textFont As Font
     Private Shared Property _arrayOfColumnWidth As Single()
+    Private ReadOnly _ownDebtorId As Guid
 
     Public Sub New(ByVal debtorId As Guid)
+        _ownDebtorId = debtorId
         _debtorId = debtorId
     End Sub
 
     Public Function GetTableDebtorBankCards() As CS.ReportLib.DataTable
 
+        _debtorId = _ownDebtorId
         _textFont = New Font("Times New Roman", 10)
         _dt = New CS.ReportLib.DataTable()
         _dt.Columns = 5
