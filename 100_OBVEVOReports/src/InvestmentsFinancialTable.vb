@@ -43,6 +43,8 @@ Public Class InvestmentsFinancialTable
         ' Eight columns: every row below adds exactly eight cells, in the same order as
         ' headerTexts.
         _dt.Columns = 8
+        totalStartingSum = 0.0
+        totalInitialSum = 0.0
 
         Data.BO.ItemListBO.GetItemList(_manProcId)
 
