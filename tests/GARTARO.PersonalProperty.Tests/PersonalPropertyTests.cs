@@ -63,4 +63,30 @@ public class PersonalPropertyTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void An_item_pledged_for_a_claim_keeps_the_claim_when_it_is_read_and_saved_again()
+    {
+        var manproc = Guid.NewGuid();
+        var claim = Guid.NewGuid();
+        using (var conn = _db.Open())
+        {
+            var controller = new PersonalPropertyController(conn);
+            var item = controller.AddNewItem(manproc, JsonConvert.SerializeObject(new PersonalPropertyItem
+            {
+                GroupId = PersonalPropertyGroupsHelper.MOVABLE_GROUP,
+                Name = "Автомобиль ВАЗ-2107",
+                ReportString = "Автомобиль ВАЗ-2107",
+                InventoryReport = "Автомобиль ВАЗ-2107",
+                ItemInfo = JsonConvert.SerializeObject(new MovableItem()),
+                ClaimId = claim
+            }));
+
+            var stored = controller.GetPersonalPropertyList(manproc).Single(i => i.ItemId == item.ItemId);
+            stored.Name = "Автомобиль ВАЗ-2107, 1999 г.в.";
+            controller.UpdatePersonalPropertyItem(stored);
+
+            Assert.Equal(claim, controller.GetPersonalPropertyList(manproc).Single(i => i.ItemId == item.ItemId).ClaimId);
+        }
+    }
 }
