@@ -44,4 +44,16 @@ public class FileStorageTests : IClassFixture<SchemaDatabase>
             Assert.Equal(Path.Combine(root, "Папка Петрова", "ИП Сидоров, КП"), bo.GetProcedureFolder(withSavedFolder));
         }
     }
+
+    [Fact]
+    public void A_saved_manager_folder_with_a_slash_stays_one_folder_of_the_storage()
+    {
+        var root = OBVEVO.Common.Settings.Instance.AConnectedFMRoot;
+        var manager = Guid.NewGuid();
+        _db.Insert("Manager", ("manager_id", manager), ("lastname", "Петров"), ("filestorage", "Петров/Сидоров"));
+        var manproc = Procedure(manager, "ИП Сидоров", false);
+
+        using (var conn = _db.Open())
+            Assert.Equal(Path.Combine(root, "Петров-Сидоров", "ИП Сидоров, КП"), new FileStorageBO(conn).GetProcedureFolder(manproc));
+    }
 }
