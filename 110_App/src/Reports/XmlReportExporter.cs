@@ -1833,9 +1833,12 @@ namespace Reports
 				System.Text.StringBuilder sbNumPages = new System.Text.StringBuilder();
 				sbNumPages = Число.Пропись(new decimal(number - 1), РодЧисло.Женский, sbNumPages);
 				AppendCData(ref doc, ref root, StringTable.bmJ(), string.Format(StringTable.aLU(), number - 1, sbNumPages.ToString()));
-				// This reads the first debtor row even when none was found, so an empty debtor
-				// table throws here.
-				AppendCData(ref doc, ref root, StringTable.bmj(), debtors.A[0].h);
+				// This reads the first debtor only when the row-count check used above finds
+				// one.
+				if (debtors.A.ao > 0)
+				{
+					AppendCData(ref doc, ref root, StringTable.bmj(), debtors.A[0].h);
+				}
 
 				string FileName = AmaCore.CommonHelpers.SanitizeFileName(fileName);
 				if (promptForPath)
