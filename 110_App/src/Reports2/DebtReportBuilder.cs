@@ -311,9 +311,9 @@ namespace Reports2
             if (pretenzion.IsSend)
             {
                 text = string.Format(StringTable.PretenzionIsSent());
-                // SendDate must be non-null here. Equals on a null string throws
-                // NullReferenceException, unlike the IsNullOrEmpty checks below.
-                if (!pretenzion.SendDate.Equals(string.Empty))
+                // A missing or empty SendDate leaves only the sent status text, matching the
+                // IsNullOrEmpty checks below.
+                if (!string.IsNullOrEmpty(pretenzion.SendDate))
                 {
                     text = string.Format(StringTable.DotWithSpace(), text, pretenzion.SendDate);
                 }
