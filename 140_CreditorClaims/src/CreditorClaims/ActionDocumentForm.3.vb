@@ -469,7 +469,7 @@ Partial Public Class ActionDocumentForm
                                 ' Each JSON column is deserialised only when not null. An empty
                                 ' SendDate leaves the template value unchanged.
                                 Dim pretenzion As DebtPretenzionInfoData = New JavaScriptSerializer().Deserialize(Of DebtPretenzionInfoData)(dr.debt_pretenzion)
-                                If Not pretenzion.SendDate.Equals(String.Empty) Then
+                                If Not String.IsNullOrEmpty(pretenzion.SendDate) Then
                                     row(5) = pretenzion.SendDate & " г."
                                 End If
                             End If
