@@ -565,7 +565,7 @@ Partial Public Class ActionEditForm
                                 ' SendDate leaves the cached value in place.
                                 Dim sdwp As New System.Web.Script.Serialization.JavaScriptSerializer()
                                 Dim х As GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData)(dd.debt_pretenzion)
-                                If Not х.SendDate.Equals(String.Empty) Then row.Item(5) = String.Format("{0} г.", х.SendDate)
+                                If Not String.IsNullOrEmpty(х.SendDate) Then row.Item(5) = String.Format("{0} г.", х.SendDate)
                             End If
                         ElseIf tp.IndexOf("series_and_number_executive_doc" & __name) > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
