@@ -496,7 +496,7 @@ Public Class MasterDialogs
                     ' The debt detail columns hold JSON, which is deserialised on each use. An
                     ' empty SendDate leaves the field unchanged.
                     Dim debtPretenzionInfoData As Global.GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of Global.GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData)(dr.debt_pretenzion)
-                    If debtPretenzionInfoData.SendDate.Equals(String.Empty) = False Then
+                    If String.IsNullOrEmpty(debtPretenzionInfoData.SendDate) = False Then
                         SetRowValue(dr1, debtPretenzionInfoData.SendDate + " г.")
                     End If
                 End If
