@@ -65,10 +65,10 @@ Public Class ComBO
                 If reportProgress Then Progress.ShowMessage($"Microsoft Word.Application открывает документ {vbCrLf}{file_name}")
 
                 ' This branch never uses the Word instance just created. It converts to PDF, opens
-                ' fileNamePdf with the shell handler and returns that path. The Finally below
-                ' still releases the instance.
+                ' fileNamePdf with the shell handler and returns that path, or returns an empty
+                ' string when the conversion failed. The Finally below still releases the instance.
                 If isOldReportAUInPDF Then
-                    TryConvertDocToPdf(file_name, fileNamePdf)
+                    If Not TryConvertDocToPdf(file_name, fileNamePdf) Then Return String.Empty
                     Process.Start(fileNamePdf)
                     Return fileNamePdf
                 End If
