@@ -176,7 +176,9 @@ Public Class FormChangeProps
         If nDataSource = "PRECONSTRUCTED" AndAlso nDataName.Split(SepChar)(0) = "PROCEDURERESULT" Then
             Dim lstBankIds As New ArrayList()
             lstCustom.BeginUpdate()
+            _lstIds.Add(OBVEVO.Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescription(VUProcedureResult.ProcedureStopping))
             lstCustom.Items.Add(OBVEVO.Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescription(VUProcedureResult.ProcedureStopping))
+            _lstIds.Add(OBVEVO.Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescription(VUProcedureResult.DeclarationBankrupt))
             lstCustom.Items.Add(OBVEVO.Common.CS.DataMap.CodeAndDescriptionAttribute.GetDescription(VUProcedureResult.DeclarationBankrupt))
             lstCustom.EndUpdate()
             _Type = "procedureresult"
