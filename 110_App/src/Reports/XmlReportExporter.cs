@@ -637,7 +637,7 @@ namespace Reports
 					count = items.ae;
 					foreach (CreditorRegistry.DebtAccount.ItemListRow item in items.Rows)
 					{
-						if (!Information.IsDBNull(item.K))
+						if (!item.av())
 						{
 							amount = amount + item.K;
 						}
