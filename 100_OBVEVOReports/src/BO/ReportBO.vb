@@ -565,10 +565,10 @@ Namespace BO
           tsenaProdajiGr = 0.0
           numberOfItemsGr = items.Count
           For Each item As ItemListDS.ItemListRow In items.Rows
-            If Not IsDBNull(item.price_balance) Then balansStoimostGr += item.price_balance
-            If Not IsDBNull(item.price_estimation) Then ostatochnStoimostGr += item.price_estimation
-            If Not IsDBNull(item.price_permanent) Then otsenochStoimostGr += item.price_permanent
-            If Not IsDBNull(item.price_sold) Then tsenaProdajiGr += item.price_sold
+            If Not item.Isprice_balanceNull() Then balansStoimostGr += item.price_balance
+            If Not item.Isprice_estimationNull() Then ostatochnStoimostGr += item.price_estimation
+            If Not item.Isprice_permanentNull() Then otsenochStoimostGr += item.price_permanent
+            If Not item.Isprice_soldNull() Then tsenaProdajiGr += item.price_sold
           Next
           Dim nodeMass As XmlNode = doc.CreateElement("MassaGroup")
           root.AppendChild(nodeMass)
@@ -610,7 +610,7 @@ Namespace BO
           Dim summGr As Double = 0.0
           numberOfItemsGr = items.Count
           For Each item As ItemListDS.ItemListRow In items.Rows
-            If Not IsDBNull(item.item_sum) Then summGr += item.item_sum
+            If Not item.Isitem_sumNull() Then summGr += item.item_sum
           Next
           Dim nodeMass As XmlNode = doc.CreateElement("MassaGroupNDS")
           root.AppendChild(nodeMass)
@@ -669,9 +669,9 @@ Namespace BO
 #End Region
 #Region "Список процедур"
     Public Shared Sub PrintManagerProcedureList(ByVal rows As List(Of viewManagerProcedureListDS.ViewManagerProcedureListRow))
-      ' Only a Nothing first element is caught here and treated as an empty list, with a warning
+      ' An empty list or a Nothing first element is treated as an empty list, with a warning
       ' instead of a document.
-      If IsNothing(rows(0)) Then
+      If rows.Count = 0 OrElse IsNothing(rows(0)) Then
         Alert.Warning(Nothing, "Список процедур пуст")
         Return
       End If
@@ -1530,9 +1530,11 @@ Namespace BO
             Dim dependentNode As XmlNode = root.AppendChild(xmlDoc.CreateElement("dependent"))
             Dim dependentName As String = FullName(dependent.Firstname, dependent.Middlename, dependent.Lastname)
             AppendChildNode(xmlDoc, dependentNode, "dependent_name", dependentName)
-            ' Each dependent is expected to have a passport with a birth date, because Value is
-            ' read without a check.
-            AppendChildNode(xmlDoc, dependentNode, "dependent_birthday", CStr(dependent.Passport.BirthDate.Value))
+            ' Like the spouse block, the birth date is written only when the passport and its
+            ' birth date are present.
+            If dependent.Passport IsNot Nothing AndAlso dependent.Passport.BirthDate.HasValue Then
+              AppendChildNode(xmlDoc, dependentNode, "dependent_birthday", CStr(dependent.Passport.BirthDate.Value))
+            End If
           Next
         End If
       End If
@@ -1892,7 +1894,7 @@ Namespace BO
           ' _mail_no is a numeric copy of mail_number, so the registry can sort and find the range
           ' by number instead of by text. As text, "10" sorts before "9"; as numbers, 9 comes
           ' before 10.
-          mailRow._mail_no = Common.CS.StringUtil.CastStrToLong(mailRow.mail_number)
+          If Not mailRow.Ismail_numberNull Then mailRow._mail_no = Common.CS.StringUtil.CastStrToLong(mailRow.mail_number)
         Next
 
         ' Without a sort expression the rows are ordered by the numeric mail number. sortBy is
@@ -1955,9 +1957,8 @@ Namespace BO
         ' brackets after the digits.
         countText = Число.Пропись(CDec(recordNumber - 1), РодЧисло.Женский, countText)
         AppendChildNode(xmlDoc, root, "ItemCount", String.Format("{0} ({1})", recordNumber - 1, countText.ToString()))
-        ' This assumes the debtor row exists. Unlike the header lookup above, Deptor(0) is read
-        ' here without a count check.
-        AppendChildNode(xmlDoc, root, "PostIndex", deptorData.Deptor(0).post_index)
+        ' Like the header lookup above, Deptor(0) is read only when the debtor row exists.
+        If deptorData.Deptor.Count > 0 Then AppendChildNode(xmlDoc, root, "PostIndex", deptorData.Deptor(0).post_index)
 
         Dim targetFileName As String = Util.NormalizeFileName(fileName)
         If save Then
@@ -2048,7 +2049,7 @@ Namespace BO
         ' empty sort keeps the table's own order.
         Dim mailOutData As MailOutDS = MailOutBO.GetMailByMailRegistryID(mngProcedure.manproc_id, mailRegistryID)
         For Each mailRow As MailOutDS.MailOutRow In mailOutData.MailOut
-          mailRow._mail_no = Common.CS.StringUtil.CastStrToLong(mailRow.mail_number)
+          If Not mailRow.Ismail_numberNull Then mailRow._mail_no = Common.CS.StringUtil.CastStrToLong(mailRow.mail_number)
         Next
 
         Dim recordNumber As Integer = 1
@@ -2088,7 +2089,7 @@ Namespace BO
         Dim countText As New StringBuilder()
         countText = Число.Пропись(CDec(recordNumber - 1), РодЧисло.Женский, countText)
         AppendChildNode(xmlDoc, root, "ItemCount", String.Format("{0} ({1})", recordNumber - 1, countText.ToString()))
-        AppendChildNode(xmlDoc, root, "PostIndex", deptorData.Deptor(0).post_index)
+        If deptorData.Deptor.Count > 0 Then AppendChildNode(xmlDoc, root, "PostIndex", deptorData.Deptor(0).post_index)
 
         Dim targetFileName As String = Util.NormalizeFileName(FileName)
         If save Then
