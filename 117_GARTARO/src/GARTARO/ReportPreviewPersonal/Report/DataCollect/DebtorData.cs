@@ -512,7 +512,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             try
             {
                 prnFio = JsonConvert.DeserializeObject<List<DebtorFIO>>(
-                                                        debtorRow.previous_fio_list);
+                                                        debtorRow.previous_fio_list) ?? new List<DebtorFIO>();
             }
             catch
             {
