@@ -369,9 +369,9 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             // Only root registry rows (root_id equal to registry_id) of the declared kinds entered
-            // on or before the report date are candidates. With a null report date the comparison
-            // on date_in is never true, so the result is 0, unlike the row overload, which falls
-            // back to the current time.
+            // on or before the report date are candidates. With a null report date the current
+            // time is used, as the row overload does.
+            dateCalcReport = dateCalcReport ?? DateTime.Now;
             var query = from queue in dataBuffer.CreditorRegistryDS.CreditorRegistry
                         where queue.root_id == queue.registry_id &&
                               !queue.Isdate_inNull() && queue.date_in <= dateCalcReport &&
