@@ -70,7 +70,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 {
                     string firstName = !row.IsfirstnameNull() ? row.firstname : string.Empty;
                     string middleName = !row.IsmiddlenameNull() ? row.middlename : string.Empty;
-                    fio = row.lastname + " " + firstName + " " + middleName;
+                    fio = (!row.IslastnameNull() ? row.lastname : string.Empty) + " " + firstName + " " + middleName;
                 }
                 else
                 {
@@ -102,11 +102,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 }
                 else if (row.payment_type == (long)DBCommon.PaymentType.FixedSum)
                 {
-                    if (row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
+                    if (!row.IsregularityNull() && row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
                     {
                         amountTotalQuarter += !row.IsamountNull() ? row.amount : 0;
                     }
-                    else if (row.regularity == (long)DBCommon.ContractRegularity.Monthly)
+                    else if (!row.IsregularityNull() && row.regularity == (long)DBCommon.ContractRegularity.Monthly)
                     {
                         amountTotalMonth += !row.IsamountNull() ? row.amount : 0;
                     }
@@ -264,7 +264,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 {
                     string firstName = !row.IsfirstnameNull() ? row.firstname : string.Empty;
                     string middleName = !row.IsmiddlenameNull() ? row.middlename : string.Empty;
-                    fio = row.lastname + " " + firstName + " " + middleName;
+                    fio = (!row.IslastnameNull() ? row.lastname : string.Empty) + " " + firstName + " " + middleName;
                 }
                 else
                 {
@@ -292,11 +292,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 }
                 else if (row.payment_type == (long)DBCommon.PaymentType.FixedSum)
                 {
-                    if (row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
+                    if (!row.IsregularityNull() && row.regularity == (long)DBCommon.ContractRegularity.Quarterly)
                     {
                         amountTotalQuarter += !row.IsamountNull() ? row.amount : 0;
                     }
-                    else if (row.regularity == (long)DBCommon.ContractRegularity.Monthly)
+                    else if (!row.IsregularityNull() && row.regularity == (long)DBCommon.ContractRegularity.Monthly)
                     {
                         amountTotalMonth += !row.IsamountNull() ? row.amount : 0;
                     }
