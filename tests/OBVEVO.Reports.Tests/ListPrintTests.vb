@@ -42,4 +42,22 @@ Partial Public Class RegistryAndEstateTests
         Assert.Matches("<td>1</td>\s*<td>ООО ""Ромашка""</td>", File.ReadAllText(document))
         File.Delete(document)
     End Sub
+
+    <Fact>
+    Public Sub MassGroupListCountsAnItemWithoutPrices()
+        Dim groupId = Guid.NewGuid()
+        SchemaDatabase.Execute("UPDATE Deptor SET fullname = name WHERE deptor_id = @p0", _deptorId)
+        SchemaDatabase.Execute("INSERT INTO ItemGroup (group_id, manproc_id, name) VALUES (@p0, @p1, 'Транспорт')", groupId, _manProcId)
+        SchemaDatabase.Execute("INSERT INTO ItemList (item_id, manproc_id, group_id, name, price_balance, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Автомобиль', 1500, false, false)",
+                Guid.NewGuid(), _manProcId, groupId)
+        Dim document As String = Nothing
+
+        Assert.Empty(Print(Sub() ReportBO.PrintMassGroupsList(_manProcId), "MassGroupList_*.doc", document))
+
+        Using package = WordprocessingDocument.Open(document, False)
+            Dim rows = package.MainDocumentPart.Document.Body.Descendants(Of DocumentFormat.OpenXml.Wordprocessing.TableRow)()
+            Assert.Contains(rows, Function(r) r.InnerText.StartsWith("Транспорт1"))
+        End Using
+        File.Delete(document)
+    End Sub
 End Class
