@@ -9,7 +9,7 @@ using Xunit;
 
 namespace OBVEVO.Reports.CS.ReportLib.Tests
 {
-    public class DocumentFactoryMendTests
+    public class DocumentFactoryTests
     {
         [Fact]
         public void ADocumentWithoutAFormLeavesTheOthersLoaded()

@@ -4,7 +4,7 @@ using OBVEVO.SharpUtils.AsyncSearch;
 using Xunit;
 
 /// <summary>Searching a lookup's rows for a text fragment.</summary>
-public class SynchronousSearcherMendTests
+public class SynchronousSearcherTests
 {
     static DataTable Contacts()
     {

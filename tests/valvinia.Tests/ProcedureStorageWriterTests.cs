@@ -8,11 +8,11 @@ namespace valvinia.Tests
     /// <summary>
     /// A module's HTML document saved as Word into the procedure's folder of the file storage.
     /// </summary>
-    public class ProcedureStorageWriterMendTests : IClassFixture<SchemaDatabase>
+    public class ProcedureStorageWriterTests : IClassFixture<SchemaDatabase>
     {
         readonly SchemaDatabase m_db;
 
-        public ProcedureStorageWriterMendTests(SchemaDatabase db) { m_db = db; }
+        public ProcedureStorageWriterTests(SchemaDatabase db) { m_db = db; }
 
         [Fact]
         public void Html_document_saved_as_Word_leaves_the_users_html_file_of_the_same_name_as_it_was()

@@ -3,7 +3,7 @@ using Xunit;
 
 namespace GALRIRIX.Economic.Subjects.Tests
 {
-    public class PasportParserMendTests
+    public class PasportParserTests
     {
         [Fact]
         public void SeriesAndNumberWrittenTogetherSplitIntoBoth()

@@ -7,12 +7,12 @@ using Xunit;
 /// The EFRSB final report's secured claim: a repayment edited once leaves its old version in the
 /// history with a successor id, and only the newest version counts.
 /// </summary>
-public class ReportDataMendTests : IClassFixture<SchemaDatabase>
+public class ReportDataTests : IClassFixture<SchemaDatabase>
 {
     readonly SchemaDatabase _db;
     readonly Guid _manproc = Guid.NewGuid();
 
-    public ReportDataMendTests(SchemaDatabase db)
+    public ReportDataTests(SchemaDatabase db)
     {
         _db = db;
         Guid deptor = Guid.NewGuid(), manager = Guid.NewGuid(), court = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid(), newer = Guid.NewGuid();

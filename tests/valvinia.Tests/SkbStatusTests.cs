@@ -4,7 +4,7 @@ using Xunit;
 
 namespace valvinia.Tests
 {
-    public class SkbStatusMendTests
+    public class SkbStatusTests
     {
         [Fact]
         public void StatusReplyWithoutAccountIsPassedOn()

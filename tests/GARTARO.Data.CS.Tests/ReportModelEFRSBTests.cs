@@ -7,12 +7,12 @@ using Xunit;
 /// The EFRSB final report of a procedure whose term was extended: an extension stored without an
 /// end date still lets the report be read.
 /// </summary>
-public class ReportModelEFRSBMendTests : IClassFixture<SchemaDatabase>
+public class ReportModelEFRSBTests : IClassFixture<SchemaDatabase>
 {
     readonly SchemaDatabase _db;
     readonly Guid _manproc = Guid.NewGuid();
 
-    public ReportModelEFRSBMendTests(SchemaDatabase db)
+    public ReportModelEFRSBTests(SchemaDatabase db)
     {
         _db = db;
         Guid deptor = Guid.NewGuid(), manager = Guid.NewGuid(), court = Guid.NewGuid();

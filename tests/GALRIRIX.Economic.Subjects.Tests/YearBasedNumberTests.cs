@@ -4,7 +4,7 @@ using Xunit;
 
 namespace GALRIRIX.Economic.Subjects.Tests
 {
-    public class YearBasedNumberMendTests
+    public class YearBasedNumberTests
     {
         [Fact]
         public void TwoYearlyNumbersInARowAreOneAndTwo()

@@ -11,7 +11,7 @@ namespace GALRIRIX.Economic.Subjects.Tests
     /// <summary>
     /// The CSV source read block by block, as the parsing step of the import wizard reads it.
     /// </summary>
-    public class CSVReaderMendTests
+    public class CSVReaderTests
     {
         [Fact]
         public void SecondBlockStartsAtItsOwnLineAfterTheFirstBlockStoppedAtTheBlockSize()

@@ -10,7 +10,7 @@ using Xunit;
 /// A document for Word with a signature image: the image tag becomes a Word shape and the text
 /// after it on the same line stays.
 /// </summary>
-public class PrintHtmlDocumentMendTests
+public class PrintHtmlDocumentTests
 {
     [Fact]
     public void Text_after_an_image_on_the_same_line_is_kept()

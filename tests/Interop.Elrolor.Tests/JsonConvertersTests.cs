@@ -9,7 +9,7 @@ using Xunit;
 /// The receiving-claim sums as the program passes them to the EFRSB form: written to the "Claims"
 /// JSON and read back from it, in the program's Russian culture.
 /// </summary>
-public class JsonConvertersMendTests
+public class JsonConvertersTests
 {
     [Fact]
     public void ReceivingClaimSumReadsBackAsWritten()

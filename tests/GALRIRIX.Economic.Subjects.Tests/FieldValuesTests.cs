@@ -4,7 +4,7 @@ using Xunit;
 
 namespace GALRIRIX.Economic.Subjects.Tests
 {
-    public class FieldValuesMendTests
+    public class FieldValuesTests
     {
         [Fact]
         public void AFieldTheImportedRecordLacksKeepsTheStoredValue()

@@ -3,7 +3,7 @@ using Word = Microsoft.Office.Interop.Word;
 
 namespace OBVEVO.Reports.CS.ReportLib.Tests
 {
-    public class BaseWordControllerMendTests
+    public class BaseWordControllerTests
     {
         [Fact]
         public void ABookmarkInsertedAfterADeletedOneKeepsTheOthers()

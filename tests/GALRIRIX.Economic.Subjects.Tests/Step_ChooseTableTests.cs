@@ -13,7 +13,7 @@ namespace GALRIRIX.Economic.Subjects.Tests
     /// <summary>
     /// The source step of the import wizard, opened with settings saved for a longer file.
     /// </summary>
-    public class Step_ChooseTableMendTests
+    public class Step_ChooseTableTests
     {
         [Fact]
         public void SavedFirstLineBeyondTheRowsOfTheFileStopsAtTheLastRow()

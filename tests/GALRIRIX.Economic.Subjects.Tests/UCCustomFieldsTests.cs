@@ -5,7 +5,7 @@ using Xunit;
 
 namespace GALRIRIX.Economic.Subjects.Tests
 {
-    public class UCCustomFieldsMendTests
+    public class UCCustomFieldsTests
     {
         [Fact]
         public void DeleteRightAfterAddLeavesTheFieldsAsTheyWere()

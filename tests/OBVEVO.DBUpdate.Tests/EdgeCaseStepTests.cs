@@ -7,7 +7,7 @@ using OBVEVO.DBUpdate.ItemList;
 using Xunit;
 
 /// <summary>Steps on the rows that once broke them: new accounts, empty lists, links without actions.</summary>
-public class MendedStepTests
+public class EdgeCaseStepTests
 {
     [Fact]
     public void NewDepositAndPledgeAccountsGetTheirOpeningOperation()

@@ -14,7 +14,7 @@ namespace OBVEVO.DataExchange.Tests
     /// The Russian Post contact the post-receipt form creates (ContactAPI.GetPostContact), when the analytics
     /// server answers with its wrapped list.
     /// </summary>
-    public class ContactAPIMendTests
+    public class ContactAPITests
     {
         [Fact]
         public void A_wrapped_list_gives_the_post_contact_it_holds()

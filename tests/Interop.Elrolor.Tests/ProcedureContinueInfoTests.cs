@@ -6,7 +6,7 @@ using Xunit;
 /// The EFRSB message names the court ruling of the latest extension of the procedure's term; an
 /// extension stored without an end date still counts.
 /// </summary>
-public class ProcedureContinueInfoMendTests
+public class ProcedureContinueInfoTests
 {
     [Fact]
     public void The_court_date_of_an_extension_stored_without_an_end_date_is_found()

@@ -9,7 +9,7 @@ namespace GALRIRIX.Economic.Subjects.Tests
     /// <summary>
     /// Import settings saved with a column read into a custom field, and loaded again.
     /// </summary>
-    public class ColumnFormatBaseMendTests
+    public class ColumnFormatBaseTests
     {
         [Fact]
         public void SavedCustomFieldColumnKeepsItsFieldName()

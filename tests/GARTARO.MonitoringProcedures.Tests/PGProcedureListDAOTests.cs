@@ -12,12 +12,12 @@ using Xunit;
 /// <summary>
 /// The procedures list tab filtered by a next session date, over a database made from the schema.
 /// </summary>
-public class PGProcedureListDAOMendTests : IClassFixture<SchemaDatabase>
+public class PGProcedureListDAOTests : IClassFixture<SchemaDatabase>
 {
     readonly SchemaDatabase _db;
     static readonly Guid Manager = Guid.NewGuid();
 
-    public PGProcedureListDAOMendTests(SchemaDatabase db)
+    public PGProcedureListDAOTests(SchemaDatabase db)
     {
         _db = db;
         _db.WriteSettings();

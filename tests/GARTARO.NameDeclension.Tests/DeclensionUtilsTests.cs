@@ -2,7 +2,7 @@ using GARTARO.NameDeclension.Core;
 using OBVEVO.Domain.Declension;
 using Xunit;
 
-public class DeclensionUtilsMendTests
+public class DeclensionUtilsTests
 {
     [Fact]
     public void Listed_abbreviation_inside_a_longer_word_leaves_that_word_whole()

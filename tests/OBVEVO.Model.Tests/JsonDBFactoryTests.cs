@@ -12,12 +12,12 @@ using Xunit;
 
 namespace OBVEVO.Model.Tests
 {
-    public class JsonDBFactoryMendTests : IDisposable
+    public class JsonDBFactoryTests : IDisposable
     {
         private readonly SchemaDatabase _db = new SchemaDatabase();
         private readonly CultureInfo _culture = Thread.CurrentThread.CurrentCulture;
 
-        public JsonDBFactoryMendTests()
+        public JsonDBFactoryTests()
         {
             DB.g_Connection = _db.Connection;
         }

@@ -3,7 +3,7 @@ using Newtonsoft.Json;
 using Xunit;
 
 /// <summary>A publications tab row whose manager has a blank first name, as the page receives it.</summary>
-public class FioMendTests
+public class FioTests
 {
     [Fact]
     public void A_blank_first_name_is_left_out_of_the_short_name()

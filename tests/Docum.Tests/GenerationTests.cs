@@ -9,7 +9,7 @@ using Xunit;
 
 namespace Docum.Tests
 {
-    public class GenerationMendTests
+    public class GenerationTests
     {
         [Fact]
         public void ConvertingAnHtmPageKeepsThePageAndWritesTheDocumentBesideIt()

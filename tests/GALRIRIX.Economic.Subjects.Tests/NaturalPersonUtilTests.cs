@@ -5,7 +5,7 @@ using Xunit;
 
 namespace GALRIRIX.Economic.Subjects.Tests
 {
-    public class NaturalPersonUtilMendTests
+    public class NaturalPersonUtilTests
     {
         [Fact]
         public void EmptyFieldsLoseNoValueAndEndNoRecordEarly()

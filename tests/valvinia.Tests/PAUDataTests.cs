@@ -7,7 +7,7 @@ namespace valvinia.Tests
     /// <summary>
     /// The evrono page's procedure and debtor answers (Select2, over PAUData) for a debtor with no passport data.
     /// </summary>
-    public class PAUDataMendTests
+    public class PAUDataTests
     {
         class Host : Method
         {

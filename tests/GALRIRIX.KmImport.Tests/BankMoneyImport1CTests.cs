@@ -8,9 +8,9 @@ namespace GALRIRIX.KmImport.Tests
     /// Bank money import from 1C 7.7: one bank account whose money sits on two accounts, the
     /// settlement account 51 and the special account 55.1.
     /// </summary>
-    public class BankMoneyImport1CMendTests : Infobase1CTests
+    public class BankMoneyImport1CTests : Infobase1CTests
     {
-        public BankMoneyImport1CMendTests() : base(@"<infobase calculatedTo='2024-03-31'>
+        public BankMoneyImport1CTests() : base(@"<infobase calculatedTo='2024-03-31'>
   <enum name='ВидыСчетов'><value id='Расчетный' present='Расчетный'/></enum>
   <catalog name='Банки'>
     <attr name='Адрес' type='s'/><attr name='Телефоны' type='s'/><attr name='КоррСчет' type='s'/>

@@ -14,7 +14,7 @@ using Xunit;
 /// Replacing a stored scan: the manager re-adds the file already kept for the type, and a
 /// spouse's scan stored with a full path is replaced and the change cancelled.
 /// </summary>
-public class DocScanControllerMendTests
+public class DocScanControllerTests
 {
     class Bridge : IManagerDocScanBridge
     {
