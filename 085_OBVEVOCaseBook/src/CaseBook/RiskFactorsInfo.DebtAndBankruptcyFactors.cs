@@ -7,22 +7,22 @@ namespace OBVEVO.CaseBook.CaseBook {
             /// </summary>
             public event System.ComponentModel.PropertyChangedEventHandler PropertyChanged {
                 add {
-                    System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.B;
+                    System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.propertyChangedHandler;
                     System.ComponentModel.PropertyChangedEventHandler prevPropertyChanged;
                     do {
                         prevPropertyChanged = propertyChanged;
                         System.ComponentModel.PropertyChangedEventHandler newPropertyChanged = ((System.ComponentModel.PropertyChangedEventHandler)(global::System.Delegate.Combine(prevPropertyChanged, value)));
-                        propertyChanged = global::System.Threading.Interlocked.CompareExchange(ref this.B, newPropertyChanged, prevPropertyChanged);
+                        propertyChanged = global::System.Threading.Interlocked.CompareExchange(ref this.propertyChangedHandler, newPropertyChanged, prevPropertyChanged);
                     }
                     while ((propertyChanged != prevPropertyChanged));
                 }
                 remove {
-                    System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.B;
+                    System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.propertyChangedHandler;
                     System.ComponentModel.PropertyChangedEventHandler prevPropertyChanged;
                     do {
                         prevPropertyChanged = propertyChanged;
                         System.ComponentModel.PropertyChangedEventHandler newPropertyChanged = ((System.ComponentModel.PropertyChangedEventHandler)(global::System.Delegate.Remove(prevPropertyChanged, value)));
-                        propertyChanged = global::System.Threading.Interlocked.CompareExchange(ref this.B, newPropertyChanged, prevPropertyChanged);
+                        propertyChanged = global::System.Threading.Interlocked.CompareExchange(ref this.propertyChangedHandler, newPropertyChanged, prevPropertyChanged);
                     }
                     while ((propertyChanged != prevPropertyChanged));
                 }
@@ -33,7 +33,7 @@ namespace OBVEVO.CaseBook.CaseBook {
             /// </summary>
             /// <param name="propertyName">The property that has a new value.</param>
             protected void RaisePropertyChanged(string propertyName) {
-                System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.B;
+                System.ComponentModel.PropertyChangedEventHandler propertyChanged = this.propertyChangedHandler;
                 if ((propertyChanged != null)) {
                     propertyChanged(this, new System.ComponentModel.PropertyChangedEventArgs(propertyName));
                 }

@@ -27,26 +27,26 @@ namespace OBVEVO.CaseBook.CaseBook {
             {
                 add
                 {
-                    PropertyChangedEventHandler propertyChanged = this.b;
+                    PropertyChangedEventHandler propertyChanged = this.propertyChangedHandler;
                     PropertyChangedEventHandler propertyChanged2;
                     do
                     {
                         propertyChanged2 = propertyChanged;
                         PropertyChangedEventHandler value2 = (PropertyChangedEventHandler)Delegate.Combine(propertyChanged2, value);
-                        propertyChanged = Interlocked.CompareExchange(ref this.b, value2, propertyChanged2);
+                        propertyChanged = Interlocked.CompareExchange(ref this.propertyChangedHandler, value2, propertyChanged2);
                     }
                     while (propertyChanged != propertyChanged2);
                 }
 
                 remove
                 {
-                    PropertyChangedEventHandler propertyChanged = this.b;
+                    PropertyChangedEventHandler propertyChanged = this.propertyChangedHandler;
                     PropertyChangedEventHandler propertyChanged2;
                     do
                     {
                         propertyChanged2 = propertyChanged;
                         PropertyChangedEventHandler value2 = (PropertyChangedEventHandler)Delegate.Remove(propertyChanged2, value);
-                        propertyChanged = Interlocked.CompareExchange(ref this.b, value2, propertyChanged2);
+                        propertyChanged = Interlocked.CompareExchange(ref this.propertyChangedHandler, value2, propertyChanged2);
                     }
                     while (propertyChanged != propertyChanged2);
                 }
@@ -54,7 +54,7 @@ namespace OBVEVO.CaseBook.CaseBook {
 
             protected void RaisePropertyChanged(String propertyName)
             {
-                PropertyChangedEventHandler propertyChangedEvent = this.b;
+                PropertyChangedEventHandler propertyChangedEvent = this.propertyChangedHandler;
                 if ((propertyChangedEvent != null))
                 {
                     propertyChangedEvent(this, new PropertyChangedEventArgs(propertyName));
