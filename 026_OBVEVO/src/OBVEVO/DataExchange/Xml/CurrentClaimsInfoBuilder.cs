@@ -192,13 +192,12 @@ namespace OBVEVO.DataExchange.Xml
                     ИНН = !contactRow.IsinnNull() ? contactRow.inn : string.Empty
                 };
 
-                //#10958
                 string post_index = !contactRow.Ispost_indexNull() ? contactRow.post_index : string.Empty;
                 string region_index = !contactRow.Isregion1Null() ? contactRow.region1 : string.Empty;
                 string city_index = !contactRow.IscityNull() ? contactRow.city : string.Empty;
                 string street_index = !contactRow.Isa_addressNull() ? contactRow.a_address : string.Empty;
 
-                //#10958: Только для юр лиц
+                // Только для юр лиц
                 creditor.Адрес = StringUtils.Address(post_index, region_index, city_index, street_index, StringUtils.AddressForm.Simple);
             }
             else
@@ -211,7 +210,6 @@ namespace OBVEVO.DataExchange.Xml
                 };
             }
 
-            //#10958
             string post_index2 = !contactRow.Ispost_index2Null() ? contactRow.post_index2 : string.Empty;
             string region_index2 = !contactRow.Isregion2Null() ? contactRow.region2 : string.Empty;
             string city_index2 = !contactRow.Iscity2Null() ? contactRow.city2 : string.Empty;
@@ -219,7 +217,6 @@ namespace OBVEVO.DataExchange.Xml
 
             creditor.Адрес_почтовых_уведомлений = StringUtils.Address(post_index2, region_index2, city_index2, street_index2, StringUtils.AddressForm.Simple);
 
-            // #10427
             if (contactRow.Isbank_nameNull() &&
                 contactRow.Isbank_korrschetNull() &&
                 contactRow.Isbank_licschetNull() &&
