@@ -5,9 +5,6 @@ namespace OBVEVO.Domain.ManagerProcedure
   /// <summary>
   /// Данные по реестру ЮЛ.
   /// </summary>
-  /// <remarks>
-  /// Issue #7137.
-  /// </remarks>
   public class ДанныеОРосреестре
   {
     /// <summary>

@@ -3,9 +3,6 @@ namespace OBVEVO.Domain.Mail.RPSS
   /// <summary>
   /// Данные для аутентификации в API.
   /// </summary>
-  /// <remarks>
-  /// Issue #8337.
-  /// </remarks>
   public class ApiAuthData
   {
     /// <summary>

@@ -6,9 +6,6 @@ namespace OBVEVO.Domain.Mail.RPSS
   /// <summary>
   /// Ответ JSON для запроса прихода писем в синхр. решении РПСС.
   /// </summary>
-  /// <remarks>
-  /// Issue #8151, #8245.
-  /// </remarks>
   public class ResultDocsResponse
   {
     /// <summary>
