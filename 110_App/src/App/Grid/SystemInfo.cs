@@ -10,7 +10,7 @@ namespace App.Grid
 	/// </summary>
 	public class SystemInfo
 	{
-		private static SystemInfo pB;
+		private static SystemInfo instance;
 
 		/// <summary>
 		/// Return one and the same reference by default.
@@ -21,12 +21,12 @@ namespace App.Grid
 			{
 				// Lazily created with no lock, so two threads could each build an instance. The
 				// constructor is also public, so more instances can be made.
-				if (pB == null)
+				if (instance == null)
 				{
-					pB =  new SystemInfo();
+					instance =  new SystemInfo();
 				}
 
-				return pB;
+				return instance;
 			}
 		} //GetInstance
 
