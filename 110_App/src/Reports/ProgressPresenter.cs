@@ -17,36 +17,36 @@ namespace Reports {
 		/// Stays null until the first Generated event and again after Closed. The handlers below
 		/// check for null so that events arriving outside a report run do nothing.
 		/// </summary>
-		private ProgressDialog Properties;
-		private ReportBase IO;
+		private ProgressDialog progressDialog;
+		private ReportBase report;
 		public ProgressPresenter (ReportBase sender) {
-			this.Properties = null;
-			this.IO = sender;
+			this.progressDialog = null;
+			this.report = sender;
 			// The presenter subscribes in its constructor and never unsubscribes, so it stays
 			// alive as long as the sender does.
-			sender.AddGenerated(new ProgressHandler(this.Properties_DataRequested));
-			sender.AddSaved(new EventHandler(this.Properties_PacketAdded));
-			sender.AddClosed(new EventHandler(this.Properties_ValueRead));
-			sender.AddPrinted(new StatusHandler(this.Properties_ChangedAll));
+			sender.AddGenerated(new ProgressHandler(this.Report_Generated));
+			sender.AddSaved(new EventHandler(this.Report_Saved));
+			sender.AddClosed(new EventHandler(this.Report_Closed));
+			sender.AddPrinted(new StatusHandler(this.Report_Printed));
 		}
-		private void Properties_DataRequested (object sender, IntValueEventArgs e) {
-			this.Properties = new ProgressDialog(e.GetIntValue());
-			this.Properties.Show ();
+		private void Report_Generated (object sender, IntValueEventArgs e) {
+			this.progressDialog = new ProgressDialog(e.GetIntValue());
+			this.progressDialog.Show ();
 			// The bar is reset after Show, so the new dialog always starts at zero.
-			this.Properties.get_ProgressBar().Value = 0;
+			this.progressDialog.get_ProgressBar().Value = 0;
 		}
-		private void Properties_PacketAdded (object sender, EventArgs e) {
-			if (!(this.Properties == null))
-				this.Properties.Advance();
+		private void Report_Saved (object sender, EventArgs e) {
+			if (!(this.progressDialog == null))
+				this.progressDialog.Advance();
 		}
-		private void Properties_ValueRead (object sender, EventArgs e) {
-			if (!(this.Properties == null))
-				this.Properties.Close ();
+		private void Report_Closed (object sender, EventArgs e) {
+			if (!(this.progressDialog == null))
+				this.progressDialog.Close ();
 			// The field is cleared after closing, so a Saved event arriving later cannot advance a
 			// closed dialog.
-			this.Properties = null;
+			this.progressDialog = null;
 		}
-		private void Properties_ChangedAll (object sender, TextValueEventArgs e) {
+		private void Report_Printed (object sender, TextValueEventArgs e) {
 			// Shows the error text from the event between the prefix and suffix, with the main
 			// form as owner. The progress dialog is left open.
 			MessageDisplay.ShowWarning(((IWin32Window)AppContextHolder.Context().MainForm), StringTable.ProgressErrorPrefix() + e.GetTextValue() + StringTable.ProgressErrorSuffix());
