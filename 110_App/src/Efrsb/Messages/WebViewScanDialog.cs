@@ -19,7 +19,7 @@ namespace Efrsb.Messages
         Form, GARTARO.FileStore.Forms.Interfaces.IAddDocumentExternal
     {
         private string docType;
-        private IScanPrinter bl;
+        private IScanPrinter scanPrinter;
         private readonly ILog log = LogManager.GetLogger(typeof(WebViewScanDialog));
 
         /// <summary>
@@ -33,14 +33,14 @@ namespace Efrsb.Messages
 
         private UCWebView2Container ucWebView2_container_Finded;
 
-        public WebViewScanDialog(IScanPrinter bl, string docType = null)
+        public WebViewScanDialog(IScanPrinter scanPrinter, string docType = null)
         {
             InitializeComponent();
             // Run after InitializeComponent so the designer size is known; the minimum size is
             // lowered first, since Height and Width cannot drop below it.
             FitToScreen();
             this.docType = docType;
-            this.bl = bl;
+            this.scanPrinter = scanPrinter;
         }
 
         /// <summary>
@@ -105,7 +105,7 @@ namespace Efrsb.Messages
         public string GetDocumentType() => docType;
 
         /// <summary> Метод позволяет получить список типов документов в формате JSON строки для более удобного доступа </summary>
-        public string GetDocumentTypes() => bl.Sku();
+        public string GetDocumentTypes() => scanPrinter.Sku();
 
         /// <summary>
         /// Вывести сообщение с заданным текстом и с выбором ответа Да/Нет
@@ -138,7 +138,7 @@ namespace Efrsb.Messages
             var code = Guid.NewGuid();
 
             // The chosen path is URI-escaped before being handed back to the page.
-            System.Threading.Tasks.Task.Run(() => { var path = (string)Invoke(new Func<string>(() => bl.PrintScans(this))); return path == null ? null : Uri.EscapeUriString(path); })
+            System.Threading.Tasks.Task.Run(() => { var path = (string)Invoke(new Func<string>(() => scanPrinter.PrintScans(this))); return path == null ? null : Uri.EscapeUriString(path); })
                 .ContinueWith(tsk => this.disp_call_function(code, tsk, "Ошибка при выборе документа"));
 
             return code.ToString();
@@ -160,7 +160,7 @@ namespace Efrsb.Messages
 
                     // The result is stored only if PrintScan succeeds; on failure the form stays
                     // open and the page gets the error.
-                    DocumentScans = (DocumentScanList)Invoke(new Func<DocumentScan, IWin32Window, DocumentScanList>(bl.PrintScan), documentScan, this);
+                    DocumentScans = (DocumentScanList)Invoke(new Func<DocumentScan, IWin32Window, DocumentScanList>(scanPrinter.PrintScan), documentScan, this);
                 })
                 .ContinueWith(
                     task =>
