@@ -16,7 +16,7 @@ namespace Accounts;
 
 public class PretensionInfoForm : Form
 {
-    protected FormValidator CED;
+    protected FormValidator validator;
     public string jsonInfo = string.Empty;
     public bool isSend = true;
     public string sendDate = string.Empty;
@@ -168,16 +168,16 @@ public class PretensionInfoForm : Form
     public void ValidateInputs(object _, EventArgs __)
     {
         // A fresh validator each pass, so marks from an earlier edit do not linger.
-        CED = new FormValidator();
-        CED.Activate();
+        validator = new FormValidator();
+        validator.Activate();
 
-        CED.MarkValid(sendDateTextBox);
-        CED.CheckFilled(sendDateTextBox, false);
-        CED.MarkValid(answerDateTextBox);
-        CED.CheckFilled(answerDateTextBox, false);
+        validator.MarkValid(sendDateTextBox);
+        validator.CheckFilled(sendDateTextBox, false);
+        validator.MarkValid(answerDateTextBox);
+        validator.CheckFilled(answerDateTextBox, false);
 
         // OK is enabled only while no field has been flagged.
-        okButton.Enabled = CED.IsEmpty();
+        okButton.Enabled = validator.IsEmpty();
     }
     private void OnEnterDateControl(object? sender, EventArgs __)
     {
