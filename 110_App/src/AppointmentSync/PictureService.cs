@@ -104,8 +104,7 @@ namespace AppointmentSync
                 DataExchangeSet exchangeSet = new DataExchangeSet();
                 adapter.DataAdapter.SelectCommand = adapter.SecondaryCommand;
                 adapter.DataAdapter.Fill(exchangeSet);
-                DataExchangeSet exchangeSet1 = exchangeSet;
-                return exchangeSet1;
+                return exchangeSet;
             }
             catch (Exception ex)
             {
@@ -133,8 +132,7 @@ namespace AppointmentSync
                 adapter.DataAdapter.SelectCommand = adapter.SelectCommand;
                 DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.CachedString746(), RuntimeHelpers.GetObjectValue(RecordHelper.ToDbValue(id)));
                 adapter.DataAdapter.Fill(exchangeSet);
-                DataExchangeSet exchangeSet1 = exchangeSet;
-                return exchangeSet1;
+                return exchangeSet;
             }
             catch (Exception ex)
             {
@@ -261,8 +259,7 @@ namespace AppointmentSync
                 adapter.DataAdapter.SelectCommand = ((AdapterBase)adapter).SelectCommand;
                 DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.LocalText649(), RuntimeHelpers.GetObjectValue(RecordHelper.ToDbValue(id)));
                 adapter.DataAdapter.Fill(exchangeSet);
-                DataExchangeSet exchangeSet1 = exchangeSet;
-                return exchangeSet1;
+                return exchangeSet;
             }
             catch (Exception ex)
             {

@@ -107,8 +107,7 @@ namespace AppointmentSync
                 int num = DbAdapterHelper.UpdateTable(adapter.DataAdapter, recordSet.sessionFile.GetChanges(DataRowState.Modified));
                 adapter.Transaction.Commit();
                 // The count is copied out after Commit, so a failed commit never returns a count.
-                int num1 = num;
-                return num1;
+                return num;
             }
             catch (Exception ex)
             {
@@ -134,8 +133,7 @@ namespace AppointmentSync
                 adapter.DataAdapter.SelectCommand = adapter.SecondaryCommand;
                 DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.ListKeyParameter(), RuntimeHelpers.GetObjectValue(RecordHelper.ToDbValue(id)));
                 adapter.DataAdapter.Fill(recordSet);
-                RecordSet recordSet1 = recordSet;
-                return recordSet1;
+                return recordSet;
             }
             catch (Exception ex)
             {
@@ -160,8 +158,7 @@ namespace AppointmentSync
                 DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.RecordKeyParameter(), RuntimeHelpers.GetObjectValue(RecordHelper.ToDbValue(id)));
 
                 adapter.DataAdapter.Fill(recordSet);
-                RecordSet recordSet1 = recordSet;
-                return recordSet1;
+                return recordSet;
             }
             catch (Exception ex)
             {
@@ -217,8 +214,7 @@ namespace AppointmentSync
                 NewLateBinding.LateSetComplex(((AdapterBase)adapter).DeleteCommand.Parameters[0], null, StringTable.ParameterPropertyName(), new object[] { RecordHelper.ToDbValue(id) }, null, null, false, true);
                 int num = ((AdapterBase)adapter).DeleteCommand.ExecuteNonQuery();
                 adapter.Transaction.Commit();
-                int num1 = num;
-                return num1;
+                return num;
             }
             catch (Exception ex)
             {
