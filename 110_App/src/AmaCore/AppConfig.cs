@@ -29,8 +29,6 @@ namespace AmaCore
 
         public static AppConfig Default => instance;
 
-        public AppConfig A() => this;
-
         private static MySettings Stored => MySettings.Default;
 
         public string DbType { get => Stored.DBTYPE; set => Stored.DBTYPE = value; }
@@ -165,11 +163,7 @@ namespace AmaCore
 
         public string ApiBaseUrl { get; set; }
 
-        public string E() => ApiBaseUrl;
-
         public string SessionKey { get; set; }
-
-        public string F() => SessionKey;
 
         /// <summary>Timeout of web requests, in milliseconds.</summary>
         public int RequestTimeout { get; set; } = 100000;

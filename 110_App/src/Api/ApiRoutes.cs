@@ -98,7 +98,7 @@ namespace Api
     /// Read once, when the class is first used. Because the field is public and not readonly,
     /// reassigning it changes every address built afterwards.
     /// </summary>
-    public static string BaseUrl = AppConfig.k().E();
+    public static string BaseUrl = AppConfig.k().ApiBaseUrl;
 
     /// <summary>
     /// All builders funnel through here, so each address is the base plus a tail joined by one

@@ -50,7 +50,7 @@ namespace Contacts
         }
 
         // Private fields
-        private string baseUrl = AppConfig.k().E();
+        private string baseUrl = AppConfig.k().ApiBaseUrl;
         private string version = AppConfig.k().FullVersion;
         private log4net.ILog log = log4net.LogManager.GetLogger(typeof(ContactService));
         /// <summary>

@@ -209,7 +209,7 @@ namespace DataAccess
 					IDbDataParameter dbDataParameter = iDbCommand.CreateParameter();
 					dbDataParameter.DbType = DbType.String;
 					dbDataParameter.ParameterName = StringTable.aLx();
-					dbDataParameter.Value = (object)AppConfig.k().F();
+					dbDataParameter.Value = (object)AppConfig.k().SessionKey;
 					iDbCommand.Parameters.Add(dbDataParameter);
 					dbDataAdapter.SelectCommand = iDbCommand;
 					dbDataAdapter.Fill(dataSet);

@@ -28,7 +28,7 @@ namespace Dialogs2
 			if (this.GetProductVersion().CompareTo(this.GetStoredVersion()) > 0)
 			{
 				LayoutVersion newVersion = new LayoutVersion(Application.ProductName, Application.ProductVersion);
-				AppConfig config = AppConfig.k().A();
+				AppConfig config = AppConfig.k();
 				// Writes the upgraded XML to a temporary file only; the real file is swapped in
 				// afterwards.
 				this.ApplyMigrations(config);

@@ -107,7 +107,7 @@ namespace App.Heirs
             {
                 available = false;
             }
-            string baseAddress = AppConfig.k().E();
+            string baseAddress = AppConfig.k().ApiBaseUrl;
             string version = AppConfig.k().FullVersion;
             string searchUrl = string.Format(StringTable.EYc(), baseAddress, token, version);
             // Support counts as active up to and including the expiry moment.
