@@ -24,7 +24,7 @@ namespace DataSync
         /// Получение сообщения о лоте (для извещений, протоколов и т.д.)
         /// </summary>
         [Obsolete("This method is deprecated, use OBVEVO.Data.ManagerProcedure.Controllers.MagerProcedureController.GetLongFoundation(...) instead.")]
-        public static string BuildProcedureText(Guid aa, Guid ab, Guid ac, bool ad = false, bool ae = true)
+        public static string BuildProcedureText(Guid tradeId, Guid debtorId, Guid organizerId, bool forBroadcast = false, bool includePlatformLink = true)
         {
             // The text is assembled in two parts: lot_main_info (court, dates, lot and seller)
             // comes first, then email_text (procedure kind, footer, organizer). Both are appended
@@ -33,12 +33,12 @@ namespace DataSync
 
             // Each loader result is indexed at [0] with no count check, so a missing debtor,
             // organizer, procedure or contact row throws here rather than producing partial text.
-            CompanyInfo lotDto = DebtorRepository.LoadDebtorDefault((ab)).A[0];
+            CompanyInfo lotDto = DebtorRepository.LoadDebtorDefault((debtorId)).A[0];
 
 
-            ManagerDataSet.ManagerRow lotOrganizerData = DebtorRepository2.B((ac)).A[0];
+            ManagerDataSet.ManagerRow lotOrganizerData = DebtorRepository2.B((organizerId)).A[0];
 
-            ManagerProcedureDataSet.ManagerProcedureRow trade = LoadByIdentifier((aa)).A[0];
+            ManagerProcedureDataSet.ManagerProcedureRow trade = LoadByIdentifier((tradeId)).A[0];
 
             BankContactCollection.ContactRow ot = AddressRepository.LoadByKey((trade.IdentifierValue2), null, null).A[0];
 
@@ -129,9 +129,9 @@ namespace DataSync
                     email_text3 = StringTable.aOB();
                     email_text4End = StringTable.anX();
 
-                    // When ad is set, this type replaces both the opening text and the closing
-                    // fragment. The other types ignore ad inside the switch.
-                    if (ad)
+                    // When forBroadcast is set, this type replaces both the opening text and the closing
+                    // fragment. The other types ignore forBroadcast inside the switch.
+                    if (forBroadcast)
                     {
                         email_text1 = StringTable.aOb();
                         email_text4End = StringTable.aOC();
@@ -209,9 +209,9 @@ namespace DataSync
 
 
             string etp_link = string.Empty;
-            // ae controls whether the platform link is included. BuildElrolorProcedureMessage passes
+            // includePlatformLink controls whether the platform link is included. BuildElrolorProcedureMessage passes
             // false for every type it lists, so only other types keep the link there.
-            if (ae) // Указывать ли ссылку ЭТП
+            if (includePlatformLink) // Указывать ли ссылку ЭТП
                 etp_link = etp_link + StringTable.aOh() + email_text3 + StringTable.aOI() + etp_info;
 
             string footer_info = TextUtils.FormatPersonName(
@@ -262,7 +262,7 @@ namespace DataSync
                 }
 
                 // в эфир
-                if (ad)
+                if (forBroadcast)
                     etp_link = string.Empty;
 
                 data = new StringBuilder();
@@ -318,9 +318,9 @@ namespace DataSync
                     GetPersonFullName(lotDto) + StringTable.aki()
                     + lot_info + email_text1 + StringTable.aCW();
 
-                // For non-public types the link is dropped only when ad is set and ae is false.
-                // With ad alone it stays.
-                if (ad) if (!ae) etp_link = string.Empty;
+                // For non-public types the link is dropped only when forBroadcast is set and includePlatformLink is false.
+                // With forBroadcast alone it stays.
+                if (forBroadcast) if (!includePlatformLink) etp_link = string.Empty;
             }
 
 
@@ -921,7 +921,7 @@ namespace DataSync
                     break;
             }
 
-            // ad is always true here, so the broadcast variants inside BuildProcedureText apply.
+            // forBroadcast is always true here, so the broadcast variants inside BuildProcedureText apply.
             sb.Append(BuildProcedureText(aa.IdentifierValue4, aa.B, aa.A, true, isPublicOfferButtonNeeded));
 
             string commissionTradeDate = StringTable.aOQ();
