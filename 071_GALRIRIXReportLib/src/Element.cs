@@ -2,88 +2,37 @@
 
 using System;
 using System.Reflection;
+using System.Collections;
 
 using System.Xml;
-
+using System.Collections.Generic;
 #endregion
 
 namespace GALRIRIX.ReportLib
 {
     /// <summary>
-    /// описывает атрибут элемента (для использования в Element.)
+    /// Base for report elements. Fields marked with ElementAttribute are turned into attribute
+    /// objects by reflection when the element is built.
     /// </summary>
-    [AttributeUsage (AttributeTargets.Field)]
-    public class ElementAttribute : System.Attribute
+    public abstract class Element: IElement
     {
-// public
-        /// <summary>
-        /// имя атрибута
-        /// </summary>
-        public string Name;
+        protected string _name;
+        
+        protected string _value = "";
+        
+        protected string _desc = "";
 
-        /// <summary>
-        /// значение атрибута по-умолчанию
-        /// </summary>
-        public object Value;
+        protected ElementKind _kind;
 
-        /// <summary>
-        /// ?
-        /// </summary>
-        public object Tag;
-        //------------------------------------------
+        protected ArrayList _attrs;
+        
+        protected ArrayList _children;
 
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        public ElementAttribute (string name, object ivalue)
-        {
-            Name  = name;
-            Value = ivalue;
-            Tag   = System.Type.Missing;
-        }
+        internal GenerationController _controller;
 
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        public ElementAttribute(string name, string ivalue)
-        {
-            Name  = name;
-            Value = ivalue;
-            Tag   = System.Type.Missing;
-        }
-    }
+        protected abstract void _Eval(object context);
 
-    /// <summary>
-    /// базовый абстрактный класс атрибута элемента
-    /// </summary>
-    public abstract class BaseAbstractAttribute : IAttribute
-    {
-// private
-        /// <summary>
-        /// имя атрибута
-        /// </summary>
-        private string _name;
-        /// <summary>
-        /// значение атрибута
-        /// </summary>
-        private object _value;
-        /// <summary>
-        /// ? 
-        /// </summary>
-        private object _tag;
-
-        /// <summary>
-        /// Each subclass decides how its value is written as XML.
-        /// </summary>
-        public abstract XmlElement ConvertToXmlElement(XmlDocument dom);
-
-        //-----------------------------------
-
-        #region IAttribute Members
+        #region IElement Members
 
         public string Name
         {
@@ -92,8 +41,8 @@ namespace GALRIRIX.ReportLib
                 return _name;
             }
         }
-
-        public object Value
+        
+        public string Value
         {
             get
             {
@@ -105,159 +54,217 @@ namespace GALRIRIX.ReportLib
             }
         }
 
-        public object Tag
+        public string Desc
         {
             get
             {
-                return _tag;
+                return _desc;
+            }
+        }
+
+        public ElementKind Kind
+        {
+            get
+            {
+                return _kind;
             }
             set
             {
-                _tag = value;
+                _kind = value;
             }
         }
 
         #endregion
 
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        public BaseAbstractAttribute()
-        {}
+        #region methods
 
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        public BaseAbstractAttribute(string name, object ivalue)
+        public Element()
+        {
+			_Init();
+        }
+
+        public Element(string name)
         {
             _name = name;
-            _value = ivalue;
-            // Type.Missing as tag tells Element._Init to use the two-argument constructor.
-            _tag = System.Type.Missing;
+            _Init();
         }
-        
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        /// <param name="tag">?</param>
-        public BaseAbstractAttribute(string name, object ivalue, object tag)
+
+        public Element(string name, ElementKind kind)
         {
             _name = name;
-            _value = ivalue;
-            _tag = tag;
+            _kind = kind;
+            _Init();
+        }
+
+        public Element(string name, ElementKind kind, string desc)
+        {
+            _name = name;
+            _kind = kind;
+            _desc = desc;
+            _Init();
         }
 
         /// <summary>
-        /// A blank or whitespace-only input leaves the current value unchanged; anything else is
-        /// stored trimmed.
+        /// Fills every field that has an ElementAttribute and an IAttribute type, using the default
+        /// from that ElementAttribute. Types without a matching constructor are skipped silently.
         /// </summary>
-        public void Eval(string val)
+        protected virtual void _Init()
         {
-            if (val.Trim() != string.Empty)
+			_attrs = new ArrayList();
+			_children = new ArrayList();
+
+			FieldInfo[] fields = GetType().GetFields(BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public);
+
+			foreach (FieldInfo fi in fields)
+			{
+				object[] attrs = fi.GetCustomAttributes(typeof(ElementAttribute), true);
+
+				Type attrType = fi.FieldType;
+
+				if (attrs.Length > 0 && typeof(IAttribute).IsAssignableFrom(attrType))
+				{
+					ElementAttribute attr = (ElementAttribute) attrs[0];
+
+					IAttribute newAttr = null;
+					// The tag decides which constructor is looked up: two arguments when the tag
+					// is Type.Missing, three otherwise.
+					if (attr.Tag == Type.Missing)
+					{
+						ConstructorInfo ci = attrType.GetConstructor(new Type[]{typeof(string), typeof(object)});
+						if (ci != null)
+						{
+							object[] param = new object[] {attr.Name, attr.Value};
+							newAttr = (IAttribute) ci.Invoke(param);
+						}											
+					}
+					else
+					{
+						ConstructorInfo ci = attrType.GetConstructor(new Type[]{typeof(string), typeof(object), typeof(object)});
+						if (ci != null)
+						{
+							object[] param = new object[] {attr.Name, attr.Value, attr.Tag};
+							newAttr = (IAttribute) ci.Invoke(param);
+						}											
+					}
+					if (newAttr != null)
+					{				
+						fi.SetValue(this, newAttr);
+						CreateAttribute(newAttr);
+					}
+				}
+			}
+        }
+
+		#endregion
+
+		#region IElement Members
+
+        public bool HasAttributes()
+        {
+            return _attrs.Count > 0;
+        }
+
+        public void CreateAttribute(IAttribute attr)
+        {
+            _attrs.Add(attr);
+        }
+
+        public IAttribute CreateAttribute(string name, object tag)
+		{
+            Attribute attr = new Attribute(name, "", tag);
+			CreateAttribute(attr);
+			return attr;
+		}
+
+        public ICollection GetAttributes()
+        {
+            return _attrs;
+        }
+
+        #endregion
+
+        #region IElement Members
+
+        public bool HasChildElements()
+        {
+            return (_children.Count > 0);
+        }
+
+        public ICollection GetChildElements()
+        {
+            return _children;
+        }
+
+        public void AppendChild(IElement elem)
+        {
+            _children.Add(elem);
+            // A child takes on the parent's kind at the moment it is added.
+            elem.Kind = this.Kind;
+        }
+
+        #endregion
+
+        /// <summary>
+        /// Evaluates this element and then its children depth-first, checking the controller for
+        /// interruption between steps.
+        /// </summary>
+        public void Eval(object context)
+        {
+            if (_controller != null && _controller.IsInterrupted())
             {
-                Value = val.Trim();
+                return;
             }
-        }      
-    }
 
-    /// <summary>
-    /// конкретный класс атрибута элемента 
-    /// </summary>
-    public sealed class Attribute : BaseAbstractAttribute
-    {
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        public Attribute()
-        {}
+            // Children added by _Eval are reported to the controller as extra work.
+            int childCount = _children.Count;
 
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        public Attribute(string name, object ivalue):base(name, ivalue)
-        { }
+            _Eval(context); 
 
-        
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        /// <param name="tag">?</param>
-        public Attribute(string name, object ivalue, object tag):base(name, ivalue, tag)
-        { }
-
-        public override XmlElement ConvertToXmlElement(XmlDocument dom)
-        {
-            XmlElement el = dom.CreateElement(Name.ToLower());
-            // Throws if Value is null.
-            el.InnerText = Value.ToString();
-            return el;
-        }
-    }
-
-    /// <summary>
-    /// класс атрибута элемента - преформатированный текст
-    /// </summary>
-    public sealed class AttributePreformattedText : BaseAbstractAttribute
-    {
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        public AttributePreformattedText()
-        {}
-
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        public AttributePreformattedText(string name, object ivalue):base(name, ivalue)
-        { }
-        
-        /// <summary>
-        /// конструктор
-        /// </summary>
-        /// <param name="name">имя атрибута</param>
-        /// <param name="ivalue">значение атрибута по-умолчанию</param>
-        /// <param name="tag">?</param>
-        public AttributePreformattedText(string name, object ivalue, object tag):base(name, ivalue, tag)
-        {}
-
-        /// <summary>
-        /// Each CRLF-separated line becomes its own &lt;p&gt;. E.g. "a\r\nb" gives
-        /// &lt;p&gt;a&lt;/p&gt;&lt;p&gt;b&lt;/p&gt;, and a trailing CRLF adds an empty &lt;p&gt;.
-        /// </summary>
-        public override XmlElement ConvertToXmlElement(XmlDocument dom)
-        {
-			XmlElement elem = dom.CreateElement(Name.ToLower());
-
-			string text = Value.ToString();
-			XmlElement node = dom.CreateElement("p");
-
-            int start = 0;
-            int pos = text.IndexOf("\r\n", 0);
-            while (pos != -1)
+            if (childCount != _children.Count && _controller != null)
             {
-                node.InnerText = text.Substring(start, pos - start);
-				elem.AppendChild(node);
-                node = dom.CreateElement("p");
-                // Skip the two characters of "\r\n".
-                start = pos + 2;
-                pos = text.IndexOf("\r\n", start);
+                if (_controller.IsInterrupted()) { return; }
+                _controller.UpdateProcess(_children.Count - childCount);
             }
 
-			node.InnerText = text.Substring(start);
-			elem.AppendChild(node);
+            if (HasChildElements())
+            {
+                foreach (object obj in _children)
+                {
+                    ((IElement) obj).Eval(context); 
 
-			return elem;
+                    if (_controller != null)
+                    {
+                        if (_controller.IsInterrupted()) { return; }
+
+                        _controller.DoStep();
+                    }
+                }
+            }
         }
-        
+
+        public XmlElement ConvertToXmlElement(XmlDocument dom)
+        {
+            // The tag name is the lower-cased element name, so that name must be a valid XML name.
+            XmlElement elem = dom.CreateElement(Name.ToLower());
+
+            elem.Attributes.Append(dom.CreateAttribute("value"));
+            elem.Attributes["value"].Value = Value;
+            elem.Attributes.Append(dom.CreateAttribute("desc"));
+            elem.Attributes["desc"].Value = Desc;
+
+            foreach (IAttribute attr in _attrs)
+            {
+                elem.AppendChild(attr.ConvertToXmlElement(dom));
+            }
+
+            if (HasChildElements())
+            {
+                foreach (IElement child in _children)
+                {
+                    elem.AppendChild(child.ConvertToXmlElement(dom));
+                }
+            }    
+            return elem;
+        }
     }
 }
