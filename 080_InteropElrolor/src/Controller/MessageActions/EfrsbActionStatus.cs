@@ -1,62 +1,64 @@
-using System;
-using System.Collections.Generic;
-using System.Reflection;
-
 namespace Interop.Elrolor.Controller.MessageActions
 {
     /// <summary>
-    /// Описывает EFRSB-код статуса результата действия.
+    /// Values are implicit and sequential from 0, so inserting a member renumbers every later one.
+    /// The second attribute argument, true, marks only Success, AlreadyFilled and Skipped.
     /// </summary>
-    [AttributeUsage(AttributeTargets.Field, AllowMultiple = false)]
-    public class EfrsbStatusAttribute : Attribute
-    {
-        public string Code { get; }
-        public bool IsSuccess { get; }
-
-        public EfrsbStatusAttribute(string code, bool isSuccess = false)
-        {
-            Code = code;
-            IsSuccess = isSuccess;
-        }
-    }
-
-    /// <summary>
-    /// Расширения для EfrsbActionStatus: получение кода и проверки успешности.
-    /// </summary>
-    public static class EfrsbActionStatusExtensions
+    public enum EfrsbActionStatus
     {
         /// <summary>
-        /// Built once in the static constructor and only read afterwards.
+        /// Пустое, является значением по умолчанию, возвращается как признак того, что документ что-то не нашел (в lookup'ах) или вообще корявый
         /// </summary>
-        private static readonly Dictionary<EfrsbActionStatus, EfrsbStatusAttribute> _cache;
+        [EfrsbStatus("NONE")]
+        None = 0,
 
-        static EfrsbActionStatusExtensions()
-        {
-            _cache = new Dictionary<EfrsbActionStatus, EfrsbStatusAttribute>();
-            // Statuses without EfrsbStatusAttribute are left out of the cache and fall back in
-            // GetCode and IsSuccess.
-            foreach (EfrsbActionStatus status in Enum.GetValues(typeof(EfrsbActionStatus)))
-            {
-                // GetField by name returns the first declared field when several enum members
-                // share a value, so aliases reuse that field's attribute.
-                var attr = typeof(EfrsbActionStatus).GetField(status.ToString())
-                    ?.GetCustomAttribute<EfrsbStatusAttribute>();
-                if (attr != null)
-                    _cache[status] = attr;
-            }
-        }
+        /// <summary>
+        /// Дейстие завершено успешно
+        /// </summary>
+        [EfrsbStatus("OK", true)]
+        Success,
 
-        /// <summary>Возвращает EFRSB-код для статуса.</summary>
-        public static string GetCode(this EfrsbActionStatus status)
-        {
-            return _cache.TryGetValue(status, out var attr) ? attr.Code : status.ToString();
-        }
+        /// <summary>
+        /// Действие не выполнено, т.к. было выполнено ранее
+        /// </summary>
+        [EfrsbStatus("ALREADY-FILLED", true)]
+        AlreadyFilled,
 
-        /// <summary>Возвращает true, если статус означает успешное завершение.</summary>
-        public static bool IsSuccess(this EfrsbActionStatus status)
-        {
-            // Missing attribute means not successful.
-            return _cache.TryGetValue(status, out var attr) && attr.IsSuccess;
-        }
+        /// <summary>
+        /// Выполнение пропущено: ситуация предусмотренная
+        /// </summary>
+        [EfrsbStatus("SKIP", true)]
+        Skipped,
+
+        /// <summary>
+        /// Выполнение пропущено: ситуация предусмотренная
+        /// </summary>
+        /// Например: нет необходимости поставить ссылку на ПЗ в поле "ссылка на ПЗ" ЗвГКИ
+        [EfrsbStatus("NOT-FOUND")]
+        NotFound,
+
+        /// <summary>
+        /// Ошибка: не появилось нужное сообщение в течение timeout
+        /// </summary>
+        [EfrsbStatus("NOT-APPEARED")]
+        NotAppeared,
+
+        /// <summary>
+        /// Ошибка: не закончились срабатывания тригеров в интервале timeout
+        /// </summary>
+        [EfrsbStatus("TIMEOUT")]
+        Timeout,
+
+        /// <summary>
+        /// Ошибка: указано некорректное значение
+        /// </summary>
+        [EfrsbStatus("INVALID")]
+        InvalidInput,
+
+        /// <summary>
+        /// Иная ошибка, в данных ЕФРСБ или в данных Datamart или в сетевом соединении 
+        /// </summary>
+        [EfrsbStatus("FAIL")]
+        Failed
     }
 }
