@@ -163,7 +163,6 @@ namespace MIRENOR.App.Forms.MailList
 
         public bool ExtractZip(String filepath, IWin32Window owner)
         {
-            //#72124 Сообщение об ошибке - InvalidOperationException 
             //Проверяем переданный файл
 
             if (!File.Exists(filepath))
@@ -972,7 +971,7 @@ namespace MIRENOR.App.Forms.MailList
                     {
                         fileName = Path.GetFileName(pdfFilePath);
 
-                        //#73951 - копируем присоединённый файл в папку по имени коллекции (тлько тут)
+                        //копируем присоединённый файл в папку по имени коллекции (тлько тут)
                         File.Copy(pdfFilePath, Path.Combine(_archiveExtractDir, fileName), true);
 
                         var mailInfo = new MailInfo();
