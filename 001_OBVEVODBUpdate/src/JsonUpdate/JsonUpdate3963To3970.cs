@@ -25,7 +25,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
             logger_.InfoFormat("Start update json verson {0}", "3.96.3 -- 3.97.0");
 
             UpdateItemData(connection);
-            Update15686_3970(connection);
+            UpdateJointClaims_3970(connection);
         }
 
         private void UpdateItemData(IDbConnection connection)
@@ -142,7 +142,7 @@ namespace OBVEVO.DBUpdate.JsonUpdate
         /// Gives every creditor an empty "idСовместныхТребований" list and every meeting an empty
         /// "совместныеТребования" list, all inside one transaction.
         /// </summary>
-        private void Update15686_3970(IDbConnection connection)
+        private void UpdateJointClaims_3970(IDbConnection connection)
         {
             using (var command = connection.CreateCommand())
             {
