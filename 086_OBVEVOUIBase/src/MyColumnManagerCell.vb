@@ -35,16 +35,17 @@ Public Class MyColumnManagerCell
     ''' Left indent for the first visible header while the grid has groups; text and underline both
     ''' use it.
     ''' </summary>
-    Private Const np As Integer = 20
+    Private Const GroupedFirstIndent As Integer = 20
 
     ''' <summary>
     ''' Left indent for the first visible header when the grid has no groups.
     ''' </summary>
-    Private Const a As Integer = 3
+    Private Const FirstIndent As Integer = 3
     ''' <summary>
-    ''' Feeds the header padding (B + 6 = 8) and the underline start (indent + B + 2).
+    ''' Feeds the header padding (PaddingBase + 6 = 8) and the underline start (indent +
+    ''' PaddingBase + 2).
     ''' </summary>
-    Private Const B As Integer = 2
+    Private Const PaddingBase As Integer = 2
 
 
     Protected ReadOnly Property IsGrouping As Boolean
@@ -146,11 +147,11 @@ Public Class MyColumnManagerCell
 
         Dim imageRect As Rectangle, textRect As Rectangle
         theme.CalculateColumnHeaderRectangles(e.DisplayRectangle, state, Me.GridControl.RightToLeft = RightToLeft.Yes,
-                                             B + 6, textRect, imageRect)
-        ' Same indent as the underline start, minus its extra B + 2: 20 when grouping, 3
+                                             PaddingBase + 6, textRect, imageRect)
+        ' Same indent as the underline start, minus its extra PaddingBase + 2: 20 when grouping, 3
         ' otherwise.
         If IsFirst Then
-            textRect.X += CType(IIf(IsGrouping, np, a), Integer)
+            textRect.X += CType(IIf(IsGrouping, GroupedFirstIndent, FirstIndent), Integer)
         End If
 
         ' paint image
@@ -203,7 +204,7 @@ Public Class MyColumnManagerCell
         Dim p0 As New Point(rectangle.X, rectangle.Y + rectangle.Height - 1)
         Dim p1 As New Point(rectangle.X + rectangle.Width - 1, rectangle.Y + rectangle.Height - 1)
         If IsFirst Then
-            p0.X += CType(IIf(IsGrouping, np, a), Integer) + B + 2
+            p0.X += CType(IIf(IsGrouping, GroupedFirstIndent, FirstIndent), Integer) + PaddingBase + 2
         End If
 
         ' The pen is created and disposed on every paint.
