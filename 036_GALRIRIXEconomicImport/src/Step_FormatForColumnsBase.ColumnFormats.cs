@@ -165,10 +165,10 @@ namespace GALRIRIX.Economic.Import
                     if (format == "") format = FORMAT_NOT_SET;
 
                     System.Data.DataRow dataRow = dtTF.NewRow();
-                    dataRow[0] = (object)num++;
-                    dataRow[1] = (object)column_format.Name;
-                    dataRow[2] = (object)format;
-                    dataRow[3] = (object)column_format.IsMandatory;
+                    dataRow[0] = num++;
+                    dataRow[1] = column_format.Name;
+                    dataRow[2] = format;
+                    dataRow[3] = column_format.IsMandatory;
                     dtTF.Rows.Add(dataRow);
                 }
             }
@@ -380,7 +380,7 @@ namespace GALRIRIX.Economic.Import
             // The new flag comes from the table cell and is written back, so the grid and the
             // settings keep the same value.
             container_column.IsMandatory = !(bool)dtTableFormat.Rows[iRow][3];
-            dtTableFormat.Rows[iRow][3] = (object)container_column.IsMandatory;
+            dtTableFormat.Rows[iRow][3] = container_column.IsMandatory;
         }
 
         private void Grid_FormatCol_IsMandatoryVal_Click(object sender, EventArgs e)
@@ -590,7 +590,7 @@ namespace GALRIRIX.Economic.Import
             // The item is checked when the column already uses this parser instance.
             MenuItem mitem = new MenuItem(parser.Name)
             {
-                Checked = parsers.Contains((object)parser)
+                Checked = parsers.Contains(parser)
             };
             mitem.Click += new EventHandler(this.mitem_Select);
             return mitem;
@@ -604,10 +604,10 @@ namespace GALRIRIX.Economic.Import
             // The parser is looked up again by the menu text, and clicking toggles it in the
             // column's list.
             ICellParser cellParser = PredefinedIns.TableParsers.FindParserByName(text);
-            if (parsers.Contains((object)cellParser))
-                parsers.Remove((object)cellParser);
+            if (parsers.Contains(cellParser))
+                parsers.Remove(cellParser);
             else
-                parsers.Add((object)cellParser);
+                parsers.Add(cellParser);
             
             UpdateColumnAfterChanging(index);
         }
@@ -620,7 +620,7 @@ namespace GALRIRIX.Economic.Import
         protected void CopyArrayList(ArrayList arr, ArrayList newArr)
         {
             foreach (ICellParser obj in arr)
-                newArr.Add((object)obj);
+                newArr.Add(obj);
         }
 
         protected bool NotContainsName(ArrayList parsers, string name)
@@ -661,7 +661,7 @@ namespace GALRIRIX.Economic.Import
             foreach (ICellParser parser in parsers)
             {
                 if (parser.Type == type)
-                    deleteParsers.Add((object)parser);
+                    deleteParsers.Add(parser);
             }
             this.DeleteParser(deleteParsers, parsers);
         }
@@ -669,7 +669,7 @@ namespace GALRIRIX.Economic.Import
         protected void DeleteParser(ArrayList deleteParsers, ArrayList parsers)
         {
             foreach (ICellParser parser in deleteParsers)
-                parsers.Remove((object)parser);
+                parsers.Remove(parser);
         }
 
         #region -=== lnk_Save_clicked ===-
