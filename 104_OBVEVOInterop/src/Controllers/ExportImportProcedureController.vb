@@ -469,7 +469,7 @@ Namespace OBVEVO.Interop.Controllers
         ''' <param name="manProcDS">Набор данных ведения</param>
         ''' <param name="row">Строка с данными для заполнения</param>
         ''' <remarks>
-        ''' Используется для прохождения обратнойсовместимости при экспорт-импорте. Для задач №4173, №27893
+        ''' Используется для прохождения обратнойсовместимости при экспорт-импорте.
         ''' </remarks>
         Public Shared Sub FillDataInManagerProcedureRow(reader As XmlReader, manProcDS As ManagerProcedureDS, row As ManagerProcedureDS.ManagerProcedureRow)
             ' This is fetched once per call for the comparison in the appoint and deceased
