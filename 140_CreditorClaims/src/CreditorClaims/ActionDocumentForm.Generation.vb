@@ -38,7 +38,7 @@ Partial Public Class ActionDocumentForm
         Return romeNumber
     End Function
 
-    Private Sub GenerateBulletins(ByVal documentGroupId As Guid, ByVal mailOutId As Guid, documentDate As Date, Optional ueInfoText As String = "")
+    Private Sub GenerateBulletins(ByVal documentGroupId As Guid, ByVal mailOutId As Guid, documentDate As Date, Optional infoText As String = "")
         Dim arAI(-1) As AgendaItem
         Dim AIIds As New ArrayList
         ' With an empty group id, no agenda items are loaded and the id list stays empty.
@@ -60,7 +60,7 @@ Partial Public Class ActionDocumentForm
                                                 sCountsOfVotersPerMeeting, True, Nothing)
         ' The lists are filled by the call above. Note the argument order here: sums before end
         ' currencies, the reverse of that call.
-        GenerateAndSendDocuments(mailOutId, arDebts, documentDate, arSums, arEndCurr, ueInfoText)
+        GenerateAndSendDocuments(mailOutId, arDebts, documentDate, arSums, arEndCurr, infoText)
     End Sub
 
     Private Sub GenerateForContacts(ByVal mailOutList As ArrayList, ByVal mailId As Guid, ByVal docDate As Date)
@@ -161,7 +161,7 @@ Partial Public Class ActionDocumentForm
 
     End Sub
 
-    Private Sub GenerateDocument(ByVal documentGroupId As Guid, documentDate As Date, Optional ueInfoText As String = "", Optional Sum As String = "", Optional IsSigningByRepresentative As Boolean = False, _
+    Private Sub GenerateDocument(ByVal documentGroupId As Guid, documentDate As Date, Optional infoText As String = "", Optional Sum As String = "", Optional IsSigningByRepresentative As Boolean = False, _
                                   Optional defaultEmailAddress As String = Nothing, Optional isSendMailOutMessage As Boolean = False, Optional showRepresentative As Boolean = False)
         ' Everything below runs only when OldDocumentGenerationWithDocumentArchive is set. The
         ' other path returns here.
