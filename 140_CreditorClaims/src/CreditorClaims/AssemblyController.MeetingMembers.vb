@@ -23,12 +23,12 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Получение JSON собрания по Id и установка его в свойство AssemblySourceCache
         ''' </summary>
-        Public Function GetAssemblyJsonAndSetCache(dificationId As String) As String
+        Public Function GetAssemblyJsonAndSetCache(assemblyId As String) As String
             Logger.WarnFormat("AssemblyController начали выполнение GetAssemblyJsonByIdAndSetAssemblyCacheInAMA")
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали установку собрания как текущего")
             ' The cache must be set before anything else. GetVoteMembersJson,
             ' GetGroupVoteMembersJson and GetNotificationMembersJson read AssemblyID from it.
-            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(dificationId)))
+            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(assemblyId)))
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - закончили установку собрания как текущего")
             Logger.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали назначение CurrentState")
             Dim assembly = CurrentState.AssemblySourceCache
@@ -71,9 +71,9 @@ Namespace ManagerProcedureForms
         End Function
 
 
-        Public Function GetCommCreditorMembersJson(assemblyid As Guid, ueInfoText As String) As String
+        Public Function GetCommCreditorMembersJson(assemblyid As Guid, meetingJson As String) As String
             Dim uniq = assemblyid
-            Dim selmeeting = JsonConvert.DeserializeObject(Of Meeting)(ueInfoText)
+            Dim selmeeting = JsonConvert.DeserializeObject(Of Meeting)(meetingJson)
             Return JsonConvert.SerializeObject(GetCommCreditorsFromAssemblies(uniq, selmeeting))
         End Function
 
@@ -341,11 +341,11 @@ Namespace ManagerProcedureForms
 
 
 
-        Public Function GetGroupClaimsBuildersCreditorsForMembers(datefromcurr As String, dificationId As Guid) As String
+        Public Function GetGroupClaimsBuildersCreditorsForMembers(datefromcurr As String, buildingId As Guid) As String
             Logger.WarnFormat("AssemblyController начали выполнение GetGroupClaimsBuildersCreditorsForMembers")
             Dim datcurr = JsonConvert.DeserializeObject(Of Date)(datefromcurr)
 
-            Return Model.Assembly.JsonDBFactory.GetGroupClaimsBuildersCreditorsForMembers(AMAState.ManProcId, dificationId, datcurr)
+            Return Model.Assembly.JsonDBFactory.GetGroupClaimsBuildersCreditorsForMembers(AMAState.ManProcId, buildingId, datcurr)
         End Function
 
 

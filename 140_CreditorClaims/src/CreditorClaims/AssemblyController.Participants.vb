@@ -365,15 +365,15 @@ Namespace ManagerProcedureForms
 			End If
 			Return fioFromProcedureMember
 		End Function
-		Private Function MapContactSearchResult(ueInfoText As ContactDS.ContactRow) As OBVEVO.Domain.Search.ContactSearchResult
-			Dim isPhysical = ueInfoText.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
-			Dim result = CType(ContactMapper.CreateContactSearchResult(ueInfoText, False), OBVEVO.Domain.Search.ContactSearchResult)
+		Private Function MapContactSearchResult(contactRow As ContactDS.ContactRow) As OBVEVO.Domain.Search.ContactSearchResult
+			Dim isPhysical = contactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
+			Dim result = CType(ContactMapper.CreateContactSearchResult(contactRow, False), OBVEVO.Domain.Search.ContactSearchResult)
 			' An empty correspondence address falls back to AddressF.
 			If String.IsNullOrEmpty(result.СorrespondenceAddress) Then result.СorrespondenceAddress = result.AddressF
 			' Physical persons get a name built from parts; organisations use lastname as the
 			' title and shortname, falling back to the title, as the short title.
-			result.Title = If(isPhysical, StringUtils.FullName(ueInfoText.firstname, ueInfoText.middlename, ueInfoText.lastname), ueInfoText.lastname)
-			result.ShortTitle = If(isPhysical, StringUtils.ShortName(ueInfoText.firstname, ueInfoText.middlename, ueInfoText.lastname), ueInfoText.shortname)
+			result.Title = If(isPhysical, StringUtils.FullName(contactRow.firstname, contactRow.middlename, contactRow.lastname), contactRow.lastname)
+			result.ShortTitle = If(isPhysical, StringUtils.ShortName(contactRow.firstname, contactRow.middlename, contactRow.lastname), contactRow.shortname)
 
 			If String.IsNullOrEmpty(result.ShortTitle) Then
 				result.ShortTitle = result.Title
@@ -382,7 +382,7 @@ Namespace ManagerProcedureForms
 		End Function
 		''' <param name="troller">путь для сохранения файла</param>
 		''' <returns>пусть до сохраненного файла</returns>
-		Public Function SaveNotificationFile(ueInfoText As String, cal_group_title As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal troller As String = Nothing, Optional ByRef eEfrsbSetting As Boolean = True) As String
+		Public Function SaveNotificationFile(customTemplate As String, cal_group_title As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal troller As String = Nothing, Optional ByRef eEfrsbSetting As Boolean = True) As String
 			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 			Dim path_to_html As String = String.Empty
@@ -421,7 +421,7 @@ Namespace ManagerProcedureForms
 				Dim sw As New IO.StreamWriter(String.Concat(path_to_doc, ".html"))
 				Try
 					TypeLogger.DebugFormat("Начинаю запись в файл {0}", String.Concat(path_to_doc, ".html"))
-					sw.Write(InsertManagerSignature(110, 110, ueInfoText))
+					sw.Write(InsertManagerSignature(110, 110, customTemplate))
 					sw.Dispose()
 				Catch ex As Exception
 					TypeLogger.DebugFormat("Не удалось записать данныe в файл {0} {1}", String.Concat(path_to_doc, ".html"), ex.Message)

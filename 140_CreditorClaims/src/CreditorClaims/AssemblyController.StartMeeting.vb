@@ -36,25 +36,25 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Получить список соответствующих типу сборки кредиторов
         ''' </summary>
-        ''' <param name="dificationId">Идентификатор собрания</param>
+        ''' <param name="buildingId">Идентификатор собрания</param>
         ''' <returns>Список соответствующих типу сборки кредиторов</returns>
-        Public Function GetBuilderCreditorsForMembers(dificationId As Guid, assemblyDate_json As String) As String
+        Public Function GetBuilderCreditorsForMembers(buildingId As Guid, assemblyDate_json As String) As String
 
             Logger.WarnFormat("AssemblyController начали выполнение GetBuilderCreditorsForMembers")
             Dim assemblyDate As DateTime = JsonConvert.DeserializeObject(Of DateTime)(assemblyDate_json)
-            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForMembers(AMAState.ManProcId, dificationId, assemblyDate)
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForMembers(AMAState.ManProcId, buildingId, assemblyDate)
         End Function
 
         ''' <summary>
         ''' Получить список соответствующих типу сборки кредиторов с лицами на уведомление
         ''' </summary>
-        ''' <param name="dificationId">Идентификатор собрания</param>
+        ''' <param name="buildingId">Идентификатор собрания</param>
         ''' <returns>Список соответствующих типу сборки кредиторов с лицами на уведомление</returns>
-        Public Function GetBuilderCreditorsForNotification(dificationId As Guid, assemblyDate_json As String) As String
+        Public Function GetBuilderCreditorsForNotification(buildingId As Guid, assemblyDate_json As String) As String
 
             Logger.WarnFormat("AssemblyController начали выполнение GetBuilderCreditorsForNotification")
             Dim assemblyDate As DateTime = JsonConvert.DeserializeObject(Of DateTime)(assemblyDate_json)
-            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForNotification(AMAState.ManProcId, dificationId, assemblyDate)
+            Return OBVEVO.Model.Assembly.JsonDBFactory.GetBuilderCreditorsForNotification(AMAState.ManProcId, buildingId, assemblyDate)
         End Function
 
         ''' <summary>
