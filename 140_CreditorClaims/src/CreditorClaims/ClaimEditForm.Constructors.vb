@@ -80,7 +80,7 @@ Partial Public Class ClaimEditForm
 #Region "Constructors"
 
     Public Sub New(ByVal claimId As Guid, ByVal claim_manproc_id As Guid,
-                    Optional ByVal cal_group_title As Boolean = False, Optional numberLine As String = "", Optional moveClaimToOtherCategory As Boolean = False, Optional dificationId As Guid = Nothing)
+                    Optional ByVal cal_group_title As Boolean = False, Optional numberLine As String = "", Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
         ' The control assignments below rely on the parameterless constructor having run first.
         Me.New()
         If Not String.IsNullOrEmpty(numberLine) Then
@@ -96,7 +96,7 @@ Partial Public Class ClaimEditForm
         _claimId = claimId
         Me._creditorId = claim_manproc_id
         Me._isNew = moveClaimToOtherCategory
-        Me._linkedTransactionId = dificationId
+        Me._linkedTransactionId = linkedTransactionId
         If Common.g_IsEnterprise Then
             _projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(Me._creditorId)
         End If
@@ -104,7 +104,7 @@ Partial Public Class ClaimEditForm
     End Sub
 
 
-    Public Sub New(ByVal claim_manproc_id As Guid, ByVal Sum As Byte, Optional dificationId As Guid = Nothing,
+    Public Sub New(ByVal claim_manproc_id As Guid, ByVal Sum As Byte, Optional accountId As Guid = Nothing,
                    Optional ByVal commitment As String = "")
         Me.New()
         Me._creditorId = claim_manproc_id
@@ -115,8 +115,8 @@ Partial Public Class ClaimEditForm
         End If
         txtNumberLine.ReadOnly = True
         ' A non-empty id is kept in _accountId and later loaded as a contact in ConfigureControls.
-        If dificationId <> Guid.Empty Then
-            _accountId = dificationId
+        If accountId <> Guid.Empty Then
+            _accountId = accountId
         End If
         Me._commitment = commitment
         If Common.g_IsEnterprise Then
@@ -143,7 +143,7 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Public Sub New(ByVal claim_manproc_id As Guid, FilterDS As CreditorRegistryDS, Optional ByVal Claim_Id As Guid = Nothing, Optional listSelection As List(Of SelectionInfo) = Nothing, Optional cal_group_title As Boolean = False, Optional moveClaimToOtherCategory As Boolean = False, Optional dificationId As Guid = Nothing)
+    Public Sub New(ByVal claim_manproc_id As Guid, FilterDS As CreditorRegistryDS, Optional ByVal Claim_Id As Guid = Nothing, Optional listSelection As List(Of SelectionInfo) = Nothing, Optional cal_group_title As Boolean = False, Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
         Me.New()
         If Settings.Instance.ASaveLog Then
             Me._logPrefix = "Изменена запись "
@@ -157,7 +157,7 @@ Partial Public Class ClaimEditForm
         _claimId = Claim_Id
         Me._creditorId = claim_manproc_id
         Me._isNew = moveClaimToOtherCategory
-        Me._linkedTransactionId = dificationId
+        Me._linkedTransactionId = linkedTransactionId
 
         If Common.g_IsEnterprise Then
             Me._projectGroup = GARTARO.Data.CS.UserPermission.ProjectGroupController.Instance.GetByManProcId(_creditorId)

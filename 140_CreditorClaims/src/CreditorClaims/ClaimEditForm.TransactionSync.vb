@@ -303,15 +303,15 @@ Partial Public Class ClaimEditForm
 
     End Sub
 
-    Private Function SelectHistoryRow(dificationId As Guid) As Boolean
+    Private Function SelectHistoryRow(historyId As Guid) As Boolean
         ' An empty id never matches, so cells whose empty value converts to Guid.Empty are never
         ' selected.
-        If dificationId = Guid.Empty Then Return False
+        If historyId = Guid.Empty Then Return False
 
         For Each gridRow As DataGridViewRow In dgvHist.Rows
             Dim val As Object = gridRow.Cells("hist_id").Value
             Dim CurHistId As Guid = If(val Is Nothing, Nothing, CType(val, Guid))
-            If CurHistId = dificationId Then
+            If CurHistId = historyId Then
                 gridRow.Selected = True
                 Return True
             End If
@@ -383,13 +383,13 @@ Partial Public Class ClaimEditForm
 
     End Sub
 
-    Private Sub SyncClaimDate(ueInfoText As CreditorRegistryDS.CreditorClaimHistoryRow, accountTransactionText As AccountDS.AccountTransactionRow)
+    Private Sub SyncClaimDate(historyRow As CreditorRegistryDS.CreditorClaimHistoryRow, accountTransactionText As AccountDS.AccountTransactionRow)
         ' An invalid date leaves both rows untouched.
         Dim validateDateClaimPurpose As Boolean = ValidationContext.DateIsValid(mtbClaimDate, False)
 
-        If ueInfoText IsNot Nothing Then
+        If historyRow IsNot Nothing Then
             If validateDateClaimPurpose Then
-                If ueInfoText.date_paid <> CDate(mtbClaimDate.Text) Then ueInfoText.date_paid = CDate(mtbClaimDate.Text)
+                If historyRow.date_paid <> CDate(mtbClaimDate.Text) Then historyRow.date_paid = CDate(mtbClaimDate.Text)
             End If
         End If
 
@@ -400,10 +400,10 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Private Sub SyncClaimSum(ueInfoText As CreditorRegistryDS.CreditorClaimHistoryRow, accountTransactionText As AccountDS.AccountTransactionRow)
+    Private Sub SyncClaimSum(historyRow As CreditorRegistryDS.CreditorClaimHistoryRow, accountTransactionText As AccountDS.AccountTransactionRow)
         ' An invalid or zero sum leaves both rows untouched. Values are compared as Double.
-        If ueInfoText IsNot Nothing AndAlso ValidationContext.CurrencyIsValid(txtClaimSum) AndAlso CDbl(txtClaimSum.Text) <> 0.0 AndAlso CDbl(ueInfoText.sum_paid) <> CDbl(txtClaimSum.Text) Then
-            ueInfoText.sum_paid = CDec(txtClaimSum.Text)
+        If historyRow IsNot Nothing AndAlso ValidationContext.CurrencyIsValid(txtClaimSum) AndAlso CDbl(txtClaimSum.Text) <> 0.0 AndAlso CDbl(historyRow.sum_paid) <> CDbl(txtClaimSum.Text) Then
+            historyRow.sum_paid = CDec(txtClaimSum.Text)
         End If
         If accountTransactionText IsNot Nothing AndAlso ValidationContext.CurrencyIsValid(txtClaimSum) AndAlso CDbl(txtClaimSum.Text) <> 0.0 AndAlso CDbl(Math.Abs(accountTransactionText.amount)) <> CDbl(txtClaimSum.Text) Then
             ' The stored sign is kept: an amount of -500 with 750 entered becomes -750.
@@ -415,9 +415,9 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Private Sub SyncClaimCommitment(ueInfoText As AccountDS.AccountTransactionRow)
-        If ueInfoText IsNot Nothing AndAlso ueInfoText.category <> cbCommitment.Text Then
-            ueInfoText.category = cbCommitment.Text
+    Private Sub SyncClaimCommitment(transactionRow As AccountDS.AccountTransactionRow)
+        If transactionRow IsNot Nothing AndAlso transactionRow.category <> cbCommitment.Text Then
+            transactionRow.category = cbCommitment.Text
         End If
     End Sub
 
