@@ -159,9 +159,9 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Private Sub LoadExclusionDetails(ByVal dificationId As Guid)
+        Private Sub LoadExclusionDetails(ByVal rootClaimId As Guid)
             Dim dS As New CreditorRegistryDS
-            CreditorClaimBO.GetById(dificationId, dS, Nothing)
+            CreditorClaimBO.GetById(rootClaimId, dS, Nothing)
             ' The id must return at least one row; CreditorClaim(0) fails on an empty table.
             Dim creditorClaimRow As CreditorRegistryDS.CreditorClaimRow = dS.CreditorClaim(0)
             ' A missing inclusion date becomes Date.MaxValue rather than staying empty.
@@ -177,10 +177,10 @@ Namespace CreditorClaims
             _objectionText = DBCommon.StringDBValue(creditorClaimRow, "exclude_reason", DBCommon.DBTypeEnum.String)
         End Sub
 
-        Private Sub LoadPreviousGroupExclusion(ByVal dificationId As Guid)
+        Private Sub LoadPreviousGroupExclusion(ByVal groupId As Guid)
             ' Same as LoadExclusionDetails, but the row is found by ClaimId2 and the previous
             ' group id instead of by claim id.
-            Dim dS As CreditorRegistryDS = CreditorClaimBO.GetByPrevGroupId(ClaimId2, dificationId, Nothing)
+            Dim dS As CreditorRegistryDS = CreditorClaimBO.GetByPrevGroupId(ClaimId2, groupId, Nothing)
             Dim creditorClaimRow As CreditorRegistryDS.CreditorClaimRow = dS.CreditorClaim(0)
             If creditorClaimRow.Isdate_inNull Then
                 _finalClaimDate = Date.MaxValue

@@ -159,15 +159,15 @@ Partial Public Class CreditorClaimForm
         End If
     End Sub
 
-    Private Function SelectHistRow(ByVal dificationId As Guid) As Boolean
-        If dificationId = Guid.Empty Then Return False
+    Private Function SelectHistRow(ByVal historyId As Guid) As Boolean
+        If historyId = Guid.Empty Then Return False
 
         For Each row As DataGridViewRow In dgvHist.Rows
             Dim o = row.Cells("hist_id").Value
             ' A null cell becomes Guid.Empty, which never equals the non-empty id checked above.
             ' Only the first match is selected.
             Dim current = If(o Is Nothing, New Guid(), CType(o, Guid))
-            If (current = dificationId) Then
+            If (current = historyId) Then
                 row.Selected = True
                 Return True
             End If

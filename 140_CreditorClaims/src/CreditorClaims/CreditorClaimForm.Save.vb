@@ -183,28 +183,28 @@ Namespace CreditorClaims
         End Sub
 
         ''' <summary>
-        ''' dificationId selects which of the two demand data sets is used. If no model is passed,
+        ''' isInclusionClaim selects which of the two demand data sets is used. If no model is passed,
         ''' one is built from the existing row or created new.
         ''' </summary>
-        Private Sub SaveEfrsbDemand(dificationId As Boolean, Optional dataModelAboutMessage As DataAboutMessageEfrsbModel = Nothing)
-            Dim demandRow = GetDemandRow(dificationId)
+        Private Sub SaveEfrsbDemand(isInclusionClaim As Boolean, Optional dataModelAboutMessage As DataAboutMessageEfrsbModel = Nothing)
+            Dim demandRow = GetDemandRow(isInclusionClaim)
             If dataModelAboutMessage Is Nothing Then
                 dataModelAboutMessage = DataAboutMessageEfrsbController.GetDataFromRowOrNew(
-                    demandRow, GetRegistryDS, dificationId)
+                    demandRow, GetRegistryDS, isInclusionClaim)
             End If
 
             ' A missing row is created with a fresh id and bound to the current claim.
             If demandRow Is Nothing Then
-                demandRow = GetDemandDataSet(dificationId).EfrsbDemand.NewEfrsbDemandRow()
+                demandRow = GetDemandDataSet(isInclusionClaim).EfrsbDemand.NewEfrsbDemandRow()
                 DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(demandRow, dataModelAboutMessage)
                 demandRow.id = Guid.NewGuid()
                 demandRow.item_id = GetClaimRow.claim_id
-                GetDemandDataSet(dificationId).EfrsbDemand.AddEfrsbDemandRow(demandRow)
+                GetDemandDataSet(isInclusionClaim).EfrsbDemand.AddEfrsbDemandRow(demandRow)
             Else
                 DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(demandRow, dataModelAboutMessage)
             End If
-            UpdateDemands(dificationId)
-            Call UpdateEfrsbLinkText(dificationId)
+            UpdateDemands(isInclusionClaim)
+            Call UpdateEfrsbLinkText(isInclusionClaim)
         End Sub
 
         ''' <summary>
