@@ -30,9 +30,9 @@ Partial Public Class CreditorClaimForm2
 
 #End Region
 
-    Private Function IsNotInContactIds(ByVal dificationId As Guid) As Boolean
+    Private Function IsNotInContactIds(ByVal contactId As Guid) As Boolean
         ' _contactIds must be assigned before this is called.
-        Return Not _contactIds.Contains(dificationId)
+        Return Not _contactIds.Contains(contactId)
     End Function
 
     Friend NotInheritable Class ContactClaimFilter
