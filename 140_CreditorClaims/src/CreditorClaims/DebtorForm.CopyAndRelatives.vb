@@ -97,15 +97,15 @@ Partial Public Class DebtorForm
     ''' one. Any failure while reading, parsing or indexing is rethrown as BOException with the
     ''' original as the inner exception.
     ''' </summary>
-    Public Function GetPhysicIncome(ueInfoText As Integer) As PhysicIncomes
+    Public Function GetPhysicIncome(incomeIndex As Integer) As PhysicIncomes
         Try
             Dim dbModel = Json.JsonConvert.DeserializeObject(Of DebtorPhysicalModel)(_debtorDataSet.Deptor(0).json)
 
-            If ueInfoText > dbModel.incomes.Count - 1 Then
+            If incomeIndex > dbModel.incomes.Count - 1 Then
                 Return Nothing
             End If
 
-            Return dbModel.incomes(ueInfoText)
+            Return dbModel.incomes(incomeIndex)
         Catch ex As Exception
             Throw New OBVEVO.Data.BOException("Ошибка при получении доходов должника", ex)
         End Try
