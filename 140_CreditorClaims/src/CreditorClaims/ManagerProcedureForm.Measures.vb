@@ -12,7 +12,7 @@ Partial Public Class ManagerProcedureForm
     '''<summary>
     '''Удалить 
     '''</summary>
-    Private Sub DeleteAppealAt(ByVal ueInfoText As Integer)
+    Private Sub DeleteAppealAt(ByVal appealIndex As Integer)
 
         '==Проверка наличия прав для удаления дочернего функционального элемента
         Try
@@ -32,9 +32,9 @@ Partial Public Class ManagerProcedureForm
         End Try
         '==/Проверка наличия прав для удаления дочернего функционального элемента
 
-        If Not ueInfoText = -1 Then
+        If Not appealIndex = -1 Then
             ' -1 means no selection. The rights warning still comes first even then.
-            _appeals.RemoveAt(ueInfoText)
+            _appeals.RemoveAt(appealIndex)
             RefreshAppealsList()
         End If
     End Sub
@@ -43,9 +43,9 @@ Partial Public Class ManagerProcedureForm
     '''<summary>
     '''Редактировать 
     '''</summary>
-    Private Sub EditAppealAt(ByVal ueInfoText As Integer)
+    Private Sub EditAppealAt(ByVal appealIndex As Integer)
         ' -1 means no selection, and then neither the rights check nor the dialog runs.
-        If Not ueInfoText = -1 Then
+        If Not appealIndex = -1 Then
 
             '==Проверка наличия прав для изменения дочернего функционального элемента
             Dim ИзменениеЗапрещено As Boolean = False
@@ -66,19 +66,19 @@ Partial Public Class ManagerProcedureForm
 
             If CanMove OrElse IsReadOnlyMode OrElse UseBrowserHistoryEditor Then
 
-                Dim frmArbitration As New ArbitrationAppealForm(ИзменениеЗапрещено, _appeals(ueInfoText))
+                Dim frmArbitration As New ArbitrationAppealForm(ИзменениеЗапрещено, _appeals(appealIndex))
 
                 If frmArbitration.ShowDialog(Me) = DialogResult.OK Then
-                    _appeals(ueInfoText) = frmArbitration.Appeal
+                    _appeals(appealIndex) = frmArbitration.Appeal
                     frmArbitration.Close()
                     RefreshAppealsList()
                 End If
             Else
 
-                Dim Form As New AppealEditForm(ИзменениеЗапрещено, _appeals(ueInfoText))
+                Dim Form As New AppealEditForm(ИзменениеЗапрещено, _appeals(appealIndex))
 
                 If Form.ShowDialog(Me) = DialogResult.OK Then
-                    _appeals(ueInfoText) = Form.CurrentAppeal
+                    _appeals(appealIndex) = Form.CurrentAppeal
                     Form.Close()
 
                     RefreshAppealsList()

@@ -23,146 +23,146 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' The row is filled in place and the same instance is returned.
     ''' </summary>
-    Private Function FillManagerProcedureRow(ByRef ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As ManagerProcedureDS.ManagerProcedureRow
-        DBCommon.SetDbValue(ueInfoText, "manager_id", Util.FormatGuid(_managerId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(ueInfoText, "procedure_id", Util.FormatGuid(_procedureId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(ueInfoText, "deptor_id", Util.FormatGuid(_deptorId), DBCommon.DBTypeEnum.Guid)
+    Private Function FillManagerProcedureRow(ByRef procedureRow As ManagerProcedureDS.ManagerProcedureRow) As ManagerProcedureDS.ManagerProcedureRow
+        DBCommon.SetDbValue(procedureRow, "manager_id", Util.FormatGuid(_managerId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(procedureRow, "procedure_id", Util.FormatGuid(_procedureId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(procedureRow, "deptor_id", Util.FormatGuid(_deptorId), DBCommon.DBTypeEnum.Guid)
 
-        DBCommon.SetDbValue(ueInfoText, "declaration_date", _generalTab.DeclarationDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "description", txtDescription.Text, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "notes", txtNote.Text, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "is_iomanager", CStr(_generalTab.Manager.IsIOManager), DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(procedureRow, "declaration_date", _generalTab.DeclarationDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "description", txtDescription.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "notes", txtNote.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "is_iomanager", CStr(_generalTab.Manager.IsIOManager), DBCommon.DBTypeEnum.Boolean)
 
-        ueInfoText.verdict_def_id = _generalTab.CourtCaseNumber
-        ueInfoText.verdict_id = _generalTab.CourtCaseNumber
+        procedureRow.verdict_def_id = _generalTab.CourtCaseNumber
+        procedureRow.verdict_id = _generalTab.CourtCaseNumber
 
         'Основание
-        DBCommon.SetDbValue(ueInfoText, "procedure_start", _generalTab.BeginFoundation.DocDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "proc_start_resolute", _generalTab.BeginFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "assigned_manager_date", _generalTab.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "assigned_manager_resolute", _generalTab.ManagerAssingFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "beginFoundation", CStr(CInt(_generalTab.BeginFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
+        DBCommon.SetDbValue(procedureRow, "procedure_start", _generalTab.BeginFoundation.DocDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "proc_start_resolute", _generalTab.BeginFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "assigned_manager_date", _generalTab.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "assigned_manager_resolute", _generalTab.ManagerAssingFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "beginFoundation", CStr(CInt(_generalTab.BeginFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
         ' The appeal court is stored only for FIRST_AC foundations. Otherwise it is nulled so a
         ' court from an earlier choice does not remain.
-        If ueInfoText.beginFoundation = DBCommon.FoundationType.FIRST_AC Then
-            ueInfoText.begin_foundation_court = _generalTab.BeginFoundation.AppealCourt
+        If procedureRow.beginFoundation = DBCommon.FoundationType.FIRST_AC Then
+            procedureRow.begin_foundation_court = _generalTab.BeginFoundation.AppealCourt
         Else
-            ueInfoText.Setbegin_foundation_courtNull()
+            procedureRow.Setbegin_foundation_courtNull()
         End If
 
-        DBCommon.SetDbValue(ueInfoText, "appointFoundation", CStr(CInt(_generalTab.ManagerAssingFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
-        If ueInfoText.appointFoundation = DBCommon.FoundationType.FIRST_AC Then
-            ueInfoText.appoint_foundation_court = _generalTab.ManagerAssingFoundation.AppealCourt
+        DBCommon.SetDbValue(procedureRow, "appointFoundation", CStr(CInt(_generalTab.ManagerAssingFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
+        If procedureRow.appointFoundation = DBCommon.FoundationType.FIRST_AC Then
+            procedureRow.appoint_foundation_court = _generalTab.ManagerAssingFoundation.AppealCourt
         Else
-            ueInfoText.Setappoint_foundation_courtNull()
+            procedureRow.Setappoint_foundation_courtNull()
         End If
 
 
-        DBCommon.SetDbValue(ueInfoText, "procedure_finish", _generalTab.FinishDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "assigned_manager_date", _generalTab.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "procedure_finish", _generalTab.FinishDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "assigned_manager_date", _generalTab.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.Date)
 
         'Если выбрана процедура БФЛ, то сохраняем информацию по ПРИЗНАНИЮ ФИЗ ЛИЦА УМЕРШИМ
-        If ueInfoText.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
-            DBCommon.SetDbValue(ueInfoText, "deceased_foundation", CStr(CInt(_generalTab.DeceasedFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
-            DBCommon.SetDbValue(ueInfoText, "deceased_resolution_date", _generalTab.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
-            DBCommon.SetDbValue(ueInfoText, "deceased_foundation_date", _generalTab.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.Date)
-            If ueInfoText.deceased_foundation = DBCommon.FoundationType.FIRST_AC Then
-                ueInfoText.deceased_foundation_court = _generalTab.DeceasedFoundation.AppealCourt
+        If procedureRow.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
+            DBCommon.SetDbValue(procedureRow, "deceased_foundation", CStr(CInt(_generalTab.DeceasedFoundation.FoundationType)), DBCommon.DBTypeEnum.SmallInt)
+            DBCommon.SetDbValue(procedureRow, "deceased_resolution_date", _generalTab.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(procedureRow, "deceased_foundation_date", _generalTab.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.Date)
+            If procedureRow.deceased_foundation = DBCommon.FoundationType.FIRST_AC Then
+                procedureRow.deceased_foundation_court = _generalTab.DeceasedFoundation.AppealCourt
             Else
-                ueInfoText.Setdeceased_foundation_courtNull()
+                procedureRow.Setdeceased_foundation_courtNull()
             End If
         Else
             ' For cases other than Deceased, deceased_foundation is set to -1 and its dates and
             ' court are cleared.
-            DBCommon.SetDbValue(ueInfoText, "deceased_foundation", CStr(-1), DBCommon.DBTypeEnum.SmallInt)
-            ueInfoText.Setdeceased_foundation_dateNull()
-            ueInfoText.Setdeceased_resolution_dateNull()
-            ueInfoText.Setdeceased_foundation_courtNull()
+            DBCommon.SetDbValue(procedureRow, "deceased_foundation", CStr(-1), DBCommon.DBTypeEnum.SmallInt)
+            procedureRow.Setdeceased_foundation_dateNull()
+            procedureRow.Setdeceased_resolution_dateNull()
+            procedureRow.Setdeceased_foundation_courtNull()
         End If
         'Если дата ТЕКУЩЕГО собрания кредиторов задана
         If Not String.IsNullOrEmpty(_generalTab.CourtMeetingDate) Then
             ' The date and time are joined and parsed with de-DE culture, so the date must be in
             ' day.month.year order.
-            ueInfoText.next_session_date = _
+            procedureRow.next_session_date = _
                 Convert.ToDateTime(_generalTab.CourtMeetingDate & " " & _generalTab.CourtMeetingTime, _
                                    System.Globalization.CultureInfo.CreateSpecificCulture("de-DE"))
         Else
             'дата СЛЕДУЮЩЕГО собрания кредикоров не задана
-            ueInfoText.Setnext_session_dateNull()
+            procedureRow.Setnext_session_dateNull()
         End If
-        DBCommon.SetDbValue(ueInfoText, "procedure_continue", _generalTab.ContinueDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "procedure_continue", _generalTab.ContinueDate, DBCommon.DBTypeEnum.Date)
 
         'Обработка вкладки "Дополнительно"
-        DBCommon.SetDbValue(ueInfoText, "registryclose_date", _additionalTab.CreditorRegistryCloseDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "registryclose_date", _additionalTab.CreditorRegistryCloseDate, DBCommon.DBTypeEnum.Date)
         ' With no registry holder contact, both the holder id and owner info are cleared. Owner
         ' info is stored as JSON only when an owner is present and not empty.
         If _additionalTab.CreditorRegistryHolder.ContactId = Guid.Empty Then
-            ueInfoText.Setowner_contact_idNull()
-            ueInfoText.Setowner_infoNull()
+            procedureRow.Setowner_contact_idNull()
+            procedureRow.Setowner_infoNull()
         Else
-            DBCommon.SetDbValue(ueInfoText, "owner_contact_id", Util.FormatGuid(_additionalTab.CreditorRegistryHolder.ContactId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(procedureRow, "owner_contact_id", Util.FormatGuid(_additionalTab.CreditorRegistryHolder.ContactId), DBCommon.DBTypeEnum.Guid)
             If _additionalTab.CreditorRegistryHolder.RegistryOwner Is Nothing OrElse _additionalTab.CreditorRegistryHolder.RegistryOwner.IsEmpty Then
-                ueInfoText.Setowner_infoNull()
+                procedureRow.Setowner_infoNull()
             Else
-                DBCommon.SetDbValue(ueInfoText, "owner_info", JsonConvert.SerializeObject(_additionalTab.CreditorRegistryHolder.RegistryOwner), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(procedureRow, "owner_info", JsonConvert.SerializeObject(_additionalTab.CreditorRegistryHolder.RegistryOwner), DBCommon.DBTypeEnum.String)
             End If
         End If
-        DBCommon.SetDbValue(ueInfoText, "contact_id", Util.FormatGuid(_generalTab.Court.ContactId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(procedureRow, "contact_id", Util.FormatGuid(_generalTab.Court.ContactId), DBCommon.DBTypeEnum.Guid)
 
         If _additionalTab.Rosreestr.ContactId = Guid.Empty Then
-            ueInfoText.Setrosreestr_idNull()
+            procedureRow.Setrosreestr_idNull()
         Else
-            DBCommon.SetDbValue(ueInfoText, "rosreestr_id", Util.FormatGuid(_additionalTab.Rosreestr.ContactId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(procedureRow, "rosreestr_id", Util.FormatGuid(_additionalTab.Rosreestr.ContactId), DBCommon.DBTypeEnum.Guid)
         End If
 
-        DBCommon.SetDbValue(ueInfoText, "judge_name", _generalTab.Judge.Title, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "judge_name", _generalTab.Judge.Title, DBCommon.DBTypeEnum.String)
 
         'Если заявитель - Должник
         If _generalTab.Declarant.ContactType = "Должник" Then
-            DBCommon.SetDbValue(ueInfoText, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
-            DBCommon.SetDbValue(ueInfoText, "declarant_name", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(procedureRow, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(procedureRow, "declarant_name", String.Empty, DBCommon.DBTypeEnum.String)
         Else
             If _generalTab.Declarant.ContactId = System.Guid.Empty Then
-                DBCommon.SetDbValue(ueInfoText, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
+                DBCommon.SetDbValue(procedureRow, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
             Else
-                DBCommon.SetDbValue(ueInfoText, "declarant_id", _generalTab.Declarant.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
+                DBCommon.SetDbValue(procedureRow, "declarant_id", _generalTab.Declarant.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
             End If
 
-            DBCommon.SetDbValue(ueInfoText, "declarant_name", _generalTab.Declarant.Title, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(procedureRow, "declarant_name", _generalTab.Declarant.Title, DBCommon.DBTypeEnum.String)
         End If
 
-        DBCommon.SetDbValue(ueInfoText, "newspaper_no", _publishInfoTab2.NewsPaperNumber, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "poster_no", _publishInfoTab2.NewsPaperMessageNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "newspaper_no", _publishInfoTab2.NewsPaperNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "poster_no", _publishInfoTab2.NewsPaperMessageNumber, DBCommon.DBTypeEnum.String)
 
         ' publication_date must be set before NotifyFirstMeeting, because that method returns when
         ' the row's publication date is null.
-        DBCommon.SetDbValue(ueInfoText, "publication_date", _publishInfoTab2.NewsPaperPublishDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "publication_date", _publishInfoTab2.NewsPaperPublishDate, DBCommon.DBTypeEnum.Date)
         If Not String.IsNullOrEmpty(_publishInfoTab2.NewsPaperPublishDate) Then
-            NotifyFirstMeeting(ueInfoText)
+            NotifyFirstMeeting(procedureRow)
         End If
 
-        DBCommon.SetDbValue(ueInfoText, "newspaper_contact_id", _publishInfoTab2.NewsPaper.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(procedureRow, "newspaper_contact_id", _publishInfoTab2.NewsPaper.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
         'отчет
-        DBCommon.SetDbValue(ueInfoText, "ensurence_dop_name", _additionalTab.InsuranceCompanyAdditional, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "ensurence_dop_number", _additionalTab.InsuranceDateNumberAdditional, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "managerfee", _additionalTab.ManagerFee, DBCommon.DBTypeEnum.Decimal)
-        DBCommon.SetDbValue(ueInfoText, "managerfee_date", _additionalTab.ManagerFeeDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "mask_mail_in", _additionalTab.MaskMailIn, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "mask_mail_out", _additionalTab.MaskMailOut, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "fedresurs_date", _publishInfoTab2.FedresursPublishDate, DBCommon.DBTypeEnum.Date)
-        DBCommon.SetDbValue(ueInfoText, "fedresurs_number", _publishInfoTab2.FedresursMessageNumber, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "inventory_data", _additionalTab.InventoryInfo, DBCommon.DBTypeEnum.String) 'написать коряво для совместимости со старым форматом
-        DBCommon.SetDbValue(ueInfoText, "estimate_data", _additionalTab.EstimateInfo, DBCommon.DBTypeEnum.String) 'написать коряво для совместимости со старым форматом
-        DBCommon.SetDbValue(ueInfoText, "appeals", (New JavaScriptSerializer).Serialize(_appeals), DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "measure", (New JavaScriptSerializer).Serialize(ConvertMeasures(_measures)), DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(ueInfoText, "manager_email", _publishInfoTab2.ManagerEmail, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "ensurence_dop_name", _additionalTab.InsuranceCompanyAdditional, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "ensurence_dop_number", _additionalTab.InsuranceDateNumberAdditional, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "managerfee", _additionalTab.ManagerFee, DBCommon.DBTypeEnum.Decimal)
+        DBCommon.SetDbValue(procedureRow, "managerfee_date", _additionalTab.ManagerFeeDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "mask_mail_in", _additionalTab.MaskMailIn, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "mask_mail_out", _additionalTab.MaskMailOut, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "fedresurs_date", _publishInfoTab2.FedresursPublishDate, DBCommon.DBTypeEnum.Date)
+        DBCommon.SetDbValue(procedureRow, "fedresurs_number", _publishInfoTab2.FedresursMessageNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "inventory_data", _additionalTab.InventoryInfo, DBCommon.DBTypeEnum.String) 'написать коряво для совместимости со старым форматом
+        DBCommon.SetDbValue(procedureRow, "estimate_data", _additionalTab.EstimateInfo, DBCommon.DBTypeEnum.String) 'написать коряво для совместимости со старым форматом
+        DBCommon.SetDbValue(procedureRow, "appeals", (New JavaScriptSerializer).Serialize(_appeals), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "measure", (New JavaScriptSerializer).Serialize(ConvertMeasures(_measures)), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "manager_email", _publishInfoTab2.ManagerEmail, DBCommon.DBTypeEnum.String)
         ' project_group_id and info_about_deposit come from the first loaded ManagerProcedure row,
         ' not from the tabs, so that row must exist.
-        DBCommon.SetDbValue(ueInfoText, "project_group_id", CStr(_managerProcedureData.ManagerProcedure(0).project_group_id), DBCommon.DBTypeEnum.Integer)
+        DBCommon.SetDbValue(procedureRow, "project_group_id", CStr(_managerProcedureData.ManagerProcedure(0).project_group_id), DBCommon.DBTypeEnum.Integer)
 
-        DBCommon.SetDbValue(ueInfoText, "info_about_deposit", _managerProcedureData.ManagerProcedure(0).info_about_deposit, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(procedureRow, "info_about_deposit", _managerProcedureData.ManagerProcedure(0).info_about_deposit, DBCommon.DBTypeEnum.String)
 
-        Return ueInfoText
+        Return procedureRow
     End Function
 
 
