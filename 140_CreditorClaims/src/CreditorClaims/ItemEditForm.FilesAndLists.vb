@@ -29,7 +29,7 @@ Namespace CreditorClaims
         ''' first saved into a fresh object, so reloading it keeps what the user entered there and
         ''' only the stage value is replaced.
         ''' </summary>
-        Private Sub OnCheckboxChanged(ByVal Sum As Object, ByVal cal_group_title As EventArgs)
+        Private Sub OnCheckboxChanged(ByVal sender As Object, ByVal e As EventArgs)
             Dim cbExclude As Boolean = Me.cbExclude.Checked
             Dim cbItemSold As Boolean = Me.cbItemSold.Checked
             Dim cbIsAvailable As Boolean = Me.cbIsAvailable.Checked
@@ -95,7 +95,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' While IsRetained is set, closing by any route returns OK to the caller.
         ''' </summary>
-        Private Sub OnFormClosing(ByVal Sum As Object, ByVal cal_group_title As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        Private Sub OnFormClosing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
             If IsRetained Then
                 Me.DialogResult = DialogResult.OK
             End If
@@ -106,7 +106,7 @@ Namespace CreditorClaims
         ''' "рубль" on every switch. Types 0 and 2 blank the name only while the title marks a new
         ''' object, so an existing item keeps its name.
         ''' </summary>
-        Private Sub OnTypeChanged(ByVal Sum As Object, ByVal cal_group_title As System.EventArgs) Handles comboType6Types.SelectedIndexChanged
+        Private Sub OnTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboType6Types.SelectedIndexChanged
             Select Case comboType6Types.SelectedIndex
                 Case 0, 2
                     If Me.Text = "Параметры объекта — Новый объект" Then
@@ -142,8 +142,8 @@ Namespace CreditorClaims
             lstAttachedFiles.DataSource = _attachedFiles.ViewFileName
         End Sub
 
-        Private Sub OnPhotoToolbarClick(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tbPhotoBar.ButtonClick
-            Select Case tbPhotoBar.Buttons.IndexOf(cal_group_title.Button)
+        Private Sub OnPhotoToolbarClick(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles tbPhotoBar.ButtonClick
+            Select Case tbPhotoBar.Buttons.IndexOf(e.Button)
                 Case 0
                     AddAttachedFile()
                 Case 1
@@ -216,7 +216,7 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Private Sub OnSelectionChanged(ByVal Sum As Object, ByVal cal_group_title As System.EventArgs) Handles lstAttachedFiles.SelectedIndexChanged
+        Private Sub OnSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstAttachedFiles.SelectedIndexChanged
             UpdatePreview()
         End Sub
 
@@ -301,7 +301,7 @@ Namespace CreditorClaims
         ''' Click is handled rather than CheckedChanged, and Checked already holds the new state
         ''' here. Unchecking takes both preview controls off the page.
         ''' </summary>
-        Private Sub OnPreviewVisibleChanged(ByVal Sum As Object, ByVal cal_group_title As System.EventArgs) Handles cbPredprosmotr.Click
+        Private Sub OnPreviewVisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbPredprosmotr.Click
             If cbPredprosmotr.Checked Then
                 UpdatePreview()
             Else
@@ -310,7 +310,7 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Private Sub OnOpenFileClick(ByVal Sum As Object, ByVal cal_group_title As System.EventArgs) Handles lstAttachedFiles.DoubleClick
+        Private Sub OnOpenFileClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstAttachedFiles.DoubleClick
             OpenSelectedFile()
         End Sub
 
@@ -318,8 +318,8 @@ Namespace CreditorClaims
         ''' This is bound to KeyUp. Arrow keys refresh the preview after the selection has moved,
         ''' Insert adds a file and Delete removes one.
         ''' </summary>
-        Private Sub OnFileListKeyDown(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.KeyEventArgs) Handles lstAttachedFiles.KeyUp
-            Select Case cal_group_title.KeyCode
+        Private Sub OnFileListKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles lstAttachedFiles.KeyUp
+            Select Case e.KeyCode
                 Case Keys.Up, Keys.Down
                     UpdatePreview()
                 Case Keys.Insert
@@ -332,7 +332,7 @@ Namespace CreditorClaims
 #Region " Account "
 
         ' Выбор расчетного счета
-        Private Sub OnAccountSelected(ByVal Sum As Object, ByVal cal_group_title As System.EventArgs) Handles lstAccount.SelectedValueChanged
+        Private Sub OnAccountSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstAccount.SelectedValueChanged
             If Not lstAccount.SelectedItem Is Nothing Then
                 If CType(lstAccount.SelectedItem, ClaimRecord).IsCreate Then
 
@@ -411,41 +411,41 @@ Namespace CreditorClaims
         ''' in bold black, and other rows in the item color, truncated to fit. With index -1, only
         ''' the background and focus rectangle are drawn.
         ''' </summary>
-        Private Sub DrawAccountItem(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.DrawItemEventArgs) Handles lstAccount.DrawItem
-            cal_group_title.DrawBackground()
+        Private Sub DrawAccountItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles lstAccount.DrawItem
+            e.DrawBackground()
 
-            Dim myFont As Font = cal_group_title.Font
+            Dim myFont As Font = e.Font
             Dim viewString As String = Nothing
 
-            If cal_group_title.Index >= 0 Then
-                If (cal_group_title.State And DrawItemState.Selected) = DrawItemState.Selected Then
-                    myFont = New System.Drawing.Font(cal_group_title.Font, FontStyle.Bold)
+            If e.Index >= 0 Then
+                If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
+                    myFont = New System.Drawing.Font(e.Font, FontStyle.Bold)
                 End If
 
-                If CType(lstAccount.Items(cal_group_title.Index), ClaimRecord).IsCreate Then
-                    cal_group_title.Graphics.DrawString(lstAccount.Items(cal_group_title.Index).ToString(), New Font(myFont, myFont.Style Or FontStyle.Underline), Brushes.Blue, cal_group_title.Bounds)
-                ElseIf CType(lstAccount.Items(cal_group_title.Index), ClaimRecord).IsMain Then
-                    cal_group_title.Graphics.DrawString(lstAccount.Items(cal_group_title.Index).ToString(), New Font(myFont, myFont.Style Or FontStyle.Bold), Brushes.Black, cal_group_title.Bounds)
+                If CType(lstAccount.Items(e.Index), ClaimRecord).IsCreate Then
+                    e.Graphics.DrawString(lstAccount.Items(e.Index).ToString(), New Font(myFont, myFont.Style Or FontStyle.Underline), Brushes.Blue, e.Bounds)
+                ElseIf CType(lstAccount.Items(e.Index), ClaimRecord).IsMain Then
+                    e.Graphics.DrawString(lstAccount.Items(e.Index).ToString(), New Font(myFont, myFont.Style Or FontStyle.Bold), Brushes.Black, e.Bounds)
                 Else
                     Dim g As Graphics = lstAccount.CreateGraphics()
-                    If g.MeasureString(lstAccount.Items(cal_group_title.Index).ToString(), myFont).Width > cal_group_title.Bounds.Width Then
-                        viewString = lstAccount.Items(cal_group_title.Index).ToString()
+                    If g.MeasureString(lstAccount.Items(e.Index).ToString(), myFont).Width > e.Bounds.Width Then
+                        viewString = lstAccount.Items(e.Index).ToString()
                         ' Each pass cuts four characters and appends "...", so the text shrinks by
                         ' one character per pass, and the dots from the previous pass are cut
                         ' along with it. For example, "ABCDEFGHIJ" becomes "ABCDEF...", then
                         ' "ABCDE...", then "ABCD...", until it fits the item width.
-                        Do While g.MeasureString(viewString, myFont).Width > cal_group_title.Bounds.Width
+                        Do While g.MeasureString(viewString, myFont).Width > e.Bounds.Width
                             viewString = Mid(viewString, 1, viewString.Length - 4) + "..."
                         Loop
-                        cal_group_title.Graphics.DrawString(viewString, myFont, New SolidBrush(cal_group_title.ForeColor), cal_group_title.Bounds)
+                        e.Graphics.DrawString(viewString, myFont, New SolidBrush(e.ForeColor), e.Bounds)
                     Else
-                        cal_group_title.Graphics.DrawString(lstAccount.Items(cal_group_title.Index).ToString(), myFont, New SolidBrush(cal_group_title.ForeColor), cal_group_title.Bounds)
+                        e.Graphics.DrawString(lstAccount.Items(e.Index).ToString(), myFont, New SolidBrush(e.ForeColor), e.Bounds)
                     End If
                     g.Dispose()
                 End If
             End If
 
-            cal_group_title.DrawFocusRectangle()
+            e.DrawFocusRectangle()
         End Sub
 
 #Region " Ограничение прав использования объекта недвижимости "
@@ -455,35 +455,35 @@ Namespace CreditorClaims
         ''' together. The focused row is filled with InactiveCaption and the other rows with the
         ''' window background.
         ''' </summary>
-        Private Sub DrawRestrictionItem(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.DrawItemEventArgs) Handles comboRestrictionRight.DrawItem
-            If cal_group_title.Index > -1 Then
-                Dim itemText As String = comboRestrictionRight.Items(cal_group_title.Index).ToString()
+        Private Sub DrawRestrictionItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles comboRestrictionRight.DrawItem
+            If e.Index > -1 Then
+                Dim itemText As String = comboRestrictionRight.Items(e.Index).ToString()
 
-                If (cal_group_title.State And DrawItemState.Focus) = DrawItemState.Focus Then
+                If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then
                     ' If hot-tracked.
-                    cal_group_title.Graphics.FillRectangle(SystemBrushes.InactiveCaption, cal_group_title.Bounds)
+                    e.Graphics.FillRectangle(SystemBrushes.InactiveCaption, e.Bounds)
                 Else
-                    cal_group_title.Graphics.FillRectangle(SystemBrushes.Window, cal_group_title.Bounds)
+                    e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
                 End If
 
                 ' Если возможно -- комбо 1:1, иначе:
                 If itemText.Length <= 70 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight))
 
                 ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight * 2))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 2))
 
                 ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight * 3))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 3))
 
                 ElseIf itemText.Length > 210 And itemText.Length <= 280 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight * 4))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 4))
 
                 ElseIf itemText.Length > 280 And itemText.Length <= 350 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight * 5))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 5))
 
                 Else
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboRestrictionRight.ItemHeight * 6))
+                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 6))
                 End If
             End If
         End Sub
@@ -494,27 +494,27 @@ Namespace CreditorClaims
         ''' × ItemHeight, and anything over 350 characters gets six. WinForms raises MeasureItem
         ''' only when DrawMode is OwnerDrawVariable.
         ''' </summary>
-        Private Sub MeasureRestrictionItem(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.MeasureItemEventArgs) Handles comboRestrictionRight.MeasureItem
-            Dim itemText As String = comboRestrictionRight.Items(cal_group_title.Index).ToString()
+        Private Sub MeasureRestrictionItem(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles comboRestrictionRight.MeasureItem
+            Dim itemText As String = comboRestrictionRight.Items(e.Index).ToString()
 
             ' Если возможно -- комбо 1:1, иначе:
             If itemText.Length <= 70 Then
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight
+                e.ItemHeight = comboRestrictionRight.ItemHeight
 
             ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight * 2
+                e.ItemHeight = comboRestrictionRight.ItemHeight * 2
 
             ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight * 3
+                e.ItemHeight = comboRestrictionRight.ItemHeight * 3
 
             ElseIf itemText.Length > 210 And itemText.Length <= 280 Then
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight * 4
+                e.ItemHeight = comboRestrictionRight.ItemHeight * 4
 
             ElseIf itemText.Length > 280 And itemText.Length <= 350 Then
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight * 5
+                e.ItemHeight = comboRestrictionRight.ItemHeight * 5
 
             Else
-                cal_group_title.ItemHeight = comboRestrictionRight.ItemHeight * 6
+                e.ItemHeight = comboRestrictionRight.ItemHeight * 6
             End If
         End Sub
 #End Region
@@ -524,29 +524,29 @@ Namespace CreditorClaims
         ''' Same drawing as DrawRestrictionItem, with at most four lines, matching
         ''' MeasureAppointmentItem.
         ''' </summary>
-        Private Sub DrawAppointmentItem(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.DrawItemEventArgs) Handles comboAppointmentObject.DrawItem
-            If cal_group_title.Index > -1 Then
-                Dim itemText As String = comboAppointmentObject.Items(cal_group_title.Index).ToString()
+        Private Sub DrawAppointmentItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles comboAppointmentObject.DrawItem
+            If e.Index > -1 Then
+                Dim itemText As String = comboAppointmentObject.Items(e.Index).ToString()
 
-                If (cal_group_title.State And DrawItemState.Focus) = DrawItemState.Focus Then
+                If (e.State And DrawItemState.Focus) = DrawItemState.Focus Then
                     ' If hot-tracked.
-                    cal_group_title.Graphics.FillRectangle(SystemBrushes.InactiveCaption, cal_group_title.Bounds)
+                    e.Graphics.FillRectangle(SystemBrushes.InactiveCaption, e.Bounds)
                 Else
-                    cal_group_title.Graphics.FillRectangle(SystemBrushes.Window, cal_group_title.Bounds)
+                    e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
                 End If
 
                 ' Если возможно -- комбо 1:1, иначе:
                 If itemText.Length <= 70 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboAppointmentObject.ItemHeight))
+                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight))
 
                 ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
+                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
 
                 ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
+                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
 
                 Else
-                    cal_group_title.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(cal_group_title.Bounds.Left, cal_group_title.Bounds.Top, cal_group_title.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
+                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
                 End If
             End If
         End Sub
@@ -555,20 +555,20 @@ Namespace CreditorClaims
         ''' Same stepping as MeasureRestrictionItem, but capped at four lines, so every entry over
         ''' 210 characters gets 4 × ItemHeight. Keep it in step with DrawAppointmentItem.
         ''' </summary>
-        Private Sub MeasureAppointmentItem(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.MeasureItemEventArgs) Handles comboAppointmentObject.MeasureItem
-            Dim itemText As String = comboAppointmentObject.Items(cal_group_title.Index).ToString()
+        Private Sub MeasureAppointmentItem(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles comboAppointmentObject.MeasureItem
+            Dim itemText As String = comboAppointmentObject.Items(e.Index).ToString()
             ' Если возможно -- комбо 1:1, иначе:
             If itemText.Length <= 70 Then
-                cal_group_title.ItemHeight = comboAppointmentObject.ItemHeight
+                e.ItemHeight = comboAppointmentObject.ItemHeight
 
             ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                cal_group_title.ItemHeight = comboAppointmentObject.ItemHeight * 2
+                e.ItemHeight = comboAppointmentObject.ItemHeight * 2
 
             ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                cal_group_title.ItemHeight = comboAppointmentObject.ItemHeight * 3
+                e.ItemHeight = comboAppointmentObject.ItemHeight * 3
 
             Else
-                cal_group_title.ItemHeight = comboAppointmentObject.ItemHeight * 4
+                e.ItemHeight = comboAppointmentObject.ItemHeight * 4
             End If
         End Sub
 #End Region
