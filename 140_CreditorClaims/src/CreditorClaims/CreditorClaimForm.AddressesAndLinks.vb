@@ -255,12 +255,12 @@ Partial Public Class CreditorClaimForm
     ''' <summary>
     '''     Очищает управляющие символы в строке
     ''' </summary>
-    ''' <param name="Sum">Текстовое поле</param>
+    ''' <param name="sender">Текстовое поле</param>
     ''' <param name="e"></param>
-    Private Sub CleanControlChars(ByVal Sum As Object, ByVal e As EventArgs) Handles txtClaimDocumentNumber.TextChanged
-        Dim cleaned = DirectCast(Sum, TextBox).Text
+    Private Sub CleanControlChars(ByVal sender As Object, ByVal e As EventArgs) Handles txtClaimDocumentNumber.TextChanged
+        Dim cleaned = DirectCast(sender, TextBox).Text
         StringUtils.ClearControlCharInString(cleaned)
-        DirectCast(Sum, TextBox).Text = cleaned
+        DirectCast(sender, TextBox).Text = cleaned
     End Sub
 
     ''' <summary>
@@ -293,8 +293,8 @@ Partial Public Class CreditorClaimForm
     '''     Открывает форму ввода адреса фактического местонахождения
     ''' </summary>
     ''' <returns>иъем json c адресс</returns>
-    Public Function OpenFactAddressForm(ByVal Sum As String) As String Implements IExternalCreditor.OpenFactAddressForm
-        Dim adress = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Address)(Sum)
+    Public Function OpenFactAddressForm(ByVal addressJson As String) As String Implements IExternalCreditor.OpenFactAddressForm
+        Dim adress = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Address)(addressJson)
         Return OpenAddressDialog(adress)
     End Function
 
@@ -302,20 +302,20 @@ Partial Public Class CreditorClaimForm
     '''     Открывает форму ввода адреса почтового
     ''' </summary>
     ''' <returns>иъем json c адресс</returns>
-    Public Function OpenPostAddressForm(ByVal Sum As String) As String Implements IExternalCreditor.OpenPostAddressForm
-        Dim adress = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Address)(Sum)
+    Public Function OpenPostAddressForm(ByVal addressJson As String) As String Implements IExternalCreditor.OpenPostAddressForm
+        Dim adress = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Address)(addressJson)
         Return OpenAddressDialog(adress, True)
     End Function
 
     ''' <summary>
     '''     парсер адреса
     ''' </summary>
-    ''' <param name="Sum">json c адресс</param>
+    ''' <param name="fullAddressJson">json c адресс</param>
     ''' <returns>json c адресс</returns>
-    Public Function ParseMimelioAddress(ByVal Sum As String) As String Implements IExternalCreditor.ParseMimelioAddress
-        ' Sum must be a quoted JSON string. DeserializeObject then returns its text, which CStr
+    Public Function ParseMimelioAddress(ByVal fullAddressJson As String) As String Implements IExternalCreditor.ParseMimelioAddress
+        ' fullAddressJson must be a quoted JSON string. DeserializeObject then returns its text, which CStr
         ' passes to the parser. A JSON object would not convert to String.
-        Dim obj = Newtonsoft.Json.JsonConvert.DeserializeObject(Sum)
+        Dim obj = Newtonsoft.Json.JsonConvert.DeserializeObject(fullAddressJson)
         Dim parsedAddress = ContactMapper.ParseAddress(CStr(obj))
         Return Newtonsoft.Json.JsonConvert.SerializeObject(parsedAddress)
     End Function
