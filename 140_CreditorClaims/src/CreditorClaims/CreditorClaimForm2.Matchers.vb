@@ -15,16 +15,16 @@ Partial Public Class CreditorClaimForm2
 
 #Region "Парсинг адресов, загрузка реквизитов"
 
-    Public Function ParseMimelioAddress(ByVal Sum As String) As String Implements IExternalCreditor.ParseMimelioAddress
-        ' Sum must be a JSON string literal, which is unwrapped before parsing. A JSON object or
+    Public Function ParseMimelioAddress(ByVal fullAddressJson As String) As String Implements IExternalCreditor.ParseMimelioAddress
+        ' fullAddressJson must be a JSON string literal, which is unwrapped before parsing. A JSON object or
         ' array cannot pass through CStr and throws InvalidCastException. The parsed address is
         ' returned as JSON.
-        Return JsonConvert.SerializeObject(ContactMapper.ParseAddress(CStr(JsonConvert.DeserializeObject(Sum))))
+        Return JsonConvert.SerializeObject(ContactMapper.ParseAddress(CStr(JsonConvert.DeserializeObject(fullAddressJson))))
     End Function
 
-    Public Function GetBankRequisites(ByVal Sum As String) As String Implements IExternalCreditor.GetBankRequisites
+    Public Function GetBankRequisites(ByVal inn As String) As String Implements IExternalCreditor.GetBankRequisites
 
-        ' Callers always receive an empty string, whatever Sum holds.
+        ' Callers always receive an empty string, whatever inn holds.
         Return String.Empty
     End Function
 
