@@ -478,14 +478,14 @@ Partial Public Class AccountTransactionForm
         ''' <summary>
         ''' Bitwise OR, so adding a flag that is already set changes nothing.
         ''' </summary>
-        Public Sub AddSettingFlag(ByVal eEfrsbSetting As FieldOptions)
-            FormSettingFlags = (FormSettingFlags Or eEfrsbSetting)
+        Public Sub AddSettingFlag(ByVal flag As FieldOptions)
+            FormSettingFlags = (FormSettingFlags Or flag)
         End Sub
         ''' <summary>
         ''' Clears only the given bits. For example, flags 0110 minus 0010 gives 0100.
         ''' </summary>
-        Public Sub RemoveSettingFlag(ByVal eEfrsbSetting As FieldOptions)
-            FormSettingFlags = (FormSettingFlags And (Not eEfrsbSetting))
+        Public Sub RemoveSettingFlag(ByVal flag As FieldOptions)
+            FormSettingFlags = (FormSettingFlags And (Not flag))
         End Sub
 #End Region
     End Class
