@@ -301,7 +301,7 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Private Sub CreateOutcomeTransaction(ByVal CrReg As CreditorRegistryDS, ByVal eEfrsbSetting As ClaimHistoryState)
+    Private Sub CreateOutcomeTransaction(ByVal CrReg As CreditorRegistryDS, ByVal historyState As ClaimHistoryState)
 
         Dim TransactionSetting = New AccountTransactionForm.FormOptions()
         ' The amount and payment date are locked to the repayment. The dialog does not write to
@@ -310,12 +310,12 @@ Partial Public Class ClaimEditForm
         TransactionSetting.AddSettingFlag(AccountTransactionForm.FieldOptions.ReadOnlyPaymentDate)
         TransactionSetting.AddSettingFlag(AccountTransactionForm.FieldOptions.DontSaveInDB)
 
-        Dim AccDS = TransactionHelper.CreatePaymentTransactions(ManProcRow, CrReg, eEfrsbSetting.HistRow.sum_paid, eEfrsbSetting.HistRow.date_paid)
+        Dim AccDS = TransactionHelper.CreatePaymentTransactions(ManProcRow, CrReg, historyState.HistRow.sum_paid, historyState.HistRow.date_paid)
         Dim model = TransactionHelper.EditAccountTransaction(_creditorId, AccDS, Nothing, _claimId, CrReg, Nothing, True, False, TransactionSetting, Me)
         If model IsNot Nothing Then
             ' Only the first transaction of the returned set is linked. First throws if the set is
             ' empty.
-            eEfrsbSetting.HistRow.outcome_id = model.AccDS.AccountTransaction.First.transaction_id
+            historyState.HistRow.outcome_id = model.AccDS.AccountTransaction.First.transaction_id
             GetAccountDS.Merge(model.AccDS)
         End If
     End Sub
@@ -347,12 +347,12 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Private Sub SyncOutcomeFromHistory(ByVal eEfrsbSetting As ClaimHistoryState)
-        If Not eEfrsbSetting.HistRow.Isoutcome_idNull() Then
-            Dim TransactionRow As AccountDS.AccountTransactionRow = GetAccountDS.AccountTransaction.FindBytransaction_id(eEfrsbSetting.HistRow.outcome_id)
+    Private Sub SyncOutcomeFromHistory(ByVal historyState As ClaimHistoryState)
+        If Not historyState.HistRow.Isoutcome_idNull() Then
+            Dim TransactionRow As AccountDS.AccountTransactionRow = GetAccountDS.AccountTransaction.FindBytransaction_id(historyState.HistRow.outcome_id)
 
             If TransactionRow IsNot Nothing Then
-                Dim message As String = DescribeOutcomeChanges(TransactionRow, eEfrsbSetting.HistRow)
+                Dim message As String = DescribeOutcomeChanges(TransactionRow, historyState.HistRow)
                 If Not String.IsNullOrEmpty(message) Then
                     Alert.Info(Me, message)
                 End If
@@ -361,27 +361,27 @@ Partial Public Class ClaimEditForm
                     'это старый механизм объеднения
                     For Each TransactionRow In
                         GetAccountDS.AccountTransaction.Where(Function(X) Not X.Ismerge_idNull() AndAlso (X.merge_id = TransactionRow.merge_id)).ToArray()
-                        TransactionHelper.SyncTransactionWithClaimHistory(TransactionRow, eEfrsbSetting.HistRow)
+                        TransactionHelper.SyncTransactionWithClaimHistory(TransactionRow, historyState.HistRow)
                     Next
                 Else
-                    TransactionHelper.SyncTransactionWithClaimHistory(TransactionRow, eEfrsbSetting.HistRow)
+                    TransactionHelper.SyncTransactionWithClaimHistory(TransactionRow, historyState.HistRow)
                 End If
 
             Else
                 ' The linked transaction is no longer in the account data, so the link is dropped.
-                eEfrsbSetting.HistRow.Setoutcome_idNull()
+                historyState.HistRow.Setoutcome_idNull()
             End If
 
             ' When the claim itself came from this transaction, the claim's sum and date follow
             ' the repayment.
-            If Not GetClaimRow.Istransaction_idNull() AndAlso Not eEfrsbSetting.HistRow.Isoutcome_idNull() AndAlso GetClaimRow.transaction_id = eEfrsbSetting.HistRow.outcome_id Then
-                If Not ValidationContext.CurrencyIsValid(txtClaimSum) OrElse CDbl(txtClaimSum.Text) <> Convert.ToDouble(eEfrsbSetting.HistRow.sum_paid) Then
-                    txtClaimSum.Text = CStr(eEfrsbSetting.HistRow.sum_paid)
+            If Not GetClaimRow.Istransaction_idNull() AndAlso Not historyState.HistRow.Isoutcome_idNull() AndAlso GetClaimRow.transaction_id = historyState.HistRow.outcome_id Then
+                If Not ValidationContext.CurrencyIsValid(txtClaimSum) OrElse CDbl(txtClaimSum.Text) <> Convert.ToDouble(historyState.HistRow.sum_paid) Then
+                    txtClaimSum.Text = CStr(historyState.HistRow.sum_paid)
                 End If
 
                 ' The claim date text must parse as a date, because CDate throws otherwise.
-                If CDate(mtbClaimDate.Text) <> eEfrsbSetting.HistRow.date_paid Then
-                    mtbClaimDate.Text = CStr(eEfrsbSetting.HistRow.date_paid)
+                If CDate(mtbClaimDate.Text) <> historyState.HistRow.date_paid Then
+                    mtbClaimDate.Text = CStr(historyState.HistRow.date_paid)
                 End If
             End If
 
