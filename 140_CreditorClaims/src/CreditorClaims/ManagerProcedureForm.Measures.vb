@@ -124,9 +124,9 @@ Partial Public Class ManagerProcedureForm
     '''<summary>
     '''Редактировать 
     '''</summary>
-    Private Sub EditMeasure(ByVal eEfrsbSetting As OBVEVO.Domain.Procedures.MeasureInfo)
+    Private Sub EditMeasure(ByVal measure As OBVEVO.Domain.Procedures.MeasureInfo)
         ' Mail-derived measures are skipped, because their data comes from the mail registry.
-        If Not eEfrsbSetting.ИзДелопроизводства Then
+        If Not measure.ИзДелопроизводства Then
 
             '==Проверка наличия прав для изменения дочернего функционального элемента
             Dim ИзменениеЗапрещено As Boolean = False
@@ -144,9 +144,9 @@ Partial Public Class ManagerProcedureForm
             End Try
             '==/Проверка наличия прав для изменения дочернего функционального элемента
 
-            Dim Form As New PropertyMeasureForm(_procedureId, ИзменениеЗапрещено, eEfrsbSetting)
+            Dim Form As New PropertyMeasureForm(_procedureId, ИзменениеЗапрещено, measure)
 
-            ' Nothing is copied back from the dialog. The re-sort reads eEfrsbSetting as it sits
+            ' Nothing is copied back from the dialog. The re-sort reads measure as it sits
             ' in MeasureBindings.
             If Form.ShowDialog(Me) = DialogResult.OK Then
 
@@ -160,7 +160,7 @@ Partial Public Class ManagerProcedureForm
     '''<summary>
     '''Удалить 
     '''</summary>
-    Private Sub DeleteMeasure(ByVal eEfrsbSetting As OBVEVO.Domain.Procedures.MeasureInfo)
+    Private Sub DeleteMeasure(ByVal measure As OBVEVO.Domain.Procedures.MeasureInfo)
         'Проверка наличия прав для удаления дочернего функционального элемента
         Try
             ' Rights are checked before the mail-derived flag, so a user without rights is warned
@@ -179,12 +179,12 @@ Partial Public Class ManagerProcedureForm
         End Try
         'Проверка наличия прав для удаления дочернего функционального элемента
 
-        If Not eEfrsbSetting.ИзДелопроизводства Then
+        If Not measure.ИзДелопроизводства Then
             ' Removal needs explicit confirmation. Declining leaves the bindings and JSON
             ' untouched.
             If Alert.YesNo(Me, "Удалить меру?") Then
 
-                Me.MeasureBindings.Remove(eEfrsbSetting)
+                Me.MeasureBindings.Remove(measure)
 
                 Me.SortMeasures()
                 Me.RenumberMeasures()
