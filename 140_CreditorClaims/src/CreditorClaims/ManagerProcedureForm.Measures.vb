@@ -342,7 +342,7 @@ Partial Public Class ManagerProcedureForm
         End Try
     End Sub
 
-    Private Sub LoadOtherMeasures(ByVal Sum As Integer)
+    Private Sub LoadOtherMeasures(ByVal lastNumber As Integer)
         Me._otherMeasures.Clear()
 
         ' The procedure row is read again from the database instead of from _managerProcedureData.
@@ -374,8 +374,8 @@ Partial Public Class ManagerProcedureForm
             For Each Maila As OBVEVO.Data.MailOutDS.MailOutRow In МаилаиСДатой
                 Dim NewMeasure As New OBVEVO.Domain.Procedures.MeasureInfo
 
-                Sum += 1
-                NewMeasure.Номер = Sum
+                lastNumber += 1
+                NewMeasure.Номер = lastNumber
                 NewMeasure.ВидМеры = "Иные меры"
                 ' This flag keeps the measure out of the saved JSON. It also makes EditMeasure and
                 ' DeleteMeasure do nothing for it, because it is rebuilt from mail on every load.
