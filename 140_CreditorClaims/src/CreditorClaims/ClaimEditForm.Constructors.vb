@@ -80,7 +80,7 @@ Partial Public Class ClaimEditForm
 #Region "Constructors"
 
     Public Sub New(ByVal claimId As Guid, ByVal claim_manproc_id As Guid,
-                    Optional ByVal cal_group_title As Boolean = False, Optional numberLine As String = "", Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
+                    Optional ByVal isCopyMode As Boolean = False, Optional numberLine As String = "", Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
         ' The control assignments below rely on the parameterless constructor having run first.
         Me.New()
         If Not String.IsNullOrEmpty(numberLine) Then
@@ -92,7 +92,7 @@ Partial Public Class ClaimEditForm
         End If
         txtNumberLine.ReadOnly = True
         txtNumberLine.Text = Me._numberLine
-        _isCopyMode = cal_group_title
+        _isCopyMode = isCopyMode
         _claimId = claimId
         Me._creditorId = claim_manproc_id
         Me._isNew = moveClaimToOtherCategory
@@ -104,12 +104,12 @@ Partial Public Class ClaimEditForm
     End Sub
 
 
-    Public Sub New(ByVal claim_manproc_id As Guid, ByVal Sum As Byte, Optional accountId As Guid = Nothing,
+    Public Sub New(ByVal claim_manproc_id As Guid, ByVal queue As Byte, Optional accountId As Guid = Nothing,
                    Optional ByVal commitment As String = "")
         Me.New()
         Me._creditorId = claim_manproc_id
-        ' The Sum argument is stored as the queue number, not as an amount.
-        Me._queue = Sum
+        ' The queue argument is stored as the queue number, not as an amount.
+        Me._queue = queue
         If Settings.Instance.ASaveLog Then
             Me._logPrefix = "Создана запись "
         End If
@@ -124,7 +124,7 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Public Sub New(ByVal claimRow As CreditorRegistryDS.CreditorClaimRow, claim_manproc_id As Guid, Optional cal_group_title As Boolean = False)
+    Public Sub New(ByVal claimRow As CreditorRegistryDS.CreditorClaimRow, claim_manproc_id As Guid, Optional isCopyMode As Boolean = False)
         Me.New()
         If Not String.IsNullOrEmpty(CStr(claimRow.number_line)) Then
             _numberLine = CStr(claimRow.number_line)
@@ -134,7 +134,7 @@ Partial Public Class ClaimEditForm
         End If
         txtNumberLine.ReadOnly = True
         txtNumberLine.Text = _numberLine
-        _isCopyMode = cal_group_title
+        _isCopyMode = isCopyMode
         _claimId = claimRow.claim_id
         Me._creditorId = claim_manproc_id
         _isNew = False
@@ -143,7 +143,7 @@ Partial Public Class ClaimEditForm
         End If
     End Sub
 
-    Public Sub New(ByVal claim_manproc_id As Guid, FilterDS As CreditorRegistryDS, Optional ByVal Claim_Id As Guid = Nothing, Optional listSelection As List(Of SelectionInfo) = Nothing, Optional cal_group_title As Boolean = False, Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
+    Public Sub New(ByVal claim_manproc_id As Guid, FilterDS As CreditorRegistryDS, Optional ByVal Claim_Id As Guid = Nothing, Optional listSelection As List(Of SelectionInfo) = Nothing, Optional isCopyMode As Boolean = False, Optional moveClaimToOtherCategory As Boolean = False, Optional linkedTransactionId As Guid = Nothing)
         Me.New()
         If Settings.Instance.ASaveLog Then
             Me._logPrefix = "Изменена запись "
@@ -153,7 +153,7 @@ Partial Public Class ClaimEditForm
         _creditorRegistry = FilterDS
         ' When Nothing is passed, InitializeClaim loads the pledged property list itself.
         _selectionList = listSelection
-        _isCopyMode = cal_group_title
+        _isCopyMode = isCopyMode
         _claimId = Claim_Id
         Me._creditorId = claim_manproc_id
         Me._isNew = moveClaimToOtherCategory

@@ -348,7 +348,7 @@ Partial Public Class ClaimEditForm
     End Sub
 
 
-    Private Sub RefreshClaimFields(Optional cal_group_title As ClaimSortField = ClaimSortField.All)
+    Private Sub RefreshClaimFields(Optional field As ClaimSortField = ClaimSortField.All)
         ' A claim with no linked transaction has nothing to sync.
         If Me.GetClaimRow Is Nothing OrElse
                 Me.GetClaimRow.Istransaction_idNull = True OrElse
@@ -368,7 +368,7 @@ Partial Public Class ClaimEditForm
                 Where(Function(it) it.transaction_type = 2 OrElse it.transaction_type = 3).
                 FirstOrDefault(Function(it) it.transaction_id = Me.GetClaimRow.transaction_id)
 
-        Select Case cal_group_title
+        Select Case field
             Case ClaimSortField.All
                 Me.SyncClaimDate(resultHistline, resultTransact)
                 Me.SyncClaimSum(resultHistline, resultTransact)
