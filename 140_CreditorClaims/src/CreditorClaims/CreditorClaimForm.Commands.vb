@@ -79,13 +79,13 @@ Partial Public Class CreditorClaimForm
 
 #Region "EditHistoryRecord и EditAccountTransaction"
 	''' <summary>
-	''' When cal_group_title is True a new repayment record is created, and the permission check for
+	''' When createNew is True a new repayment record is created, and the permission check for
 	''' creating applies only in that case. Otherwise the selected row is edited.
 	''' </summary>
-	Private Sub EditHistoryRecord(Optional ByVal cal_group_title As Boolean = False)
+	Private Sub EditHistoryRecord(Optional ByVal createNew As Boolean = False)
 		Dim historyId As Guid = Guid.Empty
 
-		If cal_group_title AndAlso Common.g_IsEnterprise Then
+		If createNew AndAlso Common.g_IsEnterprise Then
 			Try
 				If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser,
 					_projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Create) Then
@@ -100,7 +100,7 @@ Partial Public Class CreditorClaimForm
 			End Try
 		End If
 
-		If Not cal_group_title Then historyId = SelectedHistRow.hist_id
+		If Not createNew Then historyId = SelectedHistRow.hist_id
 
 		Dim accountDs = New AccountDS
 
@@ -272,7 +272,7 @@ Partial Public Class CreditorClaimForm
 #End Region
 
 #Region "EditPawn"
-	Private Sub EditPawn(Optional ByVal cal_group_title As Boolean = False)
+	Private Sub EditPawn(Optional ByVal createNew As Boolean = False)
 		Try
 			If Common.g_IsEnterprise Then
 				If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, _projectGroup, GARTARO.Common.CS.AppCommands.CommonEmployer.Update) Then
@@ -287,7 +287,7 @@ Partial Public Class CreditorClaimForm
 		End Try
 		Dim pawnId As Guid = Guid.Empty
 		Dim firstOnGroup = True
-		If Not cal_group_title Then pawnId = GetSelectedPawnId(ctlPawnGrid, firstOnGroup)
+		If Not createNew Then pawnId = GetSelectedPawnId(ctlPawnGrid, firstOnGroup)
 
 		Dim dlgPawn = New PawnPropertiesForm(pawnId, ClaimId)
 		If dlgPawn.ShowDialog = DialogResult.OK Then
