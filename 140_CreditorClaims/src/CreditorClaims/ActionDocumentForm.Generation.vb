@@ -26,9 +26,9 @@ Partial Public Class ActionDocumentForm
     ''' an integer. For example, "Group.07" gives ".7" and "Group.IV" gives "". A title without a
     ''' dot is parsed whole, so "12" gives ".12".
     ''' </summary>
-    Private Function ExtractNumberSuffix(ByVal cal_group_title As String) As String
+    Private Function ExtractNumberSuffix(ByVal title As String) As String
         Dim romeNumber As String
-        Dim mass As String() = cal_group_title.Split(".")
+        Dim mass As String() = title.Split(".")
         romeNumber = mass(mass.Length - 1)
         Try
             romeNumber = "." + Integer.Parse(romeNumber).ToString()
@@ -487,13 +487,13 @@ Partial Public Class ActionDocumentForm
     ''' must be a PropsDataTable, and the name searched uses a hyphen. An empty list gives Nothing,
     ''' and with duplicate names the first row wins.
     ''' </summary>
-    Private Function FindPropsRow(Optional ByVal troller As ArrayList = Nothing) As InternalDS.PropsRow
-        If troller Is Nothing Then
+    Private Function FindPropsRow(Optional ByVal propsList As ArrayList = Nothing) As InternalDS.PropsRow
+        If propsList Is Nothing Then
             Return _generationContext.paramCache.Props.FirstOrDefault(Function(row As InternalDS.PropsRow)
                                                                           Return row.dataname = "object.employee"
                                                                       End Function)
-        ElseIf troller.Count > 0 Then
-            Dim pd As InternalDS.PropsDataTable = CType(troller.Item(0), InternalDS.PropsDataTable)
+        ElseIf propsList.Count > 0 Then
+            Dim pd As InternalDS.PropsDataTable = CType(propsList.Item(0), InternalDS.PropsDataTable)
             Return pd.FirstOrDefault(Function(row As InternalDS.PropsRow)
                                          Return row.dataname = "object-employee"
                                      End Function)
@@ -505,11 +505,11 @@ Partial Public Class ActionDocumentForm
     ''' Same lookup rules as FindPropsRow, for "decision.confirm_type", or "decision-confirm_type"
     ''' in a passed table.
     ''' </summary>
-    Private Function FindPropsRowAlternate(Optional troller As ArrayList = Nothing) As InternalDS.PropsRow
-        If troller Is Nothing Then
+    Private Function FindPropsRowAlternate(Optional propsList As ArrayList = Nothing) As InternalDS.PropsRow
+        If propsList Is Nothing Then
             Return _generationContext.paramCache.Props.FirstOrDefault(Function(row As InternalDS.PropsRow) row.dataname = "decision.confirm_type")
-        ElseIf troller.Count > 0 Then
-            Dim pd As InternalDS.PropsDataTable = CType(troller.Item(0), InternalDS.PropsDataTable)
+        ElseIf propsList.Count > 0 Then
+            Dim pd As InternalDS.PropsDataTable = CType(propsList.Item(0), InternalDS.PropsDataTable)
             Return pd.FirstOrDefault(Function(row As InternalDS.PropsRow) row.dataname = "decision-confirm_type")
         Else
             Return Nothing
