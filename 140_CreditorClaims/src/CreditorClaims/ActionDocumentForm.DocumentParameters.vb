@@ -43,14 +43,14 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Факсимиле подписи АУ
         ''' </summary>
-        Private Sub SyncSignatureParameters(ByVal Sum As Boolean, Optional ByRef troller As ArrayList = Nothing)
+        Private Sub SyncSignatureParameters(ByVal addSignature As Boolean, Optional ByRef propsList As ArrayList = Nothing)
 
-            ' Sum picks the direction. When it is False, the managefax and judge rows leave the
+            ' addSignature picks the direction. When it is False, the managefax and judge rows leave the
             ' cache and the manage, fax and judge address rows are stripped from each table in
-            ' troller. When it is True, the manage, fax and judge address rows from InternalData
+            ' propsList. When it is True, the manage, fax and judge address rows from InternalData
             ' are copied into the cache and into each table.
             Try
-                If Sum = False Then
+                If addSignature = False Then
                     Dim faxRow = _generationContext.paramCache.Props.FirstOrDefault(Function(ch) ch.datasource = "officesign" And
                                                                    ch.dataname = "managefax")
                     If faxRow IsNot Nothing Then
@@ -78,8 +78,8 @@ Namespace CreditorClaims
                         _generationContext.paramCache.Props.RemovePropsRow(judgeNameRow)
                     End If
 
-                    If troller IsNot Nothing Then
-                        For Each item In troller
+                    If propsList IsNot Nothing Then
+                        For Each item In propsList
                             Try
                                 ' Each item must be an InternalDS.PropsDataTable. A failed cast or
                                 ' removal is logged, and the loop goes on to the next table.
@@ -102,7 +102,7 @@ Namespace CreditorClaims
                 Else
 
                     ' These three lookups run once. The same rows are then copied into the cache
-                    ' and into every table in troller.
+                    ' and into every table in propsList.
                     Dim source = InternalData.Props.FirstOrDefault(Function(cp) cp.datasource = "officesign" And
                                                              cp.dataname = "manage")
                     Dim FAX = InternalData.Props.FirstOrDefault(Function(cp) cp.datasource = "officesign" And
@@ -126,8 +126,8 @@ Namespace CreditorClaims
                                                                              cp.dataname = "address") Is Nothing Then _generationContext.paramCache.Props.Rows.Add(judge.ItemArray)
                     End If
 
-                    If troller IsNot Nothing Then
-                        For Each item In troller
+                    If propsList IsNot Nothing Then
+                        For Each item In propsList
                             Try
                                 Dim table = CType(item, InternalDS.PropsDataTable)
                                 If table.FirstOrDefault(Function(ch) ch.datasource = "officesign" And
