@@ -273,9 +273,9 @@ Namespace CreditorClaims
         End Function
 
         ''' <summary>
-        ''' Here cal_group_title receives the lower-cased recipient-name key, not a group number.
+        ''' Here recipientNameKey receives the lower-cased recipient-name key, not a group number.
         ''' </summary>
-        Private Sub ResolveParameterNames(id_document As Guid, ByRef cal_group_title As String, ByRef addr_name As String)
+        Private Sub ResolveParameterNames(id_document As Guid, ByRef recipientNameKey As String, ByRef addr_name As String)
 
             Dim documentData = DocumentBO.GetById(id_document)
             Dim result As ParamsDS
@@ -293,7 +293,7 @@ Namespace CreditorClaims
                     result = ParamBO.GetByParamId(doc.r_name)
                     ' Only the first returned parameter row is used, and an empty result throws
                     ' here.
-                    cal_group_title = result.Params.Item(0).datasource.ToLower + "." + result.Params.Item(0).dataname.ToLower
+                    recipientNameKey = result.Params.Item(0).datasource.ToLower + "." + result.Params.Item(0).dataname.ToLower
                 End If
                 If Not doc.Isr_addrNull AndAlso Not isWordDoc Then
                     result = ParamBO.GetByParamId(doc.r_addr)
