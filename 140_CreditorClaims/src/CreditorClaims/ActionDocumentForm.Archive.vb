@@ -325,7 +325,7 @@ Partial Public Class ActionDocumentForm
         End With
     End Sub
 
-    Private Function CreateRegistryEntries(ByVal contactId As Guid, Optional requestId As Guid = Nothing, Optional isDebitor As Boolean = False, Optional eEfrsbSetting As Boolean = False, Optional useCustomRecipient As Boolean = False, Optional customContact As String = "", Optional customAddress As String = "") As MailOutResult
+    Private Function CreateRegistryEntries(ByVal contactId As Guid, Optional requestId As Guid = Nothing, Optional isDebitor As Boolean = False, Optional allowMailOutForm As Boolean = False, Optional useCustomRecipient As Boolean = False, Optional customContact As String = "", Optional customAddress As String = "") As MailOutResult
 
         Dim mail_type As Integer
         Dim maxid As MailOutResult = Nothing
@@ -417,9 +417,9 @@ Partial Public Class ActionDocumentForm
                     ' A non-empty requestId replaces the archive's ProcedureId as the first
                     ' argument.
                     If Not requestId.Equals(Guid.Empty) Then
-                        maxid = CreateMailOutDocument(requestId, contact, address, arc.ProcedureCode, arc.ModifiedAt, listInfo.Count, arc.ReferenceId, eEfrsbSetting)
+                        maxid = CreateMailOutDocument(requestId, contact, address, arc.ProcedureCode, arc.ModifiedAt, listInfo.Count, arc.ReferenceId, allowMailOutForm)
                     Else
-                        maxid = CreateMailOutDocument(arc.ProcedureId, contact, address, arc.ProcedureCode, arc.ModifiedAt, listInfo.Count, arc.ReferenceId, eEfrsbSetting)
+                        maxid = CreateMailOutDocument(arc.ProcedureId, contact, address, arc.ProcedureCode, arc.ModifiedAt, listInfo.Count, arc.ReferenceId, allowMailOutForm)
                     End If
                 Case 5
                     maxid = CreateOtherMailDocument(arc.ProcedureId, arc.ProcedureName, arc.ModifiedAt, listInfo.Count)

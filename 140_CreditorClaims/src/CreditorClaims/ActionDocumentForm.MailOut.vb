@@ -40,7 +40,7 @@ Namespace CreditorClaims
         ByVal SendDate As Date, _
         ByVal RecepientDeliveryID As Integer, _
         ByVal documentTypeId As Guid, _
-        Optional ByVal eEfrsbSetting As Boolean = True) As MailOutResult
+        Optional ByVal allowMailOutForm As Boolean = True) As MailOutResult
 
       Dim res As MailOutResult = Nothing
       ' Without a sender name or address nothing is written and the result is Nothing, so callers
@@ -159,7 +159,7 @@ Namespace CreditorClaims
         ' The dialog is offered only when the setting is off or the caller allows it. If the
         ' setting is on and the caller passes False, the record keeps the generated number and a
         ' creation log is written. The dialog path writes no log.
-        If Not Settings.Instance.ASomeContactInPackage OrElse (Settings.Instance.ASomeContactInPackage AndAlso eEfrsbSetting) Then
+        If Not Settings.Instance.ASomeContactInPackage OrElse (Settings.Instance.ASomeContactInPackage AndAlso allowMailOutForm) Then
             If RecepientDeliveryID = 1 AndAlso ma <> Guid.Empty Then
                 Dim M As New MailRegistryForms.MailOutForm(_managerProcedureId, ma, Guid.Empty, Guid.Empty, False, True, Nothing, 0)
                 ' Cancelling removes the record just created and returns Guid.Empty as the id,

@@ -27,7 +27,7 @@ Partial Public Class ActionDocumentForm
 
 #Region "LinkTexts"
     Private Function CreateMailOutRecord(ByVal templateId As Guid, _
-                                 ByVal documentName As String, Optional ByVal sendDate As Date = Nothing, Optional ByVal eEfrsbSetting As Boolean = False) As MailOutResult
+                                 ByVal documentName As String, Optional ByVal sendDate As Date = Nothing, Optional ByVal showMailOutForm As Boolean = False) As MailOutResult
 
         'Название и номер нового письма генерируется автоматически
         Dim availableMailOutTable As New MailOutDS()
@@ -74,7 +74,7 @@ Partial Public Class ActionDocumentForm
         ' dialog has to delete it again.
         Dim availableMailOutId As Guid = MailOutBO.Create(availableMailOutTable)
 
-        If eEfrsbSetting Then
+        If showMailOutForm Then
             Dim availableMailOutForm As New MailRegistryForms.MailOutForm(_managerProcedureId, availableMailOutId, Guid.Empty, Nothing, False, True, Nothing, 0)
             If availableMailOutForm.ShowDialog(Me) = DialogResult.OK Then
                 ' The number comes from the form's text box, so an edit made in the dialog wins
@@ -156,9 +156,9 @@ Partial Public Class ActionDocumentForm
                 ' Non-outgoing types end here with no record and no message.
                 If mailType = DBCommon.MailTypeEnum.MailOut Then
                     ' The selected document's id is passed as the template id and compared with
-                    ' template GUIDs in CreateMailOutRecord. With eEfrsbSetting the user must
+                    ' template GUIDs in CreateMailOutRecord. With showMailOutForm the user must
                     ' confirm the record in MailOutForm.
-                    CreateRegistryEntry = CreateMailOutRecord(GetSelectedDocument.document_id, GetSelectedDocument.name, eEfrsbSetting:=True)
+                    CreateRegistryEntry = CreateMailOutRecord(GetSelectedDocument.document_id, GetSelectedDocument.name, showMailOutForm:=True)
                 End If
             End If
         End If
