@@ -85,14 +85,14 @@ Partial Public Class MailRegistryForm
     End Sub
 
     'Форма вызывается в режиме добавления новой записи
-    Public Sub New(ByVal parentId As Guid, ByVal ID As Guid, projectGroupId As Guid, Optional ByVal ueInfoText As Boolean = False, Optional ByVal isNew As Boolean = True)
+    Public Sub New(ByVal parentId As Guid, ByVal ID As Guid, projectGroupId As Guid, Optional ByVal isInitializing As Boolean = False, Optional ByVal isNew As Boolean = True)
         ' Me.New runs InitializeComponent first, so all controls exist before the fields below are
         ' set.
         Me.New()
         _manprocId = parentId
         _registryId = ID
         _contextId = projectGroupId
-        _isInitializing = ueInfoText
+        _isInitializing = isInitializing
         'Добавление или редактирование записи
         AllowEditing = isNew
 
