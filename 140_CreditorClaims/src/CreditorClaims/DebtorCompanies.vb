@@ -14,16 +14,16 @@ Namespace CreditorClaims
 
         Private Field_parent_id As Guid
         Private Field_deptor_id As Guid
-        Private field_ueInfoText As String
+        Private field_category As String
 
         ''' <summary>
         ''' parent_id is stored in Field_deptor_id and dificationId in Field_parent_id. LoadData and
         ''' the created forms use them under those field names.
         ''' </summary>
-        Public Sub New(ByVal parent_id As Guid, ByVal dificationId As Guid, ueInfoText As String)
+        Public Sub New(ByVal parent_id As Guid, ByVal dificationId As Guid, category As String)
             ' This exact category text switches the list to that category and turns directory
             ' search off. Any other value lists every category except it.
-            If ueInfoText = "Физическое лицо" Then
+            If category = "Физическое лицо" Then
                 MyBase.Title = "Гражданин"
                 MyBase.Analytics.SearchInAnalytics = False
             Else
@@ -44,14 +44,14 @@ Namespace CreditorClaims
             Field_parent_id = dificationId
             Field_deptor_id = parent_id
             MyBase.IsCreateNewObject = True
-            field_ueInfoText = ueInfoText
+            field_category = category
         End Sub
 
         Public Overrides Function LoadData() As DataTable
             ' Must stay the same text as in the constructor, or the title and the loaded rows stop
             ' agreeing.
-            If field_ueInfoText = "Физическое лицо" Then
-                Return DeptorBO.GetListButProcedureByCategory(Field_parent_id, Field_deptor_id, field_ueInfoText).Deptor
+            If field_category = "Физическое лицо" Then
+                Return DeptorBO.GetListButProcedureByCategory(Field_parent_id, Field_deptor_id, field_category).Deptor
             Else
                 Return DeptorBO.GetListButProcedureByNotIncludingСategory(Field_parent_id, Field_deptor_id, "Физическое лицо").Deptor
             End If
