@@ -199,7 +199,7 @@ Namespace CreditorClaims
     End Class
 
     Public Class ContactsGrid : Inherits ContactFilterBase
-        Private Field_cal_group_title As DBCommon.ContactType
+        Private Field_contact_type As DBCommon.ContactType
 
         ''' <summary>
         ''' Private, so every instance comes through the typed constructor and has a fallback
@@ -226,9 +226,9 @@ Namespace CreditorClaims
             New ColumnInfo("middlename", String.Empty, 100, True, False, GridColumnTypes.String)}
         End Sub
 
-        Public Sub New(ByVal cal_group_title As DBCommon.ContactType)
+        Public Sub New(ByVal contactType As DBCommon.ContactType)
             Me.New()
-            Field_cal_group_title = cal_group_title
+            Field_contact_type = contactType
             MyBase.Analytics.SearchInAnalytics = True
         End Sub
 
@@ -268,7 +268,7 @@ Namespace CreditorClaims
                 If Not ContactRow.IsinnNull AndAlso ContactRow.inn.Length = 10 Then
                     ContactRow.type_id = DBCommon.GetGuid(DBCommon.ContactType.Company)
                 Else
-                    ContactRow.type_id = DBCommon.GetGuid(Field_cal_group_title)
+                    ContactRow.type_id = DBCommon.GetGuid(Field_contact_type)
                 End If
                 ' Name fields are cut to 255 characters, while ContactFullName below keeps the
                 ' full title.
@@ -344,13 +344,13 @@ Namespace CreditorClaims
 
 
     Public Class ContactTypeGrid : Inherits ContactFilterBase
-        Private Field_cal_group_title As DBCommon.ContactType
+        Private Field_contact_type As DBCommon.ContactType
 
-        Public Sub New(ByVal cal_group_title As String,
+        Public Sub New(ByVal title As String,
                        ByVal [type] As DBCommon.ContactType)
             MyBase.New()
-            Field_cal_group_title = [type]
-            MyBase.Title = cal_group_title
+            Field_contact_type = [type]
+            MyBase.Title = title
             MyBase.IsCreateNewObject = True
             ' Types not listed keep the directory search settings the base class sets. Регистратор
             ' and Конкурсный_кредитор search without a category.
@@ -390,11 +390,11 @@ Namespace CreditorClaims
         Public Overrides Function LoadData() As DataTable
             MyBase.LoadContext()
 
-            Return ContactBO.GetByTypeId(DBCommon.GetGuid(Field_cal_group_title), Guid.Empty).Contact
+            Return ContactBO.GetByTypeId(DBCommon.GetGuid(Field_contact_type), Guid.Empty).Contact
         End Function
 
         Public Overrides Function CreateDialogNewObject() As Form
-            Return New ContactEditForm(Field_cal_group_title)
+            Return New ContactEditForm(Field_contact_type)
         End Function
 
         Public Overrides Function CreateDialogNewObjectOfAnalytics(ContactFromAnalytics As ContactLite, EfrsbSetting As Boolean, Optional trollerRecordCreation As Boolean = True) As DataRow
@@ -418,7 +418,7 @@ Namespace CreditorClaims
                 ExtractAddresses(digest,
                               ContactRow.post_index, ContactRow.region1, ContactRow.city, ContactRow.a_address,
                               ContactRow.post_index2, ContactRow.region2, ContactRow.city2, ContactRow.a_address2)
-                ContactRow.type_id = DBCommon.GetGuid(Field_cal_group_title)
+                ContactRow.type_id = DBCommon.GetGuid(Field_contact_type)
                 Dim lastname As String
                 ' Unlike ContactsGrid, the short title is preferred here. The same value fills
                 ' both lastname and ContactFullName, with no 255-character cut.
