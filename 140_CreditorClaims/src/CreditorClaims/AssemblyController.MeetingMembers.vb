@@ -129,7 +129,7 @@ Namespace ManagerProcedureForms
             Return CommCreditorMembersFromLastAssembly
         End Function
 
-        Public Sub CopyNotificationsFromLastAssembly(manprocID As Guid, eEfrsbSetting As AssemblyType, ByRef selmeeting As Meeting)
+        Public Sub CopyNotificationsFromLastAssembly(manprocID As Guid, assemblyKind As AssemblyType, ByRef selmeeting As Meeting)
             Logger.WarnFormat("AssemblyController - начали выполнение GetNotificationFromLastWorkerOrDevelopersAssembly")
             Dim assemblies As DataTable
             Dim msj As Meeting = Nothing
@@ -137,7 +137,7 @@ Namespace ManagerProcedureForms
             Dim members As CreditorMember()
             ' Worker meetings take the first worker row. Other types search developer meetings for
             ' the same MeetingBuilding, so selmeeting.MeetingBuilding must be set.
-            If eEfrsbSetting = AssemblyType.Workers Then
+            If assemblyKind = AssemblyType.Workers Then
                 assemblies = AssemblyBO.GetAssembliesByTypeAndManProcID(manprocID, AssemblyType.Workers)
                 If assemblies.Rows.Count = 0 Then
                     Return
@@ -176,7 +176,7 @@ Namespace ManagerProcedureForms
                     item.IsChecked = False
                 Next
 
-                If eEfrsbSetting = AssemblyType.Workers Then
+                If assemblyKind = AssemblyType.Workers Then
                     Dim notifiresult = members.Select(AddressOf ToNotifyMember2).ToArray
                     ' For workers, existing recipients are kept and only new Ids are appended.
                     ' Example: existing A, B and source A, C give A, B, C, with A left as it was.

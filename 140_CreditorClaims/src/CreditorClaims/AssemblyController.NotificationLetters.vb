@@ -295,12 +295,12 @@ Namespace ManagerProcedureForms
 
         End Function
 
-        Private Sub SendStatistic(Sum As Interop.Datamart.DMStatisticSections)
+        Private Sub SendStatistic(section As Interop.Datamart.DMStatisticSections)
 
             Dim oAMACntr = TryCast(OBVEVO.UIBase.AMABaseController.Instance, MainController)
 
             If oAMACntr IsNot Nothing Then
-                oAMACntr.DoSendStatisticToDatamart(Sum, Nothing)
+                oAMACntr.DoSendStatisticToDatamart(section, Nothing)
             End If
 
         End Sub

@@ -140,9 +140,9 @@ Namespace ManagerProcedureForms
 		''' Returns an empty string when the flag is False, when the manager has no signature image,
 		''' or on any exception.
 		''' </summary>
-		Private Function GetSignatureImageBase64(cal_group_title As Boolean) As String
+		Private Function GetSignatureImageBase64(addManagerSignature As Boolean) As String
 			Try
-				If Not cal_group_title Then Return String.Empty
+				If Not addManagerSignature Then Return String.Empty
 				Dim mds As ManagerDS.ManagerRow = BO.ManagerBO.GetById(WorkspaceState.CurrentManagerId).Manager(0)
 				If mds.Issign_imageNull Then
 					Return String.Empty
@@ -380,9 +380,9 @@ Namespace ManagerProcedureForms
 			End If
 			Return result
 		End Function
-		''' <param name="troller">путь для сохранения файла</param>
+		''' <param name="folderPath">путь для сохранения файла</param>
 		''' <returns>пусть до сохраненного файла</returns>
-		Public Function SaveNotificationFile(customTemplate As String, cal_group_title As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal troller As String = Nothing, Optional ByRef eEfrsbSetting As Boolean = True) As String
+		Public Function SaveNotificationFile(customTemplate As String, documentName As String, model As ModelForGenerateNotificationInPDF, participant As ModelMeetingParticipantForMeetingNotification, Optional ByVal folderPath As String = Nothing, Optional ByRef registerMailOut As Boolean = True) As String
 			Dim deptorDS As DeptorDS.DeptorRow = DeptorBO.GetById(DirectCast(Me, MainController).AMAState.DebtorID).Deptor(0)
 
 			Dim path_to_html As String = String.Empty
@@ -390,32 +390,32 @@ Namespace ManagerProcedureForms
 			Try
 
 				' A mail-out record is registered only when the model asks for the case file and
-				' eEfrsbSetting is True.
+				' registerMailOut is True.
 				If model.добавитьВДелопроизводство Then
-					If eEfrsbSetting = True Then
-						Util.NormalizeFileName(RegisterMailOutRecord(participant, cal_group_title))
+					If registerMailOut = True Then
+						Util.NormalizeFileName(RegisterMailOutRecord(participant, documentName))
 					End If
 				End If
-				Dim file_name As String = cal_group_title
+				Dim file_name As String = documentName
 				' A blank target folder falls back to the model's path.
-				If String.IsNullOrWhiteSpace(troller) Then
-					troller = model.путьДоФХ
+				If String.IsNullOrWhiteSpace(folderPath) Then
+					folderPath = model.путьДоФХ
 				End If
 				' The HTML and DOC files live in the temp folder; only the PDF is written to the
 				' target folder.
-				path_to_html = IO.Path.Combine(troller, file_name)
+				path_to_html = IO.Path.Combine(folderPath, file_name)
 				path_to_doc = IO.Path.Combine(IO.Path.GetTempPath, file_name)
 				Progress.ShowMessage($"Путь до сохраненных файлов:{vbCrLf}{path_to_doc}")
 				' If a DOC of the same name is already in the temp folder, a "(n)" suffix is
 				' added, where n is the count of matching files in the target folder. The PDF name
 				' keeps the unsuffixed name.
 				If IO.File.Exists(String.Concat(path_to_doc, ".doc")) Then
-					Dim шп = $"({CountFilesContaining(troller, file_name)})"
+					Dim шп = $"({CountFilesContaining(folderPath, file_name)})"
 					file_name += шп
 					file_name = Util.NormalizeFileName(file_name)
 					path_to_doc = IO.Path.Combine(IO.Path.GetTempPath, file_name)
 				End If
-				Progress.ShowMessage($"Создаем временный файл{vbCrLf}{String.Format("{0}.html", cal_group_title)}")
+				Progress.ShowMessage($"Создаем временный файл{vbCrLf}{String.Format("{0}.html", documentName)}")
 
 				' A failed write is only logged, and conversion still runs.
 				Dim sw As New IO.StreamWriter(String.Concat(path_to_doc, ".html"))
