@@ -360,8 +360,8 @@ Partial Public Class CreditorClaimForm
         End Try
     End Function
 
-    Public Sub InitAjaxHelper(troller As Object) Implements IExternalCreditor.ajax
-        Dim ajaxHelper = New CreditorAjaxHelper(UcCreditor1._browser, troller)
+    Public Sub InitAjaxHelper(options As Object) Implements IExternalCreditor.ajax
+        Dim ajaxHelper = New CreditorAjaxHelper(UcCreditor1._browser, options)
         ' Focus moves to the ruble box only when the flag is set at the time the page calls this.
         If ShouldFocusRubBox Then
             txtClaimSumRub.Select()

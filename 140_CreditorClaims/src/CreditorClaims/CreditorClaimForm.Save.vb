@@ -213,7 +213,7 @@ Namespace CreditorClaims
         ''' saves the claim, its co-owners and any archive copies, and returns the resulting claim
         ''' id.
         ''' </summary>
-        Private Function SaveClaimRecord(eEfrsbSetting As Boolean) As Guid
+        Private Function SaveClaimRecord(sendStatistic As Boolean) As Guid
 #Region "Разные проверки"
 
             ' Default result, used when the update below yields no other id.
@@ -310,7 +310,7 @@ Namespace CreditorClaims
                         oldCorowner.CreditorClaim.ImportRow(ccr)
 
                         PrepareRegistry(ccr, currentId, coOwnerDs)
-                        SaveClaimRow(ccr, eEfrsbSetting, reas, False)
+                        SaveClaimRow(ccr, sendStatistic, reas, False)
                         ' For an archived change the co-owner moves to the new group and keeps the
                         ' old one as prev_group_id.
                         If _changeMark.ЯвляетсяАрхивной Then
@@ -378,7 +378,7 @@ Namespace CreditorClaims
 
             ' The main claim is prepared and saved before any co-owner rows are touched.
             Call PrepareRegistry(cl, gp, _creditorRegistryData)
-            SaveClaimRow(cl, eEfrsbSetting, reas, False)
+            SaveClaimRow(cl, sendStatistic, reas, False)
 
             'производим расчет и сохраняем процентные доли в owner
 
