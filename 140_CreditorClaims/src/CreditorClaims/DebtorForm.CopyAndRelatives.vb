@@ -26,13 +26,13 @@ Partial Public Class DebtorForm
     ''' (after logging and an alert) or when the editor never invokes its callback. Otherwise it
     ''' returns the edited dependent as JSON.
     ''' </summary>
-    Public Function OpenDependentProps(Sum As String) As String Implements IExternalDebtor.OpenDependentProps
+    Public Function OpenDependentProps(dependentPropsJson As String) As String Implements IExternalDebtor.OpenDependentProps
         Dim dependentData As OBVEVO.Domain.DebtorFamily.Dependent.Dependent = Nothing
 
         'регразбор иждивенца из Json в Domian
         Try
-            If (Not String.IsNullOrEmpty(Sum)) Then
-                dependentData = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Dependent.Dependent)(Sum)
+            If (Not String.IsNullOrEmpty(dependentPropsJson)) Then
+                dependentData = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Dependent.Dependent)(dependentPropsJson)
             End If
         Catch ex As Exception
             _log.Error("Произошла ошибка при десериализации данных иждивенца.", ex)
@@ -72,9 +72,9 @@ Partial Public Class DebtorForm
     ''' <summary>
     ''' The method returns Nothing unless the address dialog ends with OK.
     ''' </summary>
-    Public Function OpenAddressForm(Sum As String) As String Implements IExternalDebtor.OpenAddressForm
+    Public Function OpenAddressForm(jsonAddress As String) As String Implements IExternalDebtor.OpenAddressForm
 
-        Dim addl = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Address.Address)(Sum)
+        Dim addl = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Address.Address)(jsonAddress)
         Dim f = New OBVEVO.WebForms.AddressForm.FormAddress(addl, Nothing)
 
         Dim dr = f.ShowDialog(Me)
