@@ -374,7 +374,7 @@ Namespace CreditorClaims
         End Sub
 
         ' Заполняем список счетов по поиску или без него 
-        Private Sub ReloadAccounts(Optional ByVal eEfrsbSetting As String = "")
+        Private Sub ReloadAccounts(Optional ByVal searchText As String = "")
             ' The list is rebuilt from every debtor account, ordered by account number, and the
             ' create entry is appended last. The filter is a case-insensitive substring match on
             ' the item text. The create entry is always shown, and a null or empty filter shows
@@ -389,12 +389,12 @@ Namespace CreditorClaims
 
             lstAccount.Items.Clear()
 
-            eEfrsbSetting = eEfrsbSetting?.ToLower()
+            searchText = searchText?.ToLower()
 
             For Each a As ClaimRecord In _accountItems
-                If a.IsCreate OrElse String.IsNullOrEmpty(eEfrsbSetting) Then
+                If a.IsCreate OrElse String.IsNullOrEmpty(searchText) Then
                     lstAccount.Items.Add(a)
-                ElseIf a.ToString.ToLower().Contains(eEfrsbSetting) Then
+                ElseIf a.ToString.ToLower().Contains(searchText) Then
                     lstAccount.Items.Add(a)
                 End If
             Next
