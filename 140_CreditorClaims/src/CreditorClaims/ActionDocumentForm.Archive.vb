@@ -277,11 +277,11 @@ Partial Public Class ActionDocumentForm
 
         With ctlArchiveGrid
             If ctlArchiveGrid.CurrentRowIndex >= 0 Then
-                Dim cal_group_title As String = CStr(.Item(.CurrentRowIndex, 1))
-                cal_group_title = New FormPromptParam().Show(Me, "Название документа", cal_group_title, False, Nothing, False)
+                Dim documentName As String = CStr(.Item(.CurrentRowIndex, 1))
+                documentName = New FormPromptParam().Show(Me, "Название документа", documentName, False, Nothing, False)
                 ' An empty result leaves the name unchanged and skips the reload.
-                If cal_group_title = String.Empty Then Exit Sub
-                OBVEVO.Data.BO.DocumentArchiveBO.Rename(DirectCast(.Item(.CurrentRowIndex, 0), System.Guid), cal_group_title)
+                If documentName = String.Empty Then Exit Sub
+                OBVEVO.Data.BO.DocumentArchiveBO.Rename(DirectCast(.Item(.CurrentRowIndex, 0), System.Guid), documentName)
                 LoadArchive()
             End If
         End With
@@ -303,7 +303,7 @@ Partial Public Class ActionDocumentForm
             If .DataSource IsNot Nothing Then
                 If ctlArchiveGrid.CurrentRowIndex >= 0 Then
                     Dim docarch_id As Guid = DirectCast(.Item(.CurrentRowIndex, 0), Guid)
-                    Dim cal_group_title As String = CStr(.Item(.CurrentRowIndex, 1))
+                    Dim documentName As String = CStr(.Item(.CurrentRowIndex, 1))
                     ' Columns used are 0 archive id, 1 title, 4 manager procedure id as text, and
                     ' 6 document id. The copy takes manager, procedure and debtor from the row's
                     ' own procedure, not from this form's.
@@ -318,7 +318,7 @@ Partial Public Class ActionDocumentForm
                         m = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(procID).ManagerProcedure(0)
                         ' The document is treated as Excel when its extend value ends with
                         ' "excel".
-                        GenerationBO.CopyAndOpen(m.manager_id, m.procedure_id, doc_id, m.deptor_id, _contextObjectId, docarch.DocumentArchive(0).document, d.extend.EndsWith("excel"), cal_group_title, docarch.DocumentArchive(0).zipped_data)
+                        GenerationBO.CopyAndOpen(m.manager_id, m.procedure_id, doc_id, m.deptor_id, _contextObjectId, docarch.DocumentArchive(0).document, d.extend.EndsWith("excel"), documentName, docarch.DocumentArchive(0).zipped_data)
                     End If
                 End If
             End If

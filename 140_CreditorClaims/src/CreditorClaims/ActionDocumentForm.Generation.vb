@@ -161,14 +161,14 @@ Partial Public Class ActionDocumentForm
 
     End Sub
 
-    Private Sub GenerateDocument(ByVal documentGroupId As Guid, documentDate As Date, Optional infoText As String = "", Optional Sum As String = "", Optional IsSigningByRepresentative As Boolean = False, _
+    Private Sub GenerateDocument(ByVal documentGroupId As Guid, documentDate As Date, Optional infoText As String = "", Optional recipientsJson As String = "", Optional IsSigningByRepresentative As Boolean = False, _
                                   Optional defaultEmailAddress As String = Nothing, Optional isSendMailOutMessage As Boolean = False, Optional showRepresentative As Boolean = False)
         ' Everything below runs only when OldDocumentGenerationWithDocumentArchive is set. The
         ' other path returns here.
         If Not Settings.Instance.OldDocumentGenerationWithDocumentArchive Then
             DocumentGenerator2.GenerateAndOpenDocument(_generationContext, _generator, _managerProcedureId, _procedureId, ObjectId, _managerId, _actionId, _sourceId, _continueReason,
                                    _continueReasonText, cbCopyFile.Checked, cbMailOut.Checked, InternalData, MailSender, ContinueReasonNote,
-                                   IsRecepientCourt, documentGroupId, Sum, showRepresentative, Me)
+                                   IsRecepientCourt, documentGroupId, recipientsJson, showRepresentative, Me)
             If Settings.Instance.SaveDocumentInDocumentArchive Then
                 LoadArchive()
             End If
@@ -183,11 +183,11 @@ Partial Public Class ActionDocumentForm
         parObj = FindPropsRow(Nothing)
 
         If parObj IsNot Nothing Then
-            If String.IsNullOrEmpty(Sum) Then
+            If String.IsNullOrEmpty(recipientsJson) Then
                 parObj.value = RecipientsBuilder.GetRecipientsDisplay(_managerProcedureId, documentGroupId, _generator.GetDocumentExtend, GetRecipients())
             Else
-                ' When Sum is not empty it is read as recipients JSON, not as an amount.
-                parObj.value = New RecipientTextBuilder(_managerProcedureId, "system", True, True).RecipientsFromJson(Sum)
+                ' When recipientsJson is not empty it is read as recipients JSON, not as an amount.
+                parObj.value = New RecipientTextBuilder(_managerProcedureId, "system", True, True).RecipientsFromJson(recipientsJson)
             End If
         End If
 
