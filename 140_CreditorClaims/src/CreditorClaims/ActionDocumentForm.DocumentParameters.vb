@@ -159,7 +159,7 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Получение списка адресатов
         ''' </summary>
-        Private Function FillDocumentParameters(ByVal id_document As Guid, id_contact As Guid, troller As InternalDS.PropsDataTable, ByRef cal_group_title As Integer, ByRef cal_name As String, ByRef cal_address As String, ByRef name_descr As String, ByRef name_name As String) As Boolean
+        Private Function FillDocumentParameters(ByVal id_document As Guid, id_contact As Guid, props As InternalDS.PropsDataTable, ByRef mail_type As Integer, ByRef cal_name As String, ByRef cal_address As String, ByRef name_descr As String, ByRef name_name As String) As Boolean
             ' Returns True only when a name-and-address pair came from the template parameters or
             ' the judge rows; creditors and debtors never change it. If the dialog is cancelled,
             ' cal_name and cal_address come back as Nothing.
@@ -177,13 +177,13 @@ Namespace CreditorClaims
                 name_descr = document.name
 
                 If Not document.Ismail_typeNull Then
-                    cal_group_title = CType(document.mail_type, Integer)
+                    mail_type = CType(document.mail_type, Integer)
                     ' A mail_type of 0 and a null mail_type both fall back to group 2.
-                    If cal_group_title = 0 Then
-                        cal_group_title = 2
+                    If mail_type = 0 Then
+                        mail_type = 2
                     End If
                 Else
-                    cal_group_title = 2
+                    mail_type = 2
                 End If
 
                 ' Fills name_before and addr_before with lower-cased "datasource.dataname" keys,
@@ -200,7 +200,7 @@ Namespace CreditorClaims
             End If
 
 
-            For Each propRow In troller
+            For Each propRow In props
 
                 ' The key joins the two fields; datasource "judge" and dataname "address" give
                 ' "judge.address".
