@@ -508,8 +508,7 @@ Partial Public Class ActionDocumentForm
                 Return CreateOtherMailDocument(Guid.Empty, doc.name, DateTime.Now, 1)
 
         End Select
-        Dim ev As MailOutResult = CreateMailOutDocument(Guid.Empty, String.Empty, String.Empty, doc.name, DateTime.Now, 1, doc.document_id, True)
-        Return ev
+        Return CreateMailOutDocument(Guid.Empty, String.Empty, String.Empty, doc.name, DateTime.Now, 1, doc.document_id, True)
 
     End Function
 

@@ -88,21 +88,18 @@ Partial Public Class AssemblyController
         ' dateJson must be a JSON date literal, quotes included, in the format set by
         ' JsonDateSettings. A bare date string fails to deserialize.
         Dim data As DateTime = JsonConvert.DeserializeObject(Of DateTime)(dateJson, JsonDBFactory.JsonDateSettings)
-        Dim result As String = JsonDBFactory.GetCountBuildersCreditors(AMAState.ManProcId, objectId, data)
-        Return result
+        Return JsonDBFactory.GetCountBuildersCreditors(AMAState.ManProcId, objectId, data)
     End Function
 
     Public Function GetProceduresAgenda() As String
         Logger.WarnFormat("AssemblyController - начали выполнение GetProceduresAgenda")
         ' The agenda list depends on the meeting type as well as the manager and procedure.
-        Dim result As String = JsonDBFactory.GetProceduresAgenda(WorkspaceState.CurrentManagerId, Me.AssemblyType, AMAState.ManProcId)
-        Return result
+        Return JsonDBFactory.GetProceduresAgenda(WorkspaceState.CurrentManagerId, Me.AssemblyType, AMAState.ManProcId)
     End Function
 
     Public Function GetProcedureAgendaFull() As String
         Logger.WarnFormat("AssemblyController - Начали выполнение GetProcedureAgendaFull")
-        Dim result As String = JsonDBFactory.GetProcedureAgendaFull(AMAState.ManProcId)
-        Return result
+        Return JsonDBFactory.GetProcedureAgendaFull(AMAState.ManProcId)
     End Function
 
     Private Function GetMemberIdsByStatus(json As String, memberType As String) As List(Of Guid)

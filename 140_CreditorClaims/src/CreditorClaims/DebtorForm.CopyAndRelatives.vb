@@ -61,8 +61,7 @@ Partial Public Class DebtorForm
         dependentData = dependentAdapter.MapFromRelativePerson(dependentModel, dependentData)
 
         'сериализуем в Json
-        Dim resJSON = Json.JsonConvert.SerializeObject(dependentData)
-        Return resJSON
+        Return Json.JsonConvert.SerializeObject(dependentData)
     End Function
 
 #End Region

@@ -392,8 +392,7 @@ Namespace CreditorClaims
             Try
                 ' A False sex flag maps to "female" and True to "male", the same convention
                 ' CreateSpouseContacts relies on.
-                Dim sex As String = IIf(Not Me.DebtorRow.sex, "female", "male").ToString()
-                Return sex
+                Return IIf(Not Me.DebtorRow.sex, "female", "male").ToString()
             Catch ex As Exception
                 Return Nothing
             End Try
