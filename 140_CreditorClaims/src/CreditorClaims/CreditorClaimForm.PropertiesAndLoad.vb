@@ -603,10 +603,9 @@ Partial Public Class CreditorClaimForm
                                                                                                    txtNumberLineNext.TextChanged,
                                                                                                    mtbClaimDate.TextChanged, mtbReceiptDate.TextChanged,
                                                                                                    mtbClaimDocumentDate.TextChanged
-        Dim sender_object = CType(sender, Object)
-        Dim controlText = CType(sender_object.Text, String)
+        Dim controlText = CType(sender.Text, String)
         StringUtils.ClearControlCharInString(controlText)
-        sender_object.Text = controlText
+        sender.Text = controlText
         ' Errors from refreshing the buttons are only logged, so typing is never interrupted by an
         ' error box.
         Try
