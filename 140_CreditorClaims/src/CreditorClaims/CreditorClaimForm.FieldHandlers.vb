@@ -154,7 +154,7 @@ Partial Public Class CreditorClaimForm
         ' The pawn-tab statistic is sent at most once per form instance.
         If tabMain.SelectedTab Is tbpPawn AndAlso Not IsPawnStatisticSent Then
             IsPawnStatisticSent = True
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(141, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.CreditorClaimPawnTab, Nothing)
         End If
     End Sub
 
@@ -552,7 +552,7 @@ Partial Public Class CreditorClaimForm
         End If
         ' The statistic is sent after any extract attempt, including missing INN/OGRN or no match.
         ' Refusals above return first and send nothing.
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(151, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.BtnCompanyInformation, Nothing)
     End Sub
 
 #Region "IExternalCreditor"

@@ -652,19 +652,19 @@ Namespace CreditorClaims
         End Function
 
         Private Sub OnAddedIncome()
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(60, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AddedDebtorIncome, Nothing)
         End Sub
 
         Private Sub OnImportIncome()
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(59, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ImportDebtorIncome, Nothing)
         End Sub
 
         Public Sub OnSaveSpouse() Implements IExternalDebtor.OnSaveSpouse
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(61, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AddDebtorSpouse, Nothing)
         End Sub
 
         Public Sub OnAddPreviousSpouseFIO() Implements IExternalDebtor.OnAddPreviousSpouseFIO
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(205, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AddSpousePreviousFIO, Nothing)
         End Sub
     End Class
 

@@ -418,7 +418,7 @@ Partial Public Class DebtorForm
 #End Region
 
     Private Sub SendStatistic203()
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(203, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SavePassport, Nothing)
     End Sub
 
     Private Sub SendStatistic310()

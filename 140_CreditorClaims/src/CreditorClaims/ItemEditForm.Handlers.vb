@@ -368,7 +368,7 @@ Partial Public Class ItemEditForm
         ' whenever the index changes.
         If TabControl1.SelectedTab.Equals(TabBiddingPreparation) AndAlso Not _biddingStatisticSent Then
             _biddingStatisticSent = True
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(138, Interop.Datamart.DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMItemPropsShowBiddingPrepareTab, Nothing)
         End If
     End Sub
 
@@ -379,7 +379,7 @@ Partial Public Class ItemEditForm
     Private Sub SendPageStatistic(ByVal page As String)
         If Not _flag10 Then
             _flag10 = True
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(139, Interop.Datamart.DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMItemPropsChangeBiddingStage, Nothing)
         End If
     End Sub
 

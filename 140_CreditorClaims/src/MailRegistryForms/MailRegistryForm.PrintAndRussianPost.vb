@@ -306,11 +306,11 @@ Partial Public Class MailRegistryForm
                         If Me.IsNoReturnEnabled Then
                             Me.BindRegistryRow(Me._currentRegistryRow)
                             Dim SendDMController As MainController = CType(AMABaseController.Instance, MainController)
-                            SendDMController.DoSendStatisticToDatamart(CType(10, DMStatisticSections), Nothing)
+                            SendDMController.DoSendStatisticToDatamart(DMStatisticSections.CreateRussianPostBatch, Nothing)
                             If Me.GetNoReturnValue() = PostalMailHelper.ReturnOption.NoReturn Then
-                                SendDMController.DoSendStatisticToDatamart(CType(235, DMStatisticSections), Nothing)
-                            ElseIf Me.GetNoReturnValue() = 0 Then
-                                SendDMController.DoSendStatisticToDatamart(CType(234, DMStatisticSections), Nothing)
+                                SendDMController.DoSendStatisticToDatamart(DMStatisticSections.MailRegistryRefundNoRefund, Nothing)
+                            ElseIf Me.GetNoReturnValue() = PostalMailHelper.ReturnOption.None Then
+                                SendDMController.DoSendStatisticToDatamart(DMStatisticSections.MailRegistryRefundByDefault, Nothing)
                             End If
                         End If
                     End If
@@ -462,11 +462,11 @@ Partial Public Class MailRegistryForm
                             Me.IsNoReturnEnabled = True
                             Dim envelopeType As PostalMailHelper.MailCategory = Me.GetSelectedMailType()
                             If envelopeType = PostalMailHelper.MailCategory.PremiumOrderedLetter Then
-                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, CType(247, DMStatisticSections), Nothing)
+                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, DMStatisticSections.FormMailRegistrySaveMailTypePremiumOrderLetter, Nothing)
                             ElseIf envelopeType = PostalMailHelper.MailCategory.SimpleParcel Then
-                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, CType(248, DMStatisticSections), Nothing)
+                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, DMStatisticSections.FormMailRegistrySaveMailTypeSimpleParcel, Nothing)
                             ElseIf envelopeType = PostalMailHelper.MailCategory.OrderedParcel Then
-                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, CType(249, DMStatisticSections), Nothing)
+                                DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, _manprocId, DMStatisticSections.FormMailRegistrySaveMailTypeOrderedParcel, Nothing)
                             End If
                         End If
                     End If
