@@ -76,10 +76,10 @@ Partial Public Class ActionDocumentForm
                 If _generationContext.arAIds.Count > 1 Then
                     For Each item As DataRow In _generationContext.paramCache.Props.Rows
                         If CStr(item(2)) = "notify_list.name" Then
-                            item(5) = CType("список", String)
+                            item(5) = "список"
                         End If
                         If CStr(item(2)) = "notify_list.address" Then
-                            item(5) = CType("список", String)
+                            item(5) = "список"
                         End If
                     Next
                 End If
