@@ -28,7 +28,6 @@ Namespace CreditorClaims
         Private managerProcRow As ManagerProcedureDS.ManagerProcedureRow
 
         ''' <summary>
-        ''' task 12816
         ''' запись информации ManagerProcedureDS. модуль анализа сделок
         ''' </summary>
         Private proc As ManagerProcedureDS
@@ -225,7 +224,6 @@ Namespace CreditorClaims
 
 
         ''' <summary>
-        ''' task 12816
         ''' Возвращает краткое обозначение процедуры.
         ''' </summary>
         ''' <param name="ProcID">proectId</param>
@@ -356,7 +354,6 @@ Namespace CreditorClaims
             Return If((Not managerProcRow.Isdeal_jsonNull()), managerProcRow.deal_json, "{}")
         End Function
 
-        'task 65013-16-11
         Public Sub ShowFictitiousBankruptcyDoc(documentId As Integer)
             Dim deals As List(Of Сделки) = Nothing
 
@@ -448,7 +445,6 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        'task 62506-04-10
         Public Function IsPhysicsProcedureType() As Boolean
             ' Only VD, VU and UD count as physics procedures here.
             Return Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization) OrElse Me.AMAState.ProcedureID = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
@@ -498,12 +494,10 @@ Namespace CreditorClaims
             GoogleAnalytics.Instance.SendAction("Анализ сделок", "Сделки", "Редактирование сделки")
         End Sub
 
-        'task 60916-26-09
         Public Sub OnDeleteDeal() Implements IDealsExternal.OnDeleteDeal
             GoogleAnalytics.Instance.SendAction("Анализ сделок", "Сделки", "Удаление сделки")
         End Sub
 
-        'task 62506-26-10
         Public Sub OnDeleteDeals(count As Integer) Implements IDealsExternal.OnDeleteDeals
             ' One event per deleted deal. A count of zero or less sends nothing.
             For i As Integer = 1 To count
@@ -519,7 +513,6 @@ Namespace CreditorClaims
             _controller.ShowFictitiousBankruptcyDoc(documentId)
         End Sub
 
-        'task 62506-04-10
         ''' <summary>
         ''' Проверяет, действительно ли следует выводить информацию по физикам в Analysis
         ''' </summary>
@@ -619,7 +612,6 @@ Namespace CreditorClaims
 
         End Sub
 
-        'task 57314-31-07-2014
         Private Sub DealsBrowserForm_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
 
             Dim htmlDoc As HtmlDocument = WebBrowser1.Document

@@ -90,7 +90,6 @@ Namespace CreditorClaims
 					SetDbValue(manager, "passport_date", Nothing, DBTypeEnum.[Date])
 				End If
 
-				'#4973
 				manager.place_birth = linkPassportInfo.Passport.BirthPlace
 				If linkPassportInfo.Passport.BirthDate IsNot Nothing Then
 					manager.date_birth = linkPassportInfo.Passport.BirthDate.Value
@@ -245,7 +244,6 @@ Namespace CreditorClaims
 				DialogAccepted = True
 				If TypeOf AMABaseController.Instance Is AnalyticsController Then CType(AMABaseController.Instance, AnalyticsController).DoCommand("Refresh")
 
-				' #6163
 				Dim prevSelectedHeaderId As Guid = DBCommon.GetGuid(DBCommon.HeaderDocumentId.Bankruptcy)
 				' The statistic is sent only when the standard header is newly selected. Missing
 				' or empty HeaderData counts as Guid.Empty, which is different from the standard

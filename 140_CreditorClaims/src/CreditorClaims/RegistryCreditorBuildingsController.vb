@@ -232,7 +232,6 @@ Namespace CreditorClaims
 
         End Sub
 
-        'Задача 3143
         'обработчик кнопки
         '<remarks>
         'Для реализации Задачи: 3143

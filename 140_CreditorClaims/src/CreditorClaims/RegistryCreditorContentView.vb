@@ -120,7 +120,7 @@ Partial Public Class RegistryCreditorContentView
         ' CR-2471 2017-02-10 / Reg.No = X-198
         AddHandler ContentViewGrid.Grid.AddingDataRow, AddressOf Me.ContentViewGrid_ControlAddingDataRow
 
-        ' AMA-3001 2019-02-11 / AMA.5 (par 3 Реализовать возможность объединения и разъединения кредиторов)
+        ' Реализовать возможность объединения и разъединения кредиторов
         AddHandler ContentViewGrid.Grid.GroupAdded, AddressOf ContentViewGrid_GroupAdded
     End Sub
 

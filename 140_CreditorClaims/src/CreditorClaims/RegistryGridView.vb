@@ -14,7 +14,6 @@ Partial Public Class RegistryGridView
 
 	Public Sub New()
 		MyBase.New()
-		'Задача №25326
 		MyBase.IsShowInstruction = True
 		InitPanels()
 	End Sub

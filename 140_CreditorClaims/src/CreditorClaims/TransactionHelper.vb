@@ -257,7 +257,7 @@ Public Class TransactionHelper
         ' A null claim name becomes an empty string, so the manager-name check below fails for
         ' that claim.
         account_transaction_row.payer = If(_creditorClaimRow.Is_nameNull, String.Empty, _creditorClaimRow._name)
-        '#7503 Устанавливаем расход в дело для расхода в текущих требованиях опеределяя исходя из того, расход пришел до или после начала ЭО
+        'Устанавливаем расход в дело для расхода в текущих требованиях опеределяя исходя из того, расход пришел до или после начала ЭО
         account_transaction_row.is_outcome_on_procedure = _creditorClaimRow.claim_date >= op_date
         account_transaction_row.cur_claim_id = _creditorClaimRow.claim_id
         AccessInspector.SetRowAuthor(account_transaction_row, WorkspaceState.CurrentUser, True, WorkspaceState.CurrentUser)

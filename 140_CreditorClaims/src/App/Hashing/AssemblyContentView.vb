@@ -194,7 +194,6 @@ Namespace App.Hashing
 #End Region
 
 #Region "IAssembly"
-        '#2091
         Public Overrides Sub SaveToAMA(val As String)
             ' Read the meeting date before saving, because the comparison below needs the value
             ' from before the save. When the saved JSON carries a different date, the dates on the
@@ -402,9 +401,6 @@ Namespace App.Hashing
             AssemblyController.GenerateAssemblyDocuments(val, eEfrsbSetting)
         End Sub
 
-        ''' <summary>
-        ''' #1316
-        ''' </summary>
         Public Sub CommandNotImplemented(IsCWorkerAssembly As Boolean, IsDevelopers As Boolean) Implements IExternalDocuments.CommandNotImplemented
             Log.Warn("AssemblyContentView - начали IExternalDocuments.CommandNotImplemented")
             ' The developers flag is checked last, so it wins when both flags are True.
@@ -705,7 +701,6 @@ Namespace App.Hashing
 
 #End Region
 
-        '#1240
         Public Sub GenerateTemplateById(val As String, id As String) Implements IExternalDocuments.GenerateTemplateById
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateTemplateById")
             AssemblyController.OpenAssemblyDocument(val, id)
@@ -747,7 +742,6 @@ Namespace App.Hashing
             Return AssemblyController.GetDefaultAddresses(CalendGroupTitle, textToDisplay)
         End Function
 
-        '#1589
         Public Sub GenerateBulletinPackage(val As String, textToDisplay As Boolean) Implements IExternalDocuments.GenerateBulletinPackage
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateBulletinPackage")
             AssemblyController.PrintBulletins(val, textToDisplay)
@@ -758,7 +752,6 @@ Namespace App.Hashing
             Return AssemblyController.GetProceduresAgenda()
         End Function
 
-        '#1482
         Public Function GetProcedureAgendaFull() As String Implements IAssembly.GetProcedureAgendaFull
             Log.WarnFormat("AssemblyContentView - начали выполнение IAssembly.GetProcedureAgendaFull")
             Return AssemblyController.GetProcedureAgendaFull()
@@ -827,7 +820,6 @@ Namespace App.Hashing
 
         End Function
 
-        '#1780
         Public Sub OnSaveAndGoToAgenda(SaveAndGoToMeetingNotification As Boolean) Implements IAssembly.OnSaveAndGoToAgenda
             AssemblyController.SendAssemblyStatistics(SaveAndGoToMeetingNotification)
         End Sub
