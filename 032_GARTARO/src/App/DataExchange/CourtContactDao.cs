@@ -37,11 +37,11 @@ namespace App.DataExchange
             stringBuilder.Append("WHERE type_id = @type_id");
             try
             {
-                using (IDbCommand outdata = _connection.CreateCommand())
+                using (IDbCommand dbCommand = _connection.CreateCommand())
                 {
-                    outdata.CommandText = stringBuilder.ToString();
-                    Common.AddParameter(outdata, "@type_id", CourtTypeId);
-                    object value = outdata.ExecuteScalar();
+                    dbCommand.CommandText = stringBuilder.ToString();
+                    Common.AddParameter(dbCommand, "@type_id", CourtTypeId);
+                    object value = dbCommand.ExecuteScalar();
                     // MAX over an empty set yields NULL rather than no row, hence the 0 fallback.
                     if (Common.IsDBNull(value))
                     {
@@ -60,16 +60,16 @@ namespace App.DataExchange
         /// Fills the given dataset's Court table with all court contacts and returns the same
         /// instance; existing rows are kept, not cleared.
         /// </summary>
-        public CourtDS LoadCourts(CourtDS eColumn)
+        public CourtDS LoadCourts(CourtDS courts)
         {
             try
             {
-                using (IDbCommand outdata = _connection.CreateCommand())
+                using (IDbCommand dbCommand = _connection.CreateCommand())
                 {
-                    outdata.CommandText = BuildSelectQuery();
-                    Common.AddParameter(outdata, "@type_id", CourtTypeId);
-                    Common.FillDataSet(outdata, "Court", eColumn);
-                    return eColumn;
+                    dbCommand.CommandText = BuildSelectQuery();
+                    Common.AddParameter(dbCommand, "@type_id", CourtTypeId);
+                    Common.FillDataSet(dbCommand, "Court", courts);
+                    return courts;
                 }
             }
             catch (Exception ex)
@@ -82,7 +82,7 @@ namespace App.DataExchange
         /// Writes every row in Added state through the data adapter inside one transaction, so a
         /// failure on any row leaves none of them inserted.
         /// </summary>
-        public CourtDS InsertCourts(CourtDS eColumn)
+        public CourtDS InsertCourts(CourtDS courts)
         {
             StringBuilder stringBuilder = new StringBuilder();
             stringBuilder.Append("INSERT INTO Contact (");
@@ -134,10 +134,10 @@ namespace App.DataExchange
                     dbDataAdapter.InsertCommand = dbCommand;
                     // Rows not in Added state are ignored here because only an insert command is
                     // set; a modified or deleted row would make the adapter throw.
-                    dbDataAdapter.Update(eColumn);
+                    dbDataAdapter.Update(courts);
                     dbTransaction.Commit();
-                    eColumn.Court.AcceptChanges();
-                    return eColumn;
+                    courts.Court.AcceptChanges();
+                    return courts;
                 }
             }
             catch (Exception ex)
@@ -156,7 +156,7 @@ namespace App.DataExchange
         /// Saves modified rows by court_id in one transaction; name, tax number, address, revision
         /// and numbering prefix are overwritten, other Contact columns stay as they are.
         /// </summary>
-        public CourtDS UpdateCourts(CourtDS eColumn)
+        public CourtDS UpdateCourts(CourtDS courts)
         {
             StringBuilder stringBuilder = new StringBuilder();
             stringBuilder.Append("UPDATE Contact SET ");
@@ -183,9 +183,9 @@ namespace App.DataExchange
                     IDbDataAdapter dbDataAdapter = Common.CreateDataAdapter(_connection);
                     dbDataAdapter.TableMappings.Add("Table", "Court");
                     dbDataAdapter.UpdateCommand = dbCommand;
-                    dbDataAdapter.Update(eColumn);
+                    dbDataAdapter.Update(courts);
                     dbTransaction.Commit();
-                    return eColumn;
+                    return courts;
                 }
             }
             catch (Exception ex)
@@ -257,9 +257,9 @@ namespace App.DebtorContacts
             _dao.UpdateCourts(_courts);
         }
 
-        public void SaveCourts(CourtDS eColumn)
+        public void SaveCourts(CourtDS courts)
         {
-            _dao.InsertCourts(eColumn);
+            _dao.InsertCourts(courts);
         }
 
         /// <summary>
