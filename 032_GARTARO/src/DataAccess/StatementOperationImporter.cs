@@ -33,9 +33,9 @@ namespace DataAccess
         /// <summary>
         /// Создает расходы на счете должника.
         /// </summary>
-        /// <param name="columns">Выписка по счету должника.</param>
-        /// <param name="cite">Счет должника в БД.</param>
-        public void ImportOperations(IEnumerable<BankStatementRow> columns, BankAccountInfo cite)
+        /// <param name="statementRows">Выписка по счету должника.</param>
+        /// <param name="bankAccount">Счет должника в БД.</param>
+        public void ImportOperations(IEnumerable<BankStatementRow> statementRows, BankAccountInfo bankAccount)
         {
             IDbTransaction transaction = null;
             try
@@ -44,7 +44,7 @@ namespace DataAccess
                 // already imported and is rethrown to the caller.
                 transaction = this._conn.BeginTransaction(IsolationLevel.ReadCommitted);
 
-                this.CreateObjects(columns, cite, transaction);
+                this.CreateObjects(statementRows, bankAccount, transaction);
 
                 transaction.Commit();
             }
@@ -62,35 +62,35 @@ namespace DataAccess
         /// <summary>
         /// Создает и связывает объекты в БД.
         /// </summary>
-        /// <param name="cite">Классификационное дерево.</param>
+        /// <param name="bankAccount">Классификационное дерево.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void CreateObjects(IEnumerable<BankStatementRow> columns, BankAccountInfo cite, IDbTransaction transaction)
+        private void CreateObjects(IEnumerable<BankStatementRow> statementRows, BankAccountInfo bankAccount, IDbTransaction transaction)
         {
             // Both caches live for one import run, so all rows in the statement share the
             // remaining expense amounts and the looked-up contact names.
             Dictionary<Guid, decimal> creditorContactsInfo = new Dictionary<Guid, decimal>();
             Dictionary<Guid, string> contactNamesInfo = new Dictionary<Guid, string>();
-            foreach (BankStatementRow column in columns)
+            foreach (BankStatementRow statementRow in statementRows)
             {
-                switch (column.SelectedAction)
+                switch (statementRow.SelectedAction)
                 {
                     case OperationActions.AddNewOperation:
-                        this.CreateAccountTransaction(column, cite, transaction);
+                        this.CreateAccountTransaction(statementRow, bankAccount, transaction);
                         break;
 
                     case OperationActions.Confirmed:
-                        bool isSuccess = this.CheckAllConnectedLinks(column, transaction);
+                        bool isSuccess = this.CheckAllConnectedLinks(statementRow, transaction);
                         if (isSuccess)
                         {
                             // Groups all rows of the whole statement linked to the same expense,
                             // whatever their selected action, so the sum check sees the full set
                             // of payments for that expense.
-                            IEnumerable<BankStatementRow> columnCommitments = columns.Where(other => (other.ConnectedOutcomeId == column.ConnectedOutcomeId));
-                            this.SetConnectedOutcome(column, cite, columnCommitments, creditorContactsInfo, contactNamesInfo, transaction);
+                            IEnumerable<BankStatementRow> columnCommitments = statementRows.Where(other => (other.ConnectedOutcomeId == statementRow.ConnectedOutcomeId));
+                            this.SetConnectedOutcome(statementRow, bankAccount, columnCommitments, creditorContactsInfo, contactNamesInfo, transaction);
                         }
                         break;
                     case OperationActions.CreateCurClaimPayment:
-                        this.CreateCurClaimPayment(column, cite, transaction);
+                        this.CreateCurClaimPayment(statementRow, bankAccount, transaction);
 
                         break;
                 }
@@ -100,12 +100,12 @@ namespace DataAccess
         /// <summary>
         /// Создает новую операцию по счету.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void CreateAccountTransaction(BankStatementRow eColumn, BankAccountInfo cite, IDbTransaction transaction)
+        private void CreateAccountTransaction(BankStatementRow statementRow, BankAccountInfo bankAccount, IDbTransaction transaction)
         {
-            DataAccountTransaction transactionOut = this.CreateAccountTransactionEntity(eColumn, cite);
+            DataAccountTransaction transactionOut = this.CreateAccountTransactionEntity(statementRow, bankAccount);
             // The claim for a new expense is created below and linked afterwards, so any claim id
             // from the statement row is dropped here.
             transactionOut.CurClaimId = null; // Не нужно.
@@ -115,25 +115,25 @@ namespace DataAccess
 
             if (this._isSaveLog)
             {
-                log = this.GetAccountTransactionLog(transactionOut, cite);
+                log = this.GetAccountTransactionLog(transactionOut, bankAccount);
                 this._da.InsertLog(log, transaction);
             }
 
             // Only an expense row with a non-zero queue opens a current creditor claim; incomes
             // and queue 0 only get the account operation.
-            if (eColumn.IsIncome == false && eColumn.Queue != 0)
+            if (statementRow.IsIncome == false && statementRow.Queue != 0)
             {
                 // Queues 1 to 5 map to 11 to 15; any other value throws, which rolls back the
                 // whole import.
-                int moveSortCore = this.TransformMoveSortOld(eColumn.Queue);
+                int moveSortCore = this.TransformMoveSortOld(statementRow.Queue);
                 // Reuses the creditor's registry entry for this contact and queue if one exists,
                 // and otherwise creates one with the next line number in that queue.
-                var registryId = this._da.FindCreditorRegistryId(eColumn.ContactId, moveSortCore, this._manprocId, transaction);
+                var registryId = this._da.FindCreditorRegistryId(statementRow.ContactId, moveSortCore, this._manprocId, transaction);
                 if (registryId.HasValue == false)
                 {
                     int lineNum = this._da.GetMaxRegistryLineNumber(moveSortCore, this._manprocId, transaction);
                     lineNum++;
-                    var registry = this.CreateCreditorRegistryEntity(eColumn, lineNum);
+                    var registry = this.CreateCreditorRegistryEntity(statementRow, lineNum);
                     this._da.InsertCreditorRegistry(registry, transaction);
                     registryId = registry.RegistryId;
                 }
@@ -142,18 +142,18 @@ namespace DataAccess
                 // queue.
                 int claimLineNum = this.GetManprocQueue(moveSortCore, transaction);
                 claimLineNum++;
-                var claim = this.CreateCreditorClaimEntity(eColumn, registryId.Value, transactionOut.TransactionId, claimLineNum);
+                var claim = this.CreateCreditorClaimEntity(statementRow, registryId.Value, transactionOut.TransactionId, claimLineNum);
                 this._da.InsertCreditorClaim(claim, transaction);
 
                 if (this._isSaveLog)
                 {
-                    log = this.GetCreditorClaimLog(claim, eColumn.Queue, eColumn.ContactName);
+                    log = this.GetCreditorClaimLog(claim, statementRow.Queue, statementRow.ContactName);
                     this._da.InsertLog(log, transaction);
                 }
 
                 // The new claim is recorded as paid at once by this same expense, so the history
                 // row carries the full row sum with a rest of zero.
-                var history = CreateCreditorClaimHistoryEntity(eColumn, claim.ClaimId, transactionOut.TransactionId);
+                var history = CreateCreditorClaimHistoryEntity(statementRow, claim.ClaimId, transactionOut.TransactionId);
                 this._da.InsertCreditorClaimHistory(history, transaction);
 
                 // The claim id is set on the operation only after the claim exists, because the
@@ -165,12 +165,12 @@ namespace DataAccess
         /// <summary>
         /// Устанавливает связанный расход.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
         /// <param name="columnCommitments">Назначения платежа.</param>
         /// <param name="creditorContactsInfo">Информация о контактах кредитора.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void SetConnectedOutcome(BankStatementRow eColumn, BankAccountInfo cite, IEnumerable<BankStatementRow> columnCommitments, Dictionary<Guid, decimal> creditorContactsInfo, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
+        private void SetConnectedOutcome(BankStatementRow statementRow, BankAccountInfo bankAccount, IEnumerable<BankStatementRow> columnCommitments, Dictionary<Guid, decimal> creditorContactsInfo, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
         {
             // The total of all statement rows linked to the same expense, including this row, is
             // what gets compared with the stored expense amount.
@@ -179,19 +179,19 @@ namespace DataAccess
             // Every row in the group was selected by the same linked expense, so this count is the
             // number of rows in the group; a value of 1 means the row is the only one linked to
             // that expense.
-            int openClaimCount = columnCommitments.Count(log => log.ConnectedOutcomeId == eColumn.ConnectedOutcomeId);
+            int openClaimCount = columnCommitments.Count(log => log.ConnectedOutcomeId == statementRow.ConnectedOutcomeId);
 
             decimal? outcomeSum = null;
-            if (creditorContactsInfo.ContainsKey(eColumn.ConnectedOutcomeId))
+            if (creditorContactsInfo.ContainsKey(statementRow.ConnectedOutcomeId))
             {
-                outcomeSum = creditorContactsInfo[eColumn.ConnectedOutcomeId];
+                outcomeSum = creditorContactsInfo[statementRow.ConnectedOutcomeId];
             }
             else
             {
-                outcomeSum = this._da.GetTransactionAmount(eColumn.ConnectedOutcomeId, transaction);
+                outcomeSum = this._da.GetTransactionAmount(statementRow.ConnectedOutcomeId, transaction);
                 if (outcomeSum.HasValue)
                 {
-                    creditorContactsInfo.Add(eColumn.ConnectedOutcomeId, outcomeSum.Value);
+                    creditorContactsInfo.Add(statementRow.ConnectedOutcomeId, outcomeSum.Value);
                 }
             }
 
@@ -200,45 +200,45 @@ namespace DataAccess
             // above the stored amount (or a missing expense) only logs a warning.
             if (outcomeSum.HasValue && outcomeSum.Value == openSum && openClaimCount == 1)
             {
-                this.UpdateAccountTransaction(eColumn, cite, contactNamesInfo, transaction);
+                this.UpdateAccountTransaction(statementRow, bankAccount, contactNamesInfo, transaction);
             }
             else if (outcomeSum.HasValue && outcomeSum.Value >= openSum)
             {
-                this.UpdateAccountTransactionOutcome(eColumn, cite, contactNamesInfo, transaction);
+                this.UpdateAccountTransactionOutcome(statementRow, bankAccount, contactNamesInfo, transaction);
                 // The remaining amount of this expense is kept per call so that later rows linked
                 // to the same expense are compared against what is left, not against the stored
                 // amount; for example 1000 minus a row of 400 leaves 600 for the next row.
-                creditorContactsInfo[eColumn.ConnectedOutcomeId] -= eColumn.Sum;
+                creditorContactsInfo[statementRow.ConnectedOutcomeId] -= statementRow.Sum;
             }
             else
             {
-                WriteConnectedOutcomeWarning(eColumn, "сумма связанного расхода изменилась");
+                WriteConnectedOutcomeWarning(statementRow, "сумма связанного расхода изменилась");
             }
         }
 
         /// <summary>
         /// Проверяет все связи.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
         /// <param name="transaction">Транзакция.</param>
         /// <returns>Признак успешного прохождения проверки.</returns>
-        private bool CheckAllConnectedLinks(BankStatementRow eColumn, IDbTransaction transaction)
+        private bool CheckAllConnectedLinks(BankStatementRow statementRow, IDbTransaction transaction)
         {
             // A confirmed row must point to an existing expense; without one it is skipped with a
             // warning and the import goes on.
-            if (eColumn.ConnectedOutcomeId == Guid.Empty)
+            if (statementRow.ConnectedOutcomeId == Guid.Empty)
             {
-                WriteConnectedOutcomeWarning(eColumn, "связанный расход не указан");
+                WriteConnectedOutcomeWarning(statementRow, "связанный расход не указан");
                 return false;
             }
 
             DataCreditorClaim curClaim = null;
-            if (eColumn.CurClaimId != Guid.Empty)
+            if (statementRow.CurClaimId != Guid.Empty)
             {
-                curClaim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
+                curClaim = this._da.GetCreditorClaim(statementRow.CurClaimId, transaction);
                 if (curClaim == null)
                 {
-                    WriteConnectedOutcomeWarning(eColumn, "связанный расход не является текущим требованием");
+                    WriteConnectedOutcomeWarning(statementRow, "связанный расход не является текущим требованием");
                     return false;
                 }
 
@@ -247,9 +247,9 @@ namespace DataAccess
                 {
                     if (curClaim.TransactionId.HasValue == true)
                     {
-                        if (curClaim.TransactionId.Value != eColumn.ConnectedOutcomeId)
+                        if (curClaim.TransactionId.Value != statementRow.ConnectedOutcomeId)
                         {
-                            WriteConnectedOutcomeWarning(eColumn, "связанное текущее требование ссылается на другой расход");
+                            WriteConnectedOutcomeWarning(statementRow, "связанное текущее требование ссылается на другой расход");
                             return false;
                         }
                     }
@@ -262,12 +262,12 @@ namespace DataAccess
                 var outcome1Count = outcomes1Ids.Count();
 
                 IEnumerable<Guid> outcome2Ids = null;
-                outcome2Ids = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
+                outcome2Ids = this._da.GetHistoryIdsByOutcome(statementRow.ConnectedOutcomeId, transaction);
                 // An expense may be the payment of at most one claim history row; more than one is
                 // rejected.
                 if (outcome2Ids.Count() > 1)
                 {
-                    WriteConnectedOutcomeWarning(eColumn, "у связанного расхода более чем одно погашение текущего требования");
+                    WriteConnectedOutcomeWarning(statementRow, "у связанного расхода более чем одно погашение текущего требования");
                     return false;
                 }
 
@@ -275,7 +275,7 @@ namespace DataAccess
                 {
                     if (!outcomes1Ids.Contains(id))
                     {
-                        WriteConnectedOutcomeWarning(eColumn, "у связанного расхода и связанного текущего требования связи с разными погашениями текущего требований");
+                        WriteConnectedOutcomeWarning(statementRow, "у связанного расхода и связанного текущего требования связи с разными погашениями текущего требований");
                         return false;
                     }
                 }
@@ -284,10 +284,10 @@ namespace DataAccess
             {
                 // Without a linked claim the expense must not be the payment of any claim history
                 // row.
-                var outcomeIds = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
+                var outcomeIds = this._da.GetHistoryIdsByOutcome(statementRow.ConnectedOutcomeId, transaction);
                 if (outcomeIds.Any())
                 {
-                    WriteConnectedOutcomeWarning(eColumn, "связанный расход не ссылается на текущее требование, но при этом является расходом на погашение текущего требования");
+                    WriteConnectedOutcomeWarning(statementRow, "связанный расход не ссылается на текущее требование, но при этом является расходом на погашение текущего требования");
                     return false;
                 }
             }
@@ -298,17 +298,17 @@ namespace DataAccess
         /// <summary>
         /// Выводит сообщение о неуспешной связи расходов.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
         /// <param name="reason">Причина неуспешной сверки данных.</param>
-        private static void WriteConnectedOutcomeWarning(BankStatementRow eColumn, string reason)
+        private static void WriteConnectedOutcomeWarning(BankStatementRow statementRow, string reason)
         {
             // Only writes a log4net warning; the row is skipped but the transaction still commits
             // the other rows.
             StringBuilder sb = new StringBuilder();
-            sb.AppendFormat("Импорт банковской выписки - подтверждение расхода номер: \"{0}\"", eColumn.Number);
-            sb.AppendFormat(", дата платежа: {0:dd.MM.yyyy},", eColumn.PaymentDate);
-            sb.AppendFormat(", сумма: {0:N2}", eColumn.Sum);
-            sb.AppendFormat(", идентификатор: {0}", eColumn.ConnectedOutcomeId);
+            sb.AppendFormat("Импорт банковской выписки - подтверждение расхода номер: \"{0}\"", statementRow.Number);
+            sb.AppendFormat(", дата платежа: {0:dd.MM.yyyy},", statementRow.PaymentDate);
+            sb.AppendFormat(", сумма: {0:N2}", statementRow.Sum);
+            sb.AppendFormat(", идентификатор: {0}", statementRow.ConnectedOutcomeId);
             sb.AppendFormat(" отменено, так как {0}.", reason);
 
             log.Warn(sb.ToString());
@@ -317,33 +317,33 @@ namespace DataAccess
         /// <summary>
         /// Обновляет расход.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
         /// <param name="contactNamesInfo">Информация о контактах кредитора.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void UpdateAccountTransaction(BankStatementRow eColumn, BankAccountInfo cite, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
+        private void UpdateAccountTransaction(BankStatementRow statementRow, BankAccountInfo bankAccount, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
         {
             DataAccountTransaction oldOut = null;
             // The stored expense is read before the update only when the change log is on, because
             // it is needed only to build the difference text.
             if (this._isSaveLog)
             {
-                oldOut = this._da.GetAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
+                oldOut = this._da.GetAccountTransaction(statementRow.ConnectedOutcomeId, transaction);
             }
 
             DataAccountTransaction newOut = new DataAccountTransaction();
-            newOut.TransactionId = eColumn.ConnectedOutcomeId;
-            newOut.PaymentDate = eColumn.PaymentDate.Date;
-            newOut.DocDate = eColumn.DocDate.Date;
-            newOut.Docnum = eColumn.Number;
-            newOut.Doctype = eColumn.DocumentSection;
-            newOut.TransactionDate = eColumn.DocDate;
+            newOut.TransactionId = statementRow.ConnectedOutcomeId;
+            newOut.PaymentDate = statementRow.PaymentDate.Date;
+            newOut.DocDate = statementRow.DocDate.Date;
+            newOut.Docnum = statementRow.Number;
+            newOut.Doctype = statementRow.DocumentSection;
+            newOut.TransactionDate = statementRow.DocDate;
             newOut.DateCreated = DateTime.Now;
             newOut.OutcomeIsConfirmed = true;
             newOut.IncomeIsConfirmed = true;
 
             // The expense is stored with a negative amount, so the row sum is negated.
-            newOut.Amount = -1M * eColumn.Sum;
+            newOut.Amount = -1M * statementRow.Sum;
 
             this._da.UpdateAccountTransaction(newOut, transaction);
 
@@ -351,8 +351,8 @@ namespace DataAccess
             {
                 if (oldOut != null && IfChange(oldOut, newOut))
                 {
-                    var log = this.GetAccountTransactionChangeLog(newOut, cite);
-                    log.Description = this.GetLogMessage(oldOut, newOut, cite);
+                    var log = this.GetAccountTransactionChangeLog(newOut, bankAccount);
+                    log.Description = this.GetLogMessage(oldOut, newOut, bankAccount);
                     this._da.InsertLog(log, transaction);
                 }
             }
@@ -361,31 +361,31 @@ namespace DataAccess
             DataCreditorClaim newClaim = null;
             // The claim is reread and logged only if the update reports a changed row and logging
             // is on; the old values read here are already the updated ones.
-            if (this._da.UpdateClaimDate(eColumn.CurClaimId, newOut.TransactionId, eColumn.PaymentDate.Date, transaction) && this._isSaveLog)
+            if (this._da.UpdateClaimDate(statementRow.CurClaimId, newOut.TransactionId, statementRow.PaymentDate.Date, transaction) && this._isSaveLog)
             {
                 // Старое требование.
-                oldClaim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
+                oldClaim = this._da.GetCreditorClaim(statementRow.CurClaimId, transaction);
 
                 // Новое требование
                 newClaim = new DataCreditorClaim();
                 newClaim.ClaimSum = oldClaim.ClaimSum;
                 newClaim.Commitment = oldClaim.Commitment;
                 newClaim.Claim = oldClaim.Claim;
-                newClaim.ClaimDate = eColumn.PaymentDate.Date;
+                newClaim.ClaimDate = statementRow.PaymentDate.Date;
 
-                var contactName = eColumn.ContactName;
+                var contactName = statementRow.ContactName;
                 // The contact name is looked up only when the row has none but has a contact id,
                 // and the result is cached for later rows.
-                if (string.IsNullOrEmpty(contactName) && eColumn.ContactId != Guid.Empty)
+                if (string.IsNullOrEmpty(contactName) && statementRow.ContactId != Guid.Empty)
                 {
-                    if (contactNamesInfo.ContainsKey(eColumn.ContactId))
+                    if (contactNamesInfo.ContainsKey(statementRow.ContactId))
                     {
-                        contactName = contactNamesInfo[eColumn.ContactId];
+                        contactName = contactNamesInfo[statementRow.ContactId];
                     }
                     else
                     {
-                        contactName = this._da.GetContactName(eColumn.ContactId, transaction);
-                        contactNamesInfo.Add(eColumn.ContactId, contactName);
+                        contactName = this._da.GetContactName(statementRow.ContactId, transaction);
+                        contactNamesInfo.Add(statementRow.ContactId, contactName);
                     }
                 }
 
@@ -398,65 +398,65 @@ namespace DataAccess
                 }
             }
 
-            var outcomeIds = this._da.GetHistoryIdsByOutcome(eColumn.ConnectedOutcomeId, transaction);
+            var outcomeIds = this._da.GetHistoryIdsByOutcome(statementRow.ConnectedOutcomeId, transaction);
             // The payment date of the claim history is moved only when exactly one history row is
             // linked to this expense.
             if (outcomeIds.Count() == 1)
             {
-                this._da.UpdateHistoryDatePaid(outcomeIds.First(), eColumn.PaymentDate.Date, transaction);
+                this._da.UpdateHistoryDatePaid(outcomeIds.First(), statementRow.PaymentDate.Date, transaction);
             }
         }
 
         /// <summary>
         /// Обновляет расход в случае погашения требования расходом.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
         /// <param name="contactNamesInfo">Информация о контактах кредитора.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void UpdateAccountTransactionOutcome(BankStatementRow eColumn, BankAccountInfo cite, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
+        private void UpdateAccountTransactionOutcome(BankStatementRow statementRow, BankAccountInfo bankAccount, Dictionary<Guid, string> contactNamesInfo, IDbTransaction transaction)
         {
-            var contactName = eColumn.ContactName;
-            if (string.IsNullOrEmpty(contactName) && eColumn.ContactId != Guid.Empty)
+            var contactName = statementRow.ContactName;
+            if (string.IsNullOrEmpty(contactName) && statementRow.ContactId != Guid.Empty)
             {
-                if (contactNamesInfo.ContainsKey(eColumn.ContactId))
+                if (contactNamesInfo.ContainsKey(statementRow.ContactId))
                 {
-                    contactName = contactNamesInfo[eColumn.ContactId];
+                    contactName = contactNamesInfo[statementRow.ContactId];
                 }
                 else
                 {
-                    contactName = this._da.GetContactName(eColumn.ContactId, transaction);
-                    contactNamesInfo.Add(eColumn.ContactId, contactName);
+                    contactName = this._da.GetContactName(statementRow.ContactId, transaction);
+                    contactNamesInfo.Add(statementRow.ContactId, contactName);
                 }
             }
 
             // The split-off part is inserted as a new operation built from the statement row.
-            var outcome = CreateAccountTransactionEntity(eColumn, cite);
+            var outcome = CreateAccountTransactionEntity(statementRow, bankAccount);
             this._da.InsertAccountTransaction(outcome, transaction);
             if (this._isSaveLog)
             {
-                var log = this.GetAccountTransactionLog(outcome, cite);
+                var log = this.GetAccountTransactionLog(outcome, bankAccount);
                 this._da.InsertLog(log, transaction);
             }
 
             // Старый расход.
-            var old = this._da.GetAccountTransaction(eColumn.ConnectedOutcomeId, transaction);
+            var old = this._da.GetAccountTransaction(statementRow.ConnectedOutcomeId, transaction);
 
             // Новый расход.
             var @new = old.Clone();
             // Adds the row sum to the stored expense amount, which is negative for an expense; for
             // example -500 plus a row sum of 200 gives -300, so the existing expense shrinks by
             // the part moved to the new expense inserted above.
-            @new.Amount += eColumn.Sum;
+            @new.Amount += statementRow.Sum;
 
             this._da.UpdateTransactionAmount(@new.Amount, @new.TransactionId, transaction);
 
             if (this._isSaveLog)
             {
-                var log = this.GetAccountTransactionChangeLog(@new, cite);
+                var log = this.GetAccountTransactionChangeLog(@new, bankAccount);
 
                 StringBuilder sb = new StringBuilder();
-                this.GetTittleLogSb(sb, @new.TransactionType, cite);
+                this.GetTittleLogSb(sb, @new.TransactionType, bankAccount);
                 this.GetAmountLogSb(sb, old.Amount, @new.Amount);
                 log.Description = sb.ToString();
 
@@ -472,12 +472,12 @@ namespace DataAccess
                 if (oldHists.Count() == 1)
                 {
                     var oldHist = oldHists.First();
-                    var newHist = this.CreateCreditorClaimHistoryEntity(eColumn, oldHist.ClaimId, outcome.TransactionId);
+                    var newHist = this.CreateCreditorClaimHistoryEntity(statementRow, oldHist.ClaimId, outcome.TransactionId);
                     // The new history row takes over the rest of the old one.
                     newHist.SumRest = oldHist.SumRest;
                     this._da.InsertCreditorClaimHistory(newHist, transaction);
 
-                    oldHist.SumPaid -= eColumn.Sum;
+                    oldHist.SumPaid -= statementRow.Sum;
                     // The old history row is reduced by the part now recorded on the new history
                     // row, and its rest grows by what it still pays; for example SumPaid 300,
                     // SumRest 0 and a row sum of -100 give SumPaid 400 and SumRest 400, so the
@@ -494,33 +494,33 @@ namespace DataAccess
         /// <summary>
         /// Создает расход для погашения текущего требования.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
         /// <param name="transaction">Транзакция.</param>
-        private void CreateCurClaimPayment(BankStatementRow eColumn, BankAccountInfo cite, IDbTransaction transaction)
+        private void CreateCurClaimPayment(BankStatementRow statementRow, BankAccountInfo bankAccount, IDbTransaction transaction)
         {
-            var claim = this._da.GetCreditorClaim(eColumn.CurClaimId, transaction);
+            var claim = this._da.GetCreditorClaim(statementRow.CurClaimId, transaction);
             // The payment is created only if the claim sum, less recorded payments and this row,
             // stays zero or more; for example 1000 - 700 - 300 = 0 passes, while 1000 - 700 - 400
             // fails and only logs a warning.
-            decimal payments = this._da.GetPaidSumByClaim(eColumn.CurClaimId, transaction);
-            if (claim.ClaimSum - payments - eColumn.Sum >= 0)
+            decimal payments = this._da.GetPaidSumByClaim(statementRow.CurClaimId, transaction);
+            if (claim.ClaimSum - payments - statementRow.Sum >= 0)
             {
-                var outcome = CreateAccountTransactionEntity(eColumn, cite);
+                var outcome = CreateAccountTransactionEntity(statementRow, bankAccount);
                 this._da.InsertAccountTransaction(outcome, transaction);
 
-                var history = CreateCreditorClaimHistoryEntity(eColumn, claim.ClaimId, outcome.TransactionId);
+                var history = CreateCreditorClaimHistoryEntity(statementRow, claim.ClaimId, outcome.TransactionId);
                 this._da.InsertCreditorClaimHistory(history, transaction);
 
                 if (this._isSaveLog)
                 {
-                    var log = this.GetAccountTransactionLog(outcome, cite);
+                    var log = this.GetAccountTransactionLog(outcome, bankAccount);
                     this._da.InsertLog(log, transaction);
                 }
             }
             else
             {
-                WriteConnectedOutcomeWarning(eColumn, "Оставшая сумма для погашения требования меньше чем сумма расхода из выписки.");
+                WriteConnectedOutcomeWarning(statementRow, "Оставшая сумма для погашения требования меньше чем сумма расхода из выписки.");
                 return;
             }
         }
@@ -571,49 +571,49 @@ namespace DataAccess
         /// <summary>
         /// Инициализирует сущность Счет дебитора.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
-        /// <param name="cite">Класификационное дерево.</param>
-        private DataAccountTransaction CreateAccountTransactionEntity(BankStatementRow eColumn, BankAccountInfo cite)
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
+        /// <param name="bankAccount">Класификационное дерево.</param>
+        private DataAccountTransaction CreateAccountTransactionEntity(BankStatementRow statementRow, BankAccountInfo bankAccount)
         {
             var transaction = new DataAccountTransaction()
             {
-                AccountId = cite.AccountId,
-                DebtorAccountId = cite.DebtorAccountId
+                AccountId = bankAccount.AccountId,
+                DebtorAccountId = bankAccount.DebtorAccountId
             };
 
-            decimal sum = eColumn.Sum;
+            decimal sum = statementRow.Sum;
             // Incomes are stored positive and expenses negative.
-            transaction.Amount = eColumn.IsIncome ? sum : -1M * sum;
-            transaction.Category = eColumn.Category;
-            transaction.SubCategory = eColumn.SubCategory;
+            transaction.Amount = statementRow.IsIncome ? sum : -1M * sum;
+            transaction.Category = statementRow.Category;
+            transaction.SubCategory = statementRow.SubCategory;
             transaction.TransactionId = Guid.NewGuid();
-            transaction.TransactionType = eColumn.IsIncome ? DataAccountTransactionType.Income : DataAccountTransactionType.Outcome;
-            transaction.TransactionDate = eColumn.DocDate;
+            transaction.TransactionType = statementRow.IsIncome ? DataAccountTransactionType.Income : DataAccountTransactionType.Outcome;
+            transaction.TransactionDate = statementRow.DocDate;
             transaction.DateCreated = DateTime.Now;
-            transaction.PaymentDate = eColumn.PaymentDate;
-            transaction.PaymentBasing = eColumn.PaymentBasing;
+            transaction.PaymentDate = statementRow.PaymentDate;
+            transaction.PaymentBasing = statementRow.PaymentBasing;
             transaction.OutcomeIsConfirmed = true;
             transaction.IncomeIsConfirmed = true;
             transaction.Author = this._authorId;
-            transaction.Docnum = eColumn.Number;
-            transaction.Doctype = eColumn.DocumentSection;
-            transaction.IsOutcomeOnProcedure = eColumn.IsOutcomeOnProcedure;
-            transaction.Payer = eColumn.ContactName;
-            transaction.DocDate = eColumn.DocDate.Date;
-            transaction.CurClaimId = eColumn.CurClaimId;
-            transaction.PayerInn = eColumn.ContactINN;
+            transaction.Docnum = statementRow.Number;
+            transaction.Doctype = statementRow.DocumentSection;
+            transaction.IsOutcomeOnProcedure = statementRow.IsOutcomeOnProcedure;
+            transaction.Payer = statementRow.ContactName;
+            transaction.DocDate = statementRow.DocDate.Date;
+            transaction.CurClaimId = statementRow.CurClaimId;
+            transaction.PayerInn = statementRow.ContactINN;
 
             // Notes and payment purpose are joined with ". " when notes are present; otherwise the
             // purpose alone is kept.
             StringBuilder sb = new StringBuilder();
-            sb.Append(eColumn.Notes);
+            sb.Append(statementRow.Notes);
             if (sb.Length > 0)
             {
-                sb.AppendFormat(". {0}", eColumn.PaymentPurpose);
+                sb.AppendFormat(". {0}", statementRow.PaymentPurpose);
             }
             else
             {
-                sb.Append(eColumn.PaymentPurpose);
+                sb.Append(statementRow.PaymentPurpose);
             }
 
             transaction.Notes = sb.ToString();
@@ -624,23 +624,23 @@ namespace DataAccess
         /// <summary>
         /// Инициализирует сущность Реестр текущих требований.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
         /// <param name="numberLine">Номер строки.</param>
-        private DataCreditorRegistry CreateCreditorRegistryEntity(BankStatementRow eColumn, int numberLine)
+        private DataCreditorRegistry CreateCreditorRegistryEntity(BankStatementRow statementRow, int numberLine)
         {
             var registry = new DataCreditorRegistry()
             {
                 RegistryId = Guid.NewGuid(),
-                ContactId = eColumn.ContactId,
-                Queue = this.TransformMoveSortOld(eColumn.Queue),
+                ContactId = statementRow.ContactId,
+                Queue = this.TransformMoveSortOld(statementRow.Queue),
                 Part = 0
             };
             // A new registry entry is its own root.
             registry.RootId = registry.RegistryId;
 
             registry.ManprocId = this._manprocId;
-            registry.DateIn = eColumn.PaymentDate.Date;
-            registry.Note = eColumn.Notes;
+            registry.DateIn = statementRow.PaymentDate.Date;
+            registry.Note = statementRow.Notes;
             registry.NumberLine = numberLine;
 
             return registry;
@@ -649,28 +649,28 @@ namespace DataAccess
         /// <summary>
         /// Инициализирует сущность Текущее требование.
         /// </summary>
-        /// <param name="eColumn">Информация о выбранном аккаунте.</param>
+        /// <param name="statementRow">Информация о выбранном аккаунте.</param>
         /// <param name="registryId">Идентификатор записи.</param>
         /// <param name="transactionId">Идентификатор счета.</param>
         /// <param name="numberLine">Номер строки.</param>
-        private DataCreditorClaim CreateCreditorClaimEntity(BankStatementRow eColumn, Guid registryId, Guid? transactionId, int numberLine)
+        private DataCreditorClaim CreateCreditorClaimEntity(BankStatementRow statementRow, Guid registryId, Guid? transactionId, int numberLine)
         {
             var claim = new DataCreditorClaim()
             {
                 RegistryId = registryId,
                 ClaimId = Guid.NewGuid(),
-                ClaimDate = eColumn.PaymentDate.Date,
-                ClaimSum = eColumn.Sum,
-                DateIn = eColumn.PaymentDate.Date,
+                ClaimDate = statementRow.PaymentDate.Date,
+                ClaimSum = statementRow.Sum,
+                DateIn = statementRow.PaymentDate.Date,
                 Include = true
             };
             // A new claim is its own root.
             claim.RootId = claim.ClaimId;
 
-            claim.Commitment = eColumn.Category;
+            claim.Commitment = statementRow.Category;
             // The claim basis text combines the payment date in dd.MM.yyyy with the row
             // subcategory.
-            claim.Claim = $"от {eColumn.PaymentDate.ToString("dd.MM.yyyy")}, {eColumn.SubCategory}";
+            claim.Claim = $"от {statementRow.PaymentDate.ToString("dd.MM.yyyy")}, {statementRow.SubCategory}";
             claim.NumberLine = numberLine;
             claim.TransactionId = transactionId;
             claim.Author = this._authorId;
@@ -678,18 +678,18 @@ namespace DataAccess
             return claim;
         }
 
-        private DataCreditorClaimHistory CreateCreditorClaimHistoryEntity(BankStatementRow eColumn, Guid claimId, Guid? outcomeId)
+        private DataCreditorClaimHistory CreateCreditorClaimHistoryEntity(BankStatementRow statementRow, Guid claimId, Guid? outcomeId)
         {
             var hist = new DataCreditorClaimHistory()
             {
                 HistId = Guid.NewGuid(),
                 ClaimId = claimId,
-                DateIn = eColumn.PaymentDate.Date,
-                DatePaid = eColumn.PaymentDate.Date,
+                DateIn = statementRow.PaymentDate.Date,
+                DatePaid = statementRow.PaymentDate.Date,
                 Comment = null
             };
 
-            hist.SumPaid = eColumn.Sum;
+            hist.SumPaid = statementRow.Sum;
             hist.Note = null;
             hist.SumRest = 0m;
             hist.LinkToNext = null;
@@ -705,9 +705,9 @@ namespace DataAccess
         /// Создает запись лога по о расходах/доходах.
         /// </summary>
         /// <param name="accountTransaction">Счет дебитора.</param>
-        /// <param name="cite">Классифкационное дерево.</param>
+        /// <param name="bankAccount">Классифкационное дерево.</param>
         /// <returns>Запись лога.</returns>
-        private DataLog GetAccountTransactionLog(DataAccountTransaction accountTransaction, BankAccountInfo cite)
+        private DataLog GetAccountTransactionLog(DataAccountTransaction accountTransaction, BankAccountInfo bankAccount)
         {
             DataLog logEntry = new DataLog();
             logEntry.LogsId = Guid.NewGuid();
@@ -727,7 +727,7 @@ namespace DataAccess
             logEntry.NameSection = "Доходы/Расходы";
             logEntry.IdRecord = accountTransaction.TransactionId;
             logEntry.NameTable = "AccountTransaction";
-            logEntry.Description = this.GetLogMessage(accountTransaction, cite);
+            logEntry.Description = this.GetLogMessage(accountTransaction, bankAccount);
 
             return logEntry;
         }
@@ -736,9 +736,9 @@ namespace DataAccess
         /// Формирует сообщение для записи лога о расходах/доходах.
         /// </summary>
         /// <param name="accountTransaction">Счет дебитора.</param>
-        /// <param name="cite">Классифкационное дерево.</param>
+        /// <param name="bankAccount">Классифкационное дерево.</param>
         /// <returns>Сообщение для лога.</returns>
-        private string GetLogMessage(DataAccountTransaction accountTransaction, BankAccountInfo cite)
+        private string GetLogMessage(DataAccountTransaction accountTransaction, BankAccountInfo bankAccount)
         {
             StringBuilder sb = new StringBuilder();
             if (accountTransaction.TransactionType == DataAccountTransactionType.Income)
@@ -750,15 +750,15 @@ namespace DataAccess
                 sb.Append("Расход со счета ");
             }
 
-            if (cite.AccountType == AccountTypeEnum.Primary)
+            if (bankAccount.AccountType == AccountTypeEnum.Primary)
             {
                 sb.Append("Основной");
             }
-            else if (cite.AccountType == AccountTypeEnum.Makings)
+            else if (bankAccount.AccountType == AccountTypeEnum.Makings)
             {
                 sb.Append("Задатки");
             }
-            else if (cite.AccountType == AccountTypeEnum.Mortgage)
+            else if (bankAccount.AccountType == AccountTypeEnum.Mortgage)
             {
                 sb.Append("Залоговый");
             }
@@ -819,9 +819,9 @@ namespace DataAccess
         /// Создает запись лога по о изменении записи расходах/доходах.
         /// </summary>
         /// <param name="accountTransaction">Счет дебитора.</param>
-        /// <param name="cite">Классифкационное дерево.</param>
+        /// <param name="bankAccount">Классифкационное дерево.</param>
         /// <returns>Запись лога.</returns>
-        private DataLog GetAccountTransactionChangeLog(DataAccountTransaction accountTransaction, BankAccountInfo cite)
+        private DataLog GetAccountTransactionChangeLog(DataAccountTransaction accountTransaction, BankAccountInfo bankAccount)
         {
             DataLog logEntry = new DataLog();
             logEntry.LogsId = Guid.NewGuid();
@@ -849,13 +849,13 @@ namespace DataAccess
         /// </summary>
         /// <param name="old">Старый счет дебитора.</param>
         /// <param name="updated">Новый счет дебитора.</param>
-        /// <param name="cite">Классифкационное дерево.</param>
+        /// <param name="bankAccount">Классифкационное дерево.</param>
         /// <returns>Сообщение для лога.</returns>
-        private string GetLogMessage(DataAccountTransaction old, DataAccountTransaction updated, BankAccountInfo cite)
+        private string GetLogMessage(DataAccountTransaction old, DataAccountTransaction updated, BankAccountInfo bankAccount)
         {
             StringBuilder sb = new StringBuilder();
 
-            this.GetTittleLogSb(sb, updated.TransactionType, cite);
+            this.GetTittleLogSb(sb, updated.TransactionType, bankAccount);
             this.GetAmountLogSb(sb, old.Amount, updated.Amount);
             this.GetDocDateLogSb(sb, old.DocDate, updated.DocDate);
             this.GetDocnumLogSb(sb, old.Docnum, updated.Docnum);
@@ -870,8 +870,8 @@ namespace DataAccess
         /// </summary>
         /// <param name="sb">Сообщение для лога.</param>
         /// <param name="transactionType">Тип операции: доход/расход.</param>
-        /// <param name="cite">Информация о расчетном счете.</param>
-        private void GetTittleLogSb(StringBuilder sb, DataAccountTransactionType transactionType, BankAccountInfo cite)
+        /// <param name="bankAccount">Информация о расчетном счете.</param>
+        private void GetTittleLogSb(StringBuilder sb, DataAccountTransactionType transactionType, BankAccountInfo bankAccount)
         {
             if (transactionType == DataAccountTransactionType.Income)
             {
@@ -882,17 +882,17 @@ namespace DataAccess
                 sb.Append("Расход со счета ");
             }
 
-            if (cite.AccountType == AccountTypeEnum.Primary)
+            if (bankAccount.AccountType == AccountTypeEnum.Primary)
             {
                 sb.Append("Основной");
                 return;
             }
-            else if (cite.AccountType == AccountTypeEnum.Makings)
+            else if (bankAccount.AccountType == AccountTypeEnum.Makings)
             {
                 sb.Append("Задатки");
                 return;
             }
-            else if (cite.AccountType == AccountTypeEnum.Mortgage)
+            else if (bankAccount.AccountType == AccountTypeEnum.Mortgage)
             {
                 sb.Append("Залоговый");
                 return;
