@@ -111,7 +111,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
             {
                 // Any failure is logged and then rethrown as BOException, with the original
                 // exception kept as the inner one.
-                asO.Error("Произошла ошибка при получении объектов по id", e);
+                log.Error("Произошла ошибка при получении объектов по id", e);
                 throw new BOException("Произошла ошибка при получении объектов по id", e);
             }
         }
@@ -139,7 +139,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
             }
             catch (Exception e)
             {
-                asO.Error("Произошла ошибка при получении залогового имущества по требованию", e);
+                log.Error("Произошла ошибка при получении залогового имущества по требованию", e);
                 throw new BOException("Произошла ошибка при получении залогового имущества по требованию", e);
             }
         }
@@ -179,7 +179,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
             }
             catch (Exception e)
             {
-                asO.Error("Произошла ошибка при получении количества записей по требованию", e);
+                log.Error("Произошла ошибка при получении количества записей по требованию", e);
                 throw new BOException("Произошла ошибка при получении количества записей по требованию", e);
             }
         }
@@ -208,7 +208,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
             {
                 // The log and exception text here speak of a record count even though this method
                 // reads a sum.
-                asO.Error("Произошла ошибка при получении количества записей по требованию", e);
+                log.Error("Произошла ошибка при получении количества записей по требованию", e);
                 throw new BOException("Произошла ошибка при получении количества записей по требованию", e);
             }
         }
@@ -305,7 +305,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
                 {
                     objDAO.trans?.Rollback();
                 }
-                asO.Error("Произошла ошибка при удалении связи между требованием и залоговым имуществом", e);
+                log.Error("Произошла ошибка при удалении связи между требованием и залоговым имуществом", e);
                 throw new BOException("Произошла ошибка при удалении между требованием и залоговым имуществом", e);
             }
         }
@@ -348,7 +348,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
                 {
                     objDAO.trans?.Rollback();
                 }
-                asO.Error("Произошла ошибка при удалении связи требования с залоговым имуществом", e);
+                log.Error("Произошла ошибка при удалении связи требования с залоговым имуществом", e);
                 throw new BOException("Произошла ошибка при удалении связи требования с залоговым имуществом", e);
             }
         }
@@ -390,7 +390,7 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
                 {
                     objDAO.trans?.Rollback();
                 }
-                asO.Error("Произошла ошибка при удалении связи залогового имущества с требованиями", e);
+                log.Error("Произошла ошибка при удалении связи залогового имущества с требованиями", e);
                 throw new BOException("Произошла ошибка при удалении связи залогового имущества с требованиями", e);
             }
         }
@@ -398,6 +398,6 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
         /// <summary>
         /// Лог
         /// </summary>
-        private static readonly ILog asO = LogManager.GetLogger(typeof(ItemListCreditorClaimBO));
+        private static readonly ILog log = LogManager.GetLogger(typeof(ItemListCreditorClaimBO));
     }
 }
