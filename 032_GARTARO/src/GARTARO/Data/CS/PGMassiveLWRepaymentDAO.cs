@@ -18,7 +18,7 @@ namespace GARTARO.Data.CS
 			protected readonly IDbTransaction transaction;
 			protected readonly IDbDataAdapter dataAdapter;
 
-			private const string cok = "MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000'";
+			private const string OpenProcedureCondition = "MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000'";
 
 			public PGMassiveLWRepaymentDAO(IDbConnection conn)
 			{
@@ -33,7 +33,7 @@ namespace GARTARO.Data.CS
 
 			public DeptorDS GetDebtorsWithoutLivingWageRepayments(int limit, int page, string query, Guid? managerId, DateTime? dateStart, DateTime? dateEnd)
 			{
-				// The outer filter repeats the open-procedure conditions from cok, so changing one
+				// The outer filter repeats the open-procedure conditions from OpenProcedureCondition, so changing one
 				// copy without the other makes the list disagree with the count.
 				string cmdText = "SELECT DISTINCT D.*, MP.manproc_id as _manproc_id, " + "MP.procedure_continue, MP.procedure_finish " + "FROM Deptor as D" + " INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id " + "WHERE MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND D.is_receive_living_wage = true AND " + "D.category = 'Физическое лицо' AND MP.deptor_id " + "NOT IN (SELECT DISTINCT MP.deptor_id FROM AccountTransaction as AСT " + "INNER JOIN Account as A ON A.account_id = AСT.account_id INNER JOIN ManagerProcedure as MP " + "ON MP.manproc_id = A.manproc_id WHERE MP.closed = false AND " + "(MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND AСT.category = 'Выплата прожиточного минимума' AND " + "AСT.payment_date BETWEEN @date_start AND @date_end)";
 				if (managerId.HasValue)
