@@ -260,92 +260,92 @@ namespace DebtorAccounts
 		/// Menu handlers ignore their arguments and only pick the operation; different procedure
 		/// types share the same operation values.
 		/// </summary>
-		private void AMALetterGetState(Object eColumn, EventArgs moveSortCore)
+		private void AMALetterGetState(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetState);
 		}
 
-		private void AMALetterAllAccounts(object eColumn, EventArgs moveSortCore)
+		private void AMALetterAllAccounts(object sender, EventArgs e)
 		{
 			ShowBankPacketRequest();
 		}
 
-		private void AMALetterGetUnknownAccounts(Object eColumn, EventArgs moveSortCore)
+		private void AMALetterGetUnknownAccounts(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetUnknownAccounts);
 		}
 
-		private void FinLetterGetState(Object eColumn, EventArgs moveSortCore)
+		private void FinLetterGetState(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetState);
 		}
 
-		private void FinLetterCloseAddAccounts(Object eColumn, EventArgs moveSortCore)
+		private void FinLetterCloseAddAccounts(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseAddAccounts);
 		}
 
-		private void FinLetterBlockAccounts(object eColumn, EventArgs moveSortCore)
+		private void FinLetterBlockAccounts(object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.BlockAccounts);
 		}
 
-		private void FinLetterAllAccounts(object eColumn, EventArgs moveSortCore)
+		private void FinLetterAllAccounts(object sender, EventArgs e)
 		{
 			ShowBankPacketRequest();
 		}
 
-		private void FinLetterCloseUnknownAccounts(object eColumn, EventArgs moveSortCore)
+		private void FinLetterCloseUnknownAccounts(object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseUnknownAccounts);
 		}
 
-		private void FinLetterBlockUnknownAccounts(object eColumn, EventArgs moveSortCore)
+		private void FinLetterBlockUnknownAccounts(object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.BlockUnknownAccounts);
 		}
 
-		private void SDPLetterCloseAddAccounts(Object eColumn, EventArgs moveSortCore)
+		private void SDPLetterCloseAddAccounts(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseAddAccounts);
 		}
 
-		private void SDPLetterAllAccounts(object eColumn, EventArgs moveSortCore)
+		private void SDPLetterAllAccounts(object sender, EventArgs e)
 		{
 			ShowBankPacketRequest();
 		}
 
-		private void SDPLetterCloseUnknownAccounts(object eColumn, EventArgs moveSortCore)
+		private void SDPLetterCloseUnknownAccounts(object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseUnknownAccounts);
 		}
 
-		private void FinLetterGetStateForPreKDProc(Object eColumn, EventArgs moveSortCore)
+		private void FinLetterGetStateForPreKDProc(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetState);
 		}
 
-		private void FinLetterCloseAddAccountsForPreKD(Object eColumn, EventArgs moveSortCore)
+		private void FinLetterCloseAddAccountsForPreKD(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseAddAccounts);
 		}
 
-		private void FinLetterCloseUnknownAccountsForPreKD(Object eColumn, EventArgs moveSortCore)
+		private void FinLetterCloseUnknownAccountsForPreKD(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.CloseUnknownAccounts);
 		}
 
-		private void BLetterGetState(Object eColumn, EventArgs moveSortCore)
+		private void BLetterGetState(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetState);
 		}
 
-		private void BLetterGetUnknownAccounts(Object eColumn, EventArgs moveSortCore)
+		private void BLetterGetUnknownAccounts(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.GetUnknownAccounts);
 		}
 
-		private void CLetterAboutClosedAccounts(Object eColumn, EventArgs moveSortCore)
+		private void CLetterAboutClosedAccounts(Object sender, EventArgs e)
 		{
 			ShowAccountOperations(AccountOperation.AboutClosedAccounts);
 		}
