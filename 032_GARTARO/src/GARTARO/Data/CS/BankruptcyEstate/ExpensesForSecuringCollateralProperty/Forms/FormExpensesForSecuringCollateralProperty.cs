@@ -214,11 +214,11 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
         /// Runs on the UI thread after either worker finishes and hands the result string to the
         /// page.
         /// </summary>
-        private void formbackgroundCompleted(object eColumn, System.ComponentModel.RunWorkerCompletedEventArgs moveSortCore)
+        private void formbackgroundCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
         {
             try
             {
-                var res = (BwFormArgs) moveSortCore.Result;
+                var res = (BwFormArgs) e.Result;
 
                 if (this.ucWV2Container.IsHandleCreated)
                 {
@@ -242,7 +242,7 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
 
             // Only the open-claim handler is detached; the handler attached by PayOfClaims stays
             // on the worker, which is dropped anyway.
-            var worker = (BackgroundWorker) eColumn;
+            var worker = (BackgroundWorker) sender;
             worker.DoWork -= this.formBackgrondWork;
             worker.RunWorkerCompleted -= this.formbackgroundCompleted;
             this.bg = null;
@@ -252,9 +252,9 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
         /// Opens the claim card for the id in the JSON and, if the claim still belongs to this
         /// collateral item, returns its refreshed data to the page.
         /// </summary>
-        private void formBackgrondWork(object eColumn, System.ComponentModel.DoWorkEventArgs moveSortCore)
+        private void formBackgrondWork(object sender, System.ComponentModel.DoWorkEventArgs e)
         {
-            BwFormArgs arg = (BwFormArgs) moveSortCore.Argument;
+            BwFormArgs arg = (BwFormArgs) e.Argument;
             var result = new BwFormArgs(arg.CallbackId, arg.FormName, arg.FormOperation, String.Empty);
 
             try
@@ -299,14 +299,14 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                 }
 
                 result.Data = dataStr;
-                moveSortCore.Result = result;
+                e.Result = result;
             }
             catch (Exception ex)
             {
                 _log.Error("Произошла ошибка при выполнении запроса", ex);
                 // The page tells failures apart by the literal text "error".
                 result.Data = "error";
-                moveSortCore.Result = result;
+                e.Result = result;
             }
         }
 
@@ -314,9 +314,9 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
         /// Opens the payment dialog for the amount still to pay, records the payments against the
         /// listed claims, and returns the updated model.
         /// </summary>
-        private void PayOfBackgroundWork(object eColumn, System.ComponentModel.DoWorkEventArgs moveSortCore)
+        private void PayOfBackgroundWork(object sender, System.ComponentModel.DoWorkEventArgs e)
         {
-            var arg = (BwFormArgs) moveSortCore.Argument;
+            var arg = (BwFormArgs) e.Argument;
             var result = new BwFormArgs(arg.CallbackId, arg.FormName, arg.FormOperation, String.Empty);
             try
             {
@@ -353,17 +353,17 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
                 }
 
                 result.Data = dataStr;
-                moveSortCore.Result = result;
+                e.Result = result;
             }
             catch (Exception ex)
             {
                 _log.Error("Произошла ошибка при выполнении запроса", ex);
                 result.Data = "error";
-                moveSortCore.Result = result;
+                e.Result = result;
             }
         }
 
-        private void FormClaimRegistry_Load(object eColumn, EventArgs moveSortCore)
+        private void FormClaimRegistry_Load(object sender, EventArgs e)
         {
             // The script object is set after navigation starts; page calls into the form depend on
             // it being in place.
@@ -375,13 +375,13 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
         /// A user close is cancelled once and forwarded to the page, which closes through
         /// CloseForm; the flag lets the second close attempt through even without OK.
         /// </summary>
-        private void FormClaimRegistry_FormClosing(object eColumn, FormClosingEventArgs moveSortCore)
+        private void FormClaimRegistry_FormClosing(object sender, FormClosingEventArgs e)
         {
             if (this.DialogResult != DialogResult.OK)
             {
                 if (!_isDialogClosing)
                 {
-                    moveSortCore.Cancel = true;
+                    e.Cancel = true;
                     _isDialogClosing = true;
                     this.ucWV2Container.InvokeScript("window.formExternal.closeForm();");
                 }
