@@ -72,7 +72,7 @@ namespace GARTARO.Data.CS.WorkCalendar.Forms
 
         #region Event handlers
 
-        private void FormWorkCalendar_Load(object eColumn, System.EventArgs moveSortCore)
+        private void FormWorkCalendar_Load(object sender, System.EventArgs e)
         {
             // The scripting object must be set before navigating so the page can reach it as soon
             // as it loads.
