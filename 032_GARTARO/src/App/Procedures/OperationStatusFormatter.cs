@@ -15,34 +15,34 @@ namespace App.Procedures
         /// <summary>
         /// Получить модель отображения для операции
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операций</returns>
-        public static OperationDescribeModel GetStatusMessage(BankStatementRow eColumn)
+        public static OperationDescribeModel GetStatusMessage(BankStatementRow statementRow)
         {
             // NotSelected and any unknown action fall through to a message built from the match
             // status alone.
-            switch (eColumn.SelectedAction)
+            switch (statementRow.SelectedAction)
             {
                 case OperationActions.Confirmed:
-                    return GetConfirmOperationModel(eColumn);
+                    return GetConfirmOperationModel(statementRow);
                 case OperationActions.CreateCurClaimPayment:
-                    return GetPaidCurrentClaim(eColumn);
+                    return GetPaidCurrentClaim(statementRow);
                 case OperationActions.IgnoreOperation:
-                    return GetIgnoreOperationModel(eColumn);
+                    return GetIgnoreOperationModel(statementRow);
                 case OperationActions.AddNewOperation:
-                    return GetAddNewOperation(eColumn);
+                    return GetAddNewOperation(statementRow);
                 case OperationActions.NotSelected:
                 default:
-                    return isDontWorry(eColumn);
+                    return isDontWorry(statementRow);
             }
         }
 
         /// <summary>
         /// Получить модель отображения для операции
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операций</returns>
-        private static OperationDescribeModel isDontWorry(BankStatementRow eColumn)
+        private static OperationDescribeModel isDontWorry(BankStatementRow statementRow)
         {
             // This prefix and the contact and category details are used only for duplicates. The
             // other statuses return their own fixed text or pass to another builder.
@@ -51,17 +51,17 @@ namespace App.Procedures
             StringBuilder stb = new StringBuilder();
             stb.Append(comment);
 
-            if(!string.IsNullOrEmpty(eColumn.ContactName))
+            if(!string.IsNullOrEmpty(statementRow.ContactName))
             {
-                stb.AppendFormat(" с контрагентом {0}", eColumn.ContactName);
+                stb.AppendFormat(" с контрагентом {0}", statementRow.ContactName);
             }
 
-            if (!string.IsNullOrEmpty(eColumn.Category))
+            if (!string.IsNullOrEmpty(statementRow.Category))
             {
-                stb.AppendFormat(", как \"{0}\"", eColumn.Category);
+                stb.AppendFormat(", как \"{0}\"", statementRow.Category);
             }
 
-            switch (eColumn.Status)
+            switch (statementRow.Status)
             {
                 case JoinIssueKind.DuplicateOutcome:
                 case JoinIssueKind.DuplicateIncome:
@@ -71,19 +71,19 @@ namespace App.Procedures
                 case JoinIssueKind.OneCurClaimJoin:
                         // A single matching claim or expense is proposed for confirmation at once,
                         // through the same builders that an explicit user choice uses.
-                        return GetPaidCurrentClaim(eColumn);
+                        return GetPaidCurrentClaim(statementRow);
                 case JoinIssueKind.ManyCurClaimsJoin:
                         // Several candidates cannot be chosen automatically, so the row is shown
                         // red as ignored until the user picks one.
                         return new OperationDescribeModel(PrimaryColor.Red, "Игнорировать расход: требуется уточнить, какое из запланированных текущих требований нужно погасить");
                 case JoinIssueKind.OneOutcomeJoin:
-                        return GetConfirmOperationModel(eColumn);
+                        return GetConfirmOperationModel(statementRow);
                 case JoinIssueKind.ManyOutcomesJoin:
                         return new OperationDescribeModel(PrimaryColor.Red, "Игнорировать расход: требуется уточнить, какой из запланированных расходов подтверждается");
                 case JoinIssueKind.OutcomeWithoutType:
-                        return GetOutcomeDetailsMissing(eColumn);
+                        return GetOutcomeDetailsMissing(statementRow);
                 case JoinIssueKind.IncomeWithoutCategory:
-                        return GetIncomeSourceMissing(eColumn);
+                        return GetIncomeSourceMissing(statementRow);
                 case JoinIssueKind.OutcomeContactNotFound:
                         return new OperationDescribeModel(PrimaryColor.Red, "Игнорировать расход: требуется уточнить контрагента, вид и цель расходов");
                 case JoinIssueKind.IncomeContactNotFound:
@@ -98,9 +98,9 @@ namespace App.Procedures
         /// <summary>
         /// Получить модель отображения для операции подтверждения расхода
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetConfirmOperationModel(BankStatementRow eColumn)
+        private static OperationDescribeModel GetConfirmOperationModel(BankStatementRow statementRow)
         {
             var modelText = new StringBuilder();
 
@@ -109,26 +109,26 @@ namespace App.Procedures
             // The stored sum is shown only when a linked expense exists and its sum is larger than
             // the paid amount. For example, 1,000.00 stored and 600.00 paid gives "с суммой 1
             // 000,00 руб. на сумму 600,00 руб.", in the N2 format of the current culture.
-            if (eColumn.ConnectedOutcomeId != Guid.Empty)
+            if (statementRow.ConnectedOutcomeId != Guid.Empty)
             {
-                if(eColumn.ConnectedSumInDB != null)
+                if(statementRow.ConnectedSumInDB != null)
                 {
-                    if (eColumn.ConnectedSumInDB.Value > eColumn.Sum)
+                    if (statementRow.ConnectedSumInDB.Value > statementRow.Sum)
                     {
                         modelText.AppendFormat(" с суммой {0:N2} руб. на сумму {1:N2} руб.",
-                            eColumn.ConnectedSumInDB.Value, eColumn.Sum);
+                            statementRow.ConnectedSumInDB.Value, statementRow.Sum);
                     }
                 }
             }
 
-            if (!string.IsNullOrEmpty(eColumn.Category))
+            if (!string.IsNullOrEmpty(statementRow.Category))
             {
-                modelText.AppendFormat(", вид расхода: {0}", eColumn.Category);
+                modelText.AppendFormat(", вид расхода: {0}", statementRow.Category);
             }
 
-            if (!string.IsNullOrEmpty(eColumn.SubCategory))
+            if (!string.IsNullOrEmpty(statementRow.SubCategory))
             {
-                modelText.AppendFormat(", цель: {0}", eColumn.SubCategory);
+                modelText.AppendFormat(", цель: {0}", statementRow.SubCategory);
             }
 
             return new OperationDescribeModel(PrimaryColor.Blue, modelText.ToString().Trim());
@@ -137,9 +137,9 @@ namespace App.Procedures
         /// <summary>
         /// Получить модель отображения для операции оплаты текущего требования
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetPaidCurrentClaim(BankStatementRow eColumn)
+        private static OperationDescribeModel GetPaidCurrentClaim(BankStatementRow statementRow)
         {
             var modelText = new StringBuilder();
 
@@ -147,26 +147,26 @@ namespace App.Procedures
 
             // This is the reverse of the expense check: the stored claim sum is shown only when no
             // expense is linked, since the amount then comes from the claim.
-            if (eColumn.ConnectedOutcomeId == Guid.Empty)
+            if (statementRow.ConnectedOutcomeId == Guid.Empty)
             {
-                if (eColumn.ConnectedSumInDB != null)
+                if (statementRow.ConnectedSumInDB != null)
                 {
-                    if (eColumn.ConnectedSumInDB.Value > eColumn.Sum)
+                    if (statementRow.ConnectedSumInDB.Value > statementRow.Sum)
                     {
                         modelText.AppendFormat(" с суммой {0:N2} руб. на сумму {1:N2} руб.",
-                            eColumn.ConnectedSumInDB.Value, eColumn.Sum);
+                            statementRow.ConnectedSumInDB.Value, statementRow.Sum);
                     }
                 }
             }
 
-            if (!string.IsNullOrEmpty(eColumn.Category))
+            if (!string.IsNullOrEmpty(statementRow.Category))
             {
-                modelText.AppendFormat(", вид расхода: {0}", eColumn.Category);
+                modelText.AppendFormat(", вид расхода: {0}", statementRow.Category);
             }
 
-            if (!string.IsNullOrEmpty(eColumn.SubCategory))
+            if (!string.IsNullOrEmpty(statementRow.SubCategory))
             {
-                modelText.AppendFormat(", цель: {0}", eColumn.SubCategory);
+                modelText.AppendFormat(", цель: {0}", statementRow.SubCategory);
             }
 
             return new OperationDescribeModel(PrimaryColor.Blue, modelText.ToString().Trim());
@@ -175,9 +175,9 @@ namespace App.Procedures
         /// <summary>
         /// Получить модель отображения для игнорируемой операции
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetIgnoreOperationModel(BankStatementRow eColumn)
+        private static OperationDescribeModel GetIgnoreOperationModel(BankStatementRow statementRow)
         {
             string comment = "Не беспокоиться: запись уже учтена ранее";
 
@@ -185,12 +185,12 @@ namespace App.Procedures
             // matches get fixed text with a violet primary colour and a red chart colour.
             StringBuilder stb = new StringBuilder(comment);
 
-            if (!string.IsNullOrEmpty(eColumn.Category))
+            if (!string.IsNullOrEmpty(statementRow.Category))
             {
-                stb.AppendFormat(", как \"{0}\"", eColumn.Category);
+                stb.AppendFormat(", как \"{0}\"", statementRow.Category);
             }
 
-            switch (eColumn.Status)
+            switch (statementRow.Status)
             {
                 case JoinIssueKind.OneOutcomeJoin:
                 case JoinIssueKind.ManyOutcomesJoin:
@@ -217,11 +217,11 @@ namespace App.Procedures
         /// <summary>
         /// Получить модель отображения для операции разнесения
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetAddNewOperation(BankStatementRow eColumn)
+        private static OperationDescribeModel GetAddNewOperation(BankStatementRow statementRow)
         {
-            switch (eColumn.Status)
+            switch (statementRow.Status)
             {
                 case JoinIssueKind.OneOutcomeJoin:
                 case JoinIssueKind.ManyOutcomesJoin:
@@ -232,19 +232,19 @@ namespace App.Procedures
                     // Only the "contact not found" status adds "контрагента и" to the text. If the
                     // category is empty, the text still ends with a colon and a space.
                     stb.AppendFormat("Зарегистрировать{0} расход:", 
-                        eColumn.Status == JoinIssueKind.OutcomeContactNotFound ? " контрагента и" : "");
-                    stb.AppendFormat(" {0}", eColumn.Category);
-                    if (!string.IsNullOrEmpty(eColumn.SubCategory))
+                        statementRow.Status == JoinIssueKind.OutcomeContactNotFound ? " контрагента и" : "");
+                    stb.AppendFormat(" {0}", statementRow.Category);
+                    if (!string.IsNullOrEmpty(statementRow.SubCategory))
                     {
-                        stb.AppendFormat(", цель: {0}", eColumn.SubCategory);
+                        stb.AppendFormat(", цель: {0}", statementRow.SubCategory);
                     }
                     return new OperationDescribeModel(PrimaryColor.Violet, ChartColor.Black, stb.ToString());
                 case JoinIssueKind.OutcomeWithoutType:
-                    return isFullOutcome(eColumn);
+                    return isFullOutcome(statementRow);
                 case JoinIssueKind.IncomeWithoutCategory:
-                    return isFullIncome(eColumn);
+                    return isFullIncome(statementRow);
                 case JoinIssueKind.IncomeContactNotFound:
-                    string text = string.Format("Зарегистрировать контрагента и поступление: {0}", eColumn.Category);
+                    string text = string.Format("Зарегистрировать контрагента и поступление: {0}", statementRow.Category);
                     return new OperationDescribeModel(PrimaryColor.Violet, ChartColor.Black, text);
                 default:
                     return null;
@@ -254,43 +254,43 @@ namespace App.Procedures
         /// <summary>
         /// Проверка полноты данных для вида и цели расхода
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel isFullOutcome(BankStatementRow eColumn)
+        private static OperationDescribeModel isFullOutcome(BankStatementRow statementRow)
         {
             // Both the category and the purpose are required to register. If either is missing,
             // the row falls back to the yellow warning that names what is missing.
-            if (!string.IsNullOrEmpty(eColumn.Category) && !string.IsNullOrEmpty(eColumn.SubCategory))
+            if (!string.IsNullOrEmpty(statementRow.Category) && !string.IsNullOrEmpty(statementRow.SubCategory))
             {
                 StringBuilder stb = new StringBuilder();
                 stb.Append("Зарегистрировать расход:");
-                stb.AppendFormat(" {0}", eColumn.Category);
+                stb.AppendFormat(" {0}", statementRow.Category);
                 // This check is always true here because the outer condition already requires a
                 // purpose.
-                if (!string.IsNullOrEmpty(eColumn.SubCategory))
+                if (!string.IsNullOrEmpty(statementRow.SubCategory))
                 {
-                    stb.AppendFormat(", цель: {0}", eColumn.SubCategory);
+                    stb.AppendFormat(", цель: {0}", statementRow.SubCategory);
                 }
                 return new OperationDescribeModel(PrimaryColor.Violet, ChartColor.Black, stb.ToString());
             }
-            return GetOutcomeDetailsMissing(eColumn);
+            return GetOutcomeDetailsMissing(statementRow);
         }
 
         /// <summary>
         /// Получить модель отображения для расхода без указанного вида или цели
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetOutcomeDetailsMissing(BankStatementRow eColumn)
+        private static OperationDescribeModel GetOutcomeDetailsMissing(BankStatementRow statementRow)
         {
             // Empty means null or "". If both are empty, one message names both. If only the
             // category is set, the message says the purpose is missing.
-            if (string.IsNullOrEmpty(eColumn.Category) && string.IsNullOrEmpty(eColumn.SubCategory))
+            if (string.IsNullOrEmpty(statementRow.Category) && string.IsNullOrEmpty(statementRow.SubCategory))
             {
                 return new OperationDescribeModel(PrimaryColor.Yellow, "Зарегистрировать расход: вид и цель расхода не указаны");
             }
 
-            if (string.IsNullOrEmpty(eColumn.Category))
+            if (string.IsNullOrEmpty(statementRow.Category))
             {
                 return new OperationDescribeModel(PrimaryColor.Yellow, "Зарегистрировать расход: вид расхода не указан");
             }
@@ -301,25 +301,25 @@ namespace App.Procedures
         /// <summary>
         /// Проверка полноты данных для источника поступления
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel isFullIncome(BankStatementRow eColumn)
+        private static OperationDescribeModel isFullIncome(BankStatementRow statementRow)
         {
             // An income needs only a source category. Without one, it gets the yellow warning.
-            if (!string.IsNullOrEmpty(eColumn.Category))
+            if (!string.IsNullOrEmpty(statementRow.Category))
             {
-                string text = string.Format("Зарегистрировать поступление: {0}", eColumn.Category);
+                string text = string.Format("Зарегистрировать поступление: {0}", statementRow.Category);
                 return new OperationDescribeModel(PrimaryColor.Violet, ChartColor.Black, text);
             }
-            return GetIncomeSourceMissing(eColumn);
+            return GetIncomeSourceMissing(statementRow);
         }
 
         /// <summary>
         /// Получить модель отображения для поступления без указанного источника
         /// </summary>
-        /// <param name="eColumn">Выбранная строка</param>
+        /// <param name="statementRow">Выбранная строка</param>
         /// <returns>Модель отображения для операции</returns>
-        private static OperationDescribeModel GetIncomeSourceMissing(BankStatementRow eColumn)
+        private static OperationDescribeModel GetIncomeSourceMissing(BankStatementRow statementRow)
         {
             return new OperationDescribeModel(PrimaryColor.Yellow, "Зарегистрировать поступление: источник поступления не указан");
         }
