@@ -398,63 +398,63 @@ namespace AccountCreation
             return _claimPropsCache[extCurClaimId];
         }
 
-        public void ApplyStatus(BankStatementRow eColumn)
+        public void ApplyStatus(BankStatementRow statementRow)
         {
             // Duplicate statuses are final and are never recomputed here.
-            if (eColumn.Status == JoinIssueKind.DuplicateOutcome ||
-                eColumn.Status == JoinIssueKind.DuplicateIncome)
+            if (statementRow.Status == JoinIssueKind.DuplicateOutcome ||
+                statementRow.Status == JoinIssueKind.DuplicateIncome)
             {
                 return;
             }
 
-            if (eColumn.IsIncome)
+            if (statementRow.IsIncome)
             {
-                if (eColumn.ContactId != Guid.Empty)
+                if (statementRow.ContactId != Guid.Empty)
                 {
-                    eColumn.Status = JoinIssueKind.IncomeWithoutCategory;
+                    statementRow.Status = JoinIssueKind.IncomeWithoutCategory;
                 }
                 else
                 {
-                    eColumn.Status = JoinIssueKind.IncomeContactNotFound;
+                    statementRow.Status = JoinIssueKind.IncomeContactNotFound;
                 }
             }
             else
             {
                 // Checks run in order: a confirmed link to an earlier outgoing record wins over a
                 // claim payment, which wins over a plain contact match.
-                if (eColumn.ConnectedOutcomeId != Guid.Empty &&
-                    eColumn.SelectedAction == OperationActions.Confirmed)
+                if (statementRow.ConnectedOutcomeId != Guid.Empty &&
+                    statementRow.SelectedAction == OperationActions.Confirmed)
                 {
-                    eColumn.Status = JoinIssueKind.OneOutcomeJoin;
+                    statementRow.Status = JoinIssueKind.OneOutcomeJoin;
                 }
-                else if (eColumn.CurClaimId != Guid.Empty &&
-                    eColumn.SelectedAction == OperationActions.CreateCurClaimPayment)
+                else if (statementRow.CurClaimId != Guid.Empty &&
+                    statementRow.SelectedAction == OperationActions.CreateCurClaimPayment)
                 {
-                    eColumn.Status = JoinIssueKind.OneCurClaimJoin;
+                    statementRow.Status = JoinIssueKind.OneCurClaimJoin;
                 }
-                else if (eColumn.ContactId != Guid.Empty)
+                else if (statementRow.ContactId != Guid.Empty)
                 {
-                    eColumn.Status = JoinIssueKind.OutcomeWithoutType;
+                    statementRow.Status = JoinIssueKind.OutcomeWithoutType;
                 }
-                else if (eColumn.ContactId == Guid.Empty)
+                else if (statementRow.ContactId == Guid.Empty)
                 {
-                    eColumn.Status = JoinIssueKind.OutcomeContactNotFound;
+                    statementRow.Status = JoinIssueKind.OutcomeContactNotFound;
                 }
             }
         }
 
-        public void AssignContact(BankStatementRow eColumn, Guid selectedContactId)
+        public void AssignContact(BankStatementRow statementRow, Guid selectedContactId)
         {
-            _importer.FillEntryContactById(eColumn, selectedContactId);
+            _importer.FillEntryContactById(statementRow, selectedContactId);
         }
 
-        public void ClearContact(BankStatementRow eColumn)
+        public void ClearContact(BankStatementRow statementRow)
         {
             // Empties all three contact fields together so that no stale INN or name is left with
             // an empty id.
-            eColumn.ContactId = Guid.Empty;
-            eColumn.ContactName = String.Empty;
-            eColumn.ContactINN = String.Empty;
+            statementRow.ContactId = Guid.Empty;
+            statementRow.ContactName = String.Empty;
+            statementRow.ContactINN = String.Empty;
         }
     }
 }
