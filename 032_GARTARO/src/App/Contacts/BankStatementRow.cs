@@ -438,36 +438,36 @@ namespace App.Contacts
         }
 
         //Копирует данные между экземплярами eColumnа
-        public static void CopyFrom(BankStatementRow eColumn, BankStatementRow target)
+        public static void CopyFrom(BankStatementRow source, BankStatementRow target)
         {
             // Copies every property, status and link ids included, so the stored row takes on the
             // full edited state. A property added to this class must also be added here, or edits
             // to it are lost when the form saves.
-            target.IsIncome = eColumn.IsIncome;
-            target.DocumentSection = eColumn.DocumentSection;
-            target.Number = eColumn.Number;
-            target.Sum = eColumn.Sum;
-            target.PaymentDate = eColumn.PaymentDate;
-            target.DocumentContactName = eColumn.DocumentContactName;
-            target.DocumentContactINN = eColumn.DocumentContactINN;
-            target.PaymentPurpose = eColumn.PaymentPurpose;
-            target.Status = eColumn.Status;
-            target.SelectedAction = eColumn.SelectedAction;
-            target.Category = eColumn.Category;
-            target.SubCategory = eColumn.SubCategory;
-            target.CurClaimId = eColumn.CurClaimId;
-            target.ConnectedOutcomeId = eColumn.ConnectedOutcomeId;
-            target.ContactId = eColumn.ContactId;
-            target.PaymentBasing = eColumn.PaymentBasing;
-            target.Queue = eColumn.Queue;
-            target.ShouldAddClaim = eColumn.ShouldAddClaim;
-            target.IsOutcomeOnProcedure = eColumn.IsOutcomeOnProcedure;
-            target.Notes = eColumn.Notes;
-            target.ContactName = eColumn.ContactName;
-            target.ContactINN = eColumn.ContactINN;
-            target.DocDate = eColumn.DocDate;
-            target.ConnectedSumInDB = eColumn.ConnectedSumInDB;
-            target.KPP = eColumn.KPP;
+            target.IsIncome = source.IsIncome;
+            target.DocumentSection = source.DocumentSection;
+            target.Number = source.Number;
+            target.Sum = source.Sum;
+            target.PaymentDate = source.PaymentDate;
+            target.DocumentContactName = source.DocumentContactName;
+            target.DocumentContactINN = source.DocumentContactINN;
+            target.PaymentPurpose = source.PaymentPurpose;
+            target.Status = source.Status;
+            target.SelectedAction = source.SelectedAction;
+            target.Category = source.Category;
+            target.SubCategory = source.SubCategory;
+            target.CurClaimId = source.CurClaimId;
+            target.ConnectedOutcomeId = source.ConnectedOutcomeId;
+            target.ContactId = source.ContactId;
+            target.PaymentBasing = source.PaymentBasing;
+            target.Queue = source.Queue;
+            target.ShouldAddClaim = source.ShouldAddClaim;
+            target.IsOutcomeOnProcedure = source.IsOutcomeOnProcedure;
+            target.Notes = source.Notes;
+            target.ContactName = source.ContactName;
+            target.ContactINN = source.ContactINN;
+            target.DocDate = source.DocDate;
+            target.ConnectedSumInDB = source.ConnectedSumInDB;
+            target.KPP = source.KPP;
         }
     }
 }
