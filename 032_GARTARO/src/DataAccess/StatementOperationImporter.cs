@@ -125,13 +125,13 @@ namespace DataAccess
             {
                 // Queues 1 to 5 map to 11 to 15; any other value throws, which rolls back the
                 // whole import.
-                int moveSortCore = this.TransformMoveSortOld(statementRow.Queue);
+                int queue = this.TransformMoveSortOld(statementRow.Queue);
                 // Reuses the creditor's registry entry for this contact and queue if one exists,
                 // and otherwise creates one with the next line number in that queue.
-                var registryId = this._da.FindCreditorRegistryId(statementRow.ContactId, moveSortCore, this._manprocId, transaction);
+                var registryId = this._da.FindCreditorRegistryId(statementRow.ContactId, queue, this._manprocId, transaction);
                 if (registryId.HasValue == false)
                 {
-                    int lineNum = this._da.GetMaxRegistryLineNumber(moveSortCore, this._manprocId, transaction);
+                    int lineNum = this._da.GetMaxRegistryLineNumber(queue, this._manprocId, transaction);
                     lineNum++;
                     var registry = this.CreateCreditorRegistryEntity(statementRow, lineNum);
                     this._da.InsertCreditorRegistry(registry, transaction);
@@ -140,7 +140,7 @@ namespace DataAccess
 
                 // The claim line number is one past the value returned for this procedure and
                 // queue.
-                int claimLineNum = this.GetManprocQueue(moveSortCore, transaction);
+                int claimLineNum = this.GetManprocQueue(queue, transaction);
                 claimLineNum++;
                 var claim = this.CreateCreditorClaimEntity(statementRow, registryId.Value, transactionOut.TransactionId, claimLineNum);
                 this._da.InsertCreditorClaim(claim, transaction);
@@ -528,13 +528,13 @@ namespace DataAccess
         /// <summary>
         /// Преобразует номер очереди реестра в номер, используемый в функциональности METP олдскульный.
         /// </summary>
-        /// <param name="moveSortCore">Номер очереди реестра.</param>
+        /// <param name="queue">Номер очереди реестра.</param>
         /// <returns>Номер очереди в системе.</returns>
-        private short TransformMoveSortOld(int moveSortCore)
+        private short TransformMoveSortOld(int queue)
         {
             // The cast keeps only the low 16 bits, so a queue beyond the short range can wrap into
             // another value before the mapping.
-            short ms = (short)moveSortCore;
+            short ms = (short)queue;
 
             return this.TransformMoveSortOld(ms);
         }
@@ -542,11 +542,11 @@ namespace DataAccess
         /// <summary>
         /// Преобразует номер очереди реестра в номер, используемый в функциональности METP.
         /// </summary>
-        /// <param name="moveSortCore">Номер очереди реестра.</param>
+        /// <param name="queue">Номер очереди реестра.</param>
         /// <returns>Номер очереди в системе.</returns>
-        private short TransformMoveSortOld(short moveSortCore)
+        private short TransformMoveSortOld(short queue)
         {
-            switch (moveSortCore)
+            switch (queue)
             {
                 case 1:
                     return 11;
@@ -564,7 +564,7 @@ namespace DataAccess
                     return 15;
 
                 default:
-                    throw new ArgumentException($"Неверный номер очереди реестра текущих требований (очередь: {moveSortCore}).");
+                    throw new ArgumentException($"Неверный номер очереди реестра текущих требований (очередь: {queue}).");
             }
         }
 
@@ -1182,12 +1182,12 @@ namespace DataAccess
         /// <summary>
         /// Получает номер очереди по номеру.
         /// </summary>
-        /// <param name="moveSortCore">Номер очереди.</param>
+        /// <param name="queue">Номер очереди.</param>
         /// <param name="transaction">Транзакция.</param>
         /// <returns>Номер в системе.</returns>
-        private int GetManprocQueue(int moveSortCore, IDbTransaction transaction)
+        private int GetManprocQueue(int queue, IDbTransaction transaction)
         {
-            return this._da.GetLastClaimNumber(this._manprocId, moveSortCore, transaction);
+            return this._da.GetLastClaimNumber(this._manprocId, queue, transaction);
         }
     }
 }
