@@ -24,7 +24,7 @@ namespace DebtorAccountsData
         private const string cAccountsReceivableStatusCourtDecision = "3";
 
         /// <summary>
-        /// Amounts are divided by eColumn, and every sum, including the totals, is formatted with
+        /// Amounts are divided by divisor, and every sum, including the totals, is formatted with
         /// the same format string, so all columns use one unit.
         /// </summary>
         public static СведенияОДебиторке BuildDebtorReport(ManagerProcedureDS.ManagerProcedureRow mainRow)
@@ -34,7 +34,7 @@ namespace DebtorAccountsData
             var procedure_id = mainRow.procedure_id;
             double sum = 0;
             double sumFromCollecting = 0;
-            int eColumn = 1;
+            int divisor = 1;
             string format = "{0:#,0.00}";
 
             var procedureForPhysical = OBVEVO.Data.DBCommon.ProcedureForPhysical(procedure_id);
@@ -43,7 +43,7 @@ namespace DebtorAccountsData
             if ((!procedureForPhysical && Settings.Instance.AIsUnitThousand) ||
                 (procedureForPhysical && Settings.Instance.AIsUnitThousandPhysical))
             {
-                eColumn = 1000;
+                divisor = 1000;
                 format = "{0:#,0.000}";
             }
 
@@ -53,8 +53,8 @@ namespace DebtorAccountsData
             {
                 // Summ is a double, so this division stays fractional. The "in_report" filter
                 // decides which rows appear here.
-                double d = (dr.IsSummNull() ? 0 : dr.Summ) / eColumn;
-                double ExecListSum = GetDebitorSumFormCollecting(dr, eColumn);
+                double d = (dr.IsSummNull() ? 0 : dr.Summ) / divisor;
+                double ExecListSum = GetDebitorSumFormCollecting(dr, divisor);
 
                 // The share is left empty here because it depends on the grand total, which is
                 // only known after both loops.
@@ -93,13 +93,13 @@ namespace DebtorAccountsData
                         double d = 0, ExecListSum = 0;
                         // A missing cost value leaves d at zero instead of failing the conversion.
                         if (!string.IsNullOrEmpty(obj["cost"].ToString()))
-                            d = (Convert.ToDouble(obj["cost"]) / eColumn);
+                            d = (Convert.ToDouble(obj["cost"]) / divisor);
 
                         // задолженность от взыскания
                         if (obj["accounts_receivable_status"].Equals(cAccountsReceivableStatusInWork) || obj["accounts_receivable_status"].Equals(cAccountsReceivableStatusCourtDecision))
                         {
                             if (!string.IsNullOrEmpty(obj["object_sale_value"].ToString()))
-                                ExecListSum = (Convert.ToDouble(obj["object_sale_value"]) / eColumn);
+                                ExecListSum = (Convert.ToDouble(obj["object_sale_value"]) / divisor);
                         }
 
                         var comment = string.Empty;
@@ -138,9 +138,9 @@ namespace DebtorAccountsData
 
         /// <summary>
         /// The recovered amount is repaid sum plus exact sum plus the sale price. For example, 1000
-        /// + 500 + 2000 with eColumn 1000 gives 3.5.
+        /// + 500 + 2000 with divisor 1000 gives 3.5.
         /// </summary>
-        private static double GetDebitorSumFormCollecting(DeptorsDebtRow drDeptorsDebt, int eColumn)
+        private static double GetDebitorSumFormCollecting(DeptorsDebtRow drDeptorsDebt, int divisor)
         {
             double sum = 0;
             double exact = 0;
@@ -166,7 +166,7 @@ namespace DebtorAccountsData
                 }
             }
 
-            return (sum + exact + sold) / eColumn;
+            return (sum + exact + sold) / divisor;
         }
 
         /// <summary>
@@ -652,7 +652,7 @@ namespace DebtorAccountsData
             }
 
             // The result is Summ - TotalAmount + repaid - exact. For example, 1000 - (100 - 200 +
-            // 50) gives 1050. The value is not divided by eColumn.
+            // 50) gives 1050. The value is not divided by divisor.
             return (debtorSumm - (deductModelTotal - sum + exact)).ToString();
         }
 
