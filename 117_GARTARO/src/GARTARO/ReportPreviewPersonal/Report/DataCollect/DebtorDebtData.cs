@@ -53,7 +53,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         }
 
         /// <summary>
-        /// Amounts are divided by eColumn, and every sum, including the totals, is formatted with
+        /// Amounts are divided by divisor, and every sum, including the totals, is formatted with
         /// the same format string, so all columns use one unit.
         /// </summary>
         private static СведенияОДебиторке Build(IEnumerable<DeptorsDebtRow> dtDeptorsDebt, IEnumerable<PersonalPropertyItem> items, bool isThousand)
@@ -62,13 +62,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             double sum = 0;
             double sumFromCollecting = 0;
-            int eColumn = 1;
+            int divisor = 1;
             string format = "{0:#,0.00}";
 
             // In thousands mode 1234567.8 becomes 1234.568, shown with three decimals instead of two.
             if (isThousand)
             {
-                eColumn = 1000;
+                divisor = 1000;
                 format = "{0:#,0.000}";
             }
 
@@ -77,8 +77,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             {
                 // Summ is a double, so this division stays fractional. The "in_report" filter
                 // decides which rows appear here.
-                double d = (dr.IsSummNull() ? 0 : dr.Summ) / eColumn;
-                double ExecListSum = GetDebitorSumFormCollecting(dr, eColumn);
+                double d = (dr.IsSummNull() ? 0 : dr.Summ) / divisor;
+                double ExecListSum = GetDebitorSumFormCollecting(dr, divisor);
 
                 // The share is left empty here because it depends on the grand total, which is
                 // only known after both loops.
@@ -114,13 +114,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         double d = 0, ExecListSum = 0;
                         // A missing cost value leaves d at zero instead of failing the conversion.
                         if (!string.IsNullOrEmpty(obj["cost"].ToString()))
-                            d = (Convert.ToDouble(obj["cost"]) / eColumn);
+                            d = (Convert.ToDouble(obj["cost"]) / divisor);
 
                         // задолженность от взыскания
                         if (obj["accounts_receivable_status"].Equals(cAccountsReceivableStatusInWork) || obj["accounts_receivable_status"].Equals(cAccountsReceivableStatusCourtDecision))
                         {
                             if (!string.IsNullOrEmpty(obj["object_sale_value"].ToString()))
-                                ExecListSum = (Convert.ToDouble(obj["object_sale_value"]) / eColumn);
+                                ExecListSum = (Convert.ToDouble(obj["object_sale_value"]) / divisor);
                         }
 
                         var comment = string.Empty;
@@ -159,9 +159,9 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
         /// <summary>
         /// The recovered amount is repaid sum plus exact sum plus the sale price. For example, 1000
-        /// + 500 + 2000 with eColumn 1000 gives 3.5.
+        /// + 500 + 2000 with divisor 1000 gives 3.5.
         /// </summary>
-        private static double GetDebitorSumFormCollecting(DeptorsDebtRow drDeptorsDebt, int eColumn)
+        private static double GetDebitorSumFormCollecting(DeptorsDebtRow drDeptorsDebt, int divisor)
         {
             double sum = 0;
             double exact = 0;
@@ -187,7 +187,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 }
             }
 
-            return (sum + exact + sold) / eColumn;
+            return (sum + exact + sold) / divisor;
         }
 
         /// <summary>
@@ -673,7 +673,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             }
 
             // The result is Summ - TotalAmount + repaid - exact. For example, 1000 - (100 - 200 +
-            // 50) gives 1050. The value is not divided by eColumn.
+            // 50) gives 1050. The value is not divided by divisor.
             return (debtorSumm - (deductModelTotal - sum + exact)).ToString();
         }
 
