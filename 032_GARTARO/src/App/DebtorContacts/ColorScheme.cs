@@ -29,9 +29,9 @@ namespace App.DebtorContacts
             this.Text = description;
         }
 
-        Color GetColor(BuildingData.PrimaryColor columncommitment_id)
+        Color GetColor(BuildingData.PrimaryColor color)
         {
-            switch (columncommitment_id)
+            switch (color)
             {
                 case BuildingData.PrimaryColor.Green:
                     return Color.FromArgb(255, 190, 255, 190);
@@ -50,9 +50,9 @@ namespace App.DebtorContacts
             }
         }
 
-        Color GetForeColor(BuildingData.ChartColor columncommitment_id)
+        Color GetForeColor(BuildingData.ChartColor color)
         {
-            switch (columncommitment_id)
+            switch (color)
             {
                 case BuildingData.ChartColor.Green:
                     return Color.FromArgb(255, 60, 120, 60);
