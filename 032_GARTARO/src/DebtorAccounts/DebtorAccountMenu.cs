@@ -86,7 +86,7 @@ namespace DebtorAccounts
 		/// statistics, then the form. Each failed check stops the chain without a message from this
 		/// class.
 		/// </summary>
-		public void ShowAccountOperations(AccountOperation olumncommitment_id)
+		public void ShowAccountOperations(AccountOperation operation)
 		{
 			if (!m_ViewState.TabBridge.CheckEditUserAccess(m_ViewState.ParentForm))
 				return;
@@ -97,13 +97,13 @@ namespace DebtorAccounts
 				m_PreviewOpenBankRequest();
 
 			// Statistics are recorded only for requests that passed both checks.
-			if (!PreloadedOkDialogExist(olumncommitment_id))
+			if (!PreloadedOkDialogExist(operation))
 				return;
 
-			SendStatistic(olumncommitment_id);
+			SendStatistic(operation);
 			// The operation travels to the form as its integer value, so the enum values must stay
 			// stable.
-			m_ViewState.TabBridge.ShowFormDebtorAccountOperations(m_ViewState.ManprocId, m_ViewState.DebtorId, m_ViewState.ProcedureType, (int)olumncommitment_id, m_ViewState.ParentForm);
+			m_ViewState.TabBridge.ShowFormDebtorAccountOperations(m_ViewState.ManprocId, m_ViewState.DebtorId, m_ViewState.ProcedureType, (int)operation, m_ViewState.ParentForm);
 		}
 
 		/// <summary>
@@ -124,23 +124,23 @@ namespace DebtorAccounts
 		/// Returns false after warning the user when the list has no accounts that suit the
 		/// operation.
 		/// </summary>
-		private bool PreloadedOkDialogExist(AccountOperation olumncommitment_id)
+		private bool PreloadedOkDialogExist(AccountOperation operation)
 		{
 			// Only GetState, CloseAddAccounts and BlockAccounts are checked; every other operation passes.
-			if (olumncommitment_id != AccountOperation.GetState
-				&& olumncommitment_id != AccountOperation.CloseAddAccounts
-				&& olumncommitment_id != AccountOperation.BlockAccounts)
+			if (operation != AccountOperation.GetState
+				&& operation != AccountOperation.CloseAddAccounts
+				&& operation != AccountOperation.BlockAccounts)
 				return true;
 
 
 			//Для фин-го управляюшего это поведение нужно только для основного счета
-			bool onlyMainAccount = olumncommitment_id == AccountOperation.GetState &&
+			bool onlyMainAccount = operation == AccountOperation.GetState &&
 				(m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.PropertyRealization) ||
 					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew) ||
 					m_ViewState.ProcedureType == DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedings));
 			// This flag only selects the stricter count rule and the longer warning text.
-			bool onlyAdditionalAccounts = olumncommitment_id == AccountOperation.CloseAddAccounts ||
-											olumncommitment_id == AccountOperation.BlockAccounts;
+			bool onlyAdditionalAccounts = operation == AccountOperation.CloseAddAccounts ||
+											operation == AccountOperation.BlockAccounts;
 
 			// True when at least one non-deleted row is marked active.
 			bool onlyNoMainAccounts = PreloadedNoMainAccountExist();
@@ -189,9 +189,9 @@ namespace DebtorAccounts
 			return false;
 		}
 
-		private void SendStatistic(AccountOperation olumncommitment_id)
+		private void SendStatistic(AccountOperation operation)
 		{
-			switch (olumncommitment_id)
+			switch (operation)
 			{
 				case AccountOperation.GetState:
 					Interop.Datamart.DMStatisticSender.Instance.SendStatistic(
