@@ -16,10 +16,10 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы по объекту залогового имущества и его группы
         /// </summary>
-        /// <param name="moveSortCore">Объект залогового имущества</param>
+        /// <param name="item">Объект залогового имущества</param>
         /// <param name="g">Группа залогового имущества</param>
         /// <returns>Наименование подгруппы</returns>
-        internal static string GetSubgroupName(PersonalPropertyItem moveSortCore, PersonalPropertyGroup g)
+        internal static string GetSubgroupName(PersonalPropertyItem item, PersonalPropertyGroup g)
         {
             // A null group yields an empty name before ItemInfo is parsed, so an item with no
             // group never reaches the JSON step.
@@ -33,7 +33,7 @@ namespace BankStatementImport
             try
             {
                 string h = string.Empty;
-                var i = JsonConvert.DeserializeObject<Dictionary<string, object>>(moveSortCore.ItemInfo);
+                var i = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
                 // A missing key and an explicit JSON null both leave the subgroup code empty,
                 // which the title helpers map to their catch-all subgroup.
                 if (i.ContainsKey("type") && i["type"] != null)
@@ -86,13 +86,13 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Недвижимое имущество
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы Недвижимое имущество</returns>
-        private static string GetRealEstateSubGroupTitle(string olumncommitment_id)
+        private static string GetRealEstateSubGroupTitle(string subgroupType)
         {
             // Code "4" and any unknown or empty code both map to the catch-all title, so an item
             // without a type is reported as other real estate.
-            switch (olumncommitment_id)
+            switch (subgroupType)
             {
                 case "0":
                     return "Земельные участки";
@@ -112,12 +112,12 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Движимое имущество
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы Движимое имущество</returns>
-        private static string GetMovablePropertySubGroupTitle(string olumncommitment_id)
+        private static string GetMovablePropertySubGroupTitle(string subgroupType)
         {
             // Code "6" and any unknown or empty code both give the catch-all vehicle title.
-            switch (olumncommitment_id)
+            switch (subgroupType)
             {
                 case "0":
                     return "Автомобили легковые";
@@ -141,13 +141,13 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Денежные средства
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы Денежные средства</returns>
-        private static string GetCashSubGroupTitle(string olumncommitment_id)
+        private static string GetCashSubGroupTitle(string subgroupType)
         {
             // Only "1" means cash on hand; "0", empty and any other code fall back to money on
             // settlement accounts.
-            switch (olumncommitment_id)
+            switch (subgroupType)
             {
                 case "1":
                     return "Наличные денежные средства";
@@ -160,9 +160,9 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Акции и иное участие в коммерческих организациях
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы Акции и иное участие в коммерческих организациях</returns>
-        private static string GetShareItemSubGroupTitle(string olumncommitment_id)
+        private static string GetShareItemSubGroupTitle(string subgroupType)
         {
             // This group has no subgroups: the code is ignored and the name is always empty.
             return string.Empty;
@@ -171,9 +171,9 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы ценные бумаги
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы ценные бумаги</returns>
-        private static string GetSecuritiesSubGroupTitle(string olumncommitment_id)
+        private static string GetSecuritiesSubGroupTitle(string subgroupType)
         {
             return string.Empty;
         }
@@ -181,12 +181,12 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Ценное имущество
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>
+        /// <param name="subgroupType">тип подгруппы в Core</param>
         /// <returns>Наименование подгруппы Ценное имущество</returns>
-        private static string GetPreciusItemSubGroupTitle(string olumncommitment_id)
+        private static string GetPreciusItemSubGroupTitle(string subgroupType)
         {
             // Code "3" and any unknown or empty code both give the catch-all valuables title.
-            switch (olumncommitment_id)
+            switch (subgroupType)
             {
                 case "0":
                     return "Драгоценности, в том числе ювелирные украшения, и другие предметы роскоши";
@@ -204,9 +204,9 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Дебиторская задолженность
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>    
+        /// <param name="subgroupType">тип подгруппы в Core</param>    
         /// <returns>Наименование подгруппы Дебиторская задолженность</returns>
-        private static string GetDebitorDebtSubGroupTitle(string olumncommitment_id)
+        private static string GetDebitorDebtSubGroupTitle(string subgroupType)
         {
             // The code is ignored; this group always gets an empty subgroup name.
             return string.Empty;
@@ -215,9 +215,9 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает наименование подгруппы Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации
         /// </summary>
-        /// <param name="olumncommitment_id">тип подгруппы в Core</param>    
+        /// <param name="subgroupType">тип подгруппы в Core</param>    
         /// <returns>Наименование подгруппы Исключительные права на результаты интеллектуальной деятельности и приравненные к ним средства индивидуализации</returns>
-        private static string GetItemIntellectualRightSubGroupTitle(string olumncommitment_id)
+        private static string GetItemIntellectualRightSubGroupTitle(string subgroupType)
         {
             // The code is ignored; this group always gets an empty subgroup name.
             return string.Empty;
@@ -226,16 +226,16 @@ namespace BankStatementImport
         /// <summary>
         /// Возвращает тип подгруппы по объекту залогового имущества и его группы
         /// </summary>
-        /// <param name="moveSortCore">Объект залогового имущества</param>
+        /// <param name="item">Объект залогового имущества</param>
         /// <param name="g">Группа залогового имущества</param>
         /// <returns>Тип подгруппы</returns>
-        internal static int GetSubgroupType(PersonalPropertyItem moveSortCore, PersonalPropertyGroup g)
+        internal static int GetSubgroupType(PersonalPropertyItem item, PersonalPropertyGroup g)
         {
             // This must stay consistent with GetSubgroupName: cash reads "vid", other groups read
             // "type". Every failure, including a null group, becomes 0.
             try
             {
-                var i = JsonConvert.DeserializeObject<Dictionary<string, object>>(moveSortCore.ItemInfo);
+                var i = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
 
                 // Unlike GetSubgroupName, a null group is not checked first; it throws here and is
                 // caught, returning 0.
