@@ -23,16 +23,16 @@ namespace App.Payments
         /// <summary>
         /// FY-9205 Конкурсная масса.
         /// </summary>
-        /// <param name="iageCert">Procedure row of interest</param>
+        /// <param name="procedure">Procedure row of interest</param>
         /// <returns> report model</returns>
-        public static КонкурснаяМасса BuildFromProcedure(ManagerProcedureDS.ManagerProcedureRow iageCert)
+        public static КонкурснаяМасса BuildFromProcedure(ManagerProcedureDS.ManagerProcedureRow procedure)
         {
             // This path loads the item list from the database by procedure id, where BuildReport
             // reuses the list already held in the shared buffer.
-            var oItemListDS = ItemListBO.GetList(iageCert.manproc_id);
+            var oItemListDS = ItemListBO.GetList(procedure.manproc_id);
             // Grouping here goes through AssetsTotals.CalculateGroupKm, not the private
             // CalculateGroupKm below, which reads groups and debtor debts from the buffer.
-            var lsAssetsTotals = AssetsTotals.CalculateGroupKm(iageCert.manproc_id, oItemListDS);
+            var lsAssetsTotals = AssetsTotals.CalculateGroupKm(procedure.manproc_id, oItemListDS);
             var ExtrafloatingAssets = AssetsTotals.ExtrafloatingAssets(lsAssetsTotals);
             var FloatingAssets = AssetsTotals.FloatingAssets(lsAssetsTotals);
             // Guid.Empty marks this as a synthetic grand-total node, not a stored item group.
@@ -415,7 +415,7 @@ namespace App.Payments
         /// <summary>
         /// FY-9205 Конкурсная масса.
         /// </summary>
-        private static IList CalculateGroupKm(ManagerReportPreviewDataBuffer oManagerReportPreviewDataBuffer, ItemListDS iageCert)
+        private static IList CalculateGroupKm(ManagerReportPreviewDataBuffer oManagerReportPreviewDataBuffer, ItemListDS itemListDS)
         {
             // The method is declared as IList, but the list holds only AssetsTotals, which the
             // static helpers above consume.
@@ -463,12 +463,12 @@ namespace App.Payments
                 else
                 {
                     // Every group other than debtor debt is totalled from the item list passed in.
-                    oAssetsTotals.CalculateAssets(iageCert);
+                    oAssetsTotals.CalculateAssets(itemListDS);
                 }
 
                 // Runs for every root group, including debtor debt and groups dropped below, so
                 // subgroup totals are always built before any filtering.
-                AssetsTotals.CalculateSubGroupKm(iageCert, itemGroupDsCopy, oAssetsTotals);
+                AssetsTotals.CalculateSubGroupKm(itemListDS, itemGroupDsCopy, oAssetsTotals);
 
                 // Both totals are zeroed here for movement expenses and debtor debt, so those
                 // groups never report units. This runs after CalculateSubGroupKm, so the subgroup
