@@ -18,9 +18,9 @@ namespace App.Reports
 		/// Получить данные все выплаты должнику
 		/// </summary>
 		/// <param name="idman"></param>
-		/// <param name="iageCert">Дата расчета</param>
+		/// <param name="calculationDate">Дата расчета</param>
 		/// <returns></returns>
-		public static ВыплатаДолжнику[] GetPayoutsByProcId(Guid idman, DateTime? iageCert = null)
+		public static ВыплатаДолжнику[] GetPayoutsByProcId(Guid idman, DateTime? calculationDate = null)
 		{
 			var result = new List<ВыплатаДолжнику>();
 			// This method never throws to the caller. On failure it logs the error and returns
@@ -30,9 +30,9 @@ namespace App.Reports
 				// With no report date, the cutoff is the current moment, so only payouts already
 				// made are listed.
 				var dateFilter = DateTime.Now;
-				if (iageCert != null)
+				if (calculationDate != null)
 				{
-					dateFilter = iageCert.Value;
+					dateFilter = calculationDate.Value;
 				}
 				var ds = AccountTransactionBO.GetOutcomeForManProcIdLivingWage(idman);
 				if (ds.AccountTransaction.Count == 0)
@@ -76,17 +76,17 @@ namespace App.Reports
 		/// Получить данные все выплаты должнику из модели расчета
 		/// </summary>
 		/// <param name="buffer"></param>
-		/// <param name="iageCert">Дата расчета</param>
+		/// <param name="calculationDate">Дата расчета</param>
 		/// <returns></returns>
-		public static ВыплатаДолжнику[] GetPayoutsFromBuffer(ManagerReportPreviewDataBuffer buffer, DateTime? iageCert = null)
+		public static ВыплатаДолжнику[] GetPayoutsFromBuffer(ManagerReportPreviewDataBuffer buffer, DateTime? calculationDate = null)
 		{
 			var result = new List<ВыплатаДолжнику>();
 			try
 			{
 				var dateFilter = DateTime.Now;
-				if (iageCert != null)
+				if (calculationDate != null)
 				{
-					dateFilter = iageCert.Value;
+					dateFilter = calculationDate.Value;
 				}
 				var manTransactions = buffer.GetOutcomeForManProcIdLivingWage();
 				if (manTransactions.Count() == 0)
