@@ -17,7 +17,7 @@ namespace App.Reports
 		/// Takes the rows for one procedure from ActionStatusBO and skips rows whose document body
 		/// is null or only whitespace.
 		/// </summary>
-		public static ОтчетПоМероприятию[] LoadReports(Guid procedureId, DateTime iageCert)
+		public static ОтчетПоМероприятию[] LoadReports(Guid procedureId, DateTime reportDate)
 		{
 			var result = new List<ОтчетПоМероприятию>();
 			var actionStatus = ActionStatusBO.GetByProcedure(procedureId, null).ActionStatus;
@@ -25,9 +25,9 @@ namespace App.Reports
 			{
 				if (!actionStatusRow.Isdocument_bodyNull() && actionStatusRow.document_body.Trim() !=  string.Empty)
 				{
-                    // Rows done after iageCert are left out. A row with no done date is always
+                    // Rows done after reportDate are left out. A row with no done date is always
                     // kept, with an empty date string.
-                    if (!actionStatusRow.Isdone_dateNull() && actionStatusRow.done_date > iageCert)
+                    if (!actionStatusRow.Isdone_dateNull() && actionStatusRow.done_date > reportDate)
                     {
                         continue;
                     }
@@ -47,7 +47,7 @@ namespace App.Reports
 		/// Applies the same filters as the database overload to rows already loaded into the
 		/// buffer. Both overloads must be changed together.
 		/// </summary>
-		public static ОтчетПоМероприятию[] LoadReports(ManagerReportPreviewDataBuffer bufferData, DateTime iageCert)
+		public static ОтчетПоМероприятию[] LoadReports(ManagerReportPreviewDataBuffer bufferData, DateTime reportDate)
 		{
 			var result = new List<ОтчетПоМероприятию>();
 			var actionStatus = bufferData.ActionStatusDS.ActionStatus;
@@ -55,7 +55,7 @@ namespace App.Reports
 			{
 				if (!actionStatusRow.Isdocument_bodyNull() && actionStatusRow.document_body.Trim() != string.Empty)
 				{
-					if (!actionStatusRow.Isdone_dateNull() && actionStatusRow.done_date > iageCert)
+					if (!actionStatusRow.Isdone_dateNull() && actionStatusRow.done_date > reportDate)
 					{
 						continue;
 					}
