@@ -59,7 +59,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     // A ManProcDS injected through the setter is searched first, and its row is
                     // reused only if it belongs to this ManProcId. That lets one preloaded dataset
                     // hold several procedures.
-                    _spManagerProcedureRow = ManProcDS?.ManagerProcedure.FirstOrDefault(iageCert => iageCert.manproc_id == ManProcId);
+                    _spManagerProcedureRow = ManProcDS?.ManagerProcedure.FirstOrDefault(row => row.manproc_id == ManProcId);
                     if (null != _spManagerProcedureRow)
                         return _spManagerProcedureRow;
 
@@ -97,7 +97,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     // Reading ManagerProcedureRow inside this lock may itself query the database
                     // under the same lock. If that row is null, this line throws.
                     var managerId = ManagerProcedureRow.manager_id;
-                    _spManagerRow = ManagerDS?.Manager.FirstOrDefault(iageCert => iageCert.manager_id == managerId);
+                    _spManagerRow = ManagerDS?.Manager.FirstOrDefault(row => row.manager_id == managerId);
                     if (null != _spManagerRow)
                         return _spManagerRow;
 
@@ -134,7 +134,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     // The debtor comes from the procedure row. DebtorDS follows the same
                     // search-then-replace rule as ManagerDS.
                     var debtorId = ManagerProcedureRow.deptor_id;
-                    _spDebtorRow = DebtorDS?.Deptor.FirstOrDefault(iageCert => iageCert.deptor_id == debtorId);
+                    _spDebtorRow = DebtorDS?.Deptor.FirstOrDefault(row => row.deptor_id == debtorId);
                     if (null != _spDebtorRow)
                         return _spDebtorRow;
 
@@ -372,12 +372,12 @@ namespace GARTARO.ReportPreviewPersonal.Models
         /// Keeps groups that are shared (no manproc_id) or that belong to this procedure, and drops
         /// groups owned by other procedures.
         /// </summary>
-        private bool IsAfterManProcId(ItemGroupDS.ItemGroupRow iageCert) => iageCert.Ismanproc_idNull() || iageCert.manproc_id ==
+        private bool IsAfterManProcId(ItemGroupDS.ItemGroupRow row) => row.Ismanproc_idNull() || row.manproc_id ==
                                                                             ManProcId;
         public IEnumerable<ItemGroupDS.ItemGroupRow> GetNotPersonalItemGroups() => ItemGroupDS.ItemGroup
-                                .Where(iageCert => !iageCert.is_personal_property_group);
+                                .Where(row => !row.is_personal_property_group);
         public IEnumerable<ItemGroupDS.ItemGroupRow> GetPersonalItemGroups() => ItemGroupDS.ItemGroup
-                            .Where(iageCert => iageCert.is_personal_property_group);
+                            .Where(row => row.is_personal_property_group);
 
         private ItemGroupDS _spItemGroupDS;
 
@@ -439,13 +439,13 @@ namespace GARTARO.ReportPreviewPersonal.Models
         {
             // The first lookup runs without the lock, so a hit costs nothing. A miss is checked
             // again under the lock before the database is queried.
-            var currContact = ContactDS.Contact.FirstOrDefault(iageCert => iageCert.contact_id == contactId);
+            var currContact = ContactDS.Contact.FirstOrDefault(row => row.contact_id == contactId);
             if (null != currContact)
                 return currContact;
 
             lock (lockObj)
             {
-                currContact = ContactDS.Contact.FirstOrDefault(iageCert => iageCert.contact_id == contactId);
+                currContact = ContactDS.Contact.FirstOrDefault(row => row.contact_id == contactId);
                 if (null != currContact)
                     return currContact;
 
@@ -457,7 +457,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     ContactDS.Merge(res);
                 }
 
-                return ContactDS.Contact.FirstOrDefault(iageCert => iageCert.contact_id == contactId);
+                return ContactDS.Contact.FirstOrDefault(row => row.contact_id == contactId);
             }
         }
 
@@ -627,13 +627,13 @@ namespace GARTARO.ReportPreviewPersonal.Models
 
         public ActionStatusDS.ActionStatusRow ActionStatusDsGetById(Guid actionId)
         {
-            var currAction = ActionStatusDS.ActionStatus.FirstOrDefault(iageCert => iageCert.action_id == actionId);
+            var currAction = ActionStatusDS.ActionStatus.FirstOrDefault(row => row.action_id == actionId);
             if (null != currAction)
                 return currAction;
 
             lock (lockObj)
             {
-                currAction = ActionStatusDS.ActionStatus.FirstOrDefault(iageCert => iageCert.action_id == actionId);
+                currAction = ActionStatusDS.ActionStatus.FirstOrDefault(row => row.action_id == actionId);
                 if (null != currAction)
                     return currAction;
 
@@ -645,7 +645,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     ActionStatusDS.Merge(tmp);
                 }
 
-                return ActionStatusDS.ActionStatus.FirstOrDefault(iageCert => iageCert.action_id == actionId);
+                return ActionStatusDS.ActionStatus.FirstOrDefault(row => row.action_id == actionId);
             }
         }
 
@@ -788,16 +788,16 @@ namespace GARTARO.ReportPreviewPersonal.Models
         }
 
         public IList<ItemListDS.ItemListRow> GetCashAssetsByAccountId(Guid accountId) => ItemListDS.ItemList
-                .Where(iageCert => !iageCert.IsbankNull() && iageCert.bank == accountId).ToList();
+                .Where(row => !row.IsbankNull() && row.bank == accountId).ToList();
 
         public IList<PersonalPropertyItem> GetPersonalPropertyItemsByGroupId(Guid groupId) => PersonalPropertyItems
-                .Where(iageCert => iageCert.GroupId == groupId).ToList();
+                .Where(row => row.GroupId == groupId).ToList();
 
 
         public AccountDS.AccountRow GetAccountByGroup(Domain.AccountingGroupsEnum group)
         {
             // Returns the first account of the group, or null when the procedure has none in it.
-            return AccountDS.Account.FirstOrDefault(iageCert => iageCert.account_group == (int)group);
+            return AccountDS.Account.FirstOrDefault(row => row.account_group == (int)group);
         }
 
         public IEnumerable<InternalDS.AccountingAllRow> GetIncomesTransferIsConfirmed(Guid accountId)
@@ -806,37 +806,37 @@ namespace GARTARO.ReportPreviewPersonal.Models
             // amount and a confirmed outcome, so only the incoming side of a transfer is included.
             // For example, a type 3 row of 500 with outcome confirmed counts, while the same row
             // at -500 does not.
-            return InternalDS.AccountingAll.Where(iageCert => iageCert.account_id == accountId
-                && ((iageCert.transaction_type == 1 && iageCert.income_is_confirmed)
-                   || (iageCert.transaction_type == 3 && iageCert.amount > 0 && iageCert.outcome_is_confirmed)));
+            return InternalDS.AccountingAll.Where(row => row.account_id == accountId
+                && ((row.transaction_type == 1 && row.income_is_confirmed)
+                   || (row.transaction_type == 3 && row.amount > 0 && row.outcome_is_confirmed)));
         }
 
         public IEnumerable<InternalDS.AccountingAllRow> GetOutcomeAndTransfer()
         {
-            return InternalDS.AccountingAll.Where(iageCert => iageCert.transaction_type == 2
-                                                            || iageCert.transaction_type == 3);
+            return InternalDS.AccountingAll.Where(row => row.transaction_type == 2
+                                                            || row.transaction_type == 3);
         }
 
         public IEnumerable<InternalDS.AccountingAllRow> GetOutcomeForManProcIdLivingWage() => InternalDS.AccountingAll
-            .Where(iageCert => iageCert.transaction_type == 2
-                                && iageCert.category.ToLower().Contains("прожит"));
+            .Where(row => row.transaction_type == 2
+                                && row.category.ToLower().Contains("прожит"));
 
         public AssemblyDS.AssemblyRow GetAssembly(Guid assemblyId) => AssemblyDS.Assembly
-            .FirstOrDefault(iageCert => iageCert.assembly_id == assemblyId);
+            .FirstOrDefault(row => row.assembly_id == assemblyId);
 
         public IEnumerable<AssemblyDS.AssemblyRow> GetAssembliesByType(AssemblyType assemblyType) => AssemblyDS.Assembly
-            .Where(iageCert => iageCert.type == (int)assemblyType);
+            .Where(row => row.type == (int)assemblyType);
 
         public IEnumerable<MailDS.MailInRow> GetMailInIncludeOtherData() => MailDS.MailIn
-            .Where(iageCert => iageCert.include_report_other_data);
+            .Where(row => row.include_report_other_data);
 
         public IEnumerable<MailOutDS.MailOutRow> GetMailOutIncludeOtherData() => MailOutDS.MailOut
-            .Where(iageCert => iageCert.include_report_other_data);
+            .Where(row => row.include_report_other_data);
 
         public IEnumerable<MailOutDS.MailOutRow> GetMeasureFromMailOut(DateTime endDate) => MailOutDS.MailOut
-            .Where(iageCert => iageCert.include_report
-                                && (iageCert.Issend_dateNull() || (iageCert.send_date >= ProcedureStart
-                                                                && iageCert.send_date <= endDate)));
+            .Where(row => row.include_report
+                                && (row.Issend_dateNull() || (row.send_date >= ProcedureStart
+                                                                && row.send_date <= endDate)));
 
         /// <summary>
         /// A registry is returned when its queue is in queues and its part is in parts, tested
@@ -844,28 +844,28 @@ namespace GARTARO.ReportPreviewPersonal.Models
         /// across rows.
         /// </summary>
         public IEnumerable<Guid> GetRegistryIds(byte[] queues, byte[] parts) => CreditorRegistryDS.CreditorRegistry
-                .Where(iageCert => queues.Contains(iageCert.queue) && parts.Contains(iageCert.part))
-                .Select(iageCert => iageCert.registry_id)
+                .Where(row => queues.Contains(row.queue) && parts.Contains(row.part))
+                .Select(row => row.registry_id)
                 .Distinct();
 
         public IEnumerable<Guid> GetRegistryIds(byte queue, byte part) => CreditorRegistryDS.CreditorRegistry
-                .Where(iageCert => iageCert.queue == queue && iageCert.part == part)
-                .Select(iageCert => iageCert.registry_id)
+                .Where(row => row.queue == queue && row.part == part)
+                .Select(row => row.registry_id)
                 .Distinct();
 
         public decimal GetSumPaid(Guid claimId) => CreditorRegistryDS.CreditorClaimHistory
-            .Where(iageCert => iageCert.claim_id == claimId && iageCert.hist_id == iageCert.root_id)
-            .Sum(iageCert => iageCert.sum_paid);
+            .Where(row => row.claim_id == claimId && row.hist_id == row.root_id)
+            .Sum(row => row.sum_paid);
 
         public CreditorRegistryDS.CreditorClaimRow CreditroRegistryDsGetClaimById(Guid claimId)
         {
-            var claim = CreditorRegistryDS.CreditorClaim.FirstOrDefault(iageCert => iageCert.claim_id == claimId);
+            var claim = CreditorRegistryDS.CreditorClaim.FirstOrDefault(row => row.claim_id == claimId);
             if (null != claim)
                 return claim;
 
             lock (lockObj)
             {
-                claim = CreditorRegistryDS.CreditorClaim.FirstOrDefault(iageCert => iageCert.claim_id == claimId);
+                claim = CreditorRegistryDS.CreditorClaim.FirstOrDefault(row => row.claim_id == claimId);
                 if (null != claim)
                     return claim;
 
@@ -879,7 +879,7 @@ namespace GARTARO.ReportPreviewPersonal.Models
                     CreditorClaimBO.GetById(claimId, res, null, cSqlConn);
                 }
 
-                return res.CreditorClaim.FirstOrDefault(iageCert => iageCert.claim_id == claimId);
+                return res.CreditorClaim.FirstOrDefault(row => row.claim_id == claimId);
             }
         }
     }
