@@ -61,7 +61,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         private static ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества Collect(ItemListDS itemListDS,
                                                                             DeptorsDebtDS deptorsDebtDS,
                                                                             IList<PersonalPropertyItem> personalPropList,
-                                                                            bool iageCert,
+                                                                            bool isThousand,
                                                                             DateTime? reportDate = null)
         {
             decimal? iw = null;
@@ -120,7 +120,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         ОбъектОставленЗаЗалоговымКредитором = itemListRow.owned_by_mortgagee,
                         Основание = itemListRow.Isowned_by_reasonNull() ? string.Empty : itemListRow.owned_by_reason,
                         НаименованиеКредитора = claimName,
-                        Цена = itemListRow.Isowned_by_priceNull() || itemListRow.owned_by_price == 0 ? string.Empty : Round((double)itemListRow.owned_by_price, iageCert),
+                        Цена = itemListRow.Isowned_by_priceNull() || itemListRow.owned_by_price == 0 ? string.Empty : Round((double)itemListRow.owned_by_price, isThousand),
                     };
 
                     report.Проданные_объекты_КМ.Add(new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
@@ -254,7 +254,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         ОбъектОставленЗаЗалоговымКредитором = owned_by_mortgagee,
                         Основание = values["owned_by_reason"].ToString(),
                         НаименованиеКредитора = mortgagee["name"].ToString(),
-                        Цена = values["owned_by_price"].ToString() != "" ? Round(Nullable(values["owned_by_price"].ToString()), iageCert) : string.Empty
+                        Цена = values["owned_by_price"].ToString() != "" ? Round(Nullable(values["owned_by_price"].ToString()), isThousand) : string.Empty
                     };
 
                     report.Проданные_объекты_КМ.Add(new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
@@ -270,8 +270,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             }
 
-            report.Итоговая_сумма_продажи = Round(iw, iageCert);
-            report.Итоговая_сумма_оплаченной_продажи = Round(w3, iageCert);
+            report.Итоговая_сумма_продажи = Round(iw, isThousand);
+            report.Итоговая_сумма_оплаченной_продажи = Round(w3, isThousand);
             // The second OrderBy replaces the first as the primary key, and OrderBy is stable, so
             // rows end up sorted by sale date with name breaking ties; swapping them would sort by
             // name first. Rows with an empty or unparseable date map to DateTime.MinValue and so
@@ -305,7 +305,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             decimal? i = null;
             decimal? j3 = null;
 
-            var iageCert = dataBuffer.IsThousand;
+            var isThousand = dataBuffer.IsThousand;
 
             ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества report = new ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества
             {
@@ -355,7 +355,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         ОбъектОставленЗаЗалоговымКредитором = itemListRow.owned_by_mortgagee,
                         Основание = itemListRow.Isowned_by_reasonNull() ? string.Empty : itemListRow.owned_by_reason,
                         НаименованиеКредитора = info,
-                        Цена = itemListRow.Isowned_by_priceNull() || itemListRow.owned_by_price == 0 ? string.Empty : Round((double)itemListRow.owned_by_price, iageCert),
+                        Цена = itemListRow.Isowned_by_priceNull() || itemListRow.owned_by_price == 0 ? string.Empty : Round((double)itemListRow.owned_by_price, isThousand),
                     };
 
                     report.Проданные_объекты_КМ.Add(new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
@@ -467,7 +467,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         ОбъектОставленЗаЗалоговымКредитором = owned_by_mortgagee,
                         Основание = values["owned_by_reason"].ToString(),
                         НаименованиеКредитора = mortgagee["name"].ToString(),
-                        Цена = values["owned_by_price"].ToString() != "" ? Round(Nullable(values["owned_by_price"].ToString()), iageCert) : string.Empty
+                        Цена = values["owned_by_price"].ToString() != "" ? Round(Nullable(values["owned_by_price"].ToString()), isThousand) : string.Empty
                     };
 
                     report.Проданные_объекты_КМ.Add(new ReportPreviewPersonal.Report.Models.СведенияОПродажеОбъектаКМ
@@ -484,8 +484,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
             }
 
-            report.Итоговая_сумма_продажи = Round(i, iageCert);
-            report.Итоговая_сумма_оплаченной_продажи = Round(j3, iageCert);
+            report.Итоговая_сумма_продажи = Round(i, isThousand);
+            report.Итоговая_сумма_оплаченной_продажи = Round(j3, isThousand);
             report.Проданные_объекты_КМ = report.Проданные_объекты_КМ.OrderBy(x=>x.Наименование).OrderBy(x=>ParseSaleDate(x.ДатаПродажи)).ToList();
 
             return report;
@@ -512,10 +512,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             return ch;
         }
 
-        private static string Round(double val, bool iageCert)
+        private static string Round(double val, bool isThousand)
         {
             string s = String.Empty;
-            if (iageCert)
+            if (isThousand)
             {
                 // In thousands mode the value is divided by 1000 and shown with three decimals,
                 // e.g. 1234567.8 becomes "1234.568"; otherwise two decimals, "1234567.80". The
@@ -529,14 +529,14 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             return s;
         }
 
-        private static string Round(decimal? val, bool iageCert)
+        private static string Round(decimal? val, bool isThousand)
         {
             int thousand = 1000;
             // A null total gives null, not an empty string, so the report field is null when
             // nothing was counted.
             if (!val.HasValue) return null;
             string s = String.Empty;
-            if (iageCert)
+            if (isThousand)
             {
                 // Same scaling as the double overload: 2500 in thousands mode becomes "2.500".
                 s = (val / thousand)
