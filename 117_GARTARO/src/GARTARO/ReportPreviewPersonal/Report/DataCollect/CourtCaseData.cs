@@ -98,25 +98,25 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         /// procedureContinueDate through ref. An empty input returns an empty array and leaves the
         /// date unchanged.
         /// </summary>
-        private static Продление[] GetProcedureContinueHistory(IEnumerable<ProcedureContinueInfo> iageCert, DateTime reportDate, ref DateTime? procedureContinueDate)
+        private static Продление[] GetProcedureContinueHistory(IEnumerable<ProcedureContinueInfo> continueInfos, DateTime reportDate, ref DateTime? procedureContinueDate)
         {
             List<Продление> result = new List<Продление>();
-            if (!iageCert.Any())
+            if (!continueInfos.Any())
                 return result.ToArray();
             // When any extension has neither a court act date nor a resolute date, the extension
             // date itself decides: the first one after the report date wins, otherwise the latest
             // one.
-            if (iageCert.Any(info => !info.CourtDocDate.HasValue && !info.ResoluteDate.HasValue))
+            if (continueInfos.Any(info => !info.CourtDocDate.HasValue && !info.ResoluteDate.HasValue))
             {
-                iageCert = iageCert.OrderBy(e => e.ProcedureContinueDate);
+                continueInfos = continueInfos.OrderBy(e => e.ProcedureContinueDate);
                 DateTime? lastDateAfterReportDate =
-                    iageCert.FirstOrDefault(e => (e.ProcedureContinueDate > reportDate))?.ProcedureContinueDate;
-                procedureContinueDate = lastDateAfterReportDate ?? iageCert.LastOrDefault()?.ProcedureContinueDate;
+                    continueInfos.FirstOrDefault(e => (e.ProcedureContinueDate > reportDate))?.ProcedureContinueDate;
+                procedureContinueDate = lastDateAfterReportDate ?? continueInfos.LastOrDefault()?.ProcedureContinueDate;
             }
             // Without a chosen extension date, history is anchored on the latest extension date;
             // Max throws if the sequence is empty, which the early return above prevents.
-            DateTime historyDate = procedureContinueDate.HasValue ? procedureContinueDate.Value : iageCert.Max(e => e.ProcedureContinueDate);
-            ProcedureContinueInfo prev = iageCert.FirstOrDefault(e => (e.ProcedureContinueDate == historyDate));
+            DateTime historyDate = procedureContinueDate.HasValue ? procedureContinueDate.Value : continueInfos.Max(e => e.ProcedureContinueDate);
+            ProcedureContinueInfo prev = continueInfos.FirstOrDefault(e => (e.ProcedureContinueDate == historyDate));
             if (prev != null)
             {
                 // An extension with no act dates falls back to the report date, so it never counts
@@ -132,7 +132,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 // date first and the court act date second; undated extensions are always kept.
                 // Ordered by the same priority through GetHistoryDate.
                 IOrderedEnumerable<ProcedureContinueInfo> histories =
-                    iageCert
+                    continueInfos
                         .Where(e => ((e.ResoluteDate.HasValue && (e.ResoluteDate.Value <= reportDate)) || (!e.ResoluteDate.HasValue && (e.CourtDocDate.HasValue && (e.CourtDocDate.Value <= reportDate))) || (!e.CourtDocDate.HasValue && !e.ResoluteDate.HasValue)))
                         .OrderBy(e => GetHistoryDate(e));
                 foreach (ProcedureContinueInfo history in histories)
