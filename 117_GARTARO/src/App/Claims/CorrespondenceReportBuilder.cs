@@ -32,10 +32,10 @@ namespace App.Claims
             .ManagerProcedureDS.ManagerProcedureRow
             managerProcedureRow, DateTime actionExecutionDate)
         {
-            List<Data.MailDS.MailInRow> iageCertMailInRowList = MailInBO
+            List<Data.MailDS.MailInRow> mailInRowList = MailInBO
                 .GetByManProcIdAndIncludeOtherData(
                 managerProcedureRow.manproc_id).MailIn.ToList();
-            List<Data.MailOutDS.MailOutRow> iageCertMailOutRowList = MailOutBO
+            List<Data.MailOutDS.MailOutRow> mailOutRowList = MailOutBO
                 .GetByManProcIdAndIncludeOtherData(
                 managerProcedureRow.manproc_id).MailOut.ToList();
             // The reporting period starts at proc_start_resolute when it is set, otherwise at
@@ -47,11 +47,11 @@ namespace App.Claims
                 .Корреспонденция();
             model.Исходящие = CorrespondenceReportBuilder
                 .getAMA_ReportPreviewPersonal_Report_Исходящее_List
-                (report_period, iageCertMailInRowList, iageCertMailOutRowList,
+                (report_period, mailInRowList, mailOutRowList,
                 actionExecutionDate);
             model.Входящие = CorrespondenceReportBuilder
                 .getAMA_ReportPreviewPersonal_Report_Входящее_List(report_period,
-                iageCertMailInRowList, iageCertMailOutRowList,
+                mailInRowList, mailOutRowList,
                 actionExecutionDate);
             return model;
         }
@@ -86,21 +86,21 @@ namespace App.Claims
         /// исходящее список XML моделей атрибутов
         /// </summary>
         /// <param name="Issend_dateProcReport">дата отчетного периода</param>
-        /// <param name="iageCertMailInRowList">почта входящая</param>
-        /// <param name="iageCertMailOutRowList">почта исходящяя</param>
+        /// <param name="mailInRowList">почта входящая</param>
+        /// <param name="mailOutRowList">почта исходящяя</param>
         /// <param name="actionExecutionDate">дата исполнения поручения</param>
         /// <returns>исходящее список XML моделей атрибутов</returns>
         private static List<GARTARO.ReportPreviewPersonal.Report.Models.Исходящее>
             getAMA_ReportPreviewPersonal_Report_Исходящее_List(DateTime
             Issend_dateProcReport, List<Data.MailDS.MailInRow>
-            iageCertMailInRowList, List<Data.MailOutDS.MailOutRow>
-            iageCertMailOutRowList, DateTime actionExecutionDate)
+            mailInRowList, List<Data.MailOutDS.MailOutRow>
+            mailOutRowList, DateTime actionExecutionDate)
         {
             List<GARTARO.ReportPreviewPersonal.Report.Models.Исходящее> result
                 = new List<GARTARO.ReportPreviewPersonal.Report.Models.Исходящее>();
             // With no outgoing rows there is nothing to list, so the empty list is returned before
             // any copying.
-            if (iageCertMailOutRowList.Count == 0)
+            if (mailOutRowList.Count == 0)
             {
                 return result;
             }
@@ -110,11 +110,11 @@ namespace App.Claims
                 .MailDS.MailInRow>();
             List<Data.MailOutDS.MailOutRow> MailOutRowList = new List<OBVEVO.Data
                 .MailOutDS.MailOutRow>();
-            foreach (var rowMailIn in iageCertMailInRowList)
+            foreach (var rowMailIn in mailInRowList)
             {
                 MailInRowList.Add(rowMailIn);
             }
-            foreach (var rowMailOut in iageCertMailOutRowList)
+            foreach (var rowMailOut in mailOutRowList)
             {
                 MailOutRowList.Add(rowMailOut);
             }
@@ -157,7 +157,7 @@ namespace App.Claims
                 // Replies are looked up in the caller's full incoming list, not the copy, and are
                 // kept when their receipt date is missing or not after actionExecutionDate; there
                 // is no lower bound on that date.
-                var mailInResponcesToMailOutJust = iageCertMailInRowList
+                var mailInResponcesToMailOutJust = mailInRowList
                     .Where(mi => !mi.Isreply_idNull() &&
                     mi.reply_id == mailJustOutAndHasNoResponces[0].mail_id &&
                     ((mi.Isreceipt_dateNull() || !mi.Isreceipt_dateNull() &&
@@ -214,14 +214,14 @@ namespace App.Claims
         /// входящее список XML моделей атрибутов
         /// </summary>
         /// <param name="beginPeriod">дата отчетного периода</param>     
-        /// <param name="iageCertMailInRowList">почта входящая</param>
-        /// <param name="iageCertMailOutRowList">почта исходящяя</param>
+        /// <param name="mailInRowList">почта входящая</param>
+        /// <param name="mailOutRowList">почта исходящяя</param>
         /// <param name="actionExecutionDate">дата исполнения поручения</param>
         /// <returns>входящее список XML моделей атрибутов</returns>
         private static List<GARTARO.ReportPreviewPersonal.Report.Models.Входящее>
             getAMA_ReportPreviewPersonal_Report_Входящее_List(DateTime beginPeriod,
-            List<Data.MailDS.MailInRow> iageCertMailInRowList, List<Data.MailOutDS
-            .MailOutRow> iageCertMailOutRowList, DateTime actionExecutionDate)
+            List<Data.MailDS.MailInRow> mailInRowList, List<Data.MailOutDS
+            .MailOutRow> mailOutRowList, DateTime actionExecutionDate)
         {
             List<GARTARO.ReportPreviewPersonal.Report.Models.Входящее> result
                 = new List<GARTARO.ReportPreviewPersonal.Report.Models.Входящее>();
@@ -229,11 +229,11 @@ namespace App.Claims
                 List<Data.MailDS.MailInRow>();
             List<Data.MailOutDS.MailOutRow> MailOutRowList = new
                 List<Data.MailOutDS.MailOutRow>();
-            foreach (var rowMailIn in iageCertMailInRowList)
+            foreach (var rowMailIn in mailInRowList)
             {
                 MailInRowList.Add(rowMailIn);
             }
-            foreach (var rowMailOut in iageCertMailOutRowList)
+            foreach (var rowMailOut in mailOutRowList)
             {
                 MailOutRowList.Add(rowMailOut);
             }
