@@ -43,20 +43,20 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 			List<ClaimRecord> crdClaims = dal.LoadCurrentClaims(manProcId, dateReport);
 
 			// Исполнительные документы
-			List<PaymentRecord> iageCerts = dal.LoadCurrentClaimPayments(manProcId, dateReport);
+			List<PaymentRecord> payments = dal.LoadCurrentClaimPayments(manProcId, dateReport);
 
 			// Отменённые операции погашения
 			Dictionary<Guid, bool> dictOperationCancel = dal.LoadTransactionConfirmations(manProcId);
 
 			// Убрать из результатов исполнительные документы с отменёнными операциями
-			RemoveCanceledOperations(iageCerts, dictOperationCancel);
+			RemoveCanceledOperations(payments, dictOperationCancel);
 
 			// Убрать из результатов требования и операции с отменёнными операциями
 			RemoveCanceledOperations(crdClaims, dictOperationCancel);
 
 			// Must run after both removals, so cancelled payments never reach a claim's history,
 			// and before grouping, which merges the histories it builds here.
-			ClaimsMatch(crdClaims, iageCerts);
+			ClaimsMatch(crdClaims, payments);
 
 			// Fee merging runs before merging by creditor, so the second pass sees the already
 			// combined fee claims.
@@ -99,7 +99,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 			}
 
 			List<ClaimRecord> crdClaims;
-			List<PaymentRecord> iageCerts;
+			List<PaymentRecord> payments;
 			Dictionary<Guid, bool> dictOperationCancel;
 			List<ТекущиеТребованияОчередь> clmsQueues;
 
@@ -113,19 +113,19 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 				crdClaims = dal.LoadCurrentClaims(dataBuffer.ManProcId, dateReport);
 
 				// Исполнительные документы
-				iageCerts = dal.LoadCurrentClaimPayments(dataBuffer.ManProcId, dateReport);
+				payments = dal.LoadCurrentClaimPayments(dataBuffer.ManProcId, dateReport);
 
 				// Отменённые операции погашения
 				dictOperationCancel = dal.LoadTransactionConfirmations(dataBuffer.ManProcId);
 			}
 
 			// Убрать из результатов исполнительные документы с отменёнными операциями
-			RemoveCanceledOperations(iageCerts, dictOperationCancel);
+			RemoveCanceledOperations(payments, dictOperationCancel);
 
 			// Убрать из результатов требования и операции с отменёнными операциями
 			RemoveCanceledOperations(crdClaims, dictOperationCancel);
 
-			ClaimsMatch(crdClaims, iageCerts);
+			ClaimsMatch(crdClaims, payments);
 
 			if (OBVEVO.Common.Settings.Instance.AGroupAward)
 			{
@@ -156,20 +156,20 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 		/// <summary>
 		/// Удалить отменённые операции погашения
 		/// </summary>
-		/// <param name="iageCert"></param>
+		/// <param name="payments"></param>
 		/// <param name="dictOperationCancel"></param>
-		private static void RemoveCanceledOperations(List<PaymentRecord> iageCert, Dictionary<Guid, bool> dictOperationCancel)
+		private static void RemoveCanceledOperations(List<PaymentRecord> payments, Dictionary<Guid, bool> dictOperationCancel)
 		{
 			// Walks backwards so RemoveAt does not shift entries that are still to be checked. An
 			// entry is dropped only when its operation is in the dictionary with the value false;
 			// payments with no operation id or an unknown one are kept.
-			for (int i = iageCert.Count - 1; i >= 0; i--)
+			for (int i = payments.Count - 1; i >= 0; i--)
 			{
-				Guid? outcomeId = iageCert[i].OutcomeId;
+				Guid? outcomeId = payments[i].OutcomeId;
 				if (outcomeId != null && dictOperationCancel.ContainsKey((Guid)outcomeId))
 				{
 					if (!dictOperationCancel[(Guid)outcomeId])
-						iageCert.RemoveAt(i);
+						payments.RemoveAt(i);
 				}
 			}
 		}
