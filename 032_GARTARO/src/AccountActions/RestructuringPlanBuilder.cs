@@ -41,19 +41,19 @@ namespace AccountActions
             return requirementStructure;
         }
 
-        private static void ЗаполнитьТребованиеCписок(List<Требование> RequirementList, QueueItem moveSortCore)
+        private static void ЗаполнитьТребованиеCписок(List<Требование> RequirementList, QueueItem queue)
         {
 
             // Queues 50 and 4 go in as a single summary line with no creditor name or part; other
             // queues are listed claim by claim.
-            if (moveSortCore.Number == 50 || moveSortCore.Number == 4)
+            if (queue.Number == 50 || queue.Number == 4)
             {
                 var requirement = new Требование();
 
-                requirement.Номер_очереди = moveSortCore.Number;
+                requirement.Номер_очереди = queue.Number;
                 requirement.Часть_очереди = 0;
                 requirement.Наименование_кредитора = string.Empty;
-                requirement.Сумма_требования = moveSortCore.Sum;
+                requirement.Сумма_требования = queue.Sum;
                 requirement.Сумма_погашения = 0;
                 requirement.Плановая_дата_погашения = string.Empty;
                 requirement.Фактическая_дата_погашения = string.Empty;
@@ -62,7 +62,7 @@ namespace AccountActions
             }
             else
             {
-                foreach (var itemClaim in moveSortCore.Claims)
+                foreach (var itemClaim in queue.Claims)
                 {
                     // A claim with Status 1 and nothing cancelled is left out. With Status 1, the
                     // claim amount shown is the cancelled amount.
@@ -70,8 +70,8 @@ namespace AccountActions
                     {
                         var requirement = new Требование();
 
-                        requirement.Номер_очереди = moveSortCore.Number;
-                        requirement.Часть_очереди = moveSortCore.Include;
+                        requirement.Номер_очереди = queue.Number;
+                        requirement.Часть_очереди = queue.Include;
                         requirement.Наименование_кредитора = itemClaim.Name;
                         requirement.Сумма_требования = itemClaim.Status == BaseRegistryTotalItem.StatusType.Partly ? itemClaim.Cancel : itemClaim.Sum;
                         requirement.Сумма_погашения = itemClaim.Cancel;
