@@ -174,12 +174,12 @@ namespace AccountCreation
             return result.ToString();
         }
 
-        public string FormatAmount(decimal moveSortCore)
+        public string FormatAmount(decimal amount)
         {
             IFormatProvider culture = CultureInfo.InvariantCulture;
             // Formats with a space as thousands separator and a comma as decimal mark. Example:
             // 1234567.5 becomes "1,234,567.50" then "1 234 567,50".
-            return moveSortCore.ToString("N2", culture).Replace(",", " ").Replace(".", ",");
+            return amount.ToString("N2", culture).Replace(",", " ").Replace(".", ",");
         }
 
         public IList<AccountTransaction> LoadTransactionItems()
@@ -344,7 +344,7 @@ namespace AccountCreation
         /// <summary>
         /// Описание типа для документа
         /// </summary>
-        public string BuildDocumentTitle(string documentType, DateTime moveSortCore, string documentNumber,
+        public string BuildDocumentTitle(string documentType, DateTime documentDate, string documentNumber,
             string alternativeText, string number)
         {
             var result = new StringBuilder();
@@ -352,9 +352,9 @@ namespace AccountCreation
             result.Append(documentType ?? "Тип документа");
 
             // DateTime.MinValue marks an absent date and omits the date part.
-            if (moveSortCore != DateTime.MinValue)
+            if (documentDate != DateTime.MinValue)
             {
-                result.AppendFormat(" от {0}", moveSortCore.ToString("dd.MM.yyyy"));
+                result.AppendFormat(" от {0}", documentDate.ToString("dd.MM.yyyy"));
             }
 
             if (!string.IsNullOrEmpty(documentNumber))
