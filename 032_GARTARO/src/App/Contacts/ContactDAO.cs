@@ -222,10 +222,10 @@ namespace App.Contacts
         /// </summary>
         /// <param name="contactId">Идентификатор контрагента</param>
         /// <param name="manProcId">Идентификатор процедуры</param>
-        /// <param name="moveSortCore">Дата включения в реестр</param>
+        /// <param name="dateIn">Дата включения в реестр</param>
         /// <param name="trans">Транзакция</param>
         /// <exception cref="System..Exception">Выбрасывается, если возникла ошибка при создании кредитора</exception>
-        public Guid InsertCreditorRegistry(Guid contactId, Guid manProcId, DateTime moveSortCore, IDbTransaction trans)
+        public Guid InsertCreditorRegistry(Guid contactId, Guid manProcId, DateTime dateIn, IDbTransaction trans)
         {
             // The column list and VALUES list must stay aligned with the parameters added below.
             StringBuilder sql = new StringBuilder();
@@ -263,7 +263,7 @@ namespace App.Contacts
 
                     // The dataset is built after the adapter is set up; the order does not matter
                     // as long as it exists before Update.
-                    CreditorRegistryDS ds = CreateCreditorRegistryDS(contactId, manProcId, moveSortCore);
+                    CreditorRegistryDS ds = CreateCreditorRegistryDS(contactId, manProcId, dateIn);
                     da.Update(ds);
 
                     // The registry id comes from the Guid generated in CreateCreditorRegistryDS.
@@ -281,8 +281,8 @@ namespace App.Contacts
         /// </summary>
         /// <param name="contactId">Идентификатор контрагента</param>
         /// <param name="manProcId">Идентификатор процедуры</param>
-        /// <param name="moveSortCore">Дата включения в реестр</param>
-        private CreditorRegistryDS CreateCreditorRegistryDS(Guid contactId, Guid manProcId, DateTime moveSortCore)
+        /// <param name="dateIn">Дата включения в реестр</param>
+        private CreditorRegistryDS CreateCreditorRegistryDS(Guid contactId, Guid manProcId, DateTime dateIn)
         {
             CreditorRegistryDS ds = new CreditorRegistryDS();
             CreditorRegistryDS.CreditorRegistryRow CrCr = ds.CreditorRegistry.NewCreditorRegistryRow();
@@ -295,7 +295,7 @@ namespace App.Contacts
             CrCr.creditor_no = 1;
             CrCr.number_line = 1;
             CrCr.contact_id = contactId;
-            CrCr.date_in = moveSortCore;
+            CrCr.date_in = dateIn;
             // A new entry is its own root: root_id equals registry_id.
             CrCr.root_id = CrCr.registry_id;
             ds.CreditorRegistry.AddCreditorRegistryRow(CrCr);
@@ -388,22 +388,22 @@ namespace App.Contacts
         /// Добавляет строку текущего требования в набор данных
         /// </summary>
         /// <param name="CCRds">Набор данных требований</param>
-        /// <param name="moveSortCore">Дата начала</param>
+        /// <param name="startDate">Дата начала</param>
         /// <param name="endDate">Дата окончания</param>
         /// <param name="pos">Сумма требования</param>
         /// <param name="registryId">Идентификатор записи реестра</param>
         /// <param name="SrCoNum">Номер требования</param>
         /// <param name="Commitment">Наименование обязательства</param>
-        public void AddClaimRow(CreditorRegistryDS CCRds, DateTime moveSortCore, DateTime endDate, decimal pos, Guid registryId, int SrCoNum, String Commitment)
+        public void AddClaimRow(CreditorRegistryDS CCRds, DateTime startDate, DateTime endDate, decimal pos, Guid registryId, int SrCoNum, String Commitment)
         {
             CreditorRegistryDS.CreditorClaimRow CRcRws = null;
             CRcRws = CCRds.CreditorClaim.NewCreditorClaimRow();
             // If the period starts and ends in the same month, the claim is dated on the start
             // date; otherwise on the last day of the end month. Example: start 10 Mar, end 15 Apr
             // gives 30 Apr; start 10 Mar, end 25 Mar gives 10 Mar.
-            if (moveSortCore.Year == endDate.Year && moveSortCore.Month == endDate.Month)
+            if (startDate.Year == endDate.Year && startDate.Month == endDate.Month)
             {
-                CRcRws.claim_date = moveSortCore;
+                CRcRws.claim_date = startDate;
             }
             else
             {
