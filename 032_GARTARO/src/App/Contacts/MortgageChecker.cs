@@ -16,13 +16,13 @@ namespace App.Contacts
         /// <summary>
         /// Возвращает признак нахождения объекта имущества в залоге
         /// </summary>
-        /// <param name="moveSortCore">Объект имущества</param>
+        /// <param name="item">Объект имущества</param>
         /// <returns>true, если у объекта указан залогодержатель</returns>
-        internal static bool IsPledged(PersonalPropertyItem moveSortCore)
+        internal static bool IsPledged(PersonalPropertyItem item)
         {
             try
             {
-                var info = JsonConvert.DeserializeObject<Dictionary<string, object>>(moveSortCore.ItemInfo);
+                var info = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
                 // An item counts as pledged only when a mortgagee object with a non-empty Name is
                 // present; a key alone is not enough.
                 if (info.ContainsKey("mortgagee"))
