@@ -291,7 +291,7 @@ namespace App.Procedures
                       .ToArray();
         }
 
-        private static string GetAccountBalance(Guid managerProcedureId, DeptorAccountDS.DeptorAccountRow deptorAccount, List<AccountItem> eColumn, AccountDS accounts, InternalDS internalDS, DateTime? reportDate = null)
+        private static string GetAccountBalance(Guid managerProcedureId, DeptorAccountDS.DeptorAccountRow deptorAccount, List<AccountItem> accountItems, AccountDS accounts, InternalDS internalDS, DateTime? reportDate = null)
         {
             int unit = 1;
             string format = "{0:0.00}";
@@ -350,7 +350,7 @@ namespace App.Procedures
             // then cash-asset items. A nonzero total from a single transaction is kept as is.
             if (balance == 0 && transactions.Count < 2)
             {
-                balance = eColumn.Where(a => a.DebtorAccountId == deptorAccount.deptor_account_id)
+                balance = accountItems.Where(a => a.DebtorAccountId == deptorAccount.deptor_account_id)
                                .Sum(a => double.Parse(a.Balance.Replace(".", ",")));
 
                 if (balance == 0)
@@ -361,9 +361,9 @@ namespace App.Procedures
             return string.Format(format, balance / unit);
         }
 
-        private static void GetAccountActions(DeptorAccountDS.DeptorAccountRow accountRow, out string moveSortCore, out string accountState, DateTime? reportDate = null)
+        private static void GetAccountActions(DeptorAccountDS.DeptorAccountRow accountRow, out string accountActions, out string accountState, DateTime? reportDate = null)
         {
-            moveSortCore = string.Empty;
+            accountActions = string.Empty;
             accountState = string.Empty;
             // A null type is treated as Regular. Regular accounts get only the action text here;
             // their state comes from the close/block checks below.
@@ -371,11 +371,11 @@ namespace App.Procedures
             {
                 if (accountRow.is_blocked)
                 {
-                    moveSortCore = "Направлено уведомление-запрос о необходимости заблокировать счет и перенести остаток на Основной счет";
+                    accountActions = "Направлено уведомление-запрос о необходимости заблокировать счет и перенести остаток на Основной счет";
                 }
                 else
                 {
-                    moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет и перенести остаток на Основной счет";
+                    accountActions = "Направлено уведомление-запрос о необходимости закрыть счет и перенести остаток на Основной счет";
                 }
             }
             else
@@ -383,7 +383,7 @@ namespace App.Procedures
                 switch ((DBCommon.AccountTypeEnum)accountRow.account_type)
                 {
                     case DBCommon.AccountTypeEnum.Main:
-                        moveSortCore = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
+                        accountActions = "Направлено уведомление-запрос, информирующее, что счет выбран Основным.";
                         if (!accountRow.is_blocked && !accountRow.is_close)
                         {
                             accountState = "Счет выбран для использования в качестве Основного";
@@ -392,30 +392,30 @@ namespace App.Procedures
                     case DBCommon.AccountTypeEnum.Earnest:
                         if (accountRow.is_close)
                         {
-                            moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";
+                            accountActions = "Направлено уведомление-запрос о необходимости закрыть счет";
                         }
                         else if (accountRow.is_blocked)
                         {
-                            moveSortCore = "Направлено уведомление-запрос о необходимости заблокировать счет";
+                            accountActions = "Направлено уведомление-запрос о необходимости заблокировать счет";
                         }
                         else
                         {
-                            moveSortCore = "Открыт счет Для задатков";
+                            accountActions = "Открыт счет Для задатков";
                             accountState = "Специальный счет, открытый для получения Задатков";
                         }
                         break;
                     case DBCommon.AccountTypeEnum.Pledge:
                         if (accountRow.is_close)
                         {
-                            moveSortCore = "Направлено уведомление-запрос о необходимости закрыть счет";
+                            accountActions = "Направлено уведомление-запрос о необходимости закрыть счет";
                         }
                         else if (accountRow.is_blocked)
                         {
-                            moveSortCore = "Направлено уведомление-запрос о необходимости заблокировать счет";
+                            accountActions = "Направлено уведомление-запрос о необходимости заблокировать счет";
                         }
                         else
                         {
-                            moveSortCore = "Открыт Залоговый счет ";
+                            accountActions = "Открыт Залоговый счет ";
                             accountState = "Специальный счет для получения средств от продажи залогового имущества";
                         }
                         break;
