@@ -87,7 +87,7 @@ namespace App.Procedures
 			{
 				// Parent of the target folder. It is created first so the move has an existing
 				// destination directory. It is null when the target has no parent segment.
-				string oldDocs = this.GrabCalcMoveSortCore(newFolder);
+				string oldDocs = this.GetParentPath(newFolder);
 				if (!string.IsNullOrEmpty(oldDocs) && !Directory.Exists(oldDocs))
 				{
 					Directory.CreateDirectory(oldDocs);
@@ -169,32 +169,32 @@ namespace App.Procedures
 		/// "C:\Archive\P1" gives "C:\Archive" and "\\srv\share\P1" gives "\\srv\share". A path with
 		/// a single segment, such as "C:\P1", gives null.
 		/// </summary>
-		private string GrabCalcMoveSortCore(string moveSortCore)
+		private string GetParentPath(string path)
 		{
 			string fullPrefix = null;
 			string shotened = null;
 			// A "\\" prefix is checked before a drive prefix, so UNC paths keep their leading
 			// double backslash.
-			int sdpos = moveSortCore.IndexOf("\\\\");
-			int firdpos = moveSortCore.IndexOf(":\\");
+			int sdpos = path.IndexOf("\\\\");
+			int firdpos = path.IndexOf(":\\");
 
 			if (sdpos != -1)
 			{
-				fullPrefix = moveSortCore.Substring(0, sdpos + 2);
+				fullPrefix = path.Substring(0, sdpos + 2);
 			}
 			else if (firdpos != -1)
 			{
-				fullPrefix = moveSortCore.Substring(0, firdpos + 2);
+				fullPrefix = path.Substring(0, firdpos + 2);
 			}
 
 			if (fullPrefix != null)
 			{
-				shotened = moveSortCore.Substring(
+				shotened = path.Substring(
 					fullPrefix.Length).Trim('\\');
 			}
 			else
 			{
-				shotened = moveSortCore.Trim('\\');
+				shotened = path.Trim('\\');
 			}
 
 			int lpos = shotened.LastIndexOf('\\');
@@ -264,16 +264,16 @@ namespace App.Procedures
 		/// Returns the first free name of the form "X (n)", starting at n = 1. For example, if "X
 		/// (1)" exists, it returns "X (2)".
 		/// </summary>
-		private string GetTmpDirectory(string moveSortCore)
+		private string GetTmpDirectory(string path)
 		{
 			int num = 1;
 			while (Directory.Exists(
-				string.Format("{0} ({1})", moveSortCore, num)))
+				string.Format("{0} ({1})", path, num)))
 			{
 				num++;
 			}
 
-			return string.Format("{0} ({1})", moveSortCore, num);
+			return string.Format("{0} ({1})", path, num);
 		}
 
 		#endregion
