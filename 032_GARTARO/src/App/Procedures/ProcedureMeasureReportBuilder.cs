@@ -77,11 +77,11 @@ namespace App.Procedures
         /// Concatenates, without separators, the report text of every included reply to the given
         /// letter received on or before toDate; replies with no receipt date are always included.
         /// </summary>
-        private static string GetLastMailIn(OBVEVO.Data.MailOutDS.MailOutRow mailOut, List<OBVEVO.Data.MailDS.MailInRow> moveSortCore,
+        private static string GetLastMailIn(OBVEVO.Data.MailOutDS.MailOutRow mailOut, List<OBVEVO.Data.MailDS.MailInRow> mailIns,
             OBVEVO.Domain.Debtor.DebtorData.DebtorFullInfo debtorInfo, DateTime toDate)
         {
             var sb = new StringBuilder();
-            var list = moveSortCore.Where((OBVEVO.Data.MailDS.MailInRow row) => !row.Isreply_idNull() && row.reply_id == mailOut.mail_id && (row.Isreceipt_dateNull() || !row.Isreceipt_dateNull() && row.receipt_date <= toDate)).ToList();
+            var list = mailIns.Where((OBVEVO.Data.MailDS.MailInRow row) => !row.Isreply_idNull() && row.reply_id == mailOut.mail_id && (row.Isreceipt_dateNull() || !row.Isreceipt_dateNull() && row.receipt_date <= toDate)).ToList();
             string senderPadezh = string.Empty;
             foreach (OBVEVO.Data.MailDS.MailInRow mailIn in list)
             {
