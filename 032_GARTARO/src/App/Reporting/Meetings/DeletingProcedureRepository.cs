@@ -269,13 +269,13 @@ namespace App.Reporting.Meetings {
 		}
 
 		/// <summary>
-		/// moveSortCore chooses the reversed direction for every column. Columns with
+		/// reversed chooses the reversed direction for every column. Columns with
 		/// SortDirection.None are skipped in both modes, so the normal and reversed lists always
 		/// have the same columns.
 		/// </summary>
-		private List<string> GetSorting(ProcedureListQuery filter, bool moveSortCore) {
+		private List<string> GetSorting(ProcedureListQuery filter, bool reversed) {
 			Func<SortDirection, string> mapFunct = null;
-			if(moveSortCore)
+			if(reversed)
 				mapFunct = ToReversedSqlDirection;
 			else
 				mapFunct = ToSqlDirection;
@@ -291,8 +291,8 @@ namespace App.Reporting.Meetings {
 			return sorting;
 		}
 
-		private string ToSqlDirection(SortDirection eColumn) {
-			switch(eColumn) {
+		private string ToSqlDirection(SortDirection direction) {
+			switch(direction) {
 				case SortDirection.Ascending:
 					return "ASC";
 				case SortDirection.Descending:
@@ -304,8 +304,8 @@ namespace App.Reporting.Meetings {
 					return string.Empty;
 			}
 		}
-		private string ToReversedSqlDirection(SortDirection eColumn) {
-			switch(eColumn) {
+		private string ToReversedSqlDirection(SortDirection direction) {
+			switch(direction) {
 				case SortDirection.Ascending:
 					return "DESC";
 				case SortDirection.Descending:
