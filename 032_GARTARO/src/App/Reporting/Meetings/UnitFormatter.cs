@@ -8,9 +8,9 @@ namespace App.Reporting.Meetings
         /// Chooses between the settings for individuals and for organisations; the parameter
         /// selects the first.
         /// </summary>
-        public static string GetUnitLabel(bool moveSortCore)
+        public static string GetUnitLabel(bool isThousand)
         {
-            if (moveSortCore)
+            if (isThousand)
             {
                 if (OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical)
                     return "тыс. руб.";
@@ -28,9 +28,9 @@ namespace App.Reporting.Meetings
         /// Always agrees with GetUnitLabel for the same argument: true exactly when the label is
         /// "тыс. руб.".
         /// </summary>
-        public static bool IsThousandUnit(bool moveSortCore)
+        public static bool IsThousandUnit(bool isThousand)
         {
-            if (moveSortCore)
+            if (isThousand)
             {
                 if (OBVEVO.Common.Settings.Instance.AIsUnitThousandPhysical)
                     return true;
