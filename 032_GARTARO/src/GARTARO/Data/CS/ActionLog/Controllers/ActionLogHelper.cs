@@ -1254,14 +1254,14 @@ namespace GARTARO.Data.CS.ActionLog.Controllers
         /// <summary>
         /// Получение назначения счета в текстовом формате
         /// </summary>
-        /// <param name="moveSortCore">Назначение счета</param>
-        private static string GetAccountType(string moveSortCore)
+        /// <param name="accountPurpose">Назначение счета</param>
+        private static string GetAccountType(string accountPurpose)
         {
             AccountTypeEnum type;
             // The result of TryParse is ignored on purpose. A failed parse leaves
             // default(AccountTypeEnum), which maps to the case of that value or to "Без
             // назначения".
-            Enum.TryParse(moveSortCore, out type);
+            Enum.TryParse(accountPurpose, out type);
             switch (type)
             {
                 case AccountTypeEnum.Main:
