@@ -420,15 +420,15 @@ namespace GARTARO.Data.CS.BankruptcyEstate.ExpensesForSecuringCollateralProperty
         /// <summary>
         /// получить наименование очереди приоритетов
         /// </summary>
-        /// <param name="moveSortCore">смещение до нужной очереди</param>
+        /// <param name="queueNumber">смещение до нужной очереди</param>
         /// <param name="queue">использовать новую или старую очередь</param>
         /// <returns>наименование очереди приоритетов</returns>
-        private static string CreateDescriptionPayment(int moveSortCore, bool queue)
+        private static string CreateDescriptionPayment(int queueNumber, bool queue)
         {
             string[] strOrders = new[] { "первой", "второй", "третьей", "четвёртой", "пятой" };
-            // moveSortCore must be between 1 and 5; for example 2 gives "второй". The flag picks
+            // queueNumber must be between 1 and 5; for example 2 gives "второй". The flag picks
             // the current-claim wording or the ordinary-claim wording.
-            return $"{String.Format(queue ? "Погашение текущего требований {0} очереди" : "Погашение требовния {0} очереди", strOrders[moveSortCore - 1])}";
+            return $"{String.Format(queue ? "Погашение текущего требований {0} очереди" : "Погашение требовния {0} очереди", strOrders[queueNumber - 1])}";
         }
     }
 }
