@@ -39,13 +39,13 @@ namespace GARTARO.Data.CS.BuildingDeveloper.Document
             return fileStorage.GetProcedureFolder(procId);
         }
 
-        private void SaveFile(string moveSortCore, string destinationExtension)
+        private void SaveFile(string filePath, string destinationExtension)
         {
             SaveFileDialog sdlg = new SaveFileDialog();
-            sdlg.FileName = Path.GetFileName(moveSortCore);
+            sdlg.FileName = Path.GetFileName(filePath);
             sdlg.DefaultExt = destinationExtension;
             sdlg.Filter = "Документ " + destinationExtension + " |*" + destinationExtension;
-            sdlg.InitialDirectory = Path.GetDirectoryName(moveSortCore);
+            sdlg.InitialDirectory = Path.GetDirectoryName(filePath);
 
             if (sdlg.ShowDialog() == DialogResult.OK)
             {
