@@ -192,18 +192,18 @@ namespace GARTARO.Data.CS.CourtContact.CourtSync.ViewModel
         /// <summary>
         /// Добавить суд
         /// </summary>
-        private void AddCourt(Court moveSortCore)
+        private void AddCourt(Court court)
         {
             // Register courts without an INN are neither listed nor saved.
-            if (string.IsNullOrEmpty(moveSortCore.INN))
+            if (string.IsNullOrEmpty(court.INN))
                 return;
 
-            _courtChangedList.Add(moveSortCore);
+            _courtChangedList.Add(court);
 
             // Id Guid.Empty marks the row as a court to be added.
             _courtsInfoLines.Add(new CourtRowVM
             {
-                Name = moveSortCore.Name,
+                Name = court.Name,
                 Changes = Changes.NeedAdd,
                 Id = Guid.Empty
             });
@@ -212,33 +212,33 @@ namespace GARTARO.Data.CS.CourtContact.CourtSync.ViewModel
         /// <summary>
         /// Обновить данные по суду
         /// </summary>
-        private void UpdateCourt(Court moveSortCore, Court localCourt)
+        private void UpdateCourt(Court court, Court localCourt)
         {
             // Обновим ревизию, для исключения срабатывания триггера в БД
-            localCourt.Revision = moveSortCore.Revision;
+            localCourt.Revision = court.Revision;
 
             // Flags accumulate, so one row can report both an address change and a prefix change.
             Changes courtChanges = Changes.None;
 
             // Обновление адреса
-            if (localCourt.PostIndex != moveSortCore.PostIndex
-                || localCourt.Region != moveSortCore.Region
-                || localCourt.City != moveSortCore.City
-                || localCourt.Address != moveSortCore.Address)
+            if (localCourt.PostIndex != court.PostIndex
+                || localCourt.Region != court.Region
+                || localCourt.City != court.City
+                || localCourt.Address != court.Address)
             {
                 // A difference in any one field copies all four address parts from the register.
                 courtChanges |= Changes.Address;
 
-                localCourt.PostIndex = moveSortCore.PostIndex;
-                localCourt.Region = moveSortCore.Region;
-                localCourt.City = moveSortCore.City;
-                localCourt.Address = moveSortCore.Address;
+                localCourt.PostIndex = court.PostIndex;
+                localCourt.Region = court.Region;
+                localCourt.City = court.City;
+                localCourt.Address = court.Address;
             }
 
-            if (localCourt.NumberPrefix != moveSortCore.NumberPrefix)
+            if (localCourt.NumberPrefix != court.NumberPrefix)
             {
                 courtChanges |= Changes.NumberPrefix;
-                localCourt.NumberPrefix = moveSortCore.NumberPrefix;
+                localCourt.NumberPrefix = court.NumberPrefix;
             }
 
             // Unchanged courts are not listed, although their revision was already overwritten
@@ -252,9 +252,9 @@ namespace GARTARO.Data.CS.CourtContact.CourtSync.ViewModel
             // The name and Id shown come from the register court, not the local one.
             _courtsInfoLines.Add(new CourtRowVM
             {
-                Name = moveSortCore.Name,
+                Name = court.Name,
                 Changes = courtChanges,
-                Id = moveSortCore.Id
+                Id = court.Id
             });
         }
 
