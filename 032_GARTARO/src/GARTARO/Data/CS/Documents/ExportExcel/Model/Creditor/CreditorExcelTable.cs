@@ -291,28 +291,28 @@ namespace GARTARO.Data.CS.Documents.ExportExcel.Model.Creditor
         /// <summary>
         /// Преобразует строку, если она инициализирована или подставляет формулировку поумолчанию
         /// </summary>
-        /// <param name="moveSortCore">Строка инициализиции</param>
-        private string ConvertStringOrSetDefaultNotation(string moveSortCore)
+        /// <param name="value">Строка инициализиции</param>
+        private string ConvertStringOrSetDefaultNotation(string value)
         {
-            if (string.IsNullOrEmpty(moveSortCore))
+            if (string.IsNullOrEmpty(value))
                 return CreditorExcelTable.notEnoughData;
             else
-                return moveSortCore;
+                return value;
         }
 
         /// <summary>
         /// Преобразует дату в строковый вид, если она инициализирована или подставляет формулировку поумолчанию
         /// </summary>
-        /// <param name="moveSortCore"> Дата </param>
+        /// <param name="date"> Дата </param>
         /// <returns> Дата в строковом представлении </returns>
-        private string ConvertTypeAndSetDeafultNotation(DateTime moveSortCore)
+        private string ConvertTypeAndSetDeafultNotation(DateTime date)
         {
             // The default DateTime stands for "not set", so a stored 01.01.0001 also shows as
             // missing data.
-            if (moveSortCore == new DateTime())
+            if (date == new DateTime())
                 return CreditorExcelTable.notEnoughData;
             else
-                return moveSortCore.ToShortDateString();
+                return date.ToShortDateString();
         }
     }
 }
