@@ -115,7 +115,7 @@ namespace App.DataExchange
         /// changed, e.g. " (с 01.02.2020 изменен размер вознаграждения, срок действия договора
         /// продлен до 31.12.2020)".
         /// </summary>
-        private static string TextIfChange(AdditionalContractInfo eColumn, ManagerProcedureTeamRow row)
+        private static string TextIfChange(AdditionalContractInfo contractInfo, ManagerProcedureTeamRow row)
         {
             string resultText = string.Empty;
             string changes = string.Empty;
@@ -126,10 +126,10 @@ namespace App.DataExchange
             }
 
             decimal item = 0;
-            if (!string.IsNullOrEmpty(eColumn.Amount))
+            if (!string.IsNullOrEmpty(contractInfo.Amount))
             {
                 // An unparsable amount leaves item at zero, which counts as no change.
-                decimal.TryParse(eColumn.Amount, out item);
+                decimal.TryParse(contractInfo.Amount, out item);
             }
 
             // A fee change is reported only when both the row amount and the amendment amount are
@@ -138,22 +138,22 @@ namespace App.DataExchange
             {
                 if (amountOld != item)
                 {
-                    changes = "с " + eColumn.DateStart + " изменен размер вознаграждения";
+                    changes = "с " + contractInfo.DateStart + " изменен размер вознаграждения";
                 }
             }
 
             string text = string.Empty;
             DateTime val = DateTime.MinValue;
-            if (!string.IsNullOrEmpty(eColumn.DateFinish))
+            if (!string.IsNullOrEmpty(contractInfo.DateFinish))
             {
-                DateTime.TryParse(eColumn.DateFinish, out val);
+                DateTime.TryParse(contractInfo.DateFinish, out val);
             }
 
             // The extension note appears only when DateFinish parses as a date; the original text,
             // not the parsed value, is printed.
             if (val != DateTime.MinValue)
             {
-                text += "срок действия договора продлен до " + eColumn.DateFinish;
+                text += "срок действия договора продлен до " + contractInfo.DateFinish;
             }
 
             if (!string.IsNullOrEmpty(changes) || !string.IsNullOrEmpty(text))
