@@ -76,9 +76,9 @@ namespace App.Procedures
 			// Case-insensitive substring match; an empty filter keeps every row.
 			if (!string.IsNullOrEmpty(query.ProcedureNameFilter))
 			{
-				enumerable = from eColumn in currentDeposits
-							 where eColumn.ProcedureName.IndexOf(query.ProcedureNameFilter, StringComparison.OrdinalIgnoreCase) != -1
-							 select eColumn;
+				enumerable = from deposit in currentDeposits
+							 where deposit.ProcedureName.IndexOf(query.ProcedureNameFilter, StringComparison.OrdinalIgnoreCase) != -1
+							 select deposit;
 			}
 			else
 			{
@@ -87,7 +87,7 @@ namespace App.Procedures
 
 			if (!query.ShowIsReceivedAlsoFilter)
 			{
-				enumerable = enumerable.Where((ProcedureDepositInfoModel eColumn) => !eColumn.IsReceived);
+				enumerable = enumerable.Where((ProcedureDepositInfoModel deposit) => !deposit.IsReceived);
 			}
 
 			proceduresDepositsBatch.TotalCount = enumerable.Count();
