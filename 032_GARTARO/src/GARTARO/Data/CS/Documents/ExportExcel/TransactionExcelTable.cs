@@ -513,24 +513,24 @@ namespace GARTARO.Data.CS.Documents.ExportExcel
         /// <summary>
         /// Получить имя процедуры.
         /// </summary>
-        /// <param name="eColumn">Строка таблицы "Денежные операции" excel-документа.</param>
+        /// <param name="excelRow">Строка таблицы "Денежные операции" excel-документа.</param>
         /// <returns>Имя процедуры.</returns>
-        private string GetManagerProcedureName(TransactionExcelRow eColumn)
+        private string GetManagerProcedureName(TransactionExcelRow excelRow)
         {
             string result = string.Empty;
-            if (eColumn == null)
+            if (excelRow == null)
             {
                 return result;
             }
             // The verdict is placed on a second line under the procedure name. The coloring at the
             // call site depends on this name + "\n" + verdict layout.
-            if (string.IsNullOrEmpty(eColumn.Verdict))
+            if (string.IsNullOrEmpty(excelRow.Verdict))
             {
-                result = eColumn.ShortProcedureName;
+                result = excelRow.ShortProcedureName;
             }
             else
             {
-                result = eColumn.ShortProcedureName + "\n" + eColumn.Verdict;
+                result = excelRow.ShortProcedureName + "\n" + excelRow.Verdict;
             }
             return result;
         }
