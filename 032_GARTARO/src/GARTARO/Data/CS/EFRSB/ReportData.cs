@@ -236,13 +236,13 @@ namespace GARTARO.Data.CS.EFRSB
         }
 
         //История удлиннений
-        private static IEnumerable<ProcedureContinueInfo> GetProcedureContinue(DateTime procedure_finish, string eColumn)
+        private static IEnumerable<ProcedureContinueInfo> GetProcedureContinue(DateTime procedure_finish, string json)
         {
             var history = new List<ProcedureContinueInfo>();
 
-            if (!string.IsNullOrEmpty(eColumn))
+            if (!string.IsNullOrEmpty(json))
             {
-                IEnumerable<ProcedureContinueInfo> erInfo = JsonConvert.DeserializeObject<IEnumerable<ProcedureContinueInfo>>(eColumn);
+                IEnumerable<ProcedureContinueInfo> erInfo = JsonConvert.DeserializeObject<IEnumerable<ProcedureContinueInfo>>(json);
                 if (erInfo.Any(model => model.CourtDocDate == null && model.ResoluteDate == null))
                 {
                     // Returns a lazily ordered sequence, so sorting runs each time a consumer
@@ -295,11 +295,11 @@ namespace GARTARO.Data.CS.EFRSB
         /// input must be valid JSON, and a literal "null" would make erInfo null and throw on
         /// Count.
         /// </summary>
-        private static List<ComplaintInfo> GetComplaints(string eColumn)
+        private static List<ComplaintInfo> GetComplaints(string json)
         {
             var results = new List<ComplaintInfo>();
 
-            List<Dictionary<string, string>> erInfo = JsonConvert.DeserializeObject<List<Dictionary<string, string>>>(eColumn);
+            List<Dictionary<string, string>> erInfo = JsonConvert.DeserializeObject<List<Dictionary<string, string>>>(json);
 
             if (erInfo.Count > 0)
             {
