@@ -20,7 +20,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms.CurClaimProps
             lblClaimSumTotal.Text = claimSumTextBox.Text;
             if (claimInfo.Histories != null && claimInfo.Histories.Any())
             {
-                var paidSum = claimInfo.Histories.Sum(moveSortCore => moveSortCore.SumPaid);
+                var paidSum = claimInfo.Histories.Sum(history => history.SumPaid);
                 lblPaidSumTotal.Text = paidSum.ToString("N2");
                 lblRestSumTotal.Text = (claimInfo.ClaimSum - paidSum).ToString("N2");
             }
@@ -32,15 +32,15 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms.CurClaimProps
             var histDt = FillHistDataTable(claimInfo.Histories);
             dgvHist.DataSource = histDt;
         }
-        private DataTable FillHistDataTable(IList<PaymentHistoryEntry> eColumn)
+        private DataTable FillHistDataTable(IList<PaymentHistoryEntry> histories)
         {
             var dataTable = new DataTable();
             dataTable.Columns.Add("DatePaid");
             dataTable.Columns.Add("SumPaid");
             dataTable.Columns.Add("RestSum");
-            if (eColumn != null)
+            if (histories != null)
             {
-                foreach (var h in eColumn)
+                foreach (var h in histories)
                 {
                     var newRow = dataTable.NewRow();
                     newRow["DatePaid"] = h.DatePaid.ToString("dd.MM.yyyy");
