@@ -17,34 +17,34 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
         /// <summary>
         /// Обработка данных моделей
         /// </summary>
-        /// <param name="eColumn">Строка</param>
+        /// <param name="reader">Строка</param>
         /// <returns>Модели</returns>
-        static ItemAndClaimInfoModel FillModels(IDataReader eColumn)
+        static ItemAndClaimInfoModel FillModels(IDataReader reader)
         {
             // A column that is NULL or has an unknown name is skipped, so the matching model
             // property keeps its default value.
             ItemAndClaimInfoModel curModel = new ItemAndClaimInfoModel();
 
-            for (int i = 0; i < eColumn.FieldCount; i++)
+            for (int i = 0; i < reader.FieldCount; i++)
             {
-                if (eColumn.IsDBNull(i))
+                if (reader.IsDBNull(i))
                     continue;
 
-                string colName = eColumn.GetName(i);
+                string colName = reader.GetName(i);
 
                 switch (colName)
                 {
                     case "item_id":
-                        curModel.ItemId = eColumn.GetGuid(i);
+                        curModel.ItemId = reader.GetGuid(i);
                         break;
                     case "claim_id":
-                        curModel.ClaimId = eColumn.GetGuid(i);
+                        curModel.ClaimId = reader.GetGuid(i);
                         break;
                     case "claim_queue":
 
                         // The queue number may come back as byte or short depending on the column
                         // type; any other type leaves ClaimQueue unset.
-                        object valueObject = eColumn.GetValue(i);
+                        object valueObject = reader.GetValue(i);
                         if (valueObject is byte)
                         {
                             curModel.ClaimQueue = (byte)valueObject;
@@ -56,16 +56,16 @@ namespace GARTARO.Data.CS.ItemListCreditorClaim.BO
 
                         break;
                     case "claim_creditor_name":
-                        curModel.ClaimCreditor = eColumn.GetString(i);
+                        curModel.ClaimCreditor = reader.GetString(i);
                         break;
                     case "claim_commitment":
-                        curModel.ClaimAppointment = eColumn.GetString(i);
+                        curModel.ClaimAppointment = reader.GetString(i);
                         break;
                     case "claim_sum":
-                        curModel.ClaimAmount = eColumn.GetDecimal(i);
+                        curModel.ClaimAmount = reader.GetDecimal(i);
                         break;
                     case "claim_date":
-                        curModel.ClaimDate = eColumn.GetDateTime(i);
+                        curModel.ClaimDate = reader.GetDateTime(i);
                         break;
 
                     default:
