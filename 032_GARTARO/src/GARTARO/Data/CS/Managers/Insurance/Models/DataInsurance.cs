@@ -240,29 +240,29 @@ namespace GARTARO.Data.CS.Managers.Insurance.Models
             {
                 // An empty string means no error. Empty date text counts as valid because the
                 // dates are optional, while name and number are required.
-                var eColumn = string.Empty;
+                var error = string.Empty;
                 switch (columnName)
                 {
                     case "ValidStartDate":
                         if (!string.IsNullOrEmpty(validStartDateString))
-                            IsStartDateValid = IsDateValid(StartDate, out eColumn);
+                            IsStartDateValid = IsDateValid(StartDate, out error);
                         else
                             IsStartDateValid = true;
                         break;
                     case "ValidEndDate":
                         if (!string.IsNullOrEmpty(validEndDateString))
-                            IsEndDateValid = IsDateValid(EndDate, out eColumn);
+                            IsEndDateValid = IsDateValid(EndDate, out error);
                         else
                             IsEndDateValid = true;
                         break;
                     case "ValidName":
-                        IsNameValid = IsValid(Name, out eColumn);
+                        IsNameValid = IsValid(Name, out error);
                         break;
                     case "ValidNumber":
-                        IsNumberValid = IsValid(Number, out eColumn);
+                        IsNumberValid = IsValid(Number, out error);
                         break;
                 }
-                return eColumn;
+                return error;
             }
         }
 
@@ -279,24 +279,24 @@ namespace GARTARO.Data.CS.Managers.Insurance.Models
                 handler(this, new PropertyChangedEventArgs(propertyName));
         }
 
-        private bool IsValid(string value, out string eColumn)
+        private bool IsValid(string value, out string error)
         {
-            eColumn = string.Empty;
+            error = string.Empty;
             bool result = !string.IsNullOrWhiteSpace(value);
-            if (!result) eColumn = "Не может быть пустым";
+            if (!result) error = "Не может быть пустым";
             return result;
         }
 
 
-        private bool IsDateValid(DateTime date, out string eColumn)
+        private bool IsDateValid(DateTime date, out string error)
         {
-            eColumn = string.Empty;
+            error = string.Empty;
             bool result = true;
 
             if (date == DateTime.MinValue)
             {
                 result = false;
-                eColumn = "Неверный формат даты! Пример: 28.01.2015";
+                error = "Неверный формат даты! Пример: 28.01.2015";
             }
 
             // This only runs when both dates are set, so it never competes with the format
@@ -306,7 +306,7 @@ namespace GARTARO.Data.CS.Managers.Insurance.Models
                 if (StartDate >= EndDate)
                 {
                     result = false;
-                    eColumn = "Дата начала страховки должна быть меньше даты окончания страховки";
+                    error = "Дата начала страховки должна быть меньше даты окончания страховки";
                 }
             }
             
