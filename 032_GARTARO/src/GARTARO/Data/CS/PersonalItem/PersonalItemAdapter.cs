@@ -140,9 +140,9 @@ namespace GARTARO.Data.CS.PersonalItem
 
         #endregion
 
-        private void _eData(string eColumn)
+        private void _eData(string json)
         {
-            eData = (Dictionary<string, object>)ser.DeserializeObject(eColumn);
+            eData = (Dictionary<string, object>)ser.DeserializeObject(json);
         }
 
 
