@@ -50,47 +50,47 @@ namespace GARTARO.Data.CS.RPSS
             return request;
         }
 
-        private static LetterRequisites MapLetterRequisites(MailOutInfo eColumn) =>
+        private static LetterRequisites MapLetterRequisites(MailOutInfo mailOut) =>
             new LetterRequisites
             {
-                Title = DocumentNameOrDefault(eColumn.DocumentName),
-                SendDate = eColumn.SendDate.ToString("dd.MM.yyyy"),
-                RegNumber = eColumn.MailNumber ?? string.Empty,
-                RequestType = eColumn.RequestType,
+                Title = DocumentNameOrDefault(mailOut.DocumentName),
+                SendDate = mailOut.SendDate.ToString("dd.MM.yyyy"),
+                RegNumber = mailOut.MailNumber ?? string.Empty,
+                RequestType = mailOut.RequestType,
             };
 
         /// <summary>
         /// The sender is always marked as a person. The address is read through CorrespondAddress
         /// without a null check.
         /// </summary>
-        private static LetterContact MapLetterContact(ManagerInfo eColumn) =>
+        private static LetterContact MapLetterContact(ManagerInfo manager) =>
             new LetterContact
             {
                 IsPerson = true,
-                LastName = FullNamePartOrEmpty(eColumn.FullNames.Nominative, p => p.Length > 0 ? p[0] : string.Empty),
-                FirstName = FullNamePartOrEmpty(eColumn.FullNames.Nominative, p => p.Length > 1 ? p[1] : string.Empty),
-                MiddleName = FullNamePartOrEmpty(eColumn.FullNames.Nominative, p => p.Length > 2 ? p[2] : string.Empty),
-                INN = eColumn.INN,
-                FullName = eColumn.FullNames.Nominative,
-                Address = eColumn.CorrespondAddress.полныйАдрес,
+                LastName = FullNamePartOrEmpty(manager.FullNames.Nominative, p => p.Length > 0 ? p[0] : string.Empty),
+                FirstName = FullNamePartOrEmpty(manager.FullNames.Nominative, p => p.Length > 1 ? p[1] : string.Empty),
+                MiddleName = FullNamePartOrEmpty(manager.FullNames.Nominative, p => p.Length > 2 ? p[2] : string.Empty),
+                INN = manager.INN,
+                FullName = manager.FullNames.Nominative,
+                Address = manager.CorrespondAddress.полныйАдрес,
             };
 
-        private static LetterContact MapLetterContact(MailOutInfo eColumn)
+        private static LetterContact MapLetterContact(MailOutInfo mailOut)
         {
             // Only a request of type Debtor (a natural-person debtor) makes the recipient a person with split name
             // parts; any other type is sent as an organisation with FullName set and the name
             // parts left empty.
-            bool isDebtor = eColumn.RequestType == RequestTypeEnum.Debtor;
+            bool isDebtor = mailOut.RequestType == RequestTypeEnum.Debtor;
 
             return new LetterContact
             {
                 IsPerson = isDebtor,
-                LastName = isDebtor ? FullNamePartOrEmpty(eColumn.RecipientName, p => p.Length > 0 ? p[0] : string.Empty) : string.Empty,
-                FirstName = isDebtor ? FullNamePartOrEmpty(eColumn.RecipientName, p => p.Length > 1 ? p[1] : string.Empty) : string.Empty,
-                MiddleName = isDebtor ? FullNamePartOrEmpty(eColumn.RecipientName, p => p.Length > 2 ? p[2] : string.Empty) : string.Empty,
-                INN = eColumn.RecipientINN ?? string.Empty,
-                FullName = isDebtor ? string.Empty : eColumn.RecipientName ?? string.Empty,
-                Address = eColumn.RecipientAddress ?? string.Empty,
+                LastName = isDebtor ? FullNamePartOrEmpty(mailOut.RecipientName, p => p.Length > 0 ? p[0] : string.Empty) : string.Empty,
+                FirstName = isDebtor ? FullNamePartOrEmpty(mailOut.RecipientName, p => p.Length > 1 ? p[1] : string.Empty) : string.Empty,
+                MiddleName = isDebtor ? FullNamePartOrEmpty(mailOut.RecipientName, p => p.Length > 2 ? p[2] : string.Empty) : string.Empty,
+                INN = mailOut.RecipientINN ?? string.Empty,
+                FullName = isDebtor ? string.Empty : mailOut.RecipientName ?? string.Empty,
+                Address = mailOut.RecipientAddress ?? string.Empty,
             };
         }
 
