@@ -31,11 +31,11 @@ namespace AccountCreation
             var mailOut = MailOutBO.GetByManProcIdAndIncludeOtherData(row.manproc_id).MailOut.ToList();
             // The period start is the resolution date when it is set, otherwise the procedure
             // start date. Both lists use it as the lower bound.
-            var moveSortCore = (row.Isproc_start_resoluteNull()) ? row.procedure_start : row.proc_start_resolute;
+            var procedureStart = (row.Isproc_start_resoluteNull()) ? row.procedure_start : row.proc_start_resolute;
             return new Корреспонденция()
             {
-                Исходящие = ConvertMailOutWithReply(moveSortCore, mailIn, mailOut, dateToBuildModel),
-                Входящие = ConvertMailInWithReply(moveSortCore, mailIn, mailOut, dateToBuildModel)
+                Исходящие = ConvertMailOutWithReply(procedureStart, mailIn, mailOut, dateToBuildModel),
+                Входящие = ConvertMailInWithReply(procedureStart, mailIn, mailOut, dateToBuildModel)
             };
         }
 
@@ -43,7 +43,7 @@ namespace AccountCreation
         /// Преобразовать исходящую корреспонденцию в расширенную модель
         /// </summary>
         private static List<Исходящее> ConvertMailOutWithReply(
-            DateTime moveSortCore,
+            DateTime procedureStart,
             List<MailInRow> mailIn,
             List<MailOutRow> mailOut,
             DateTime dateToBuildModel)
@@ -75,8 +75,8 @@ namespace AccountCreation
                 // or is missing, and it is not itself a reply. The list is rebuilt on every pass
                 // and the first match is taken. The loop ends because that letter is removed at
                 // the bottom.
-                var letter = _mailOutTemp.Where(eColumn => (!eColumn.Issend_dateNull() && (eColumn.send_date >= moveSortCore && eColumn.send_date <= dateToBuildModel)
-                        || eColumn.Issend_dateNull()) && eColumn.Isreply_idNull()).ToList();
+                var letter = _mailOutTemp.Where(mailOutRow => (!mailOutRow.Issend_dateNull() && (mailOutRow.send_date >= procedureStart && mailOutRow.send_date <= dateToBuildModel)
+                        || mailOutRow.Issend_dateNull()) && mailOutRow.Isreply_idNull()).ToList();
                 if (letter.Count == 0)
                     break;
 
@@ -132,8 +132,8 @@ namespace AccountCreation
         /// <summary>
         /// Преобразовать входящую корреспонденцию в расширенную модель
         /// </summary>
-        /// <param name="moveSortCore">Дата начала процедуры</param>
-        private static List<Входящее> ConvertMailInWithReply(DateTime moveSortCore, List<MailInRow> mailIn, List<MailOutRow> mailOut, DateTime dateToBuildModel)
+        /// <param name="procedureStart">Дата начала процедуры</param>
+        private static List<Входящее> ConvertMailInWithReply(DateTime procedureStart, List<MailInRow> mailIn, List<MailOutRow> mailOut, DateTime dateToBuildModel)
         {
             var result = new List<Входящее>();
 
@@ -154,8 +154,8 @@ namespace AccountCreation
                 // This mirrors the outgoing pass, using receipt date. The rows it sees may already
                 // have had reply_id cleared by ConvertMailOutWithReply, which turns those replies
                 // into top-level incoming entries.
-                var letter = _mailInTemp.Where(eColumn => (!eColumn.Isreceipt_dateNull() && (eColumn.receipt_date >= moveSortCore && eColumn.receipt_date <= dateToBuildModel)
-                        || eColumn.Isreceipt_dateNull()) && eColumn.Isreply_idNull()).ToList();
+                var letter = _mailInTemp.Where(mailInRow => (!mailInRow.Isreceipt_dateNull() && (mailInRow.receipt_date >= procedureStart && mailInRow.receipt_date <= dateToBuildModel)
+                        || mailInRow.Isreceipt_dateNull()) && mailInRow.Isreply_idNull()).ToList();
                 if (letter.Count == 0)
                     break;
 
@@ -174,7 +174,7 @@ namespace AccountCreation
                 // the outgoing pass, which has only an upper bound.
                 var replyMailOut = _mailOutTemp.Where(g => !g.Isreply_idNull()
                     && g.reply_id == letter[0].mail_id
-                    && ((!g.Issend_dateNull() && g.send_date >= moveSortCore && g.send_date <= dateToBuildModel) || g.Issend_dateNull())).ToList();
+                    && ((!g.Issend_dateNull() && g.send_date >= procedureStart && g.send_date <= dateToBuildModel) || g.Issend_dateNull())).ToList();
 
                 if (replyMailOut != null && replyMailOut.Count > 0)
                 {
@@ -205,14 +205,14 @@ namespace AccountCreation
             return result;
         }
 
-        private static string CreateStringMailOut(MailOutRow mailOut, List<MailInRow> moveSortCore, DebtorFullInfo eColumn)
+        private static string CreateStringMailOut(MailOutRow mailOut, List<MailInRow> mailIns, DebtorFullInfo debtor)
         {           
             StringBuilder result = new StringBuilder();            
             // Only incoming replies to this outgoing letter that are marked include_report add
             // text. Texts are appended with no separator.
-            List<MailInRow> moveSortCore1 = moveSortCore.Where(g => !g.Isreply_idNull() && g.reply_id == mailOut.mail_id).ToList();
+            List<MailInRow> mailInReplies = mailIns.Where(g => !g.Isreply_idNull() && g.reply_id == mailOut.mail_id).ToList();
             String sender = String.Empty;
-            foreach (MailInRow item in moveSortCore1) 
+            foreach (MailInRow item in mailInReplies) 
             {
                 if (item.include_report)
                 {
@@ -222,12 +222,12 @@ namespace AccountCreation
                     }
                     else if (mailOut.type_request == 13.ToString())
                     {
-                        sender = eColumn.FullNameGenetive;
+                        sender = debtor.FullNameGenetive;
                     }
                     else if (mailOut.type_request == 11.ToString())
                     {
-                        sender = eColumn.ShortName;
-                        string Director = eColumn.DirectorFirstName;
+                        sender = debtor.ShortName;
+                        string Director = debtor.DirectorFirstName;
                         if (!String.IsNullOrEmpty(Director))
                         {
                             sender += ", " + GARTARO.NameDeclension.Core.MorpherDeclension.ExclusionWordsName.GetFIOToPadezh(Director, OBVEVO.Domain.Declension.Padezh.Nominative, false);
