@@ -93,7 +93,7 @@ namespace App.DataExchange
 
                     adapter.Fill(dataset);
 
-                    return dataset.CreditorClaim.Select(eColumn => eColumn.claim_group_id).ToArray();
+                    return dataset.CreditorClaim.Select(claim => claim.claim_group_id).ToArray();
                 }
             }
             catch (Exception ex)
