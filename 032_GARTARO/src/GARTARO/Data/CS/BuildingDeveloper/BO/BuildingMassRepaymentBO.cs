@@ -37,8 +37,8 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
 
             var model = _creditorDAO.GetOpenCreditorClaims(_manprocId);
             //Не погашенные требования, с суммой на объект, которые не находится в погашении.
-            _notPaidclaims = model.CreditorClaim.Where(moveSortCore => moveSortCore.Isclaim_group_idNull() ||
-                                                                       !_repaymentIds.Contains(moveSortCore.claim_group_id)).ToArray();
+            _notPaidclaims = model.CreditorClaim.Where(claim => claim.Isclaim_group_idNull() ||
+                                                                       !_repaymentIds.Contains(claim.claim_group_id)).ToArray();
 
 
 
@@ -63,7 +63,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         {
             var claimsGroupedByRootId = _notPaidclaims
                 .Where(g => !g.Isclaim_group_idNull() && g.building_id == buildingId)
-                .GroupBy(eColumn => eColumn.claim_group_id);
+                .GroupBy(claim => claim.claim_group_id);
             return _notPaidclaims.Count(g => g.Isclaim_group_idNull() && g.building_id == buildingId) + claimsGroupedByRootId.Count();
         }
 
@@ -75,7 +75,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         public void CreateBuildingRepaymentsByClaimIds(IEnumerable<Guid> claimsIds, CreditorClaimHistory claimInfo)
         {
             // Ids that are not among the open claims are silently skipped.
-            var claims = _notPaidclaims.Where(eColumn => claimsIds.Contains(eColumn.claim_id)).OrderBy(g => g.number_line);
+            var claims = _notPaidclaims.Where(claim => claimsIds.Contains(claim.claim_id)).OrderBy(g => g.number_line);
             CreateMassRepayments(claims, claimInfo);
         }
 
@@ -117,7 +117,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
                 }
                 else
                 {
-                    foreach (var claimInfoGroupedByRootId in claimsGroupedByIsclaimGroupIdIsNull.GroupBy(eColumn => eColumn.claim_group_id))
+                    foreach (var claimInfoGroupedByRootId in claimsGroupedByIsclaimGroupIdIsNull.GroupBy(claim => claim.claim_group_id))
                     {
                         var claimInfoForClaimGroup = claimInfoGroupedByRootId.First();
                         var numberLine = 1L;
@@ -187,7 +187,7 @@ namespace GARTARO.Data.CS.BuildingDeveloper.BO
         private Dictionary<Guid, long> GetMaxNumberLine(IEnumerable<CreditorRegistryDS.CreditorClaimRow> claims)
         {
             var results = new Dictionary<Guid, long>();
-            foreach (var buildingId in claims.Select(eColumn => eColumn.building_id).Distinct())
+            foreach (var buildingId in claims.Select(claim => claim.building_id).Distinct())
             {
                 results.Add(buildingId, _creditorClaimHistoryDAO.GetMaxLineNumber(buildingId));
             }
