@@ -1250,7 +1250,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         private short? GetRegionCode(string region)
         {
             var found = RegionAddressDictionary.AllAddressRegion
-                .FirstOrDefault(eColumn => eColumn.Name == region);
+                .FirstOrDefault(addressRegion => addressRegion.Name == region);
 
             if (found != null)
             {
@@ -1509,7 +1509,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     var isChanged = IsDebtorDebtChanged(model);//проверка данных
                     // Any file marked as created or deleted in the page counts as a pending file
                     // change.
-                    var fileListChanged = model.fileList.Any(eColumn => eColumn.FileStatus != FileStatus.NotChange); //проверка файлов
+                    var fileListChanged = model.fileList.Any(file => file.FileStatus != FileStatus.NotChange); //проверка файлов
 
                     if (isChanged | fileListChanged)
                     {
@@ -1560,7 +1560,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             StringBuilder stringBuilder = new StringBuilder();
 
             // ToArray takes a snapshot because the loop removes items from the same list.
-            foreach (var fileForDebtor in listFiles.Where(eColumn => eColumn.FileStatus == FileStatus.Delete).ToArray())
+            foreach (var fileForDebtor in listFiles.Where(file => file.FileStatus == FileStatus.Delete).ToArray())
             {
                 try
                 {
@@ -1598,7 +1598,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
             // Only files added in this session are removed. Files marked for deletion stay on
             // disk, since nothing was deleted before saving.
-            foreach (var fileForDebtor in listFiles.Where(eColumn => eColumn.FileStatus == FileStatus.Create).ToArray())
+            foreach (var fileForDebtor in listFiles.Where(file => file.FileStatus == FileStatus.Create).ToArray())
             {
                 try
                 {
@@ -1695,7 +1695,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     {
                         // Recipients already present by id are not added again, which prevents
                         // duplicates in the cached list.
-                        if (formExposure.settings.recipients.FirstOrDefault(eColumn => eColumn.id == pro.id) == null)
+                        if (formExposure.settings.recipients.FirstOrDefault(recipient => recipient.id == pro.id) == null)
                             formExposure.settings.recipients.Add(pro);
                     }
                 }
