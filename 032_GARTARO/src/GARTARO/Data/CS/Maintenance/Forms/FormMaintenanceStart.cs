@@ -60,14 +60,14 @@ namespace GARTARO.Data.CS.Maintenance.Forms
                 {
                     // Only ids marked true in the dictionary go out. ToList takes a snapshot, so
                     // later dialog edits do not change a returned Settings.
-                    settings.CloseProcedures = _closingProceduresIds.Where(eColumn => eColumn.Value).Select(eColumn => eColumn.Key).ToList();
+                    settings.CloseProcedures = _closingProceduresIds.Where(entry => entry.Value).Select(entry => entry.Key).ToList();
                 }
 
                 // Deletion is dropped for a one-debtor license even if the model asks for it. This
                 // matches the reset in ApplySavedSettings.
                 if (_model.DeleteProcedures && !_model.IsLicenseOneDebtor)
                 {
-                    settings.DeletingProcedures = _deletingProceduresIds.Where(eColumn=> eColumn.Value).Select(eColumn => eColumn.Key).ToList();
+                    settings.DeletingProcedures = _deletingProceduresIds.Where(entry=> entry.Value).Select(entry => entry.Key).ToList();
                 }
                 return settings;
             }
@@ -351,7 +351,7 @@ namespace GARTARO.Data.CS.Maintenance.Forms
             {
                 return 0;
             }
-            return dictionary.Where(eColumn => eColumn.Value).Count();
+            return dictionary.Where(entry => entry.Value).Count();
         }
 
         /// <summary>
@@ -364,7 +364,7 @@ namespace GARTARO.Data.CS.Maintenance.Forms
             {
                 return string.Empty;
             }
-            var selected = dictionary.FirstOrDefault(eColumn => eColumn.Value);
+            var selected = dictionary.FirstOrDefault(entry => entry.Value);
             if (selected.Key != default(Guid))
             {
                 return _maintenanceBO.GetProcedureInfo(selected.Key).ToString();
