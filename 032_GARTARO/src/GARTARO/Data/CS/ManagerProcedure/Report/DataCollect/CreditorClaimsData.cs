@@ -91,18 +91,18 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             var claimsTransaction = TransactionRecord.LoadTransactions(OBVEVO.Data.DB.g_Connection, manProcRow.manproc_id);
 
             var queues = _getQueue(manProcRow.deptor_id);
-            foreach (var moveSortCore in queues)
+            foreach (var queueItem in queues)
             {
                 // The clone is filled and added, so the static table items stay unchanged between
                 // calls.
-                var temp = moveSortCore.Clone();
+                var temp = queueItem.Clone();
 
                 // Fourth-queue items and the priority-schedule item appear only when RegistryOff
                 // is set. Otherwise they are skipped before filling, so they add nothing to the
                 // totals.
-                if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Four
-                    || (moveSortCore.Number >= (char)OBVEVO.Common.Settings.Queue.FourFirst && moveSortCore.Number <= (char)OBVEVO.Common.Settings.Queue.FourFour)
-                    || moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
+                if (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Four
+                    || (queueItem.Number >= (char)OBVEVO.Common.Settings.Queue.FourFirst && queueItem.Number <= (char)OBVEVO.Common.Settings.Queue.FourFour)
+                    || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
                 {
                     if (!g.RegistryOff)
                     {
@@ -115,15 +115,15 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 // steps matters.
                 if (
                      (
-                        moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 == false
+                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 == false
                      )
                      ||
                      (
-                        moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 == false
+                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 == false
                      )
                    )
                 {
-                    if (moveSortCore.Include <= 0)
+                    if (queueItem.Include <= 0)
                     {
                         result.Add(temp);
                     }
@@ -137,7 +137,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
                 // Only heading items add to the running totals. Parts are already inside their
                 // heading, so adding them too would count them twice.
-                if (moveSortCore.Include == 0)
+                if (queueItem.Include == 0)
                 {
                     total_sum += temp.Sum;
                     total_pawn += temp.Cancel;
@@ -145,7 +145,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
                 // The subtotal row goes right after the item with Number Three and part 4. It
                 // carries the totals of every heading item seen so far.
-                if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Three && moveSortCore.Include == 4)
+                if (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Three && queueItem.Include == 4)
                 {
                     result.Add(OBVEVO.Data.QueueItem.CreateTotalItem("Итого:", total_sum, total_pawn));
                 }
@@ -161,19 +161,19 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
         }
 
         private static void _fillQueueClaims(
-            OBVEVO.Data.QueueItem moveSortCore,
+            OBVEVO.Data.QueueItem queueItem,
             OBVEVO.Data.RegistryTotalsArgs g,
             DateTime h, IEnumerable<TransactionRecord> i)
         {
             // Heading items of queues Three and Ten and of the priority schedule take totals over
             // their whole queue, with part 0, and list no creditors.
-            if (moveSortCore.Include == 0)
+            if (queueItem.Include == 0)
             {
-                if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Three
-                    || moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Ten
-                    || moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
+                if (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Three
+                    || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten
+                    || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
                 {
-                    var claims = _getCreditorClaimsByQueue(g, h, moveSortCore.Number, moveSortCore.Include, i);
+                    var claims = _getCreditorClaimsByQueue(g, h, queueItem.Number, queueItem.Include, i);
                     double sum = 0.0, cancel = 0.0;
                     // A Partly claim adds its repaid amount, not its claimed amount, to the queue
                     // sum. Example: claims of 100 (Partly, 40 repaid) and 50 (60 repaid) give Sum
@@ -190,20 +190,20 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                         }
                         cancel += item.Cancel;
                     }
-                    moveSortCore.Sum = sum;
-                    moveSortCore.Cancel = cancel;
-                    moveSortCore.CalculatePercent();
+                    queueItem.Sum = sum;
+                    queueItem.Cancel = cancel;
+                    queueItem.CalculatePercent();
                     return;
                 }
             }
             // The queue Four item totals its four parts, FourFirst to FourFour, each fetched on
             // its own with the item's Include.
-            if (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Four)
+            if (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Four)
             {
-                var regcliams = _getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFirst, moveSortCore.Include, i);
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourSecond, moveSortCore.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourThird, moveSortCore.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFour, moveSortCore.Include, i));
+                var regcliams = _getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFirst, queueItem.Include, i);
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourSecond, queueItem.Include, i));
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourThird, queueItem.Include, i));
+                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFour, queueItem.Include, i));
 
                 double sum = 0.0, cancel = 0.0;
                 foreach (var item in regcliams)
@@ -218,24 +218,24 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     }
                     cancel += item.Cancel;
                 }
-                moveSortCore.Sum = sum;
-                moveSortCore.Cancel = cancel;
-                moveSortCore.CalculatePercent();
+                queueItem.Sum = sum;
+                queueItem.Cancel = cancel;
+                queueItem.CalculatePercent();
             }
             else
             {
-                var claims = _getCreditorClaimsByQueue(g, h, moveSortCore.Number, moveSortCore.Include, i);
+                var claims = _getCreditorClaimsByQueue(g, h, queueItem.Number, queueItem.Include, i);
 
                 // Creditor rows are attached only to queues One and Two when their advanced flag
                 // is on, and to parts of Three or Ten when that flag is on. Other items carry
                 // totals only.
-                if ((moveSortCore.Number == (byte)OBVEVO.Common.Settings.Queue.One && g.AdvancedQueue1) ||
-                    (moveSortCore.Number == (byte)OBVEVO.Common.Settings.Queue.Two && g.AdvancedQueue2) ||
-                    (moveSortCore.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 && moveSortCore.Include > 0) ||
-                    (moveSortCore.Number == (byte)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 && moveSortCore.Include > 0)
+                if ((queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.One && g.AdvancedQueue1) ||
+                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Two && g.AdvancedQueue2) ||
+                    (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 && queueItem.Include > 0) ||
+                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 && queueItem.Include > 0)
                     )
                 {
-                    moveSortCore.Claims.AddRange(claims);
+                    queueItem.Claims.AddRange(claims);
                 }
 
                 double sum = 0.0, cancel = 0.0;
@@ -251,14 +251,14 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     }
                     cancel += item.Cancel;
                 }
-                moveSortCore.Sum = sum;
-                moveSortCore.Cancel = cancel;
-                moveSortCore.CalculatePercent();
+                queueItem.Sum = sum;
+                queueItem.Cancel = cancel;
+                queueItem.CalculatePercent();
             }
         }
 
         private static List<OBVEVO.Data.ClaimItem> _getCreditorClaimsByQueue(
-            OBVEVO.Data.RegistryTotalsArgs moveSortCore, DateTime h, byte i,
+            OBVEVO.Data.RegistryTotalsArgs args, DateTime h, byte i,
             byte part, IEnumerable<TransactionRecord> j)
         {
             var result = new List<OBVEVO.Data.ClaimItem>();
@@ -273,7 +273,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // GetListByQueue for the converted part.
             if (part == 3 && (i == 3 || i == 10 || i == (char)OBVEVO.Common.Settings.Queue.FourThird || i == (char)OBVEVO.Common.Settings.Queue.FourFour))
             {
-                _fillByQueuesingle(moveSortCore, i, part, h, j,
+                _fillByQueuesingle(args, i, part, h, j,
                     ref creditorClaim,
                     ref creditorClaimCurrent,
                     ref creditorRegistry,
@@ -282,7 +282,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
                 var claimDS = new OBVEVO.Data.CreditorRegistryDS();
                 OBVEVO.Data.BO.CreditorClaimBO.GetListByQueue(
-                    moveSortCore.ManProcId,
+                    args.ManProcId,
                     i,
                     (int)OBVEVO.Data.BO.CreditorClaimBO.ConvertClaimPart(i, part),
                     h, claimDS);
@@ -290,7 +290,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
             else
             {
-                _fillByQueuesingle(moveSortCore, i, part, h, j,
+                _fillByQueuesingle(args, i, part, h, j,
                     ref creditorClaim,
                     ref creditorClaimCurrent,
                     ref creditorRegistry,
@@ -487,10 +487,10 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
         }
 
-        private static ТребованиеКредитора[] GetClaims(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow moveSortCore, bool olumncommitment_id, DateTime h)
+        private static ТребованиеКредитора[] GetClaims(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow manProcRow, bool isThousand, DateTime h)
         {
             var result = new List<ТребованиеКредитора>();
-            var queues = GetQueues(moveSortCore, h);
+            var queues = GetQueues(manProcRow, h);
             foreach (var g in queues)
             {
                 // The heading row is always numbered "0", and its creditors are numbered from 1
@@ -499,8 +499,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 var query = new ТребованиеКредитора()
                 {
                     Наименование = g.Name,
-                    Сумма = GetSumAsString(g.Sum, olumncommitment_id),
-                    Погашено = GetSumAsString(g.Cancel, olumncommitment_id),
+                    Сумма = GetSumAsString(g.Sum, isThousand),
+                    Погашено = GetSumAsString(g.Cancel, isThousand),
                     Процент_погашения = g.Percent == 0 ? "0" : g.Percent.ToString("F2"),
                     Дата_погашения = string.Empty,
                     Признак_кредитора = false,
@@ -528,8 +528,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     var query1 = new ТребованиеКредитора()
                     {
                         Наименование = registryCommitmentsItem.Name,
-                        Сумма = GetSumAsString(registryCommitmentsItem.Sum, olumncommitment_id),
-                        Погашено = GetSumAsString(registryCommitmentsItem.Cancel, olumncommitment_id),
+                        Сумма = GetSumAsString(registryCommitmentsItem.Sum, isThousand),
+                        Погашено = GetSumAsString(registryCommitmentsItem.Cancel, isThousand),
                         Процент_погашения = registryCommitmentsItem.Percent == 0 ? "0" : registryCommitmentsItem.Percent.ToString("F2"),
                         Дата_погашения = GetDate(registryCommitmentsItem.Date_pawn),
                         Признак_кредитора = true,
@@ -540,10 +540,10 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
             return result.ToArray();
         }
-        private static string GetSumAsString(double d, bool olumncommitment_id)
+        private static string GetSumAsString(double d, bool isThousand)
         {
             string strS = string.Empty;
-            if (olumncommitment_id)
+            if (isThousand)
             {
                 // In thousands with three decimals. Example under en-US: 1234567.8 gives
                 // "1,234.568". Separators follow the current culture.
