@@ -40,7 +40,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             lstPersonalPropertyGroup.First(k => k.GroupId == DBCommon.GetGuid(DBCommon.SystemPersonalItemGroups.OtherSecurities)).Title = "Ценные бумаги";
             // Categories are emitted in ReportOrderBy order, so the report layout follows this
             // sort rather than the order the groups were loaded in.
-            var lstSortedPersonalPropertyGroup = lstPersonalPropertyGroup.OrderBy(moveSortCore => moveSortCore.ReportOrderBy).ToList();
+            var lstSortedPersonalPropertyGroup = lstPersonalPropertyGroup.OrderBy(group => group.ReportOrderBy).ToList();
 
             var personalProperties = personalPropertyController.GetPersonalPropertyList(manProcRow.manproc_id).ToList();
 
@@ -81,20 +81,20 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             };
 
             // в залоге
-            List<PersonalPropertyItem> propertyInPledge = personalPropertiesWithoutDzhin.Where(moveSortCore => MortgageChecker.IsPledged(moveSortCore)).ToList();
+            List<PersonalPropertyItem> propertyInPledge = personalPropertiesWithoutDzhin.Where(item => MortgageChecker.IsPledged(item)).ToList();
             // Groups with no pledged items add no category, so an empty pledged section is an
             // empty list, not empty categories.
-            lstSortedPersonalPropertyGroup.ForEach(moveSortCore =>
+            lstSortedPersonalPropertyGroup.ForEach(group =>
             {
                 // Items whose GroupId matches no loaded group are never listed in any category,
                 // yet they still enter the totals computed from propertyInPledge.
-                var propertyFromGroup = propertyInPledge.Where(p => p.GroupId == moveSortCore.GroupId).ToList();
+                var propertyFromGroup = propertyInPledge.Where(p => p.GroupId == group.GroupId).ToList();
 
                 if (propertyFromGroup.Count > 0)
                 {
                     var category = new Категория_объектов_ИГ()
                     {
-                        Наименование = moveSortCore.Title,
+                        Наименование = group.Title,
                         Список_объектов = new List<Объект_ИГ>()
                     };
 
@@ -106,7 +106,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                                 Сведения_о_стоимости = new СведенияОСтоимостиИГ(){
                                     Валюта = GetValute(p)
                                 },
-                                Подгруппа = PropertyGroupNames.GetSubgroupName(p, moveSortCore)
+                                Подгруппа = PropertyGroupNames.GetSubgroupName(p, group)
                             };
 
                             // проверка включено объект либо нет
@@ -149,20 +149,20 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             };
 
             // не в залоге
-            var propertyNotInPledge = personalPropertiesWithoutDzhin.Where(moveSortCore => !MortgageChecker.IsPledged(moveSortCore)).ToList();
+            var propertyNotInPledge = personalPropertiesWithoutDzhin.Where(item => !MortgageChecker.IsPledged(item)).ToList();
             // Mirrors the pledged pass; IsPledged splits the filtered items into two disjoint
             // lists, so each item lands in exactly one section.
-            lstSortedPersonalPropertyGroup.ForEach(moveSortCore =>
+            lstSortedPersonalPropertyGroup.ForEach(group =>
             {
                 // As in the pledged pass, items of unknown groups are left out of the categories
                 // but still counted in the totals below.
-                var propertyFromGroup = propertyNotInPledge.Where(t => t.GroupId == moveSortCore.GroupId).ToList();
+                var propertyFromGroup = propertyNotInPledge.Where(t => t.GroupId == group.GroupId).ToList();
 
                 if (propertyFromGroup.Count > 0)
                 {
                     var category = new Категория_объектов_ИГ()
                     {
-                        Наименование = moveSortCore.Title,
+                        Наименование = group.Title,
                         Список_объектов = new List<Объект_ИГ>()
                     };
 
@@ -175,7 +175,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                             {
                                 Валюта = GetValute(p)
                             },
-                            Подгруппа = PropertyGroupNames.GetSubgroupName(p, moveSortCore)
+                            Подгруппа = PropertyGroupNames.GetSubgroupName(p, group)
                         };
 
                         // проверка включено объект либо нет
@@ -222,12 +222,12 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
         /// string when the key is absent, the value is the ruble name, or parsing throws. An empty
         /// result therefore means the item counts as rubles in the totals.
         /// </summary>
-        private static string GetValute(OBVEVO.Domain.PersonalProperty.PersonalPropertyItem moveSortCore)
+        private static string GetValute(OBVEVO.Domain.PersonalProperty.PersonalPropertyItem item)
         {
             var result = string.Empty;
             try
             {
-                var paramsV = JsonConvert.DeserializeObject<Dictionary<string, object>>(moveSortCore.ItemInfo);
+                var paramsV = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
                 if (paramsV.ContainsKey("valuta"))
                 {
                     var valute = paramsV["valuta"].ToString();
