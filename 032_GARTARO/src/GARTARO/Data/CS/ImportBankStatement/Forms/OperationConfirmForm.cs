@@ -30,7 +30,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
 
             accountInfo = formSettings.AccountInfo;
             operationIndex = formSettings.OperationIndex;
-            eColumns = formSettings.OperationList;
+            statementRows = formSettings.OperationList;
             dataController = formSettings.BankOperation;
             manProcId = formSettings.ManProcId;
             bankStatementBridge = formSettings.BankStatementBridge;
@@ -60,7 +60,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
         /// <summary>
         /// Коллекция операций
         /// </summary>
-        private IList<BankStatementRow> eColumns;
+        private IList<BankStatementRow> statementRows;
 
         /// <summary>
         /// Информация о счёте
@@ -110,7 +110,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
                 control.Dispose();
             }
 
-            operationFormModel = new StatementOperation(dataController, eColumns[operationIndex], accountInfo, manProcId, dictionaryConnectedOutcomeSums, dictionaryConnectedClaimSums);
+            operationFormModel = new StatementOperation(dataController, statementRows[operationIndex], accountInfo, manProcId, dictionaryConnectedOutcomeSums, dictionaryConnectedClaimSums);
 
             if (operationFormModel.Operation.IsIncome)
             {
@@ -163,14 +163,14 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
 
             // Must be computed before CopyFrom overwrites the stored row; afterwards both ids are
             // equal and the check could never be true.
-            bool shouldSearchContact = eColumns[operationIndex].ContactId == Guid.Empty && operation.ContactId != Guid.Empty;
-            BankStatementRow bufEcolumn = eColumns[operationIndex];
+            bool shouldSearchContact = statementRows[operationIndex].ContactId == Guid.Empty && operation.ContactId != Guid.Empty;
+            BankStatementRow previous = statementRows[operationIndex];
             // Both updates compare the stored row (previous state) with the edited one, so they
             // must run before CopyFrom.
-            UpdateClaims(bufEcolumn, operation);
-            UpdateOutcomes(bufEcolumn, operation);
+            UpdateClaims(previous, operation);
+            UpdateOutcomes(previous, operation);
             operationFormModel.ApplyStatus(operation);
-            BankStatementRow.CopyFrom(operation, eColumns[operationIndex]);
+            BankStatementRow.CopyFrom(operation, statementRows[operationIndex]);
 
             if (shouldSearchContact)
             {
@@ -181,10 +181,10 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
         /// <summary>
         /// Обновляет расходные проводки, подвязанные к данной операции
         /// </summary>
-        private void UpdateClaims(BankStatementRow eColumn, BankStatementRow operation)
+        private void UpdateClaims(BankStatementRow previous, BankStatementRow operation)
         {
             bool opetationLinkedWithConfirmedClaim = operation.SelectedAction == OperationActions.Confirmed && operation.ConnectedOutcomeId != Guid.Empty;
-            bool oldVersionLinkedWithConfirmedClaim = eColumn.SelectedAction == OperationActions.Confirmed && eColumn.ConnectedOutcomeId != Guid.Empty;
+            bool oldVersionLinkedWithConfirmedClaim = previous.SelectedAction == OperationActions.Confirmed && previous.ConnectedOutcomeId != Guid.Empty;
 
             if (opetationLinkedWithConfirmedClaim && !oldVersionLinkedWithConfirmedClaim)
             {
@@ -196,11 +196,11 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
             }
             else if (!opetationLinkedWithConfirmedClaim & oldVersionLinkedWithConfirmedClaim)
             {
-                dictionaryConnectedOutcomeSums[eColumn.ConnectedOutcomeId] -= eColumn.Sum;
+                dictionaryConnectedOutcomeSums[previous.ConnectedOutcomeId] -= previous.Sum;
             }
-            else if (opetationLinkedWithConfirmedClaim & oldVersionLinkedWithConfirmedClaim && operation.ConnectedOutcomeId != eColumn.ConnectedOutcomeId)
+            else if (opetationLinkedWithConfirmedClaim & oldVersionLinkedWithConfirmedClaim && operation.ConnectedOutcomeId != previous.ConnectedOutcomeId)
             {
-                dictionaryConnectedOutcomeSums[eColumn.ConnectedOutcomeId] -= eColumn.Sum;
+                dictionaryConnectedOutcomeSums[previous.ConnectedOutcomeId] -= previous.Sum;
                 dictionaryConnectedOutcomeSums[operation.ConnectedOutcomeId] += operation.Sum;
             }
 
@@ -220,9 +220,9 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
         /// <summary>
         /// Обновляет текущие кредиторские задолженности, подвязанные к данной операции
         /// </summary>
-        private void UpdateOutcomes(BankStatementRow eColumn, BankStatementRow operation)
+        private void UpdateOutcomes(BankStatementRow previous, BankStatementRow operation)
         {
-            bool opetationLinkedWithOutcome = eColumn.SelectedAction == OperationActions.CreateCurClaimPayment && eColumn.CurClaimId != Guid.Empty;
+            bool opetationLinkedWithOutcome = previous.SelectedAction == OperationActions.CreateCurClaimPayment && previous.CurClaimId != Guid.Empty;
             bool oldVersionLinkedWithOutcome = operation.SelectedAction == OperationActions.CreateCurClaimPayment && operation.CurClaimId != Guid.Empty;
 
             if (oldVersionLinkedWithOutcome && !opetationLinkedWithOutcome)
@@ -231,11 +231,11 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
             }
             else if (!oldVersionLinkedWithOutcome & opetationLinkedWithOutcome)
             {
-                dictionaryConnectedClaimSums[eColumn.CurClaimId] -= eColumn.Sum;
+                dictionaryConnectedClaimSums[previous.CurClaimId] -= previous.Sum;
             }
-            else if (oldVersionLinkedWithOutcome & opetationLinkedWithOutcome && operation.CurClaimId != eColumn.CurClaimId)
+            else if (oldVersionLinkedWithOutcome & opetationLinkedWithOutcome && operation.CurClaimId != previous.CurClaimId)
             {
-                dictionaryConnectedClaimSums[eColumn.CurClaimId] -= eColumn.Sum;
+                dictionaryConnectedClaimSums[previous.CurClaimId] -= previous.Sum;
                 dictionaryConnectedClaimSums[operation.CurClaimId] += operation.Sum;
             }
 
@@ -255,29 +255,29 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
         /// <summary>
         /// Ищет контрагента в списке для привязки
         /// </summary>
-        private void ListOfContactsSearch(BankStatementRow eColumn)
+        private void ListOfContactsSearch(BankStatementRow statementRow)
         {
             // Does nothing if there is no contact. Clears the link if the contact no longer
             // exists. Otherwise it fills only rows that have no contact and whose statement INN
             // and name match exactly.
-            if (eColumn.ContactId == Guid.Empty)
+            if (statementRow.ContactId == Guid.Empty)
             {
                 return;
             }
 
-            if (operationFormModel.FindContact(eColumn.ContactId) == null)
+            if (operationFormModel.FindContact(statementRow.ContactId) == null)
             {
-                operationFormModel.ClearContact(eColumn);
+                operationFormModel.ClearContact(statementRow);
                 return;
             }
 
-            foreach (BankStatementRow col in eColumns)
+            foreach (BankStatementRow col in statementRows)
             {
-                if (col.ContactId == Guid.Empty && col.DocumentContactINN == eColumn.DocumentContactINN && col.DocumentContactName == eColumn.DocumentContactName)
+                if (col.ContactId == Guid.Empty && col.DocumentContactINN == statementRow.DocumentContactINN && col.DocumentContactName == statementRow.DocumentContactName)
                 {
-                    col.ContactId = eColumn.ContactId;
-                    col.ContactName = eColumn.ContactName;
-                    col.ContactINN = eColumn.ContactINN;
+                    col.ContactId = statementRow.ContactId;
+                    col.ContactName = statementRow.ContactName;
+                    col.ContactINN = statementRow.ContactINN;
 
                     if (col.Status == JoinIssueKind.OutcomeContactNotFound)
                     {
@@ -358,7 +358,7 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
             {
                 btnSaveClose.Enabled = operationControl.IsValid;
                 // Next needs both a following row and valid input.
-                btnSaveShowNext.Enabled = operationIndex < eColumns.Count - 1 && operationControl.IsValid;
+                btnSaveShowNext.Enabled = operationIndex < statementRows.Count - 1 && operationControl.IsValid;
             }
         }
 
@@ -372,11 +372,11 @@ namespace GARTARO.Data.CS.ImportBankStatement.Forms
 
             if (operationControl != null)
             {
-                btnSaveShowNext.Enabled = operationIndex < eColumns.Count - 1 && operationControl.IsValid;
+                btnSaveShowNext.Enabled = operationIndex < statementRows.Count - 1 && operationControl.IsValid;
             }
             else
             {
-                btnSaveShowNext.Enabled = operationIndex < eColumns.Count - 1;
+                btnSaveShowNext.Enabled = operationIndex < statementRows.Count - 1;
             }
         }
 
