@@ -127,7 +127,7 @@ public class ValidationReportData
 
             // A policy ending on the report date itself still counts as valid. If the report date
             // were null, the lifted comparison would be false and the warning would be raised.
-            if (!insurances.Any(iageCert => iageCert.EndDate >= dateReport)) { return validationInfo; }
+            if (!insurances.Any(insurance => insurance.EndDate >= dateReport)) { return validationInfo; }
         }
         catch { return validationInfo; }
 
@@ -383,7 +383,7 @@ public class ValidationReportData
         // Satisfied only if the queue numbered 11 exists and holds at least one claim. A missing
         // queue list, a missing queue or an empty queue all produce the warning.
         if (reportModel?.Сведения_о_текущих_требованиях?.Текущие_требования_очереди?.
-            FirstOrDefault(iageCert => iageCert.Номер_очереди == 11)?.Список_требований?.Any() == true) { return null!; }
+            FirstOrDefault(queue => queue.Номер_очереди == 11)?.Список_требований?.Any() == true) { return null!; }
 
         return new ReportValidationInfo { DisplayText = "отсутствует информация о текущих обязательствах первой очереди" };
     }
