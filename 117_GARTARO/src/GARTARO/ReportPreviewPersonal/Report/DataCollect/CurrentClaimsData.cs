@@ -105,11 +105,11 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     int i = 0;
 
                     List<IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow>> groupTime = PartnersData.Where(
-                        iageCert => iageCert.include && !iageCert.Isclaim_dateNull() && iageCert._queue == 11 && Regex.IsMatch(iageCert.commitment, patternTime, RegexOptions.IgnoreCase)).GroupBy(iageCert => iageCert._contact_id).ToList();
+                        claimRow => claimRow.include && !claimRow.Isclaim_dateNull() && claimRow._queue == 11 && Regex.IsMatch(claimRow.commitment, patternTime, RegexOptions.IgnoreCase)).GroupBy(claimRow => claimRow._contact_id).ToList();
                     List<IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow>> groupConcurs = PartnersData.Where(
-                      iageCert => iageCert.include && !iageCert.Isclaim_dateNull() && iageCert._queue == 11 && Regex.IsMatch(iageCert.commitment, patternConcurs, RegexOptions.IgnoreCase)).GroupBy(iageCert => iageCert._contact_id).ToList();
+                      claimRow => claimRow.include && !claimRow.Isclaim_dateNull() && claimRow._queue == 11 && Regex.IsMatch(claimRow.commitment, patternConcurs, RegexOptions.IgnoreCase)).GroupBy(claimRow => claimRow._contact_id).ToList();
                     List<IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow>> groupFinan = PartnersData.Where(
-                     iageCert => iageCert.include && !iageCert.Isclaim_dateNull() && iageCert._queue == 11 && Regex.IsMatch(iageCert.commitment, patternFinan, RegexOptions.IgnoreCase)).GroupBy(iageCert => iageCert._contact_id).ToList();
+                     claimRow => claimRow.include && !claimRow.Isclaim_dateNull() && claimRow._queue == 11 && Regex.IsMatch(claimRow.commitment, patternFinan, RegexOptions.IgnoreCase)).GroupBy(claimRow => claimRow._contact_id).ToList();
 
                     foreach (IList<CreditorRegistryDS.CreditorClaimRow> part in groupTime)
                     {
@@ -136,12 +136,12 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // Fee rows merged above are left out here so they are not counted twice. Only
                     // rows dated on or before dateReport pass, and queues below 11 never reach the
                     // caller on this path.
-                    return dsClaimHistory.CreditorClaim.Where(iageCert => (iageCert._queue == 11 && !Regex.IsMatch(iageCert.commitment, patternTime, RegexOptions.IgnoreCase) && !Regex.IsMatch(iageCert.commitment, patternConcurs, RegexOptions.IgnoreCase) && !Regex.IsMatch(iageCert.commitment, patternFinan, RegexOptions.IgnoreCase) || iageCert._queue > 11) && !iageCert.Isclaim_dateNull() && iageCert.claim_date <= dateReport).ToList();
+                    return dsClaimHistory.CreditorClaim.Where(claimRow => (claimRow._queue == 11 && !Regex.IsMatch(claimRow.commitment, patternTime, RegexOptions.IgnoreCase) && !Regex.IsMatch(claimRow.commitment, patternConcurs, RegexOptions.IgnoreCase) && !Regex.IsMatch(claimRow.commitment, patternFinan, RegexOptions.IgnoreCase) || claimRow._queue > 11) && !claimRow.Isclaim_dateNull() && claimRow.claim_date <= dateReport).ToList();
                 }
 
                 // Without grouping, any row with a claim date up to dateReport is kept. Rows with
                 // no date are always dropped.
-                return dsClaimHistory.CreditorClaim.Where(iageCert => !iageCert.Isclaim_dateNull() && iageCert.claim_date <= dateReport).ToList();
+                return dsClaimHistory.CreditorClaim.Where(claimRow => !claimRow.Isclaim_dateNull() && claimRow.claim_date <= dateReport).ToList();
             }
         }
 
@@ -161,7 +161,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             List<AccountDS.AccountTransactionRow> transactionRows = transactions.AccountTransaction.ToList();
             foreach (CreditorRegistryDS.CreditorClaimRow row in notPaidClaims.Where(j => !j.Istransaction_idNull()))
             {
-                AccountDS.AccountTransactionRow transaction = transactionRows.Find(iageCert => iageCert.transaction_id == row.transaction_id);
+                AccountDS.AccountTransactionRow transaction = transactionRows.Find(transactionRow => transactionRow.transaction_id == row.transaction_id);
                 // A claim whose transaction is not among the loaded ones is kept. It is dropped
                 // only when its transaction is found and the outcome is not confirmed.
                 if (transaction == null || transaction.outcome_is_confirmed)
@@ -185,10 +185,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 int i = 0;
                 List<IGrouping<Guid, CreditorRegistryDS.CreditorClaimRow>> groupedClaims;
                 groupedClaims = notPaidClaims
-                    .Where(iageCert => iageCert.include && !iageCert.Isclaim_dateNull() && iageCert._queue == row._queue &&
-                                       iageCert.commitment == row.commitment &&
-                                       GetProcedureName(manProcRow, iageCert, procedureId) == procedureById)
-                    .GroupBy(iageCert => iageCert._contact_id)
+                    .Where(claimRow => claimRow.include && !claimRow.Isclaim_dateNull() && claimRow._queue == row._queue &&
+                                       claimRow.commitment == row.commitment &&
+                                       GetProcedureName(manProcRow, claimRow, procedureId) == procedureById)
+                    .GroupBy(claimRow => claimRow._contact_id)
                     .ToList();
 
                 foreach (IList<CreditorRegistryDS.CreditorClaimRow> claimGroup in groupedClaims)
@@ -197,7 +197,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
                     // The purpose text is kept only when every row in the group has the same one.
                     // Otherwise the overload gets an empty string.
-                    if (claimGroup.All(iageCert => iageCert.claim == claim))
+                    if (claimGroup.All(claimRow => claimRow.claim == claim))
                     {
                         // isLast is groupedClaims.Count == i with i starting at 0 and i < Count
                         // inside the loop, so it is never true here.
@@ -217,7 +217,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         // Rows already merged are removed by rebuilding the local list. The
                         // foreach still walks the original list, so a later row can match and add
                         // a group again, because the Where runs on the rebuilt list.
-                        notPaidClaims = notPaidClaims.Where(iageCert => !iageCert.Equals(notPaidClaim)).ToList();
+                        notPaidClaims = notPaidClaims.Where(claimRow => !claimRow.Equals(notPaidClaim)).ToList();
                     }
                 }
             }
@@ -242,8 +242,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 decimal pay = 0;
 
                 // A payment counts when it has no outcome or its outcome is confirmed.
-                pay = tableHistoryRow.CreditorClaimHistory.Aggregate(pay, (current, iageCert) =>
-                    iageCert.Isoutcome_idNull() || iageCert._outcome_is_confirmed ? current + iageCert.sum_paid : current);
+                pay = tableHistoryRow.CreditorClaimHistory.Aggregate(pay, (current, historyRow) =>
+                    historyRow.Isoutcome_idNull() || historyRow._outcome_is_confirmed ? current + historyRow.sum_paid : current);
 
                 sumPaid += pay;
                 // _sum_paid is written onto the row so that GetClaimsByQueue can sum it later.
@@ -276,7 +276,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             List<ТекущееТребование> claimsList = new List<ТекущееТребование>();
             // Rows are filtered by dateReport again here. A row with a null claim_date that
             // reaches this point would throw when its date is read.
-            foreach (CreditorRegistryDS.CreditorClaimRow row in claims.Where(iageCert => iageCert.include && iageCert._queue == (byte)numberOfQueue && iageCert.claim_date <= dateReport).OrderBy(iageCert => iageCert.number_line))
+            foreach (CreditorRegistryDS.CreditorClaimRow row in claims.Where(claimRow => claimRow.include && claimRow._queue == (byte)numberOfQueue && claimRow.claim_date <= dateReport).OrderBy(claimRow => claimRow.number_line))
             {
                 string contactName = row._name;
                 if (!row.Istransaction_idNull())
@@ -393,8 +393,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             ref List<CreditorRegistryDS.CreditorClaimRow> notPaidClaims, QueueRegistryCur numberOfQueue)
         {
             List<CreditorRegistryDS.CreditorClaimRow> queueClaims = notPaidClaims.Where(
-                iageCert => iageCert._queue == (byte)numberOfQueue && !iageCert.Isclaim_dateNull())
-                .OrderBy(iageCert => iageCert.claim_date).ToList();
+                claimRow => claimRow._queue == (byte)numberOfQueue && !claimRow.Isclaim_dateNull())
+                .OrderBy(claimRow => claimRow.claim_date).ToList();
 
             int position = 1;
 
@@ -427,7 +427,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             ref List<CreditorRegistryDS.CreditorClaimRow> notOutComeSumClaims, string commitment, bool isLast, DateTime dateReport)
         {
             // The rows are filtered against dateReport, and payments are read as of dateReport.
-            var filtered = claims.Where(iageCert => iageCert.claim_date <= dateReport).OrderBy(iageCert => iageCert.claim_date).ToList();
+            var filtered = claims.Where(claimRow => claimRow.claim_date <= dateReport).OrderBy(claimRow => claimRow.claim_date).ToList();
 
             if (filtered.Count > 0)
             {
@@ -440,8 +440,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     BO.CreditorClaimHistoryBO.GetListByClaimID(row.claim_id, dateReport, sumPaidTable);
                     BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(sumPaidTable);
                     // newPaid sums the payments of every row in the group that have no outcome or a confirmed one.
-                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, iageCert) =>
-                        iageCert.Isoutcome_idNull() || iageCert._outcome_is_confirmed ? current + iageCert.sum_paid : current);
+                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, historyRow) =>
+                        historyRow.Isoutcome_idNull() || historyRow._outcome_is_confirmed ? current + historyRow.sum_paid : current);
                 }
 
                 // The latest row stands for the whole group. Its claim_sum is overwritten with the
@@ -480,7 +480,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                 }
 
                 // If the purposes differ, the merged row gets an empty purpose.
-                if (filtered.All(iageCert => iageCert.claim == claimForPeriod))
+                if (filtered.All(claimRow => claimRow.claim == claimForPeriod))
                 {
                     tempRow.claim = claimForPeriod;
                 }
@@ -501,7 +501,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
             ref decimal sum, ref decimal sumPaid,
            ref List<CreditorRegistryDS.CreditorClaimRow> notOutComeSumClaims, string commitment, bool isLast, string claimForPeriod = "")
         {
-            var filtered = claimHistory.Where(iageCert => iageCert.claim_date <= System.DateTime.Now).OrderBy(iageCert => iageCert.claim_date).ToList();
+            var filtered = claimHistory.Where(claimRow => claimRow.claim_date <= System.DateTime.Now).OrderBy(claimRow => claimRow.claim_date).ToList();
             // Есть для одного контрагента
 
             if (filtered.Count > 0)
@@ -514,8 +514,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
                     BO.CreditorClaimHistoryBO.GetListByClaimID(row.claim_id, DateTime.Now, sumPaidTable);
                     BO.CreditorClaimHistoryBO.FillOutcomeIsConfirmed(sumPaidTable);
-                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, iageCert) =>
-                        iageCert.Isoutcome_idNull() || iageCert._outcome_is_confirmed ? current + iageCert.sum_paid : current);
+                    newPaid = sumPaidTable.CreditorClaimHistory.Aggregate(newPaid, (current, historyRow) =>
+                        historyRow.Isoutcome_idNull() || historyRow._outcome_is_confirmed ? current + historyRow.sum_paid : current);
                 }
 
                 // The latest row is reused as the group's total row. Its sum, basis and purpose
