@@ -63,7 +63,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         // The lookup is by substring, so a group whose title appears inside a seeded name such as
         // "1. Недвижимое имущество всего, в том числе:" reuses that category. Only titles found
         // nowhere in the list get a new category appended.
-        temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+        temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
         if (temp != null)
         {
           item_cat = temp;
@@ -104,7 +104,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
         line = GetCategoryName(group.group_id);
         item_cat = new Категория_объектов_ИГ() { Наименование = category_num.ToString() + ". " + line, Итоговая_стоимость_в_категории = CreateEmptyCostInfo(), Список_объектов = new List<Объект_ИГ>() };
-        temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+        temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
         if (temp != null)
         {
           item_cat = temp;
@@ -176,12 +176,12 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
       // Дебиторская задолженность
       // список должников
-      List<DeptorsDebtDS.DeptorsDebtRow> debts = DeptorDebtsBO.GetByManProcId(manProcRow.manproc_id).DeptorsDebt.Where(iageCert => !(iageCert.not_included)).ToList<DeptorsDebtDS.DeptorsDebtRow>();
+      List<DeptorsDebtDS.DeptorsDebtRow> debts = DeptorDebtsBO.GetByManProcId(manProcRow.manproc_id).DeptorsDebt.Where(debt => !(debt.not_included)).ToList<DeptorsDebtDS.DeptorsDebtRow>();
       line = "Дебиторская задолженность";
       item_cat = new Категория_объектов_ИГ() { Наименование = category_num.ToString() + ". " + line, Итоговая_стоимость_в_категории = CreateEmptyCostInfo(), Список_объектов = new List<Объект_ИГ>() };
       // The seeded "4. Дебиторская задолженность всего, в том числе:" contains this line, so debts
       // normally land in that category and category_num is not advanced.
-      temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+      temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
       if (temp != null)
       {
         item_cat = temp;
@@ -262,7 +262,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         item_cat = new Категория_объектов_ИГ() { Наименование = category_num.ToString() + ". " + line, Итоговая_стоимость_в_категории = CreateEmptyCostInfo(), Список_объектов = new List<Объект_ИГ>() };
         // Substring match against existing names; see the first overload for how numbering and
         // reuse behave.
-        temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+        temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
         if (temp != null)
         {
           item_cat = temp;
@@ -295,7 +295,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
           List<ItemListDS.ItemListRow> groupItems = item_lst.Where(i => i.group_id == group.group_id).ToList<ItemListDS.ItemListRow>();
           line = GetCategoryName(group.group_id);
           item_cat = new Категория_объектов_ИГ() { Наименование = category_num.ToString() + ". " + line, Итоговая_стоимость_в_категории = CreateEmptyCostInfo(), Список_объектов = new List<Объект_ИГ>() };
-          temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+          temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
           if (temp != null)
               item_cat = temp;
           else
@@ -357,10 +357,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 
       // Дебиторская задолженность
       // список должников
-      List<DeptorsDebtDS.DeptorsDebtRow> debts = buffer.DebtorsDebtDS.DeptorsDebt.Where(iageCert => !(iageCert.not_included)).ToList<DeptorsDebtDS.DeptorsDebtRow>();
+      List<DeptorsDebtDS.DeptorsDebtRow> debts = buffer.DebtorsDebtDS.DeptorsDebt.Where(debt => !(debt.not_included)).ToList<DeptorsDebtDS.DeptorsDebtRow>();
       line = "Дебиторская задолженность";
       item_cat = new Категория_объектов_ИГ() { Наименование = category_num.ToString() + ". " + line, Итоговая_стоимость_в_категории = CreateEmptyCostInfo(), Список_объектов = new List<Объект_ИГ>() };
-      temp = person_property.Список_объектов.FirstOrDefault(iageCert => iageCert.Наименование.Contains(line));
+      temp = person_property.Список_объектов.FirstOrDefault(existingObject => existingObject.Наименование.Contains(line));
       if (temp != null)
       {
         item_cat = temp;
