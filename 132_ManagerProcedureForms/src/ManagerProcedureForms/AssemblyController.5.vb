@@ -1,6 +1,0 @@
-Namespace ManagerProcedureForms
-    Partial Public Class AssemblyController
-        Inherits GridViewBase
-
-    End Class
-End Namespace
