@@ -7,7 +7,7 @@ using Xunit;
 
 /// <summary>
 /// The move of a deceased debtor's estate sale (РИ) into a deceased's-estate procedure (УД), as the
-/// procedure form starts it (132 ManagerProcedureForm.4 → MoveRItoUD on the program's connection),
+/// procedure form starts it (132 ManagerProcedureForm.Save → MoveRItoUD on the program's connection),
 /// over a database made from the schema and a file storage in a temporary folder.
 /// </summary>
 public class MoveRItoUDTests : IClassFixture<SchemaDatabase>
