@@ -5,7 +5,7 @@ Imports OBVEVO.Data.ManagerProcedureDS
 Imports OBVEVO.Domain.Procedures
 
 ''' <summary>
-''' The rows of the current-claims table (BaseGenerator.3's GetCurrentClaimsTable): the claims of
+''' The rows of the current-claims table (GetCurrentClaimsTable in BaseGenerator.TeamAndClaimTables): the claims of
 ''' one queue with the interest rate of each, and the merging of a group of claims into one row.
 ''' </summary>
 Partial Public MustInherit Class BaseGenerator
