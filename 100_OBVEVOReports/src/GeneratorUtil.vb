@@ -20,7 +20,7 @@ Public Module GeneratorUtil
 
     Private Const gw As Integer = 110
     Private Const MinImageHeightWidth As Integer = 110
-    Private gv As ILog = LogManager.GetLogger(GetType(GeneratorUtil))
+    Private _log As ILog = LogManager.GetLogger(GetType(GeneratorUtil))
 
 
 #Region "Public funcs"
@@ -396,7 +396,7 @@ Public Module GeneratorUtil
                                      Optional ByVal isTestAU As Boolean = False,
                                      Optional ByVal isOldReportAUInPDF As Boolean = False,
                                      Optional ByVal fileNamePdf As String = "") As String
-        gv.Debug("Начато открытие word документа")
+        _log.Debug("Начато открытие word документа")
         ' IIf evaluates both arguments, so GenerateTmpFileName runs even when dstFilename is
         ' given, and its result is then dropped.
         Dim filepath As String = IIf(dstFilename = String.Empty,
@@ -695,7 +695,7 @@ Public Module GeneratorUtil
             ' The caller owns the returned image.
             Return sign
         Catch e As Exception
-            gv.ErrorFormat("Ошибка при записи изображения факсимиле подписи АУ во временную папку: {0}", e)
+            _log.ErrorFormat("Ошибка при записи изображения факсимиле подписи АУ во временную папку: {0}", e)
 
             Return Nothing
         End Try

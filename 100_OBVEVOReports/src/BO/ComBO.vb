@@ -9,7 +9,7 @@ Imports System.IO
 
 Namespace BO
 Public Class ComBO
-    Private Shared cz As ILog = LogManager.GetLogger(GetType(ComBO))
+    Private Shared _log As ILog = LogManager.GetLogger(GetType(ComBO))
 
 
     Public Shared Function OpenWordDocument(ByVal file_name As String,
@@ -31,7 +31,7 @@ Public Class ComBO
 
                         Return file_name
                     Catch ex As Exception
-                        cz.Error("Ошибка при открытии PDF документа", ex)
+                        _log.Error("Ошибка при открытии PDF документа", ex)
                         Alert.Warning(Nothing, "Ошибка при формировании документа")
                     End Try
                 End If
@@ -49,7 +49,7 @@ Public Class ComBO
 
         If reportProgress Then Progress.ShowMessage("..Создали объект Word.Application.")
 
-        cz.Debug("Получили обьект Word")
+        _log.Debug("Получили обьект Word")
 
         Try
             If wordapp Is Nothing Then Throw New Exception()
@@ -60,7 +60,7 @@ Public Class ComBO
                 ' questions while it opens the document or quits.
                 wordapp.NormalTemplate.Saved = True
                 wordapp.DisplayAlerts = False
-                cz.Debug("Открывается документ")
+                _log.Debug("Открывается документ")
 
                 If reportProgress Then Progress.ShowMessage($"Microsoft Word.Application открывает документ {vbCrLf}{file_name}")
 
@@ -75,7 +75,7 @@ Public Class ComBO
 
                 doc = wordapp.Documents.Open(file_name)
 
-                cz.Debug("Документ открыт")
+                _log.Debug("Документ открыт")
 
                 ' Word is left running and visible for the user. The Finally only releases the COM
                 ' reference and does not Quit.
@@ -101,7 +101,7 @@ Public Class ComBO
                 doc = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при открытии Word документа", ex)
+            _log.Error("Ошибка при открытии Word документа", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf & "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         Finally
             If wordapp IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(wordapp) Then
@@ -120,7 +120,7 @@ Public Class ComBO
             ' Returns an empty string on failure, after the error has been logged and shown.
             Return (New OBVEVO.Reports.CS.ReportLib.PDFGenerator.PDFTrialGenerator(file_name)).GenerateReport(True)
         Catch ex As Exception
-            cz.Error("Ошибка при открытии документа в PDF", ex)
+            _log.Error("Ошибка при открытии документа в PDF", ex)
             Alert.ShowErrorBox(ex, Nothing)
             Return String.Empty
         End Try
@@ -135,7 +135,7 @@ Public Class ComBO
             Return (New OBVEVO.Reports.CS.ReportLib.PDFGenerator.PDFTrialGenerator(file_name)).
                 GenerateReport(False)
         Catch ex As Exception
-            cz.Error("Ошибка при генерации документа в PDF", ex)
+            _log.Error("Ошибка при генерации документа в PDF", ex)
             Alert.ShowErrorBox(ex, Nothing)
             Return String.Empty
         End Try
@@ -151,7 +151,7 @@ Public Class ComBO
             CS.ReportLib.PDFGenerator.PDFGenerator.ConvertDocToPdf(sourceFileName, targetFileName)
             Return True
         Catch ex As Exception
-            cz.Error("Произошла ошибка при генерации PDF", ex)
+            _log.Error("Произошла ошибка при генерации PDF", ex)
             Alert.Error("Произошла ошибка при генерации PDF", ex, Nothing)
             Return False
         End Try
@@ -169,7 +169,7 @@ Public Class ComBO
             CS.ReportLib.PDFGenerator.PDFGenerator.ConvertDocToPdf(sourceFileName, targetFileName, application)
             Return True
         Catch ex As Exception
-            cz.Error("Произошла ошибка при генерации PDF", ex)
+            _log.Error("Произошла ошибка при генерации PDF", ex)
             Alert.Error("Произошла ошибка при генерации PDF", ex, Nothing)
             Return False
         End Try
@@ -189,7 +189,7 @@ Public Class ComBO
                 progressHandler)
             Return True
         Catch ex As Exception
-            cz.Error("Произошла ошибка при генерации PDF", ex)
+            _log.Error("Произошла ошибка при генерации PDF", ex)
             Alert.Error("Произошла ошибка при генерации PDF", ex, Nothing)
             Return False
         End Try
@@ -226,7 +226,7 @@ Public Class ComBO
                 If (checkIsCancel IsNot Nothing) AndAlso checkIsCancel.Invoke Then Throw New OperationCanceledException()
                 Dim doc As Object = Nothing
                 Try
-                    cz.Debug("Открываем html документ")
+                    _log.Debug("Открываем html документ")
                     If reportProgress Then Progress.ShowMessage("Microsoft Word.Application загружает документ..")
                     Try
                         ' Opens the file read-only, invisible and as a web page. If these named
@@ -239,14 +239,14 @@ Public Class ComBO
                     Catch exTransitive As Exception
                         doc = wordapp.Documents.Open(fileName)
                     End Try
-                    cz.Debug("Документ открыт")
+                    _log.Debug("Документ открыт")
                     If reportProgress Then Progress.ShowMessage("..Microsoft Word.Application загрузил документ.")
                     If (checkIsCancel IsNot Nothing) AndAlso checkIsCancel.Invoke Then Throw New OperationCanceledException()
                     Dim docFileName As String = IO.Path.Combine(
                         IO.Path.GetDirectoryName(fileName),
                         IO.Path.GetFileNameWithoutExtension(fileName) + ".doc")
 
-                    cz.Debug("Сохраняется в формате .doc")
+                    _log.Debug("Сохраняется в формате .doc")
                     ' This message is shown even when reportProgress is False.
                     Progress.ShowMessage($"В файл{vbCrLf}""{docFileName}""")
                     If reportProgress Then Progress.ShowMessage("Сохраняем в формате .doc ..")
@@ -256,7 +256,7 @@ Public Class ComBO
                     doc.SaveAs(docFileName, 0)
 
                     If reportProgress Then Progress.ShowMessage("..Сохранили в формате .doc .")
-                    cz.Debug("Печать документа")
+                    _log.Debug("Печать документа")
                     If reportProgress Then Progress.ShowMessage("Запрашиваем выбор принтера.")
                     If (checkIsCancel IsNot Nothing) AndAlso checkIsCancel.Invoke Then Throw New OperationCanceledException()
                     ' The progress window is hidden so that it does not cover the print dialog.
@@ -269,12 +269,12 @@ Public Class ComBO
                             wordapp.WordBasic.FilePrintSetup(Printer:=.PrinterSettings.PrinterName,
                                                              DoNotSetAsSysDefault:=1)
                             doc.Activate()
-                            cz.Debug("Печать документа начата")
+                            _log.Debug("Печать документа начата")
                             doc.PrintOut()
                         End If
                     End With
                 Catch ex As OperationCanceledException
-                    cz.Debug("Операция печати документа отменена")
+                    _log.Debug("Операция печати документа отменена")
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex, Nothing)
                 Finally
@@ -292,7 +292,7 @@ Public Class ComBO
                     doc = Nothing
                 End Try
             Catch ex As OperationCanceledException
-                cz.Debug("Операция печати документа отменена")
+                _log.Debug("Операция печати документа отменена")
             Finally
                 Try
                     wordapp.Quit()
@@ -305,7 +305,7 @@ Public Class ComBO
                 wordapp = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -340,7 +340,7 @@ Public Class ComBO
                 doc = Nothing
             End Try
         Catch e As Exception
-            cz.Error("Ошибка при открытии Excel документа", e)
+            _log.Error("Ошибка при открытии Excel документа", e)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Excel.Application." & vbCrLf & vbCrLf & "Проверьте, что Microsoft Excel корректно установлен на этом компьютере.")
         Finally
             If System.Runtime.InteropServices.Marshal.IsComObject(excelapp) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(excelapp)
@@ -434,7 +434,7 @@ Public Class ComBO
                 progressHandler.Invoke("..Освободили объект Word.Application..")
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -513,7 +513,7 @@ Public Class ComBO
                 If reportProgress Then Progress.ShowMessage("..Освободили объект Word.Application..")
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -593,7 +593,7 @@ Public Class ComBO
                 End If
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -654,7 +654,7 @@ Public Class ComBO
             End Try
 
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
         End Try
         Return Nothing
     End Function
@@ -735,7 +735,7 @@ Public Class ComBO
                 wordapp = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -803,7 +803,7 @@ Public Class ComBO
                 wordapp = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Word.Application", ex)
+            _log.Error("Ошибка при работе с Word.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Word.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Word корректно установлен на этом компьютере.")
         End Try
@@ -858,7 +858,7 @@ Public Class ComBO
                 excelapp = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при работе с Excel.Application", ex)
+            _log.Error("Ошибка при работе с Excel.Application", ex)
             Alert.Warning(Nothing, "Ошибка при формировании документа: не удалось создать объект Excel.Application." & vbCrLf & vbCrLf &
                 "Проверьте, что Microsoft Excel корректно установлен на этом компьютере.")
         End Try
@@ -909,10 +909,10 @@ Public Class ComBO
             End If
         Catch ex As PathTooLongException
 
-            cz.Error(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"), ex)
+            _log.Error(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"), ex)
             Progress.ShowMessage(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"))
         Catch e As Exception
-            cz.Error(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"), e)
+            _log.Error(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"), e)
             Progress.ShowMessage(String.Format("Не удалось создать PDF файл {0}", System.IO.Path.GetFileNameWithoutExtension(resultHtmlFileName) + ".pdf"))
             Throw
         End Try
@@ -974,7 +974,7 @@ Public Class ComBO
                 wordapp = Nothing
             End Try
         Catch ex As Exception
-            cz.Error("Ошибка при удалении подписи с последней страницы реестра застройщика", ex)
+            _log.Error("Ошибка при удалении подписи с последней страницы реестра застройщика", ex)
         End Try
     End Sub
 

@@ -35,7 +35,7 @@ Namespace BO
   ''' templates. Values are written as CDATA elements through AppendChildNode.
   ''' </summary>
   Public Class ReportBO
-    Private Shared ReadOnly db As ILog = LogManager.GetLogger(GetType(ReportBO))
+    Private Shared ReadOnly _log As ILog = LogManager.GetLogger(GetType(ReportBO))
 
 #Region "Списки"
 
@@ -794,7 +794,7 @@ Namespace BO
               Next
             End If
           Catch ex As Exception
-            db.ErrorFormat("Ошибка при получении данных о счете должника: {0}", ex)
+            _log.ErrorFormat("Ошибка при получении данных о счете должника: {0}", ex)
           End Try
           '№ счета должника. Конец
 
@@ -852,7 +852,7 @@ Namespace BO
               AppendChildNode(xmlDoc, node, "CreditorMeeting", buf.ToString)
             End If
           Catch ex As Exception
-            db.ErrorFormat("Ошибка при получении данных о следующем собрании кредиторов: {0}", ex)
+            _log.ErrorFormat("Ошибка при получении данных о следующем собрании кредиторов: {0}", ex)
           End Try
         Next
         ' The procedure list goes to Excel, not Word.
