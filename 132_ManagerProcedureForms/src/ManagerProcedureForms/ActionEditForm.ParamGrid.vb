@@ -157,7 +157,7 @@ Partial Public Class ActionEditForm
                         _hasSpouseParam = _generationContext.paramCache.Props.Any(Function(w) w.dataname = "problem_debtors")
                         _hasRequestParam = _generationContext.paramCache.Props.Any(Function(w) w.dataname = "supervisory_authority")
 
-                        _hasOtherParam = _generationContext.paramCache.Props.Any(Function(w) w.dataname = T5.TransferDebtor_Param)
+                        _hasOtherParam = _generationContext.paramCache.Props.Any(Function(w) w.dataname = TemplateParamNames.TransferDebtor_Param)
 
                         If Not String.IsNullOrWhiteSpace(_contextName) Then
                             Dim pr = OBVEVO.Reports.BO.PropsBO.FindPropsRow(_generationContext.paramCache.Props, "deal_sum")

@@ -3,7 +3,7 @@ Namespace ManagerProcedureForms
     ''' <summary>
     ''' Parameter names the document editor looks for among a template's parameters.
     ''' </summary>
-    Friend NotInheritable Class T5
+    Friend NotInheritable Class TemplateParamNames
 
         Public Const TransferDebtor_Param As String = "DeadLine"
 
