@@ -113,25 +113,25 @@ Namespace ManagerProcedureForms
             Return CInt(AssemblyType) <> 0
         End Function
 
-        Public Function GetCommCreditorsFromAssemblies(sonDoc As Guid, Optional ByRef onByConfig As Meeting = Nothing) As CommCreditorMember()
+        Public Function GetCommCreditorsFromAssemblies(manProcId As Guid, Optional ByRef currentMeeting As Meeting = Nothing) As CommCreditorMember()
             _log.WarnFormat("AssemblyController - начали выполнение GetCommCreditorsFromAssemblies")
 
             ' Guid.Empty means there is no current meeting to leave out.
-            Dim isCurrentMeeting = If(IsNothing(onByConfig), Guid.Empty, onByConfig.Id)
+            Dim isCurrentMeeting = If(IsNothing(currentMeeting), Guid.Empty, currentMeeting.Id)
 
             Dim dt As DataTable
             If AMAState.IsBuilderDeptor Then
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - застройщик")
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.BuilderCreditors)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(manProcId, AssemblyType.BuilderCreditors)
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - застройщик")
             Else
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре - обычный")
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Creditors)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(manProcId, AssemblyType.Creditors)
                 _log.WarnFormat("AssemblyController - внутри GetCommCreditorsFromAssemblies - закончили получать собрания по типу и процедуре - обычный")
             End If
 
             _log.WarnFormat("AssemblyController внутри GetCommCreditorsFromAssemblies - начали получать собрания по типу и процедуре  - КК")
-            Dim dt1 = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Committee)
+            Dim dt1 = AssemblyBO.GetAssembliesByTypeAndManProcID(manProcId, AssemblyType.Committee)
             If Not isCurrentMeeting = Guid.Empty Then
                 ' Rows.Find looks the meeting up by the table's primary key. The meeting being
                 ' edited is removed so that it is not taken as its own source of committee
@@ -148,7 +148,7 @@ Namespace ManagerProcedureForms
             ' or builder meetings. With neither, an empty array is returned rather than Nothing.
             If dt1.Rows.Count > 0 Then
                 _log.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromAssemblies")
-                Return GetCommCreditorsFromLastAssemblyCommCreditors(dt1, onByConfig)
+                Return GetCommCreditorsFromLastAssemblyCommCreditors(dt1, currentMeeting)
             ElseIf dt.Rows.Count > 0 Then
                 _log.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromAssemblies")
                 Return GetCommCreditorsFromLastAssembly(dt)
@@ -158,26 +158,26 @@ Namespace ManagerProcedureForms
             End If
         End Function
 
-        Public Function GetCommCreditorsFromLastAssemblyCommCreditors(_bankCardNums As DataTable, ByRef onByConfig As Meeting) As CommCreditorMember()
+        Public Function GetCommCreditorsFromLastAssemblyCommCreditors(committeeMeetings As DataTable, ByRef currentMeeting As Meeting) As CommCreditorMember()
             _log.WarnFormat("AssemblyController - начали выполнение GetCommCreditorsFromLastAssemblyCommCreditors")
             ' Only the first row is read. Which meeting that is depends on the order AssemblyBO
             ' returns.
-            Dim j = CStr(_bankCardNums.Rows(0)("json"))
-            Dim asdssd = JsonConvert.DeserializeObject(Of Meeting)(j)
-            Dim asa = asdssd.CommCreditorMembers
-            For Each commCreditorMember In asdssd.CommCreditorMembers
+            Dim j = CStr(committeeMeetings.Rows(0)("json"))
+            Dim firstMeeting = JsonConvert.DeserializeObject(Of Meeting)(j)
+            Dim members = firstMeeting.CommCreditorMembers
+            For Each commCreditorMember In firstMeeting.CommCreditorMembers
                 ' Carried-over members start unregistered for the new meeting.
                 commCreditorMember.IsRegistred = False
             Next
 
-            If Not onByConfig Is Nothing Then
-                For Each m In asdssd.NotifyMembers.AnyMembers
+            If Not currentMeeting Is Nothing Then
+                For Each m In firstMeeting.NotifyMembers.AnyMembers
                     m.IsChecked = False
                 Next
             End If
 
             _log.WarnFormat("AssemblyController - закончили выполнение GetCommCreditorsFromLastAssemblyCommCreditors")
-            Return asa
+            Return members
         End Function
 
         Public Sub SetNotificationFromLastAssembly(sonDoc As Guid, onByConfig As AssemblyType, ByRef res As Meeting)
