@@ -554,27 +554,27 @@ Partial Public Class MainController
     End Sub
 
     ''' <summary>
-    ''' Builds a code from card numbers and the first letters of the words of the second argument.
+    ''' Builds a code from the debtor's name and the first letters of the words of the second argument.
     ''' Example: "12 34" with "конкурсное производство" gives "12_34_(КП)". Both branches give the
     ''' same result for the first part. Quotes are removed at the end, so a word starting with one
     ''' adds no letter.
     ''' </summary>
-    Public Function BuildProcedureCode(ByVal _bankCardNums As String, ByVal ManagerProcedureListDataTable As String, ByVal onByConfig As Boolean) As String
+    Public Function BuildProcedureCode(ByVal debtorName As String, ByVal procedureType As String, ByVal isPhysical As Boolean) As String
         Dim zOut As New StringBuilder()
 
-        If onByConfig Then
-            For Each bc As String In _bankCardNums.Split(" "c)
+        If isPhysical Then
+            For Each bc As String In debtorName.Split(" "c)
                 zOut.Append(bc)
                 zOut.Append("_")
             Next
         Else
-            zOut.Append(_bankCardNums)
+            zOut.Append(debtorName)
             zOut.Append("_")
         End If
 
-        Dim zIN As String() = ManagerProcedureListDataTable.Split(" "c)
+        Dim words As String() = procedureType.Split(" "c)
         zOut.Append("(")
-        For Each inString As String In zIN
+        For Each inString As String In words
             ' First throws on an empty word, which happens with an empty string or a double space
             ' in the second argument.
             zOut.Append(inString.First.ToString().ToUpper())
