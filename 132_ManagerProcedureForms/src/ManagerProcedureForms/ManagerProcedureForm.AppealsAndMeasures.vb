@@ -26,7 +26,7 @@ Namespace ManagerProcedureForms
 #Region "Панель апелляций"
 
     ' Удаление апелляции
-    Private Sub RemoveAppeal(ByVal assport As Integer)
+    Private Sub RemoveAppeal(ByVal index As Integer)
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
@@ -42,8 +42,8 @@ Namespace ManagerProcedureForms
 
       ' -1 means that no appeal is selected. This check comes after the access check, so the
       ' warning can appear even with nothing selected.
-      If assport = -1 Then Exit Sub
-      _appeals.RemoveAt(assport)
+      If index = -1 Then Exit Sub
+      _appeals.RemoveAt(index)
       RefreshAppealsList()
     End Sub
 
@@ -83,8 +83,8 @@ Namespace ManagerProcedureForms
     End Sub
 
     ' Изменение апелляции
-    Private Sub EditAppeal(ByVal assport As Integer)
-      If assport = -1 Then Exit Sub
+    Private Sub EditAppeal(ByVal index As Integer)
+      If index = -1 Then Exit Sub
       Dim iReadonly As Boolean = False
       Try
         ' Without update rights the appeal opens read-only instead of being refused.
@@ -98,16 +98,16 @@ Namespace ManagerProcedureForms
       End Try
 
       If IsRecoveryMode OrElse IsSanationMode OrElse IsBankruptcyMode Then
-        Dim defForm As New ArbitrationAppealForm(iReadonly, _appeals(assport))
+        Dim defForm As New ArbitrationAppealForm(iReadonly, _appeals(index))
         If defForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appeals(assport) = defForm.Appeal
+          _appeals(index) = defForm.Appeal
           defForm.Close()
           RefreshAppealsList()
         End If
       Else
-        Dim frm5 As New AppealEditForm(iReadonly, _appeals(assport))
+        Dim frm5 As New AppealEditForm(iReadonly, _appeals(index))
         If frm5.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-          _appeals(assport) = frm5.CurrentAppeal
+          _appeals(index) = frm5.CurrentAppeal
           frm5.Close()
           RefreshAppealsList()
         End If
@@ -148,9 +148,9 @@ Namespace ManagerProcedureForms
     End Sub
 
     ' Изменение
-    Private Sub ucFed_SelectItem(onByConfig As MeasureInfo)
+    Private Sub ucFed_SelectItem(measure As MeasureInfo)
       ' Measures built from letters cannot be edited here.
-      If onByConfig.ИзДелопроизводства Then
+      If measure.ИзДелопроизводства Then
         Exit Sub
       End If
       Dim onReadOnly As Boolean = False
@@ -164,7 +164,7 @@ Namespace ManagerProcedureForms
         _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
       End Try
       ' Without update rights the form still opens, but in read-only mode.
-      Dim onByConfig2 As New PropertyMeasureForm(_procedureTypeId, onReadOnly, onByConfig)
+      Dim onByConfig2 As New PropertyMeasureForm(_procedureTypeId, onReadOnly, measure)
       If onByConfig2.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         RefreshMeasureList()
         Call UpdateFields()
@@ -172,7 +172,7 @@ Namespace ManagerProcedureForms
     End Sub
 
     ' Удаление меры
-    Private Sub ucFed_DeleteItem(onByConfig As MeasureInfo)
+    Private Sub ucFed_DeleteItem(measure As MeasureInfo)
       ' Проверка уровня доступа
       Try
         If Common.g_IsProPlus AndAlso
@@ -188,11 +188,11 @@ Namespace ManagerProcedureForms
 
       ' The access check runs first, so a user without delete rights is warned even for a measure
       ' built from letters.
-      If onByConfig.ИзДелопроизводства Then
+      If measure.ИзДелопроизводства Then
         Exit Sub
       End If
       If Alert.YesNo(Me, "Удалить меру?") Then
-        MeasureBindings.Remove(onByConfig)
+        MeasureBindings.Remove(measure)
         Call RefreshMeasureList()
         Call UpdateFields()
       End If

@@ -17,166 +17,166 @@ Partial Public Class ManagerProcedureForm
     ''' <summary>
     ''' This fills the passed row in place from the form tabs and returns that same row.
     ''' </summary>
-    Private Function FillProcedureRow(ByRef assport As ManagerProcedureDS.ManagerProcedureRow) As ManagerProcedureDS.ManagerProcedureRow
+    Private Function FillProcedureRow(ByRef row As ManagerProcedureDS.ManagerProcedureRow) As ManagerProcedureDS.ManagerProcedureRow
 
-        DBCommon.SetDbValue(assport, "manager_id", Util.FormatGuid(_managerId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(assport, "procedure_id", Util.FormatGuid(_procedureTypeId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(assport, "deptor_id", Util.FormatGuid(_deptorId), DBCommon.DBTypeEnum.Guid)
-        DBCommon.SetDbValue(assport, "declaration_date", _generalTab2.DeclarationDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "manager_id", Util.FormatGuid(_managerId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(row, "procedure_id", Util.FormatGuid(_procedureTypeId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(row, "deptor_id", Util.FormatGuid(_deptorId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(row, "declaration_date", _generalTab2.DeclarationDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "description", txtDescription.Text, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "notes", txtNote.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "description", txtDescription.Text, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "notes", txtNote.Text, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(assport, "is_iomanager", _generalTab2.Manager.IsIOManager, DBCommon.DBTypeEnum.Boolean)
+        DBCommon.SetDbValue(row, "is_iomanager", _generalTab2.Manager.IsIOManager, DBCommon.DBTypeEnum.Boolean)
 
-        assport.verdict_def_id = _generalTab2.CourtCaseNumber
-        assport.verdict_id = _generalTab2.CourtCaseNumber
+        row.verdict_def_id = _generalTab2.CourtCaseNumber
+        row.verdict_id = _generalTab2.CourtCaseNumber
 
-        DBCommon.SetDbValue(assport, "procedure_start", _generalTab2.BeginFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
-        DBCommon.SetDbValue(assport, "proc_start_resolute", _generalTab2.BeginFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "procedure_start", _generalTab2.BeginFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "proc_start_resolute", _generalTab2.BeginFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "assigned_manager_date", _generalTab2.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
-        DBCommon.SetDbValue(assport, "assigned_manager_resolute", _generalTab2.ManagerAssingFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "assigned_manager_date", _generalTab2.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "assigned_manager_resolute", _generalTab2.ManagerAssingFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "beginFoundation", _generalTab2.BeginFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
+        DBCommon.SetDbValue(row, "beginFoundation", _generalTab2.BeginFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
         ' A foundation type of 2 is the only case that keeps an appeal court. Any other type
         ' clears the court column.
-        If assport.beginFoundation = 2 Then
-            assport.begin_foundation_court = _generalTab2.BeginFoundation.AppealCourt
+        If row.beginFoundation = 2 Then
+            row.begin_foundation_court = _generalTab2.BeginFoundation.AppealCourt
         Else
-            assport.Setbegin_foundation_courtNull()
+            row.Setbegin_foundation_courtNull()
         End If
 
-        DBCommon.SetDbValue(assport, "appointFoundation", _generalTab2.ManagerAssingFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
-        If assport.appointFoundation = 2 Then
-            assport.appoint_foundation_court = _generalTab2.ManagerAssingFoundation.AppealCourt
+        DBCommon.SetDbValue(row, "appointFoundation", _generalTab2.ManagerAssingFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
+        If row.appointFoundation = 2 Then
+            row.appoint_foundation_court = _generalTab2.ManagerAssingFoundation.AppealCourt
         Else
-            assport.Setappoint_foundation_courtNull()
+            row.Setappoint_foundation_courtNull()
         End If
 
-        DBCommon.SetDbValue(assport, "procedure_finish", _generalTab2.FinishDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "procedure_finish", _generalTab2.FinishDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "assigned_manager_date", _generalTab2.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "assigned_manager_date", _generalTab2.ManagerAssingFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
 
         ' Deceased-foundation fields are kept only for the absent-debtor procedure type. Every
         ' other type stores -1 and nulls, so stale values cannot survive a type change.
-        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
-            DBCommon.SetDbValue(assport, "deceased_foundation", _generalTab2.DeceasedFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
-            DBCommon.SetDbValue(assport, "deceased_resolution_date", _generalTab2.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
-            DBCommon.SetDbValue(assport, "deceased_foundation_date", _generalTab2.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
-            If assport.deceased_foundation = 2 Then
-                assport.deceased_foundation_court = _generalTab2.DeceasedFoundation.AppealCourt
+        If row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor) Then
+            DBCommon.SetDbValue(row, "deceased_foundation", _generalTab2.DeceasedFoundation.FoundationType, DBCommon.DBTypeEnum.Integer)
+            DBCommon.SetDbValue(row, "deceased_resolution_date", _generalTab2.DeceasedFoundation.ResoluteDate, DBCommon.DBTypeEnum.DateTime)
+            DBCommon.SetDbValue(row, "deceased_foundation_date", _generalTab2.DeceasedFoundation.DocDate, DBCommon.DBTypeEnum.DateTime)
+            If row.deceased_foundation = 2 Then
+                row.deceased_foundation_court = _generalTab2.DeceasedFoundation.AppealCourt
             Else
-                assport.Setdeceased_foundation_courtNull()
+                row.Setdeceased_foundation_courtNull()
             End If
         Else
-            DBCommon.SetDbValue(assport, "deceased_foundation", -1, DBCommon.DBTypeEnum.Integer)
-            assport.Setdeceased_foundation_dateNull()
-            assport.Setdeceased_resolution_dateNull()
-            assport.Setdeceased_foundation_courtNull()
+            DBCommon.SetDbValue(row, "deceased_foundation", -1, DBCommon.DBTypeEnum.Integer)
+            row.Setdeceased_foundation_dateNull()
+            row.Setdeceased_resolution_dateNull()
+            row.Setdeceased_foundation_courtNull()
         End If
 
         If Not String.IsNullOrEmpty(_generalTab2.CourtMeetingDate) Then
             ' The de-DE culture reads the date day-first with dot separators, whatever the machine
             ' culture is. Date and time are joined with a space. Malformed input throws here, and
             ' this method does not catch it.
-            assport.next_session_date = Convert.ToDateTime((_generalTab2.CourtMeetingDate & " ") + _generalTab2.CourtMeetingTime, System.Globalization.CultureInfo.CreateSpecificCulture("de-DE"))
+            row.next_session_date = Convert.ToDateTime((_generalTab2.CourtMeetingDate & " ") + _generalTab2.CourtMeetingTime, System.Globalization.CultureInfo.CreateSpecificCulture("de-DE"))
         Else
-            assport.Setnext_session_dateNull()
+            row.Setnext_session_dateNull()
         End If
 
-        DBCommon.SetDbValue(assport, "procedure_continue", _generalTab2.ContinueDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "procedure_continue", _generalTab2.ContinueDate, DBCommon.DBTypeEnum.DateTime)
 
-        DBCommon.SetDbValue(assport, "registryclose_date", _additionalTab.CreditorRegistryCloseDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "registryclose_date", _additionalTab.CreditorRegistryCloseDate, DBCommon.DBTypeEnum.DateTime)
 
         ' An empty registry holder clears both the contact and the owner info. Owner info is
         ' stored as JSON only when it is present and not empty.
         If _additionalTab.CreditorRegistryHolder.ContactId = Guid.Empty Then
-            assport.Setowner_contact_idNull()
-            assport.Setowner_infoNull()
+            row.Setowner_contact_idNull()
+            row.Setowner_infoNull()
         Else
-            DBCommon.SetDbValue(assport, "owner_contact_id", Util.FormatGuid(_additionalTab.CreditorRegistryHolder.ContactId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(row, "owner_contact_id", Util.FormatGuid(_additionalTab.CreditorRegistryHolder.ContactId), DBCommon.DBTypeEnum.Guid)
             If _additionalTab.CreditorRegistryHolder.RegistryOwner Is Nothing OrElse _additionalTab.CreditorRegistryHolder.RegistryOwner.IsEmpty Then
-                assport.Setowner_infoNull()
+                row.Setowner_infoNull()
             Else
-                DBCommon.SetDbValue(assport, "owner_info", JsonConvert.SerializeObject(_additionalTab.CreditorRegistryHolder.RegistryOwner), DBCommon.DBTypeEnum.String)
+                DBCommon.SetDbValue(row, "owner_info", JsonConvert.SerializeObject(_additionalTab.CreditorRegistryHolder.RegistryOwner), DBCommon.DBTypeEnum.String)
             End If
         End If
 
-        DBCommon.SetDbValue(assport, "contact_id", Util.FormatGuid(_generalTab2.Court.ContactId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(row, "contact_id", Util.FormatGuid(_generalTab2.Court.ContactId), DBCommon.DBTypeEnum.Guid)
         If _additionalTab.Rosreestr.ContactId = Guid.Empty Then
-            assport.Setrosreestr_idNull()
+            row.Setrosreestr_idNull()
         Else
-            DBCommon.SetDbValue(assport, "rosreestr_id", Util.FormatGuid(_additionalTab.Rosreestr.ContactId), DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(row, "rosreestr_id", Util.FormatGuid(_additionalTab.Rosreestr.ContactId), DBCommon.DBTypeEnum.Guid)
         End If
 
-        DBCommon.SetDbValue(assport, "judge_name", _generalTab2.Judge.Title, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "judge_name", _generalTab2.Judge.Title, DBCommon.DBTypeEnum.String)
 
         ' When the declarant has the "Должник" contact type, both the declarant id and name are
         ' cleared, whatever contact was picked.
         If _generalTab2.Declarant.ContactType = "Должник" Then
-            DBCommon.SetDbValue(assport, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
-            DBCommon.SetDbValue(assport, "declarant_name", String.Empty, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
+            DBCommon.SetDbValue(row, "declarant_name", String.Empty, DBCommon.DBTypeEnum.String)
         Else
             If _generalTab2.Declarant.ContactId = Guid.Empty Then
-                DBCommon.SetDbValue(assport, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
+                DBCommon.SetDbValue(row, "declarant_id", "", DBCommon.DBTypeEnum.Guid)
             Else
-                DBCommon.SetDbValue(assport, "declarant_id", _generalTab2.Declarant.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
+                DBCommon.SetDbValue(row, "declarant_id", _generalTab2.Declarant.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
             End If
-            DBCommon.SetDbValue(assport, "declarant_name", _generalTab2.Declarant.Title, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(row, "declarant_name", _generalTab2.Declarant.Title, DBCommon.DBTypeEnum.String)
         End If
 
-        DBCommon.SetDbValue(assport, "newspaper_no", _publishInfoTab2.NewsPaperNumber, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "poster_no", _publishInfoTab2.NewsPaperMessageNumber, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "publication_date", _publishInfoTab2.NewsPaperPublishDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "newspaper_no", _publishInfoTab2.NewsPaperNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "poster_no", _publishInfoTab2.NewsPaperMessageNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "publication_date", _publishInfoTab2.NewsPaperPublishDate, DBCommon.DBTypeEnum.DateTime)
         'Если нашу функцию вызываем только если есть что перезаписать
-        If Not String.IsNullOrEmpty(_publishInfoTab2.NewsPaperPublishDate) Then NotifyFirstMeeting(assport)
-        DBCommon.SetDbValue(assport, "newspaper_contact_id", _publishInfoTab2.NewsPaper.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
+        If Not String.IsNullOrEmpty(_publishInfoTab2.NewsPaperPublishDate) Then NotifyFirstMeeting(row)
+        DBCommon.SetDbValue(row, "newspaper_contact_id", _publishInfoTab2.NewsPaper.ContactId.ToString, DBCommon.DBTypeEnum.Guid)
 
-        DBCommon.SetDbValue(assport, "ensurence_dop_name", _additionalTab.InsuranceCompanyAdditional, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "ensurence_dop_number", _additionalTab.InsuranceDateNumberAdditional, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "ensurence_dop_name", _additionalTab.InsuranceCompanyAdditional, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "ensurence_dop_number", _additionalTab.InsuranceDateNumberAdditional, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(assport, "managerfee", _additionalTab.ManagerFee, DBCommon.DBTypeEnum.Decimal)
-        DBCommon.SetDbValue(assport, "managerfee_date", _additionalTab.ManagerFeeDate, DBCommon.DBTypeEnum.DateTime)
-
-
-        DBCommon.SetDbValue(assport, "mask_mail_in", _additionalTab.MaskMailIn, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "mask_mail_out", _additionalTab.MaskMailOut, DBCommon.DBTypeEnum.String)
-
-        DBCommon.SetDbValue(assport, "fedresurs_date", _publishInfoTab2.FedresursPublishDate, DBCommon.DBTypeEnum.DateTime)
-        DBCommon.SetDbValue(assport, "fedresurs_number", _publishInfoTab2.FedresursMessageNumber, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "inventory_data", _additionalTab.InventoryInfo, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "estimate_data", _additionalTab.EstimateInfo, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "managerfee", _additionalTab.ManagerFee, DBCommon.DBTypeEnum.Decimal)
+        DBCommon.SetDbValue(row, "managerfee_date", _additionalTab.ManagerFeeDate, DBCommon.DBTypeEnum.DateTime)
 
 
-        DBCommon.SetDbValue(assport, "appeals", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(_appeals), DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(assport, "measure", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(ToDataMeasureInfos(_measureItems)), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "mask_mail_in", _additionalTab.MaskMailIn, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "mask_mail_out", _additionalTab.MaskMailOut, DBCommon.DBTypeEnum.String)
 
-        DBCommon.SetDbValue(assport, "manager_email", _publishInfoTab2.ManagerEmail, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "fedresurs_date", _publishInfoTab2.FedresursPublishDate, DBCommon.DBTypeEnum.DateTime)
+        DBCommon.SetDbValue(row, "fedresurs_number", _publishInfoTab2.FedresursMessageNumber, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "inventory_data", _additionalTab.InventoryInfo, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "estimate_data", _additionalTab.EstimateInfo, DBCommon.DBTypeEnum.String)
+
+
+        DBCommon.SetDbValue(row, "appeals", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(_appeals), DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "measure", (New Web.Script.Serialization.JavaScriptSerializer).Serialize(ToDataMeasureInfos(_measureItems)), DBCommon.DBTypeEnum.String)
+
+        DBCommon.SetDbValue(row, "manager_email", _publishInfoTab2.ManagerEmail, DBCommon.DBTypeEnum.String)
         ' These two columns are not edited on the form. They are copied from the first loaded
         ' procedure row, so at least one row must be present.
-        DBCommon.SetDbValue(assport, "project_group_id", _procedureDataSet.ManagerProcedure(0).project_group_id, DBCommon.DBTypeEnum.Number)
-        DBCommon.SetDbValue(assport, "info_about_deposit", _procedureDataSet.ManagerProcedure(0).info_about_deposit, DBCommon.DBTypeEnum.String)
+        DBCommon.SetDbValue(row, "project_group_id", _procedureDataSet.ManagerProcedure(0).project_group_id, DBCommon.DBTypeEnum.Number)
+        DBCommon.SetDbValue(row, "info_about_deposit", _procedureDataSet.ManagerProcedure(0).info_about_deposit, DBCommon.DBTypeEnum.String)
 
-        Return assport
+        Return row
     End Function
 
     ''' <summary>
     ''' Only confidential procedures with a publication date get their first-meeting notice
     ''' refreshed. Any failure is logged and swallowed, so saving the procedure goes on.
     ''' </summary>
-    Private Sub NotifyFirstMeeting(assport As ManagerProcedureDS.ManagerProcedureRow)
+    Private Sub NotifyFirstMeeting(row As ManagerProcedureDS.ManagerProcedureRow)
         Try
-            If assport.procedure_id <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
+            If row.procedure_id <> DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) Then
                 Return
             End If
-            If assport.Ispublication_dateNull Then
+            If row.Ispublication_dateNull Then
                 Return
             End If
             Dim conn As IDbConnection = DB.GetConnectionByConfig()
             DB.OpenDbConnection(conn)
 
-            MessageBO.CheckFirstMeetingForRi(assport, _deptorRow, WorkspaceState.CurrentUser.Id, conn)
+            MessageBO.CheckFirstMeetingForRi(row, _deptorRow, WorkspaceState.CurrentUser.Id, conn)
             conn.Close()
         Catch ex As Exception
             _log.Error("Произошла ошибка при обновлении уведомления о собрании", ex)
@@ -184,16 +184,16 @@ Partial Public Class ManagerProcedureForm
     End Sub
 
 
-    Private Sub InitializeAccounts(sonDoc As Guid, manProcId As Guid)
-        Dim assPort = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
-        Dim accounts As OBVEVO.Data.AccountDS = OBVEVO.Data.BO.AccountBO.GetAll(sonDoc, Nothing, Nothing)
+    Private Sub InitializeAccounts(sourceManProcId As Guid, manProcId As Guid)
+        Dim procedureRow = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
+        Dim accounts As OBVEVO.Data.AccountDS = OBVEVO.Data.BO.AccountBO.GetAll(sourceManProcId, Nothing, Nothing)
         ' With no source accounts, or in form mode 1, the three default accounts are created.
         ' Otherwise every source account is copied with its start balance, and only the missing
         ' defaults are added.
         If accounts.Account.Count = 0 OrElse _formMode = 1 Then
-            CreateMainAccount(assPort, accounts)
-            CreateCashAccount(assPort, accounts)
-            CreateOwnFundsAccount(assPort, accounts)
+            CreateMainAccount(procedureRow, accounts)
+            CreateCashAccount(procedureRow, accounts)
+            CreateOwnFundsAccount(procedureRow, accounts)
         Else
             For Each accountRow In accounts.Account
                 AccountBO.CopyAccountWithStartBalance(accountRow, _manProcId)
@@ -201,13 +201,13 @@ Partial Public Class ManagerProcedureForm
             ' These checks look at the source account set, not at the copies just made. Group 1 is
             ' the main account, 2 is cash, and 0 is own funds.
             If accounts.Account.FirstOrDefault(Function(u) u.is_main = True) Is Nothing Then
-                CreateMainAccount(assPort, accounts)
+                CreateMainAccount(procedureRow, accounts)
             End If
             If accounts.Account.FirstOrDefault(Function(u) u.is_main = False AndAlso u.account_group = 2) Is Nothing Then
-                CreateCashAccount(assPort, accounts)
+                CreateCashAccount(procedureRow, accounts)
             End If
             If accounts.Account.FirstOrDefault(Function(u) u.is_main = False AndAlso u.account_group = 0) Is Nothing Then
-                CreateOwnFundsAccount(assPort, accounts)
+                CreateOwnFundsAccount(procedureRow, accounts)
             End If
         End If
     End Sub
@@ -252,9 +252,9 @@ Partial Public Class ManagerProcedureForm
         AccountBO.Create(tSpouseFolder, Decimal.Zero, Nothing)
     End Sub
 
-    Private Sub SyncCurrentRequirements(ByVal assport As ManagerProcedureDS.ManagerProcedureRow)
+    Private Sub SyncCurrentRequirements(ByVal row As ManagerProcedureDS.ManagerProcedureRow)
         ' These two procedure types never get fee claims.
-        If assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) OrElse assport.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) Then Return
+        If row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) OrElse row.procedure_id = DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor) Then Return
         ' Создание текущего требования на вознаграждение АУ
         Dim ds = ManagerBO.GetById(_managerId)
         ' The claim contact is matched by the manager's INN. A new contact is created from the
@@ -361,7 +361,7 @@ Partial Public Class ManagerProcedureForm
                     ' unprorated.
                     If date_from.Year <> dateFrom.Year OrElse date_from.Month <> dateFrom.Month Then
                         If date_from.Year <> dateTo.Year OrElse date_from.Month <> dateTo.Month Then
-                            CreateCreditorClaim(claimContact, 0, 11, assPort, date_from, Convert.ToDouble(amount), dateTo)
+                            CreateCreditorClaim(claimContact, 0, 11, row, date_from, Convert.ToDouble(amount), dateTo)
                             Continue For
                         End If
                     End If
@@ -384,7 +384,7 @@ Partial Public Class ManagerProcedureForm
                         Continue For
                     End If
 
-                    CreateCreditorClaim(claimContact, 0, 11, assPort, date_from, Convert.ToDouble(sumAmount), dateTo)
+                    CreateCreditorClaim(claimContact, 0, 11, row, date_from, Convert.ToDouble(sumAmount), dateTo)
                 Next
             Catch ex As Exception
                 Alert.Error("Ошибка при создании текущего требования", ex, Nothing)

@@ -14,11 +14,11 @@ Partial Public Class ManagerProcedureForm
 #Region " Windows Form Designer generated code "
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overloads Overrides Sub Dispose(ByVal onByConfig As Boolean)
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
-            ' Managed components are released only on an explicit Dispose call; when onByConfig is
+            ' Managed components are released only on an explicit Dispose call; when disposing is
             ' False they are left alone.
-            If onByConfig Then
+            If disposing Then
                 ' _components stays Nothing when the designer added no components, so this check
                 ' keeps Dispose from throwing a NullReferenceException.
                 If Not (Me._components Is Nothing) Then
@@ -28,7 +28,7 @@ Partial Public Class ManagerProcedureForm
         Finally
             ' Calling the base in Finally means the form's own cleanup still runs even when
             ' disposing the component container throws.
-            MyBase.Dispose(onByConfig)
+            MyBase.Dispose(disposing)
         End Try
     End Sub
 
