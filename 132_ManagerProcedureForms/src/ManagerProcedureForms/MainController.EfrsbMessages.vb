@@ -277,18 +277,18 @@ Partial Public Class MainController
     ''' db_value alone. Anything unavailable for the current procedure, or not listed below, goes to
     ''' ValidateAndSendMessage.
     ''' </summary>
-    Public Sub DispatchEfrsbMessage(ByVal ManagerProcedureListDataTable As Efrsb_message_type, ByVal efrsbdt As Efrsb_decision_type)
+    Public Sub DispatchEfrsbMessage(ByVal messageType As Efrsb_message_type, ByVal efrsbdt As Efrsb_decision_type)
         Dim code As String
-        If ManagerProcedureListDataTable.db_value = "a" Then
-            code = ManagerProcedureListDataTable.db_value + "-" + efrsbdt.id
+        If messageType.db_value = "a" Then
+            code = messageType.db_value + "-" + efrsbdt.id
         Else
-            code = ManagerProcedureListDataTable.db_value
+            code = messageType.db_value
         End If
 
         ' Only codes that pass this check reach a dedicated handler. A case below is never reached
         ' for a procedure whose lists lack that code, e.g. "a-1" appears only in the Внешнее
         ' управление decision lists.
-        If Me.IsMessageTypeAvailable(ManagerProcedureListDataTable, efrsbdt) Then
+        If Me.IsMessageTypeAvailable(messageType, efrsbdt) Then
             Select Case code
                 Case "a-1"
                     PrepareFedresursMessage("Меню ЕФРСБ (Подача сообщения о введении)", Nothing, Nothing, Nothing)
@@ -360,10 +360,10 @@ Partial Public Class MainController
                 Case "a-8"
                     SendTerminationOfProceedings()
                 Case Else
-                    Call Me.ValidateAndSendMessage(ManagerProcedureListDataTable, efrsbdt)
+                    Call Me.ValidateAndSendMessage(messageType, efrsbdt)
             End Select
         Else
-            Call Me.ValidateAndSendMessage(ManagerProcedureListDataTable, efrsbdt)
+            Call Me.ValidateAndSendMessage(messageType, efrsbdt)
         End If
     End Sub
 
@@ -373,15 +373,15 @@ Partial Public Class MainController
     ''' decision id must also be in both decision lists. For any other code the decision id is
     ''' ignored.
     ''' </summary>
-    Private Function IsMessageTypeAvailable(ByVal ManagerProcedureListDataTable As Efrsb_message_type, ByVal efrsbdt As Efrsb_decision_type) As Boolean
+    Private Function IsMessageTypeAvailable(ByVal messageType As Efrsb_message_type, ByVal efrsbdt As Efrsb_decision_type) As Boolean
         Dim res As Boolean
         Dim settings As Choose_Efrsb_message_type_settings = BuildMessageTypeSettings(Me.AMAState.ProcedureID)
-        If ManagerProcedureListDataTable.db_value = "a" Then
-            res = settings.implemented.Contains(ManagerProcedureListDataTable.db_value) AndAlso settings.implemented_decision_type.Contains(efrsbdt.id) _
-                AndAlso settings.actual.Contains(ManagerProcedureListDataTable.db_value) AndAlso settings.actual_decision_type.Contains(efrsbdt.id)
+        If messageType.db_value = "a" Then
+            res = settings.implemented.Contains(messageType.db_value) AndAlso settings.implemented_decision_type.Contains(efrsbdt.id) _
+                AndAlso settings.actual.Contains(messageType.db_value) AndAlso settings.actual_decision_type.Contains(efrsbdt.id)
 
         Else
-            res = settings.implemented.Contains(ManagerProcedureListDataTable.db_value) AndAlso settings.actual.Contains(ManagerProcedureListDataTable.db_value)
+            res = settings.implemented.Contains(messageType.db_value) AndAlso settings.actual.Contains(messageType.db_value)
 
         End If
         Return res

@@ -588,12 +588,12 @@ Partial Public Class MainController
     ''' DateTime.Now is read when the task runs on the thread pool, not when this method is called.
     ''' The same holds for the other async wrappers here.
     ''' </summary>
-    Public Function PrepareReportInfoAsync(ByVal sonDoc As Guid) As Task(Of GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ)
-        Return Task.Run(Function() PrepareReportInfo(sonDoc))
+    Public Function PrepareReportInfoAsync(ByVal manProcId As Guid) As Task(Of GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ)
+        Return Task.Run(Function() PrepareReportInfo(manProcId))
     End Function
 
-    Public Function PrepareReportInfo(ByVal sonDoc As Guid) As GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ
-        Return GARTARO.ReportPreviewPersonal.Report.ManagerReportData.PreparePersonal(sonDoc, DateTime.Now)
+    Public Function PrepareReportInfo(ByVal manProcId As Guid) As GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ
+        Return GARTARO.ReportPreviewPersonal.Report.ManagerReportData.PreparePersonal(manProcId, DateTime.Now)
     End Function
 
     Public Function BuildProcedureReportBytesAsync(ByVal info As GARTARO.ReportPreviewPersonal.Report.Информация_для_отчета_АУ) As Task(Of Byte())
@@ -604,12 +604,12 @@ Partial Public Class MainController
         Return OBVEVO.DataExchange.Report.Xml.PhysicalReportInfoXmlBuilder.CreateActualXmlForReport(info)
     End Function
 
-    Public Function PrepareProcedureReportAsync(ByVal sonDoc As Guid) As Task(Of GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)
-        Return Task.Run(Function() PrepareProcedureReport(sonDoc))
+    Public Function PrepareProcedureReportAsync(ByVal manProcId As Guid) As Task(Of GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ)
+        Return Task.Run(Function() PrepareProcedureReport(manProcId))
     End Function
 
-    Public Function PrepareProcedureReport(ByVal sonDoc As Guid) As GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ
-        Return GARTARO.Data.CS.ManagerProcedure.Report.ManagerReportData.Prepare(sonDoc, DateTime.Now)
+    Public Function PrepareProcedureReport(ByVal manProcId As Guid) As GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ
+        Return GARTARO.Data.CS.ManagerProcedure.Report.ManagerReportData.Prepare(manProcId, DateTime.Now)
     End Function
 
     ''' <summary>

@@ -31,15 +31,15 @@ Namespace ManagerProcedureForms
 			End Set
 		End Property
 
-		Public Sub New(ByVal assport As IView)
-			MyBase.New(assport)
+		Public Sub New(ByVal view As IView)
+			MyBase.New(view)
 			m_Inst = Me
 			' m_Inst is set before the controller registers itself as the current folder.
 			WindowManager.Instance.SetCurrentFolder(Me)
 		End Sub
 
-		Public Function IsCommandPermitted(ByVal sonDoc As String) As Boolean
-			Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, sonDoc)
+		Public Function IsCommandPermitted(ByVal operation As String) As Boolean
+			Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, operation)
 		End Function
 
 		''' <summary>
@@ -47,7 +47,7 @@ Namespace ManagerProcedureForms
 		''' from parent_id. Any other procedure, including one not found in the cache, is compared
 		''' by its own ID against the type's GUID.
 		''' </summary>
-		Private Function IsProcedureOfType(ByVal procedureID As Guid, ByVal ManagerProcedureListDataTable As DBCommon.ManagerProcedureType) As Boolean
+		Private Function IsProcedureOfType(ByVal procedureID As Guid, ByVal procedureType As DBCommon.ManagerProcedureType) As Boolean
 
 			Dim filter As New ProcedureIdFilter()
 			filter._procedureId = procedureID
@@ -66,9 +66,9 @@ Namespace ManagerProcedureForms
 				Dim procedureRow As OBVEVO.Data.ProcedureDS.ProcedureRow = _procedureCache.Procedure.FirstOrDefault(New Func(Of ProcedureDS.ProcedureRow, Boolean)(AddressOf filter.MatchesProcedure))
 
 				If procedureRow IsNot Nothing AndAlso procedureRow.custom Then
-					Return procedureRow.parent_id = OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureListDataTable)
+					Return procedureRow.parent_id = OBVEVO.Data.DBCommon.GetGuid(procedureType)
 				Else
-					Return filter._procedureId = OBVEVO.Data.DBCommon.GetGuid(ManagerProcedureListDataTable)
+					Return filter._procedureId = OBVEVO.Data.DBCommon.GetGuid(procedureType)
 				End If
 
 			Catch ex As Exception
