@@ -443,51 +443,51 @@ Partial Public Class ActionEditForm
 
     End Function
 
-    Public Sub FillDebtorRequest(ByVal assport As MailOutDS.MailOutRow, ByVal sonDoc As Guid)
+    Public Sub FillDebtorRequest(ByVal mailOut As MailOutDS.MailOutRow, ByVal documentId As Guid)
         If New List(Of Guid) From {New Guid("0000288B-0000-0000-0000-000000000000"),
                                    New Guid("000028B1-0000-0000-0000-000000000000"),
                                    New Guid("00002970-0000-0000-0000-000000000000"),
-                                   New Guid("00002971-0000-0000-0000-000000000000")}.Contains(sonDoc) Then
+                                   New Guid("00002971-0000-0000-0000-000000000000")}.Contains(documentId) Then
             ' Needs an existing debtor row for AMAState.DebtorID, since item 0 is read directly.
             Dim _deptor As DeptorDS.DeptorRow = DeptorBO.GetById(AMAState.DebtorID).Deptor.Item(0)
             Dim _bus As New App.Tuples.RequestDescriptionBuilder(AMAState.ProcedureID, AMAState.ProcedureID)
 
-            assport.document_name = "Запрос должнику"
-            assport.type_request = CStr(DBCommon.RequestTypeEnum.reguest_from_arbitr)
-            assport.include_report = True
-            assport.report_string = _bus.BuildRequestText(DBCommon.RequestTypeEnum.reguest_from_arbitr, String.Empty,
+            mailOut.document_name = "Запрос должнику"
+            mailOut.type_request = CStr(DBCommon.RequestTypeEnum.reguest_from_arbitr)
+            mailOut.include_report = True
+            mailOut.report_string = _bus.BuildRequestText(DBCommon.RequestTypeEnum.reguest_from_arbitr, String.Empty,
                                                               String.Empty, App.Tuples.RequestDescriptionBuilder.SpouseRelation.None, False, False)
-            assport.sender = StringUtils.FullName(_deptor.first_name, _deptor.middle_name, _deptor.last_name)
+            mailOut.sender = StringUtils.FullName(_deptor.first_name, _deptor.middle_name, _deptor.last_name)
             ' The debtor address uses the full form, while the other recipient addresses in this
             ' form use ShortForm.
-            assport.sender_address = StringUtils.GetFullAddress(_deptor.post_index, _deptor.region1, _deptor.city, _deptor.a_address)
+            mailOut.sender_address = StringUtils.GetFullAddress(_deptor.post_index, _deptor.region1, _deptor.city, _deptor.a_address)
         End If
     End Sub
 
     ''' <summary>
     ''' Describe
     ''' </summary>
-    Public Function DescribeMailOut(assport As MailOutDS.MailOutRow) As String
+    Public Function DescribeMailOut(mailOut As MailOutDS.MailOutRow) As String
         Dim _str As String = String.Empty
-        _str &= "Номер исх. " & assport.mail_number
-        _str &= ", " & assport.document_name
-        _str &= ", получатель " & assport.sender
+        _str &= "Номер исх. " & mailOut.mail_number
+        _str &= ", " & mailOut.document_name
+        _str &= ", получатель " & mailOut.sender
         ' The report wording is appended only when include_report is set, so the log text matches
         ' what the report shows.
-        _str &= ", дата отправки " & assport.send_date.ToShortDateString
+        _str &= ", дата отправки " & mailOut.send_date.ToShortDateString
 
-        If assport.include_report Then
+        If mailOut.include_report Then
             _str &= ", установлен признак отображения в отчёте"
-            _str &= ", формулировка для отчёта: """ & assport.report_string & """"
+            _str &= ", формулировка для отчёта: """ & mailOut.report_string & """"
         End If
 
         Return _str
     End Function
 
-    Private Sub LogMailOutCreation(ByVal assport As MailOutDS.MailOutRow)
+    Private Sub LogMailOutCreation(ByVal mailOut As MailOutDS.MailOutRow)
         Dim lgc As New LogsController
-        lgc.AddLogsToRow(assport, "Создана запись ",
-                         DescribeMailOut(assport),
+        lgc.AddLogsToRow(mailOut, "Создана запись ",
+                         DescribeMailOut(mailOut),
                          Global.CreditorClaims.WorkspaceState.CurrentUser.Id, _procedureId)
 
         ' The log is saved at once, independently of any later save of the mail record.
