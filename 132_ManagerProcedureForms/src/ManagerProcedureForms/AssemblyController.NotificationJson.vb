@@ -21,12 +21,12 @@ Namespace ManagerProcedureForms
             CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DMAssemblies, Nothing)
         End Sub
 
-        Public Function GetAssemblyJsonById(sonDoc As String) As String
+        Public Function GetAssemblyJsonById(assemblyId As String) As String
             _log.WarnFormat("AssemblyController начали выполнение GetAssemblyJsonByIdAndSetAssemblyCacheInAMA")
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали установку собрания как текущего")
             ' This makes the meeting the current one. The vote and notification member methods
             ' below read AssemblyID from this cache.
-            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(sonDoc)))
+            CurrentState.SetAssemblyAdapter(New AssemblyAdapter(New Guid(assemblyId)))
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - закончили установку собрания как текущего")
             _log.WarnFormat("AssemblyController внутри GetAssemblyJsonByIdAndSetAssemblyCacheInAMA - начали назначение CurrentState")
             Dim asc = CurrentState.AssemblySourceCache
@@ -84,8 +84,8 @@ Namespace ManagerProcedureForms
             Return res
         End Function
 
-        Public Function GetCommCreditorsJson(sonDoc As Guid, assport As String) As String
-            Return JsonConvert.SerializeObject(GetCommCreditorsFromAssemblies(sonDoc, JsonConvert.DeserializeObject(Of Meeting)(assport)))
+        Public Function GetCommCreditorsJson(manProcId As Guid, currentMeetingJson As String) As String
+            Return JsonConvert.SerializeObject(GetCommCreditorsFromAssemblies(manProcId, JsonConvert.DeserializeObject(Of Meeting)(currentMeetingJson)))
         End Function
 
         Public Function SetAssemblyTypeForSection() As Boolean
@@ -180,20 +180,20 @@ Namespace ManagerProcedureForms
             Return members
         End Function
 
-        Public Sub SetNotificationFromLastAssembly(sonDoc As Guid, onByConfig As AssemblyType, ByRef res As Meeting)
+        Public Sub SetNotificationFromLastAssembly(manProcId As Guid, meetingType As AssemblyType, ByRef res As Meeting)
             _log.WarnFormat("AssemblyController - начали выполнение GetNotificationFromLastWorkerOrDevelopersAssembly")
             Dim dt As DataTable
             Dim dr2 As Meeting = Nothing
             ' For worker meetings the first worker meeting row is the source. For any other type,
             ' the source is the first developer meeting whose MeetingBuilding Id equals the Id of
             ' res.MeetingBuilding.
-            If onByConfig = AssemblyType.Workers Then
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Workers)
+            If meetingType = AssemblyType.Workers Then
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(manProcId, AssemblyType.Workers)
                 ' With no earlier meeting of this type, res is left untouched.
                 If dt.Rows.Count = 0 Then Exit Sub
                 dr2 = JsonConvert.DeserializeObject(Of Meeting)(CStr(dt.Rows(0)("json")))
             Else
-                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(sonDoc, AssemblyType.Builders)
+                dt = AssemblyBO.GetAssembliesByTypeAndManProcID(manProcId, AssemblyType.Builders)
                 If dt.Rows.Count = 0 Then Exit Sub
                 For Each row As DataRow In dt.Rows
                     Dim dr = JsonConvert.DeserializeObject(Of Meeting)(CStr(row("json")))
@@ -225,7 +225,7 @@ Namespace ManagerProcedureForms
                 ' recipient. Recipients already in res are kept, and a member whose Id is already
                 ' listed is not added twice. For developer meetings the earlier notification list
                 ' replaces the one in res.
-                If onByConfig = AssemblyType.Workers Then
+                If meetingType = AssemblyType.Workers Then
                     Dim rw = (From c In cc
                               Select ToNotifyMember(c)).ToArray
                     If Not res.NotifyMembers.AnyMembers.Any() Then
@@ -256,12 +256,12 @@ Namespace ManagerProcedureForms
                                             .Address = reditorClaim.Address, .Passport = reditorClaim.Passport}
         End Function
 
-        Public Function GetCommCreditorsFromLastAssembly(_bankCardNums As DataTable) As CommCreditorMember()
+        Public Function GetCommCreditorsFromLastAssembly(meetings As DataTable) As CommCreditorMember()
             Dim lisRes As New List(Of CommCreditorMember)
             _log.WarnFormat("AssemblyController - начали выполнение GetCommCreditorsFromLastAssembly")
-            _log.WarnFormat("AssemblyController внутри GetCommCreditorsFromLastAssembly - строк собраний - {0}", _bankCardNums.Rows.Count)
+            _log.WarnFormat("AssemblyController внутри GetCommCreditorsFromLastAssembly - строк собраний - {0}", meetings.Rows.Count)
             Dim i As Integer = 0
-            For Each dr As DataRow In _bankCardNums.Rows
+            For Each dr As DataRow In meetings.Rows
                 i += 1
                 _log.WarnFormat("AssemblyController внутри GetCommCreditorsFromLastAssembly - обработка строки {0}", i)
                 Dim a = JsonConvert.DeserializeObject(Of Meeting)(CStr(dr("json")))
