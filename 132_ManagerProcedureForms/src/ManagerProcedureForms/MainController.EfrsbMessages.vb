@@ -218,10 +218,10 @@ Partial Public Class MainController
     ''' as "3" in the Конкурсное производство list do no harm, but letter case and alphabet do
     ''' matter.
     ''' </summary>
-    Private Shared Function BuildMessageTypeSettings(ByVal sonDoc As Guid) As Choose_Efrsb_message_type_settings
+    Private Shared Function BuildMessageTypeSettings(ByVal procedureId As Guid) As Choose_Efrsb_message_type_settings
         Dim st As Choose_Efrsb_message_type_settings = New Choose_Efrsb_message_type_settings
         st.ShowOnlyActual = True
-        Select Case DBCommon.GetProcedureType(sonDoc, Nothing)
+        Select Case DBCommon.GetProcedureType(procedureId, Nothing)
             Case DBCommon.ManagerProcedureType.ObservationNew, DBCommon.ManagerProcedureType.Observation
                 st.CurrentProcedureName = "Наблюдение"
                 st.implemented = New String() {"a", "t", "c", "d", "q", "r", "о", "п", "C", ",", "*", "=", "/"}

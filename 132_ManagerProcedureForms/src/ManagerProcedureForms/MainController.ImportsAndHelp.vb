@@ -493,9 +493,9 @@ Partial Public Class MainController
         End Try
     End Sub
 
-    Private Sub OpenUrl(onByConfig As String)
+    Private Sub OpenUrl(url As String)
         Try
-            WinAPIWrapper.ShellExecute(onByConfig)
+            WinAPIWrapper.ShellExecute(url)
         Catch ex As Exception
             Alert.Error("Ошибка отрытия url", ex, Nothing)
         End Try

@@ -155,13 +155,13 @@ Partial Public Class MainController
         End If
     End Function
 
-    Public Sub OpenProcedureDialog(ByVal ManagerProcedureListDataTable As String, ByVal DebtorShortNameProcId As String)
-        Dim dcsr As New ManagerProcedureForm(AMAState.ManProcId, ManagerProcedureListDataTable, DebtorShortNameProcId)
+    Public Sub OpenProcedureDialog(ByVal tabName As String, ByVal fieldName As String)
+        Dim dcsr As New ManagerProcedureForm(AMAState.ManProcId, tabName, fieldName)
         dcsr.ShowDialog(AMAState.MainForm)
     End Sub
 
-    Public Sub OpenProcedureEditor(ManagerProcedureListDataTable As String)
-        Dim cud As New DebtorForm(AMAState.ManProcId, ManagerProcedureListDataTable)
+    Public Sub OpenProcedureEditor(initialTabName As String)
+        Dim cud As New DebtorForm(AMAState.ManProcId, initialTabName)
         cud.ShowDialog(AMAState.MainForm)
     End Sub
 
@@ -466,8 +466,8 @@ Partial Public Class MainController
 
     End Sub
 
-    Public Sub ShowPassportDialog(ByVal assport As Boolean)
-        Dim em As New EnterpriseManagerListForm(assport)
+    Public Sub ShowPassportDialog(ByVal openNewManager As Boolean)
+        Dim em As New EnterpriseManagerListForm(openNewManager)
         em.ShowDialog(AMAState.MainForm)
         ' The manager is reloaded whatever the dialog result was.
         LoadCurrentManager(Nothing)
