@@ -194,14 +194,14 @@ Partial Public Class ManagerProcedureForm
 
 #Region " Access Functions "
 
-    Public Sub New(ByVal sonDoc As Guid, Optional ByVal tSpouseFolder As SettingFlagsState = Nothing)
+    Public Sub New(ByVal manProcId As Guid, Optional ByVal settings As SettingFlagsState = Nothing)
         ' Runs the FormSettingFlagsState constructor first (it runs the parameterless one and sets _procedureId, _procedureState and _projectGroup), so the designer controls, the toolbar image
         ' list and the analytics call are all in place before the case is loaded.
-        Me.New(sonDoc, CType(Nothing, FormSettingFlagsState))
+        Me.New(manProcId, CType(Nothing, FormSettingFlagsState))
 
         ' The case must exist and return at least one row; an empty result throws on the index
         ' below before any field is set.
-        Dim procedureDS = BO.ManagerProcedureBO.GetByManProcId(sonDoc)
+        Dim procedureDS = BO.ManagerProcedureBO.GetByManProcId(manProcId)
         _managerId = procedureDS.ManagerProcedure(0).manager_id
         _procedureTypeId = procedureDS.ManagerProcedure(0).procedure_id
         _deptorId = procedureDS.ManagerProcedure(0).deptor_id
@@ -220,7 +220,7 @@ Partial Public Class ManagerProcedureForm
 #End Region
 
         ' When no state is passed, _mode keeps the new SettingFlagsState created with the field.
-        If Not (tSpouseFolder Is Nothing) Then _mode = tSpouseFolder
+        If Not (settings Is Nothing) Then _mode = settings
     End Sub
 
 #End Region
