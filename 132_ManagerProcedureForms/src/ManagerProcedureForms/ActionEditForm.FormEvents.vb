@@ -107,7 +107,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-    Private Function CreateMailOut(sonDoc As Guid, documentName As String, Optional sendDate As DateTime = Nothing, Optional onByConfig As Boolean = False) As MailOutResult
+    Private Function CreateMailOut(documentId As Guid, documentName As String, Optional sendDate As DateTime = Nothing, Optional showPropsDialog As Boolean = False) As MailOutResult
 
       Dim Mail As New MailOutDS
       Dim MailRow As MailOutDS.MailOutRow = MailOutBO.NewMailOutRow(Mail)
@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
 
       Dim mailOudUID As Guid
 
-      Select Case sonDoc
+      Select Case documentId
         Case DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateStayClaimFromRegistrant),
               DBCommon.GetGuid(DBCommon.TplDocumentID.TemplateStayClaimFromLegal)
           DBCommon.SetDbValue(MailRow, "type_request", CStr(1), DBCommon.DBTypeEnum.String)
@@ -149,15 +149,15 @@ Namespace ManagerProcedureForms
       End If
 
       ' Runs once type_request is final and before the row is added and saved.
-      FillDebtorRequest(MailRow, sonDoc)
+      FillDebtorRequest(MailRow, documentId)
 
       Mail.MailOut.AddMailOutRow(MailRow)
       mailOudUID = MailOutBO.Create(Mail)
 
-      ' With onByConfig, the record already exists before the properties dialog opens. Cancelling
+      ' With showPropsDialog, the record already exists before the properties dialog opens. Cancelling
       ' deletes it and returns Nothing. OK returns the number from the dialog's text box, which
       ' may differ from the reserved MailNumber.
-      If onByConfig Then
+      If showPropsDialog Then
         Dim ff = New MailOutPropsForm(_procedureId, mailOudUID, Guid.Empty, Nothing, False, True, Nothing, 0)
         If ff.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
           Return New MailOutResult(MailRow.mail_id, ff.txtMailNumber.Text)
@@ -267,10 +267,10 @@ Namespace ManagerProcedureForms
       End If
     End Sub
 
-    Private Function GetDocumentFolder(sonDoc As Guid) As String
+    Private Function GetDocumentFolder(documentId As Guid) As String
       Dim folderPath As String = FileStorageBO.GetProcedureFolderPath(_managerId, ContextId, _procedureId2, Nothing)
       Dim folderName As String = String.Empty
-      Dim documentGroupValuesRow = DocumentGroupValuesBO.GetRowByDocumentId(sonDoc)
+      Dim documentGroupValuesRow = DocumentGroupValuesBO.GetRowByDocumentId(documentId)
 
       If documentGroupValuesRow IsNot Nothing Then
         If DocumentGroupBO.DocumentsOnCommCreditors.Contains(documentGroupValuesRow.documentgroup_id) Then
@@ -286,11 +286,11 @@ Namespace ManagerProcedureForms
         ' lands in the procedure root folder, even if it is a report.
         If DocumentGroupBO.DocumentOnAssembly.Contains(documentGroupValuesRow.documentgroup_id) OrElse
           DocumentGroupBO.DocumentsOnBuildings.Contains(documentGroupValuesRow.documentgroup_id) OrElse
-          CommonFM.IsCreditorsRegistry(sonDoc) Then
+          CommonFM.IsCreditorsRegistry(documentId) Then
           folderName = "Собрания кредиторов"
         End If
 
-        If CommonFM.IsReportAU(sonDoc) Then
+        If CommonFM.IsReportAU(documentId) Then
           folderName = "Отчеты"
         End If
       End If

@@ -19,9 +19,9 @@ Namespace ManagerProcedureForms
         ''' segment is not an integer. For example, "12.05" gives ".5", "7" gives ".7", and "12.A"
         ''' or "" gives "".
         ''' </summary>
-        Private Function GetNumberSuffix(ManagerProcedureListDataTable As String) As String
+        Private Function GetNumberSuffix(dataName As String) As String
             Dim ExtendNumArray As String()
-            ExtendNumArray = ManagerProcedureListDataTable.Split("."c)
+            ExtendNumArray = dataName.Split("."c)
             Dim ExtendNumTemp = ExtendNumArray(ExtendNumArray.Length - 1)
             Try
                 ' Integer.Parse drops leading zeros, so "05" becomes "5", and it accepts
@@ -34,17 +34,17 @@ Namespace ManagerProcedureForms
         End Function
 
         ''' <summary>
-        ''' Builds the bulletin for one contact. When sonDoc is Guid.Empty, no agenda items are
+        ''' Builds the bulletin for one contact. When contactId is Guid.Empty, no agenda items are
         ''' loaded and no contact is passed, so parameters are built from an empty agenda.
         ''' </summary>
-        Private Sub GenerateBulletinDocument(sonDoc As Guid, agendaId As Guid, sendCreditors As DateTime, Optional ByVal assport As String = "")
+        Private Sub GenerateBulletinDocument(contactId As Guid, agendaId As Guid, sendCreditors As DateTime, Optional ByVal contactName As String = "")
 
             Dim AI As AssemblyBO.AgendaItem() = New AssemblyBO.AgendaItem() {}
             Dim alAI As New ArrayList
-            If sonDoc <> Guid.Empty Then
+            If contactId <> Guid.Empty Then
                 Dim adapter As New AssemblyAdapter(AssemblyBO.GetCurrentAssemblyWithoutType(Me._procedureId).assembly_id)
                 AI = adapter.GetAgendaItems()
-                alAI.Add(sonDoc)
+                alAI.Add(contactId)
             End If
 
             ' Works on a copy so that per-contact parameter values do not stay in the shared
@@ -58,16 +58,16 @@ Namespace ManagerProcedureForms
 
             GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, AI.ToList(), ds, alAI, arAIIds, arAITypes, arAISort, arrContact, True, Nothing)
 
-            ' agendaId and assport go straight to GenerateDocuments, and assport carries the
+            ' agendaId and contactName go straight to GenerateDocuments, and contactName carries the
             ' contact's full name when called per contact.
-            GenerateDocuments(agendaId, arAIIds, sendCreditors, arAISort, arAITypes, assport)
+            GenerateDocuments(agendaId, arAIIds, sendCreditors, arAISort, arAITypes, contactName)
 
         End Sub
 
         ''' <summary>
-        ''' _bankCardNums must hold boxed Guid contact ids. CType throws on any other element type.
+        ''' contactIds must hold boxed Guid contact ids. CType throws on any other element type.
         ''' </summary>
-        Private Sub GenerateForEachContact(_bankCardNums As ArrayList, assignor As Guid, sendCreditors As DateTime)
+        Private Sub GenerateForEachContact(contactIds As ArrayList, assignor As Guid, sendCreditors As DateTime)
             ' This is the id of the procedure's current assembly. Guid.Empty means there is no
             ' assembly, so the agenda stays empty and participants stays Nothing.
             Dim manager As Guid = AssemblyBO.GetCurrentAssemblyWithoutType(Me._procedureId).assembly_id
@@ -91,7 +91,7 @@ Namespace ManagerProcedureForms
             ' all contacts go into one package, which GenerateAndOpenPackageDocuments builds and
             ' opens.
             If Settings.Instance.ASomeContactInPackage = False Then
-                For Each contactId As Object In _bankCardNums
+                For Each contactId As Object In contactIds
 
                     Dim contactIDWithType As Guid = CType(contactId, Guid)
 
@@ -104,7 +104,7 @@ Namespace ManagerProcedureForms
                 Dim arrContact As New Dictionary(Of System.Guid, List(Of String))
 
                 If AI IsNot Nothing Then
-                    GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, AI.ToList(), ds, _bankCardNums, arAIIds, arAITypes, arAISort, arrContact, True, participants)
+                    GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, AI.ToList(), ds, contactIds, arAIIds, arAITypes, arAISort, arrContact, True, participants)
                 End If
 
                 GenerationBO.GenerateAndOpenPackageDocuments(_procedureId,
@@ -116,7 +116,7 @@ Namespace ManagerProcedureForms
                                                              ContextId,
                                                              arAITypes,
                                                              sendCreditors,
-                                                             _bankCardNums,
+                                                             contactIds,
                                                              arAISort,
                                                              cbCopyFile.Checked,
                                                              FolderId,
@@ -128,7 +128,7 @@ Namespace ManagerProcedureForms
         ''' Unlike the per-contact path, this passes paramCache itself rather than a copy, so values
         ''' set while building the bulletins remain in the cache.
         ''' </summary>
-        Private Sub GenerateAgendaPackage(_bankCardNums As ArrayList, assignor As Guid, sendCreditors As DateTime)
+        Private Sub GenerateAgendaPackage(contactIds As ArrayList, assignor As Guid, sendCreditors As DateTime)
             Dim arAIIds As New ArrayList
             Dim arAITypes As New ArrayList
             Dim arAISort As New ArrayList
@@ -147,12 +147,12 @@ Namespace ManagerProcedureForms
                 End If
             Next
             If Settings.Instance.ASomeContactInPackage = False Then
-                GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, bulletinAgenda, _generationContext.paramCache, _bankCardNums, arAIIds, arAITypes, arAISort, DirectCast(Nothing, Dictionary(Of Guid, List(Of String))), False, Nothing)
+                GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, bulletinAgenda, _generationContext.paramCache, contactIds, arAIIds, arAITypes, arAISort, DirectCast(Nothing, Dictionary(Of Guid, List(Of String))), False, Nothing)
 
                 GenerateDocuments(assignor, arAIIds, sendCreditors, arAISort, arAITypes, "")
             Else
 
-                GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, bulletinAgenda, _generationContext.paramCache, _bankCardNums, arAIIds, arAITypes, arAISort, DirectCast(Nothing, Dictionary(Of Guid, List(Of String))), False, Nothing)
+                GenerationBO.GenerateParamsForBulletins(Me._procedureId, Me._managerId, Me._procedureId2, Me.ContextId, Me._actionId, bulletinAgenda, _generationContext.paramCache, contactIds, arAIIds, arAITypes, arAISort, DirectCast(Nothing, Dictionary(Of Guid, List(Of String))), False, Nothing)
 
                 GenerateDocuments(assignor, arAIIds, sendCreditors, arAISort, arAITypes, "")
             End If

@@ -355,7 +355,7 @@ Namespace ManagerProcedureForms
         '''     Возвращает разницу между датой создания документа в архиве и текущей датой (в днях)
         ''' </summary>
         ''' <returns>Разница в днях</returns>
-        Private Function GetArchiveAgeDays(sonDoc As Guid) As Long
+        Private Function GetArchiveAgeDays(documentId As Guid) As Long
             Dim documentRow As DocumentArchiveDS.DocumentArchiveRow = Nothing
             Dim documentDs As DocumentArchiveDS = Nothing
             Dim cachedDs = TryCast(ctlArchiveGrid.DataSource, DocumentArchiveDS)
@@ -363,9 +363,9 @@ Namespace ManagerProcedureForms
             ' When the grid holds a cached set, only that set is searched by document_id, with no
             ' database fallback. A miss returns 0.
             If cachedDs IsNot Nothing Then
-                documentRow = cachedDs.DocumentArchive.FirstOrDefault(Function(l) l.document_id = sonDoc)
+                documentRow = cachedDs.DocumentArchive.FirstOrDefault(Function(l) l.document_id = documentId)
             Else
-                documentDs = DocumentArchiveBO.GetByID(sonDoc)
+                documentDs = DocumentArchiveBO.GetByID(documentId)
 
                 If documentDs.DocumentArchive.Count > 0 Then
                     documentRow = documentDs.DocumentArchive(0)

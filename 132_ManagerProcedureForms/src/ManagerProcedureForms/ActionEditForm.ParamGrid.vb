@@ -514,26 +514,26 @@ Partial Public Class ActionEditForm
 
 #Region "Найти параметр по имени"
 
-    Private Sub ApplyFolderValues(tSpouseFolder As Dictionary(Of String, String), sonDoc As ArrayList)
+    Private Sub ApplyFolderValues(values As Dictionary(Of String, String), tables As ArrayList)
         ' Each element is cast to PropsDataTable by the loop, so any other element type throws
         ' InvalidCastException. Names missing from the dictionary keep their values.
-        For Each param_row_ As OBVEVO.Data.InternalDS.PropsDataTable In sonDoc
+        For Each param_row_ As OBVEVO.Data.InternalDS.PropsDataTable In tables
             For Each param_ As OBVEVO.Data.InternalDS.PropsRow In param_row_.Rows
-                If tSpouseFolder.ContainsKey(param_.dataname) Then
-                    param_.value = tSpouseFolder(param_.dataname)
+                If values.ContainsKey(param_.dataname) Then
+                    param_.value = values(param_.dataname)
                 End If
             Next
         Next
     End Sub
 
     ''' <summary>
-    ''' Dictionaries are paired with tables by index, so sonDoc needs at least as many entries as
-    ''' tSpouseFolder. Extra tables are left unchanged.
+    ''' Dictionaries are paired with tables by index, so tables needs at least as many entries as
+    ''' values. Extra tables are left unchanged.
     ''' </summary>
-    Private Sub ApplyFolderValues(tSpouseFolder As List(Of Dictionary(Of String, String)), sonDoc As ArrayList)
-        For z As Integer = 0 To tSpouseFolder.Count - 1
-            Dim sp = tSpouseFolder(z)
-            Dim par = CType(sonDoc(z), InternalDS.PropsDataTable)
+    Private Sub ApplyFolderValues(values As List(Of Dictionary(Of String, String)), tables As ArrayList)
+        For z As Integer = 0 To values.Count - 1
+            Dim sp = values(z)
+            Dim par = CType(tables(z), InternalDS.PropsDataTable)
             For Each param_ As OBVEVO.Data.InternalDS.PropsRow In par.Rows
                 If sp.ContainsKey(param_.dataname) Then
                     param_.value = sp(param_.dataname)
