@@ -356,7 +356,7 @@ Partial Public MustInherit Class BaseGenerator
     End Function
 
     ''' <summary>A table cell's text with its words longer than 35 characters broken; its "&lt;br/&gt;" breaks stay.</summary>
-    Protected Shared Function E(ByVal text As String) As String
+    Protected Shared Function BreakLongWords(ByVal text As String) As String
         If String.IsNullOrEmpty(text) Then Return String.Empty
         Return StringUtils.FormatTextWithLongWord(text.Replace("<br/>", vbLf), 35).Replace(vbLf, "<br/>")
     End Function

@@ -419,7 +419,7 @@ Partial Public MustInherit Class BaseGenerator
             info += debtorDebtRow.comment
         End If
 
-        Return E(info)
+        Return BreakLongWords(info)
     End Function
 
     Public Function GetPretenzionInfo(ByVal pretenzionData As String) As String
