@@ -13,9 +13,9 @@ Public Class VUGenerator
         FIRST_PART
         REST_PART
     End Enum
-    Private jj As String = "<table border=""1"" cellspacing=""0"" cellpadding=""3"">"
-    Private jk As String = "</table>"
-    Private jl As String = "<td></td>"
+    Private tableOpen As String = "<table border=""1"" cellspacing=""0"" cellpadding=""3"">"
+    Private tableClose As String = "</table>"
+    Private emptyCell As String = "<td></td>"
 
     Public Sub New(ByVal AManProcID As Guid, ByVal AManagerID As Guid, ByVal AProcedureID As Guid, ByVal ADeptorID As Guid, ByVal AFinanalizID As Guid)
         ' The base constructor gets the debtor id before the procedure id, the reverse of this
@@ -199,7 +199,7 @@ Public Class VUGenerator
     Private Function GetDebitorsList() As String
         Dim s As New StringBuilder
         'Заголовок - I
-        s.Append(jj)
+        s.Append(tableOpen)
         s.Append("<tr bgcolor=#E8E8E8>")
         s.Append("<td width=10% align=center> № п/п </td>")
         s.Append("<td width=30% align=left> Наименование дебитора </td>")
@@ -223,15 +223,15 @@ Public Class VUGenerator
             If Not deptorsdebtrow.IsDebtDateNull Then
                 s.Append("<td>" & deptorsdebtrow.DebtDate & "</td>")
             Else
-                s.Append(jl)
+                s.Append(emptyCell)
             End If
             ' The basis column is always written empty, so each row keeps six cells to match
             ' the header.
-            s.Append(jl)
+            s.Append(emptyCell)
             If Not deptorsdebtrow.IscommentNull Then
                 s.Append("<td>" & deptorsdebtrow.comment & "</td>")
             Else
-                s.Append(jl)
+                s.Append(emptyCell)
             End If
             s.Append("</tr>")
         Next
@@ -241,23 +241,23 @@ Public Class VUGenerator
             ' The blank row is added whenever the total is zero, including when there are
             ' debtors whose sums are all zero.
             s.Append("<tr>")
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
             s.Append("</tr>")
         End If
         s.Append("<tr>")
-        s.Append(jl)
+        s.Append(emptyCell)
         s.Append("<td><b> ИТОГО: </b></td>")
         s.Append("<td><b>" & TotalSumm & "</b></td>")
-        s.Append(jl)
-        s.Append(jl)
-        s.Append(jl)
+        s.Append(emptyCell)
+        s.Append(emptyCell)
+        s.Append(emptyCell)
         s.Append("</tr>")
-        s.Append(jk)
+        s.Append(tableClose)
         Return s.ToString
     End Function
 
@@ -265,26 +265,26 @@ Public Class VUGenerator
     Private Function EvalCreditors() As String
         Dim s As New StringBuilder
         'Заголовок
-        s.Append(jj)
+        s.Append(tableOpen)
         s.Append("<tr bgcolor=#E8E8E8>")
         s.Append("<td width=70% align=left> Наименование кредитора </td>")
         s.Append("<td width=30% align=center> Сумма задолженности (руб.) </td>")
         s.Append("</tr>")
         'Основная часть строки
         s.Append("<tr>")
-        s.Append(jl)
-        s.Append(jl)
+        s.Append(emptyCell)
+        s.Append(emptyCell)
         s.Append("</tr>")
         s.Append("<tr>")
-        s.Append(jl)
-        s.Append(jl)
+        s.Append(emptyCell)
+        s.Append(emptyCell)
         s.Append("</tr>")
         'Итоговая строка
         s.Append("<tr>")
         s.Append("<td><b> ИТОГО: </b></td>")
-        s.Append(jl)
+        s.Append(emptyCell)
         s.Append("</tr>")
-        s.Append(jk)
+        s.Append(tableClose)
         Return s.ToString
     End Function
 
@@ -294,7 +294,7 @@ Public Class VUGenerator
 
         Dim s As New StringBuilder
         'Заголовок - I
-        s.Append(jj)
+        s.Append(tableOpen)
         s.Append("<tr bgcolor=#E8E8E8>")
         s.Append("<td width=10% align=center> № п/п </td>")
         s.Append("<td width=40% align=left> Название </td>")
@@ -336,11 +336,11 @@ Public Class VUGenerator
         If sumarray(0) + sumarray(1) = 0 Then
             ' A blank row stands in for the body when both totals are zero.
             s.Append("<tr>")
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
             s.Append("</tr>")
         End If
         s.Append("<tr>")
@@ -348,7 +348,7 @@ Public Class VUGenerator
         s.Append("<td align=center><b>" & sumarray(0) & "</b></td>")
         s.Append("<td align=center><b>" & sumarray(1) & "</b></td>")
         s.Append("</tr>")
-        s.Append(jk)
+        s.Append(tableClose)
         s.Append("<p><i><b>Внимание!</b> Если в таблицу попали объекты производственной сферы, удалите их. </i></p>")
         Return s.ToString
     End Function
@@ -380,7 +380,7 @@ Public Class VUGenerator
 
         Dim s As New StringBuilder
         'Заголовок
-        s.Append(jj)
+        s.Append(tableOpen)
         s.Append("<tr bgcolor=#E8E8E8>")
         s.Append("<td width=30% valign=top> Наименование </td>")
         s.Append("<td width=14% valign=top> Балансовая стоимость имущества, руб. </td>")
@@ -461,12 +461,12 @@ Public Class VUGenerator
         If GName.Count = 0 Then
             ' A blank row stands in for the body when no group passed the filter.
             s.Append("<tr>")
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
-            s.Append(jl)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
+            s.Append(emptyCell)
             s.Append("</tr>")
         End If
         s.Append("<tr>")
@@ -477,7 +477,7 @@ Public Class VUGenerator
         s.Append("<td><b>" & SumArray(3) & "</b></td>")
         s.Append("<td><b>" & SumArray(4) & "</b></td>")
         s.Append("</tr>")
-        s.Append(jk)
+        s.Append(tableClose)
         Return s.ToString
     End Function
 
@@ -557,7 +557,7 @@ Public Class VUGenerator
             If addnewline Then gsr.Append(Environment.NewLine)
             For colnum As Integer = 1 To datacolumns.Count
                 If Data Is Nothing Then
-                    gsr.Append(jl)
+                    gsr.Append(emptyCell)
                 Else
                     ' Data is indexed by the column's position in the full column list, not
                     ' its position within this half. So Data must be as wide as all of
@@ -569,7 +569,7 @@ Public Class VUGenerator
             gsr.Append("</tr>")
             If addnewline Then gsr.Append(Environment.NewLine)
         Next
-        gsr.Append(jk)  'Закрываем таблицу
+        gsr.Append(tableClose)  'Закрываем таблицу
         If addnewline Then gsr.Append(Environment.NewLine)
         Return gsr.ToString
     End Function
