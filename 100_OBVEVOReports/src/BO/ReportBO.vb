@@ -734,7 +734,7 @@ Namespace BO
           If Not rowsRow.Iscontact_idNull Then
             Dim contact As ContactDS.ContactRow = Nothing
             contacts.TryGetValue(rowsRow.contact_id, contact)
-            If Not contact Is Nothing Then ' JIRA № 3648, Звания вместо фамилий во всех документах, если такое поле есть (с 20.08.2014)
+            If Not contact Is Nothing Then ' Звания вместо фамилий во всех документах, если такое поле есть (с 20.08.2014)
               ' The contact's short name is preferred, and the full name is used when the short
               ' name is empty.
               Dim ForAllDocs As String = IIf(String.IsNullOrEmpty(contact.shortname), contact.ContactFullName, contact.shortname)
