@@ -18,14 +18,14 @@ Public Class PrepareBridge
     Implements IFedresursMessagePrepareBridge
 
     Public Shared Logger As log4net.ILog = log4net.LogManager.GetLogger(GetType(PrepareBridge))
-    Public Function OpenDebtorProps(ByVal sonDoc As Guid) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
+    Public Function OpenDebtorProps(ByVal manProcId As Guid) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
         Try
-            Dim propsForm As New DebtorForm(sonDoc)
+            Dim propsForm As New DebtorForm(manProcId)
             If (propsForm.ShowDialog() = DialogResult.OK) Then
                 ' The procedure type is read from the stored procedure row after the dialog
-                ' closes. ManagerProcedure(0) throws if no row exists for sonDoc, and the Catch
+                ' closes. ManagerProcedure(0) throws if no row exists for manProcId, and the Catch
                 ' turns that into a logged error and an empty result.
-                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
+                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
                 ' The second argument is the short procedure name (such as "РД" or "РИ"), despite
                 ' the parameter's name, and every Select Case in the debtor mapping branches on
@@ -38,11 +38,11 @@ Public Class PrepareBridge
         End Try
         Return String.Empty
     End Function
-    Public Function OpenDebtorProps(ByVal sonDoc As Guid, ByVal ManagerProcedureListDataTable As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
+    Public Function OpenDebtorProps(ByVal manProcId As Guid, ByVal tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
         Try
-            Dim propsForm As New DebtorForm(sonDoc, ManagerProcedureListDataTable)
+            Dim propsForm As New DebtorForm(manProcId, tabName)
             If (propsForm.ShowDialog() = DialogResult.OK) Then
-                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0).procedure_id, Nothing)
+                Dim procId As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing)
                 Dim procedureTypeLocal As String = DBCommon.GetShortCurrentProcedureName(procId)
                 Dim data = New With {.debtor = GetDataFromInfo(propsForm.DebtorRow, procedureTypeLocal)}
                 Return JsonConvert.SerializeObject(data)
@@ -53,31 +53,31 @@ Public Class PrepareBridge
         Return String.Empty
     End Function
 
-    Private Function GetDataFromInfo(ByVal assport As DeptorDS.DeptorRow, ByVal ManagerProcedureListDataTable As String) As Debtor
+    Private Function GetDataFromInfo(ByVal debtorRow As DeptorDS.DeptorRow, ByVal procedureType As String) As Debtor
         Dim debtorInfo As New Debtor()
-        Dim debtorFio As OBVEVO.Domain.Declension.DeclensionFIOInfo = BO.DebtorDeclension.GetNameDeclension(assport, Nothing, Nothing)
+        Dim debtorFio As OBVEVO.Domain.Declension.DeclensionFIOInfo = BO.DebtorDeclension.GetNameDeclension(debtorRow, Nothing, Nothing)
 
-        If (Not assport.IsogrnNull) Then debtorInfo.Ogrn = assport.ogrn
-        If (Not assport.IsinnNull) Then debtorInfo.Inn = assport.inn
-        If (Not assport.IssnilsNull) Then debtorInfo.Snils = assport.snils
+        If (Not debtorRow.IsogrnNull) Then debtorInfo.Ogrn = debtorRow.ogrn
+        If (Not debtorRow.IsinnNull) Then debtorInfo.Inn = debtorRow.inn
+        If (Not debtorRow.IssnilsNull) Then debtorInfo.Snils = debtorRow.snils
 
         Dim post_index As String = String.Empty
         Dim region1 As String = String.Empty
         Dim city As String = String.Empty
         Dim a_address As String = String.Empty
-        If (Not assport.Ispost_indexNull) Then post_index = assport.post_index
-        If (Not assport.Isregion1Null) Then region1 = assport.region1
-        If (Not assport.IscityNull) Then city = assport.city
-        If (Not assport.Isa_addressNull) Then a_address = assport.a_address
-        Select Case ManagerProcedureListDataTable
+        If (Not debtorRow.Ispost_indexNull) Then post_index = debtorRow.post_index
+        If (Not debtorRow.Isregion1Null) Then region1 = debtorRow.region1
+        If (Not debtorRow.IscityNull) Then city = debtorRow.city
+        If (Not debtorRow.Isa_addressNull) Then a_address = debtorRow.a_address
+        Select Case procedureType
             Case "РД", "РИ"
                 ' The fallback to region2 applies only when all four address parts are empty.
                 ' IsAddressFact is True only in that case.
                 If String.IsNullOrEmpty(post_index) And String.IsNullOrEmpty(region1) And String.IsNullOrEmpty(city) And String.IsNullOrEmpty(a_address) Then
-                    If (assport.Isregion2Null) Then
+                    If (debtorRow.Isregion2Null) Then
                         debtorInfo.Address = String.Empty
                     Else
-                        debtorInfo.Address = assport.region2
+                        debtorInfo.Address = debtorRow.region2
                     End If
                     debtorInfo.IsAddressFact = True
                 Else
@@ -90,19 +90,19 @@ Public Class PrepareBridge
                 debtorInfo.Address = StringUtils.GetFullAddress(post_index, region1, city, a_address)
         End Select
 
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             Case "РД", "РИ"
                 Dim final_lastname As String = String.Empty
                 Dim final_firstname As String = String.Empty
                 Dim final_middlename As String = String.Empty
-                If (Not assport.Islast_nameNull) Then final_lastname = assport.last_name
-                If (Not assport.Isfirst_nameNull) Then final_firstname = assport.first_name
-                If (Not assport.Ismiddle_nameNull) Then final_middlename = assport.middle_name
+                If (Not debtorRow.Islast_nameNull) Then final_lastname = debtorRow.last_name
+                If (Not debtorRow.Isfirst_nameNull) Then final_firstname = debtorRow.first_name
+                If (Not debtorRow.Ismiddle_nameNull) Then final_middlename = debtorRow.middle_name
                 debtorInfo.Title = StringUtils.FullName(final_firstname, final_middlename, final_lastname)
             Case Else
                 debtorInfo.Title = String.Empty
         End Select
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             Case "РД"
                 If (String.IsNullOrEmpty(debtorInfo.Title)) Then
                     debtorInfo.TitleRodPadezh = String.Empty
@@ -118,39 +118,39 @@ Public Class PrepareBridge
                     debtorInfo.TitleRodPadezh = debtorInfo.Title
                 End If
             Case Else
-                If (assport.IsnameNull) Then
+                If (debtorRow.IsnameNull) Then
                     debtorInfo.Title = String.Empty
                     debtorInfo.TitleRodPadezh = String.Empty
                 Else
-                    debtorInfo.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Genitive)
-                    debtorInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(assport.name, OBVEVO.Domain.Declension.Padezh.Genitive)
+                    debtorInfo.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debtorRow.name, OBVEVO.Domain.Declension.Padezh.Genitive)
+                    debtorInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debtorRow.name, OBVEVO.Domain.Declension.Padezh.Genitive)
 
                 End If
         End Select
 
         debtorInfo.PreviousNames = String.Empty
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             Case "РД", "РИ"
                 ' The formulation is built only when a non-empty previous_fio_list exists. An
                 ' empty formulation leaves PreviousNames as String.Empty.
-                If (Not assport.Isprevious_fio_listNull() AndAlso Not String.IsNullOrEmpty(assport.previous_fio_list)) Then
-                    Dim fullFormulation As String = BO.Deptor.PreviousFIOFormulation.GetFullFormulation(assport, True)
+                If (Not debtorRow.Isprevious_fio_listNull() AndAlso Not String.IsNullOrEmpty(debtorRow.previous_fio_list)) Then
+                    Dim fullFormulation As String = BO.Deptor.PreviousFIOFormulation.GetFullFormulation(debtorRow, True)
                     If (Not String.IsNullOrEmpty(fullFormulation)) Then debtorInfo.PreviousNames = fullFormulation
                 End If
         End Select
 
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             Case "РД", "РИ"
                 ' ToShortDateString formats with the current culture, so the JSON date follows the
                 ' workstation's regional settings. The same holds for every date in this class.
-                If (Not assport.Isdate_birthNull) Then debtorInfo.BirthDate = assport.date_birth.ToShortDateString()
-                If (Not assport.Isplace_birthNull) Then debtorInfo.BirthPlace = assport.place_birth
+                If (Not debtorRow.Isdate_birthNull) Then debtorInfo.BirthDate = debtorRow.date_birth.ToShortDateString()
+                If (Not debtorRow.Isplace_birthNull) Then debtorInfo.BirthPlace = debtorRow.place_birth
             Case Else
                 debtorInfo.BirthDate = String.Empty
                 debtorInfo.BirthPlace = String.Empty
         End Select
 
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             ' Only "Н" and "КП" get an opening text. For any other type ProcBeginText is left
             ' unassigned.
             Case "Н", "КП"
@@ -159,14 +159,14 @@ Public Class PrepareBridge
                 debtorInfo.ProcBeginText = "признан несостоятельным "
                 ' sex False selects the feminine wording. Both variants end with a space because
                 ' more text follows in the message.
-                If Not assport.sex Then debtorInfo.ProcBeginText = "признана несостоятельной "
+                If Not debtorRow.sex Then debtorInfo.ProcBeginText = "признана несостоятельной "
         End Select
 
         Return debtorInfo
     End Function
-    Public Function OpenManagerProps(ByVal sonDoc As Guid) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
+    Public Function OpenManagerProps(ByVal manProcId As Guid) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
         Try
-            Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0)
+            Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
             Dim managerId As Guid = manPropsRow.manager_id
             Dim ManagerPropsForm = New FormManagerProps(managerId, False)
             If (ManagerPropsForm.ShowDialog() = DialogResult.OK) Then
@@ -181,11 +181,11 @@ Public Class PrepareBridge
         End Try
         Return String.Empty
     End Function
-    Public Function OpenManagerProps(ByVal sonDoc As Guid, ByVal ManagerProcedureListDataTable As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
+    Public Function OpenManagerProps(ByVal manProcId As Guid, ByVal tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
         Try
-            Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0)
+            Dim manPropsRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
             Dim managerId As Guid = manPropsRow.manager_id
-            Dim ManagerPropsForm = New FormManagerProps(managerId, ManagerProcedureListDataTable)
+            Dim ManagerPropsForm = New FormManagerProps(managerId, tabName)
             ' The warning is shown only when the procedure has its own e-mail, because the warning
             ' text says messages show the e-mail from the procedure properties rather than from
             ' the manager's card.
@@ -205,20 +205,20 @@ Public Class PrepareBridge
         End Try
         Return String.Empty
     End Function
-    Private Function GetDataFromInfo(ByVal assport As ManagerDS.ManagerRow, ByVal procRow As ManagerProcedureDS.ManagerProcedureRow, ByVal ManagerProcedureListDataTable As String) As Manager
+    Private Function GetDataFromInfo(ByVal managerRow As ManagerDS.ManagerRow, ByVal procRow As ManagerProcedureDS.ManagerProcedureRow, ByVal procedureType As String) As Manager
         Dim managerInfo As New Manager()
         Dim final_lastname As String = String.Empty
         Dim final_firstname As String = String.Empty
         Dim final_middlename As String = String.Empty
-        If (Not assport.IslastnameNull) Then final_lastname = assport.lastname
-        If (Not assport.IsfirstnameNull) Then final_firstname = assport.firstname
-        If (Not assport.IsmiddlenameNull) Then final_middlename = assport.middlename
+        If (Not managerRow.IslastnameNull) Then final_lastname = managerRow.lastname
+        If (Not managerRow.IsfirstnameNull) Then final_firstname = managerRow.firstname
+        If (Not managerRow.IsmiddlenameNull) Then final_middlename = managerRow.middlename
         managerInfo.FullName = StringUtils.FullName(final_firstname, final_middlename, final_lastname)
-        If (Not assport.IsinnNull) Then managerInfo.Inn = assport.inn
+        If (Not managerRow.IsinnNull) Then managerInfo.Inn = managerRow.inn
 
-        managerInfo.Snils = If(assport.IssnilsNull, String.Empty, StringUtils.FormatSnils(assport.snils))
+        managerInfo.Snils = If(managerRow.IssnilsNull, String.Empty, StringUtils.FormatSnils(managerRow.snils))
 
-        Select Case ManagerProcedureListDataTable
+        Select Case procedureType
             Case "Н", "ВУ"
                 managerInfo.Role = "Временным управляющим утвержден"
             Case "КП", "ОД"
@@ -231,18 +231,18 @@ Public Class PrepareBridge
         End Select
         ' sex False appends "а ", so "Финансовым управляющим утвержден" becomes "Финансовым
         ' управляющим утверждена ". Otherwise only the trailing space is added.
-        If (Not assport.sex) Then
+        If (Not managerRow.sex) Then
             managerInfo.Role &= "а "
         Else
             managerInfo.Role &= " "
         End If
         ' A non-null c_address replaces the composed postal address entirely.
-        If (assport.Isc_addressNull) Then
-            managerInfo.PostAddress = StringUtils.GetFullAddress(assport.a_index, assport.a_region, assport.a_city, assport.a_address)
+        If (managerRow.Isc_addressNull) Then
+            managerInfo.PostAddress = StringUtils.GetFullAddress(managerRow.a_index, managerRow.a_region, managerRow.a_city, managerRow.a_address)
         Else
-            managerInfo.PostAddress = assport.c_address
+            managerInfo.PostAddress = managerRow.c_address
         End If
-        managerInfo.AdditionalInfoBySettings = BuildAdditionalInfo(procRow, assport)
+        managerInfo.AdditionalInfoBySettings = BuildAdditionalInfo(procRow, managerRow)
         Return managerInfo
     End Function
 
@@ -269,38 +269,38 @@ Public Class PrepareBridge
         End If
         Return sb.ToString()
     End Function
-    Private Function GetDataFromInfo(ByVal assport As ManagerDS.ManagerRow, ByVal ManagerProcedureListDataTable As String) As ManagerSRO
+    Private Function GetDataFromInfo(ByVal managerRow As ManagerDS.ManagerRow, ByVal procedureType As String) As ManagerSRO
         Dim sro As New ManagerSRO()
-        If (Not assport.IsshortsroNull) Then
+        If (Not managerRow.IsshortsroNull) Then
             ' shortsro is read through the untyped DataRow indexer. When it is null, the SRO name
             ' is built from memberof instead.
-            sro.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DirectCast(assport, System.Data.DataRow)("shortsro").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
+            sro.Title = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(DirectCast(managerRow, System.Data.DataRow)("shortsro").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
         Else
-            sro.Title = BO.ManagerBO.GetSroNameToPadezh(DirectCast(assport, System.Data.DataRow)("memberof").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
+            sro.Title = BO.ManagerBO.GetSroNameToPadezh(DirectCast(managerRow, System.Data.DataRow)("memberof").ToString(), OBVEVO.Domain.Declension.Padezh.Genitive)
         End If
-        If (Not assport.Issro_innNull) Then
-            sro.Inn = assport.sro_inn
+        If (Not managerRow.Issro_innNull) Then
+            sro.Inn = managerRow.sro_inn
         Else
             sro.Inn = String.Empty
         End If
-        If (Not assport.Issro_ogrnNull) Then
-            sro.Ogrn = assport.sro_ogrn
+        If (Not managerRow.Issro_ogrnNull) Then
+            sro.Ogrn = managerRow.sro_ogrn
         Else
             sro.Ogrn = String.Empty
         End If
-        If (Not assport.Issro_addressNull) Then
-            sro.Address = assport.sro_address
+        If (Not managerRow.Issro_addressNull) Then
+            sro.Address = managerRow.sro_address
         Else
             sro.Address = String.Empty
         End If
         Return sro
     End Function
-    Public Function OpenManagerProcedureProps(ByVal sonDoc As Guid, ByVal ManagerProcedureListDataTable As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
+    Public Function OpenManagerProcedureProps(ByVal manProcId As Guid, ByVal tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
         Try
             ' This flag tells the procedure form that it was opened from message preparation.
             Dim controllerCreditorClaim As New ManagerProcedureForm.SettingFlagsState()
             controllerCreditorClaim.AddSettingFlag(ManagerProcedureForm.FormOpenFlags.OpenFromFormFedresursMessagePrepare)
-            Dim ManagerPropsForm = New ManagerProcedureForm(sonDoc, ManagerProcedureListDataTable, controllerCreditorClaim)
+            Dim ManagerPropsForm = New ManagerProcedureForm(manProcId, tabName, controllerCreditorClaim)
             If (ManagerPropsForm.ShowDialog() = DialogResult.OK) Then
                 ' The result is mapped from the form's own row, so values edited in the dialog are
                 ' used without reloading.
@@ -332,16 +332,16 @@ Public Class PrepareBridge
         End Try
         Return String.Empty
     End Function
-    Public Function OpenCourtContactProps(ByVal sonDoc As Guid, ByVal ManagerProcedureListDataTable As String) As String Implements IFedresursMessagePrepareBridge.OpenCourtContactProps
+    Public Function OpenCourtContactProps(ByVal manProcId As Guid, ByVal tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenCourtContactProps
         Try
-            Dim procRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(sonDoc).ManagerProcedure(0)
+            Dim procRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
             ' Without a court contact there is nothing to open. The error is logged and an empty
             ' result is returned, as on cancel.
             If (procRow.Iscontact_idNull) Then
-                Logger.ErrorFormat("Не указан идентификатор контрагента суда в процедуре, идентификатор: {0}", sonDoc)
+                Logger.ErrorFormat("Не указан идентификатор контрагента суда в процедуре, идентификатор: {0}", manProcId)
                 Return String.Empty
             Else
-                Dim cp As New ContactEditForm(procRow.contact_id, ManagerProcedureListDataTable)
+                Dim cp As New ContactEditForm(procRow.contact_id, tabName)
                 If (cp.ShowDialog() = DialogResult.OK) Then
                     ' The court data is read again by contact_id, not taken from the dialog.
                     Dim data = New With {.court = GetCourt(procRow)}
@@ -354,36 +354,36 @@ Public Class PrepareBridge
         Return String.Empty
     End Function
 
-    Private Function GetDataFromInfo(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As Message
+    Private Function GetDataFromInfo(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Message
         Dim messageInfo As New Message()
-        messageInfo.MessageNumber = assport.fedresurs_number
+        messageInfo.MessageNumber = procedureRow.fedresurs_number
         messageInfo.EditedText = String.Empty
         ' Keep this order: MessageNumber must be assigned first, because IsPublished is derived
         ' from it.
         messageInfo.IsPublished = String.IsNullOrEmpty(messageInfo.MessageNumber)
         ' The message type is fixed for every message produced here.
         messageInfo.MessageType = "arbitralDecree"
-        If (assport.Isfedresurs_dateNull) Then
+        If (procedureRow.Isfedresurs_dateNull) Then
             messageInfo.PublishDate = String.Empty
         Else
-            messageInfo.PublishDate = assport.fedresurs_date.ToShortDateString()
+            messageInfo.PublishDate = procedureRow.fedresurs_date.ToShortDateString()
         End If
         Return messageInfo
     End Function
-    Private Function GetProcedure(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As Procedure
+    Private Function GetProcedure(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Procedure
         Dim procedureInfo As New Procedure()
-        procedureInfo.ProcedureType = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(assport.procedure_id, Nothing))
+        procedureInfo.ProcedureType = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(procedureRow.procedure_id, Nothing))
         Return procedureInfo
     End Function
 
-    Private Function GetCourtCaseNumber(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As String
-        Return assport.verdict_def_id
+    Private Function GetCourtCaseNumber(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As String
+        Return procedureRow.verdict_def_id
     End Function
-    Private Function GetCourt(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As Court
+    Private Function GetCourt(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Court
         Dim courtInfo As New Court
         ' Contact(0) throws when no contact exists for contact_id. The callers' Catch then returns
         ' an empty result.
-        Dim cd As ContactDS.ContactRow = BO.ContactBO.GetById(assport.contact_id, Nothing, Nothing).Contact(0)
+        Dim cd As ContactDS.ContactRow = BO.ContactBO.GetById(procedureRow.contact_id, Nothing, Nothing).Contact(0)
         If (Not cd.IslastnameNull) Then
             courtInfo.Title = cd.lastname
             courtInfo.TitleRodPadezh = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(cd.lastname, OBVEVO.Domain.Declension.Padezh.Genitive)
@@ -396,57 +396,57 @@ Public Class PrepareBridge
         courtInfo.AddressWithoutIndex = StringUtils.Address(String.Empty, cd.region1, cd.city, cd.a_address, StringUtils.AddressForm.WithoutIndex)
         Return courtInfo
     End Function
-    Private Function GetBeginFoundation(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As BeginFoundation
+    Private Function GetBeginFoundation(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As BeginFoundation
         Dim beginFoundationInfo As New BeginFoundation
-        beginFoundationInfo.FoundationType = assport.beginFoundation
-        If (assport.Isprocedure_startNull) Then
+        beginFoundationInfo.FoundationType = procedureRow.beginFoundation
+        If (procedureRow.Isprocedure_startNull) Then
             beginFoundationInfo.DocDate = String.Empty
         Else
-            beginFoundationInfo.DocDate = assport.procedure_start.ToShortDateString()
+            beginFoundationInfo.DocDate = procedureRow.procedure_start.ToShortDateString()
         End If
-        If (assport.Isproc_start_resoluteNull) Then
+        If (procedureRow.Isproc_start_resoluteNull) Then
             beginFoundationInfo.ResoluteDate = String.Empty
         Else
-            beginFoundationInfo.ResoluteDate = assport.proc_start_resolute.ToShortDateString()
+            beginFoundationInfo.ResoluteDate = procedureRow.proc_start_resolute.ToShortDateString()
         End If
         Return beginFoundationInfo
     End Function
 
-    Private Function GetAssignFoundation(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As AssignFoundation
+    Private Function GetAssignFoundation(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As AssignFoundation
         Dim assignFoundationInfo As New AssignFoundation()
-        assignFoundationInfo.FoundationType = assport.appointFoundation
-        If (assport.Isassigned_manager_dateNull) Then
+        assignFoundationInfo.FoundationType = procedureRow.appointFoundation
+        If (procedureRow.Isassigned_manager_dateNull) Then
             assignFoundationInfo.DocDate = String.Empty
         Else
-            assignFoundationInfo.DocDate = assport.assigned_manager_date.ToShortDateString()
+            assignFoundationInfo.DocDate = procedureRow.assigned_manager_date.ToShortDateString()
         End If
-        If (assport.Isassigned_manager_resoluteNull) Then
+        If (procedureRow.Isassigned_manager_resoluteNull) Then
             assignFoundationInfo.ResoluteDate = String.Empty
         Else
-            assignFoundationInfo.ResoluteDate = assport.assigned_manager_resolute.ToShortDateString()
+            assignFoundationInfo.ResoluteDate = procedureRow.assigned_manager_resolute.ToShortDateString()
         End If
         Return assignFoundationInfo
     End Function
-    Private Function GetRegistryClose(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As RegistryClose
+    Private Function GetRegistryClose(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As RegistryClose
         Dim registryCloseInfo As New RegistryClose
-        If (Not assport.Isregistryclose_dateNull) Then
-            registryCloseInfo.Date = assport.registryclose_date.ToShortDateString()
+        If (Not procedureRow.Isregistryclose_dateNull) Then
+            registryCloseInfo.Date = procedureRow.registryclose_date.ToShortDateString()
         Else
             registryCloseInfo.Date = String.Empty
         End If
         Return registryCloseInfo
     End Function
 
-    Private Function GetNextSession(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As NextSession
+    Private Function GetNextSession(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As NextSession
         Dim nextSessionInfo As New NextSession
         ' With no session date, Date, Hours and Min stay unassigned, but FullText below is still
         ' computed.
-        If (Not assport.Isnext_session_dateNull()) Then
-            nextSessionInfo.Date = assport.next_session_date.ToShortDateString()
+        If (Not procedureRow.Isnext_session_dateNull()) Then
+            nextSessionInfo.Date = procedureRow.next_session_date.ToShortDateString()
             ' Hour and Minute are zero-padded to two digits below, so 9:05 gives Hours "09" and
             ' Min "05".
-            nextSessionInfo.Hours = assport.next_session_date.Hour.ToString()
-            nextSessionInfo.Min = assport.next_session_date.Minute.ToString()
+            nextSessionInfo.Hours = procedureRow.next_session_date.Hour.ToString()
+            nextSessionInfo.Min = procedureRow.next_session_date.Minute.ToString()
             If nextSessionInfo.Hours.Length = 1 Then
                 nextSessionInfo.Hours = "0" & nextSessionInfo.Hours
             End If
@@ -456,23 +456,23 @@ Public Class PrepareBridge
         End If
         ' FullText depends only on the ShowDateNextCourtHearing setting, not on whether a date is
         ' stored.
-        nextSessionInfo.FullText = GetNextSessionText(assport)
+        nextSessionInfo.FullText = GetNextSessionText(procedureRow)
         Return nextSessionInfo
     End Function
 
-    Public Shared Function GetNextSessionText(ByVal assport As ManagerProcedureDS.ManagerProcedureRow) As String
-        Dim settings As EfrsbMessageSettingsInfo = OBVEVO.Interop.Controllers.EfrsbMessageSettingsController.GetEfrsbMessageSettingsOrDefault(assport)
+    Public Shared Function GetNextSessionText(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow) As String
+        Dim settings As EfrsbMessageSettingsInfo = OBVEVO.Interop.Controllers.EfrsbMessageSettingsController.GetEfrsbMessageSettingsOrDefault(procedureRow)
         If (settings.ShowDateNextCourtHearing) Then
-            Return Interop.Elrolor.Controller.EfrsbMessageTextHelper.GetNextCourtHearingText(assport, Nothing)
+            Return Interop.Elrolor.Controller.EfrsbMessageTextHelper.GetNextCourtHearingText(procedureRow, Nothing)
         End If
         Return String.Empty
     End Function
 
-    Public Sub SendDatamartStatistic(reditorClaim As Interop.Datamart.DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
+    Public Sub SendDatamartStatistic(section As Interop.Datamart.DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
         ' CType throws InvalidCastException unless the base controller instance is a
         ' MainController. This method has no Try, so the exception reaches the caller.
         Dim controller = CType(OBVEVO.UIBase.AMABaseController.Instance, MainController)
-        controller.DoSendStatisticToDatamart(reditorClaim, Nothing)
+        controller.DoSendStatisticToDatamart(section, Nothing)
     End Sub
 End Class
 End Namespace
