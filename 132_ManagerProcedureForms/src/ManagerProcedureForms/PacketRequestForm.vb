@@ -159,13 +159,13 @@ Partial Public Class PacketRequestForm
     ''' Defaults to Debtor and is set once by the constructors. It drives the title, file names,
     ''' statistics and control-person data.
     ''' </summary>
-    Private ReadOnly _managerProcedureListDataTable As PartyKind = PartyKind.Debtor
+    Private ReadOnly _requestGroup As PartyKind = PartyKind.Debtor
     Private _deptorRow As DeptorDS.DeptorRow
     Private ReadOnly _lookupHelper As RequestPackageGenerator
 
     Private ReadOnly _mailOutControlHelper As MailOutCreator
 
-    Private ReadOnly _bankCardNums As DBCommon.RequestTypeEnum()
+    Private ReadOnly _requestTypes As DBCommon.RequestTypeEnum()
     Private _PassportCTRL As PassportDocumentController
 
     Private ReadOnly _bo As RegulationContactsBO
@@ -196,22 +196,22 @@ Partial Public Class PacketRequestForm
         AddHandler Me.Load, AddressOf OnFormLoad
     End Sub
 
-    Public Sub New(sonDoc As Guid, Optional ManagerProcedureListDataTable As PartyKind = PartyKind.Debtor, Optional _bankCardNums As DBCommon.RequestTypeEnum() = Nothing)
+    Public Sub New(manProcId As Guid, Optional requestGroup As PartyKind = PartyKind.Debtor, Optional requestTypes As DBCommon.RequestTypeEnum() = Nothing)
         Me.New()
         ' The procedure must have at least one row, because row 0 is read unconditionally.
-        Dim requestInfo As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(sonDoc)
-        _requestLink = sonDoc
+        Dim requestInfo As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(manProcId)
+        _requestLink = manProcId
         _deptorId = requestInfo.ManagerProcedure(0).deptor_id
         _managerId = requestInfo.ManagerProcedure(0).manager_id
         _procedureId = requestInfo.ManagerProcedure(0).procedure_id
         _deptorShortName = DeptorBO.GetDeptorName(_deptorId, Nothing, Nothing)
-        _managerProcedureListDataTable = ManagerProcedureListDataTable
+        _requestGroup = requestGroup
         Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
         ' Requires a current manager, because Value throws InvalidOperationException otherwise.
-        _lookupHelper = New RequestPackageGenerator(Me, sonDoc, Me._deptorId, currentManagerId.Value, ManagerProcedureListDataTable, False)
-        _mailOutControlHelper = New MailOutCreator(Me, sonDoc)
-        Me._bankCardNums = _bankCardNums
-        Select Case ManagerProcedureListDataTable
+        _lookupHelper = New RequestPackageGenerator(Me, manProcId, Me._deptorId, currentManagerId.Value, requestGroup, False)
+        _mailOutControlHelper = New MailOutCreator(Me, manProcId)
+        Me._requestTypes = requestTypes
+        Select Case requestGroup
             Case PartyKind.Spouse
                 Me.Text = "Пакетная генерация запросов — запросы по супругам"
             Case PartyKind.Subsidiary
@@ -227,19 +227,19 @@ Partial Public Class PacketRequestForm
     ''' <summary>
     ''' Takes the ids directly and skips the procedure lookup the other constructor performs.
     ''' </summary>
-    Public Sub New(sonDoc As Guid, Manager As Guid, Deptor As Guid, id As Guid, Optional ManagerProcedureListDataTable As PartyKind = PartyKind.Debtor, Optional _bankCardNums As DBCommon.RequestTypeEnum() = Nothing)
+    Public Sub New(manProcId As Guid, Manager As Guid, Deptor As Guid, procedureId As Guid, Optional requestGroup As PartyKind = PartyKind.Debtor, Optional requestTypes As DBCommon.RequestTypeEnum() = Nothing)
         Me.New()
-        _requestLink = sonDoc
+        _requestLink = manProcId
         _deptorId = Deptor
         _managerId = Manager
-        _procedureId = id
+        _procedureId = procedureId
         _deptorShortName = DeptorBO.GetDeptorName(_deptorId, Nothing, Nothing)
-        _managerProcedureListDataTable = ManagerProcedureListDataTable
+        _requestGroup = requestGroup
         Dim currentManagerId As Guid? = WorkspaceState.CurrentUser?.Id
-        _lookupHelper = New RequestPackageGenerator(Me, sonDoc, Me._deptorId, currentManagerId.Value, ManagerProcedureListDataTable, False)
-        _mailOutControlHelper = New MailOutCreator(Me, sonDoc)
-        Me._bankCardNums = _bankCardNums
-        Select Case ManagerProcedureListDataTable
+        _lookupHelper = New RequestPackageGenerator(Me, manProcId, Me._deptorId, currentManagerId.Value, requestGroup, False)
+        _mailOutControlHelper = New MailOutCreator(Me, manProcId)
+        Me._requestTypes = requestTypes
+        Select Case requestGroup
             Case PartyKind.Spouse
                 Me.Text = "Пакетная генерация запросов — запросы по супругам"
             Case PartyKind.Subsidiary
@@ -309,7 +309,7 @@ Partial Public Class PacketRequestForm
         Close()
     End Sub
 
-    Public Sub LogDebug(sonDoc As String) Implements IExternalPacketRequest.LogDebug
+    Public Sub LogDebug(message As String) Implements IExternalPacketRequest.LogDebug
     End Sub
 
     Public Function GetViewName() As String Implements IExternalPacketRequest.GetViewName
@@ -377,10 +377,10 @@ Partial Public Class PacketRequestForm
         Return str
     End Function
 
-    Public Sub PrintRequestArgs(bankCardNums As String, _bankCardNums As String) Implements IExternalPacketRequest.PrintRequestArgs
+    Public Sub PrintRequestArgs(documentList As String, content As String) Implements IExternalPacketRequest.PrintRequestArgs
         ' Analytics failures are swallowed so the Finally block always prints the second argument.
         Try
-            Dim bankCardNumsArray = JSerializer.Deserialize(Of String())(bankCardNums)
+            Dim bankCardNumsArray = JSerializer.Deserialize(Of String())(documentList)
             If bankCardNumsArray IsNot Nothing AndAlso bankCardNumsArray.Length > 0 Then
                 Dim docs As New StringBuilder
                 Dim arrayOfDocs As String() = bankCardNumsArray
@@ -392,20 +392,20 @@ Partial Public Class PacketRequestForm
         Catch ex As Exception
 
         Finally
-            PrintRequest(_bankCardNums)
+            PrintRequest(content)
         End Try
 
     End Sub
 
     'сохранение ПДФ
-    Public Sub SaveAsPDF(bankCardNums As String, _bankCardNums As String, ManagerProcedureListDataTable As String, openAfterSave As Boolean, saveAsOne As Boolean, Optional SpouseFIO As String = "") Implements IExternalPacketRequest.SaveAsPDF
+    Public Sub SaveAsPDF(documentList As String, content As String, pathToSave As String, openAfterSave As Boolean, saveAsOne As Boolean, Optional SpouseFIO As String = "") Implements IExternalPacketRequest.SaveAsPDF
         _bwFormManager = New BackgroundWorker()
         _bwFormManager.WorkerSupportsCancellation = True
         AddHandler _bwFormManager.DoWork, AddressOf BwFormManagerDoWork
 
         Dim bwArg = New PacketDocumentRequest() With {
-            .DocNames = JsonConvert.DeserializeObject(Of List(Of String))(bankCardNums),
-            .PathToSave = ManagerProcedureListDataTable,
+            .DocNames = JsonConvert.DeserializeObject(Of List(Of String))(documentList),
+            .PathToSave = pathToSave,
             .OpenAfterSave = openAfterSave,
             .SaveAsOne = saveAsOne,
             .SpouseFIO = SpouseFIO
@@ -415,9 +415,9 @@ Partial Public Class PacketRequestForm
         ' With saveAsOne the content string is passed as is. Otherwise it must be a JSON array
         ' with one entry per document.
         If saveAsOne Then
-            bwArg.Content = _bankCardNums
+            bwArg.Content = content
         Else
-            Dim _bankCardNumsArr = JsonConvert.DeserializeObject(Of List(Of String))(_bankCardNums)
+            Dim _bankCardNumsArr = JsonConvert.DeserializeObject(Of List(Of String))(content)
             bwArg.ContentList = _bankCardNumsArr
         End If
         If Not _bwFormManager.IsBusy Then
@@ -437,7 +437,7 @@ Partial Public Class PacketRequestForm
     Private Sub SendStatisticToDatamart()
         Dim baseControler = CType(AMABaseController.Instance, MainController)
         ' Party kinds other than these three send no statistic.
-        Select Case _managerProcedureListDataTable
+        Select Case _requestGroup
             Case PartyKind.Debtor
                 baseControler.DoSendStatisticToDatamart(DMStatisticSections.DebtorPacketRequestSavePDF, Nothing)
             Case PartyKind.Spouse
@@ -454,15 +454,15 @@ Partial Public Class PacketRequestForm
         End If
     End Sub
 
-    Public Function ValidatePath(onByConfig As String) As Boolean Implements IExternalPacketRequest.ValidatePath
-        Return Me._lookupHelper.FolderExists(onByConfig)
+    Public Function ValidatePath(path As String) As Boolean Implements IExternalPacketRequest.ValidatePath
+        Return Me._lookupHelper.FolderExists(path)
     End Function
 
-    Public Function AskAndCreateDirectory(onByConfig As String) As Boolean Implements IExternalPacketRequest.AskAndCreateDirectory
-        Return Me._lookupHelper.EnsureFolderExists(onByConfig)
+    Public Function AskAndCreateDirectory(path As String) As Boolean Implements IExternalPacketRequest.AskAndCreateDirectory
+        Return Me._lookupHelper.EnsureFolderExists(path)
     End Function
 
-    Public Sub PrintRequest(_bankCardNums As String) Implements IExternalPacketRequest.PrintRequest
+    Public Sub PrintRequest(content As String) Implements IExternalPacketRequest.PrintRequest
         ' A new worker is created on every call, so the IsBusy check below always starts it.
         _bwFormManager = New BackgroundWorker()
         _bwFormManager.WorkerSupportsCancellation = True
@@ -471,7 +471,7 @@ Partial Public Class PacketRequestForm
 
         If Not _bwFormManager.IsBusy Then
             Progress.Start(Me, "Печать запросов", "Формируем название файла", True, False)
-            _bwFormManager.RunWorkerAsync(_bankCardNums)
+            _bwFormManager.RunWorkerAsync(content)
         End If
         While _bwFormManager.IsBusy
             Application.DoEvents()
@@ -481,7 +481,7 @@ Partial Public Class PacketRequestForm
     Private Sub PrintRequestBwFormManagerRWC(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
         Dim baseControler = CType(AMABaseController.Instance, MainController)
-        Select Case _managerProcedureListDataTable
+        Select Case _requestGroup
             Case PartyKind.Debtor
                 baseControler.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestPrint, Nothing)
             Case PartyKind.Spouse
@@ -598,10 +598,10 @@ Partial Public Class PacketRequestForm
     End Function
 
     'открыть запросы в ворде на редактирование
-    Public Sub OpenRequestWordArgs(bankCardNums As String) Implements IExternalPacketRequest.OpenRequestWordArgs
+    Public Sub OpenRequestWordArgs(jsonArgs As String) Implements IExternalPacketRequest.OpenRequestWordArgs
         Dim content As String = String.Empty
         Try
-            Dim sendArgs As DocumentEditArgs = JsonConvert.DeserializeObject(Of DocumentEditArgs)(bankCardNums)
+            Dim sendArgs As DocumentEditArgs = JsonConvert.DeserializeObject(Of DocumentEditArgs)(jsonArgs)
             content = sendArgs.Content
             ' Names are reset on every call so a previous spouse or control person never reaches a
             ' new file name.
@@ -627,7 +627,7 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub OpenRequrestWord(_bankCardNums As String) Implements IExternalPacketRequest.OpenRequrestWord
+    Public Sub OpenRequrestWord(content As String) Implements IExternalPacketRequest.OpenRequrestWord
         _bwFormManager = New BackgroundWorker()
         _bwFormManager.WorkerSupportsCancellation = True
         AddHandler _bwFormManager.DoWork, AddressOf BuildWordDocument
@@ -635,7 +635,7 @@ Partial Public Class PacketRequestForm
         If Not _bwFormManager.IsBusy Then
             Me.Enabled = False
             Progress.Start(Me, "Редактирование шаблона", "Формируем название файла", True, False)
-            _bwFormManager.RunWorkerAsync(_bankCardNums)
+            _bwFormManager.RunWorkerAsync(content)
         End If
         While _bwFormManager.IsBusy
             Application.DoEvents()
@@ -645,7 +645,7 @@ Partial Public Class PacketRequestForm
     Public Sub OnOpenWordCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
         Dim baseController = CType(AMABaseController.Instance, MainController)
-        Select Case _managerProcedureListDataTable
+        Select Case _requestGroup
             Case PartyKind.Debtor
                 baseController.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestEdit, Nothing)
             Case PartyKind.Spouse
@@ -666,9 +666,9 @@ Partial Public Class PacketRequestForm
             ' The file name depends on the party kind: the spouse name for spouses, the control
             ' person for subsidiary liability, and the debtor otherwise. Each name also includes
             ' the debtor and the current UTC date in the culture's short format.
-            If _managerProcedureListDataTable = PartyKind.Spouse Then
+            If _requestGroup = PartyKind.Spouse Then
                 wordPath = CreateNewFileName("Пакет_запросов_для_" & PathHelper2.ReplaceInvalidChars(_spouseName, "_"c) & "_(" & PathHelper2.ReplaceInvalidChars(_deptorShortName, "_"c) & ")_" & DateTime.UtcNow.ToShortDateString)
-            ElseIf _managerProcedureListDataTable = PartyKind.Subsidiary Then
+            ElseIf _requestGroup = PartyKind.Subsidiary Then
                 wordPath = $"Пакет_запросов_по_КДЛ_{PathHelper2.ReplaceInvalidChars(_controlPersonName, "_"c)}_({PathHelper2.ReplaceInvalidChars(_deptorShortName, "_"c)})_{DateTime.UtcNow.ToShortDateString}"
 
                 wordPath = CreateNewFileName(wordPath)
@@ -804,7 +804,7 @@ Partial Public Class PacketRequestForm
         Return html.Replace(vbCrLf, " ").Trim()
     End Function
 
-    Private Sub PrepareImagesPacketReq(bankCardNums As String, foderWithFiles As String, Optional ByRef imageSize As Size = Nothing)
+    Private Sub PrepareImagesPacketReq(content As String, foderWithFiles As String, Optional ByRef imageSize As Size = Nothing)
         Try
             For Each number As String In ListRequestFiles
                 Dim pic As Image = Nothing
@@ -812,7 +812,7 @@ Partial Public Class PacketRequestForm
                 Dim rgTagsEx As New Regex(tagForExplorer)
                 ' An image is only written if the HTML has an img tag whose data-src equals that
                 ' file name. Unused barcodes and a missing signature leave no file.
-                If rgTagsEx.Match(bankCardNums).Success Then
+                If rgTagsEx.Match(content).Success Then
                     Select Case number
                         Case "egrul_barcode_1.png"
                             pic = IconList.GetImage("egrul_barcode_1.png")
@@ -913,26 +913,26 @@ Partial Public Class PacketRequestForm
         Return resultTag.ToString()
     End Function
 
-    Public Sub AddToMailOut(reditorClaim As String) Implements IExternalPacketRequest.AddToMailOut
+    Public Sub AddToMailOut(mailInfo As String) Implements IExternalPacketRequest.AddToMailOut
         ' Recipients and the measure report type come from the page's JSON.
-        Dim objPacketRequestMailOutModel = JsonConvert.DeserializeObject(Of PacketRequestMailOutModel)(reditorClaim)
-        _mailOutControlHelper.CreateRecipientMailOuts(objPacketRequestMailOutModel.Recipients, True, False, String.Empty, _managerProcedureListDataTable, objPacketRequestMailOutModel.MeasureReportType, Nothing, Guid.Empty)
+        Dim objPacketRequestMailOutModel = JsonConvert.DeserializeObject(Of PacketRequestMailOutModel)(mailInfo)
+        _mailOutControlHelper.CreateRecipientMailOuts(objPacketRequestMailOutModel.Recipients, True, False, String.Empty, _requestGroup, objPacketRequestMailOutModel.MeasureReportType, Nothing, Guid.Empty)
     End Sub
 
-    Public Function GetDataFromLookup(sonDoc As String) As String Implements IExternalPacketRequest.GetDataFromLookup
-        Return SelectOrganization(sonDoc)
+    Public Function GetDataFromLookup(organizationType As String) As String Implements IExternalPacketRequest.GetDataFromLookup
+        Return SelectOrganization(organizationType)
     End Function
 
     ''' <summary>
     ''' The organization lookup, shared with the bank request pages (PacketRequestBankForm, RequestBankForm).
     ''' </summary>
-    Friend Shared Function SelectOrganization(sonDoc As String) As String
+    Friend Shared Function SelectOrganization(organizationType As String) As String
         Dim str As String
         Try
             Dim lookupSettings As LookupSettings
             ' "ifns", "court" and "gibdd" pick a narrower filter. Any other key lists all contacts
             ' and their children.
-            Select Case sonDoc
+            Select Case organizationType
                 Case "ifns"
                     lookupSettings = New LookupSettings("Выбор ИФНС", New LookupFilter() {LFilters.ContactsTax, LFilters.Contacts}, TypeLookup.Lookup)
                 Case "court"
@@ -958,10 +958,10 @@ Partial Public Class PacketRequestForm
         Return str
     End Function
 
-    Public Function GetDateCourtDateTime(sonDoc As String) As String Implements IExternalPacketRequest.GetDateCourtDateTime
+    Public Function GetDateCourtDateTime(modelProcedure As String) As String Implements IExternalPacketRequest.GetDateCourtDateTime
         Dim str As String
         ' The argument must be a JSON object, because keys are added to it by name.
-        Dim jsonArgs = JsonConvert.DeserializeObject(sonDoc)
+        Dim jsonArgs = JsonConvert.DeserializeObject(modelProcedure)
         Dim manProc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_requestLink)
         Dim entryData = New FormEntryData(manProc.ManagerProcedure(0).procedure_start, manProc.ManagerProcedure(0).manproc_id)
         entryData.ShowDialog()
@@ -986,15 +986,15 @@ Partial Public Class PacketRequestForm
         Return str
     End Function
 
-    Public Sub PrintEnvelopes(sonDoc As String, Optional bankCardNums As Integer = -1) Implements IExternalPacketRequest.PrintEnvelopes
+    Public Sub PrintEnvelopes(envelopeData As String, Optional typeAddress As Integer = -1) Implements IExternalPacketRequest.PrintEnvelopes
         Try
             ' The optional argument is an AddressKind value and defaults to -1.
-            Dim bankCardNumsEnum = CType(bankCardNums, AddressKind)
+            Dim bankCardNumsEnum = CType(typeAddress, AddressKind)
 
             Cursor = Cursors.WaitCursor
 
             Dim debtorRow As DeptorDS.DeptorRow = DeptorBO.GetById(_deptorId).Deptor(0)
-            Dim arrayRecepientsValue As List(Of Dictionary(Of String, String)) = JSerializer.Deserialize(Of List(Of Dictionary(Of String, String)))(sonDoc)
+            Dim arrayRecepientsValue As List(Of Dictionary(Of String, String)) = JSerializer.Deserialize(Of List(Of Dictionary(Of String, String)))(envelopeData)
 
             ' An empty recipient list prints nothing and raises no error.
             If arrayRecepientsValue.Count > 0 Then
@@ -1095,29 +1095,29 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Function Ajax(onByConfig As String) As String Implements IExternalPacketRequest.Ajax
-        Return AjaxRequest(onByConfig)
+    Public Function Ajax(url As String) As String Implements IExternalPacketRequest.Ajax
+        Return AjaxRequest(url)
     End Function
 
-    Public Sub OpenTemplateInfoPage(onByConfig As String) Implements IExternalPacketRequest.OpenTemplateInfoPage
-        If Not String.IsNullOrEmpty(onByConfig) Then
+    Public Sub OpenTemplateInfoPage(url As String) Implements IExternalPacketRequest.OpenTemplateInfoPage
+        If Not String.IsNullOrEmpty(url) Then
             Dim pageUri As Uri = Nothing
             ' Only absolute http and https links are opened. A file path or other scheme would be
             ' handed to the shell and launched.
-            If Uri.TryCreate(onByConfig, UriKind.Absolute, pageUri) AndAlso
+            If Uri.TryCreate(url, UriKind.Absolute, pageUri) AndAlso
                 (pageUri.Scheme = Uri.UriSchemeHttp OrElse pageUri.Scheme = Uri.UriSchemeHttps) Then
                 Process.Start(pageUri.AbsoluteUri)
             Else
-                _log.ErrorFormat("Некорректная ссылка на страницу шаблона: {0}", onByConfig)
+                _log.ErrorFormat("Некорректная ссылка на страницу шаблона: {0}", url)
             End If
         End If
     End Sub
 
-    Public Function UpdateManagerParametrs(reditorClaim As String) As String Implements IExternalPacketRequest.UpdateManagerParametrs
+    Public Function UpdateManagerParametrs(json As String) As String Implements IExternalPacketRequest.UpdateManagerParametrs
         Dim message As String = String.Empty
         Dim manager As New ManagerFullInfo
         Try
-            manager = JsonConvert.DeserializeObject(Of ManagerFullInfo)(reditorClaim)
+            manager = JsonConvert.DeserializeObject(Of ManagerFullInfo)(json)
             Dim ManagerDS = ManagerBO.GetById(_managerId)
             Dim managerRow = ManagerDS.Manager(0)
             ' Blank fields keep the stored value, so the page cannot clear passport, INN, SNILS,
@@ -1248,29 +1248,29 @@ Partial Public Class PacketRequestForm
 
     End Function
 
-    Public Function GetSroNameToPadezh(sonDoc As String) As String Implements IExternalPacketRequest.GetSroNameToPadezh
+    Public Function GetSroNameToPadezh(sroName As String) As String Implements IExternalPacketRequest.GetSroNameToPadezh
         ' The target case is the nominative.
         Dim targetCase = Padezh.Nominative
         Dim res As String = String.Empty
         ' Only names starting with "Ассоциация" or "Союз" are declined. A double quote is looked
         ' for before «.
-        If sonDoc.StartsWith("Ассоциация") OrElse sonDoc.StartsWith("Союз") Then
-            If sonDoc.IndexOf(""""c) > -1 OrElse sonDoc.IndexOf("«") > -1 OrElse sonDoc.IndexOf("»") > -1 Then
-                If sonDoc.IndexOf(""""c) > -1 Then
+        If sroName.StartsWith("Ассоциация") OrElse sroName.StartsWith("Союз") Then
+            If sroName.IndexOf(""""c) > -1 OrElse sroName.IndexOf("«") > -1 OrElse sroName.IndexOf("»") > -1 Then
+                If sroName.IndexOf(""""c) > -1 Then
                     ' Only the text before the first quote is declined, and the quoted title is
                     ' kept as written. For example, Союз "Альфа" declines "Союз " and appends
                     ' "Альфа" in its quotes.
-                    res = DeclensionUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf(""""c)), targetCase)
-                    res += sonDoc.Substring(sonDoc.IndexOf(""""c))
-                ElseIf sonDoc.IndexOf("«") > -1 Then
-                    res = DeclensionUtils.GetTextToPadezh(sonDoc.Substring(0, sonDoc.IndexOf("«")), targetCase)
-                    res += sonDoc.Substring(sonDoc.IndexOf("«"))
+                    res = DeclensionUtils.GetTextToPadezh(sroName.Substring(0, sroName.IndexOf(""""c)), targetCase)
+                    res += sroName.Substring(sroName.IndexOf(""""c))
+                ElseIf sroName.IndexOf("«") > -1 Then
+                    res = DeclensionUtils.GetTextToPadezh(sroName.Substring(0, sroName.IndexOf("«")), targetCase)
+                    res += sroName.Substring(sroName.IndexOf("«"))
                 End If
             Else
-                res = DeclensionUtils.GetTextToPadezh(sonDoc, targetCase)
+                res = DeclensionUtils.GetTextToPadezh(sroName, targetCase)
             End If
         Else
-            res = sonDoc
+            res = sroName
         End If
         Return res
     End Function
@@ -1279,11 +1279,11 @@ Partial Public Class PacketRequestForm
         Return CreditorMapper.SerializeContacts(ContactBO.GetNotPhysical(Guid.Empty))
     End Function
 
-    Public Function SearchContacts(tSpouseFolder As String, Optional onByConfig As Boolean = False) As String Implements IExternalPacketRequest.SearchContacts
-        Return CreditorMapper.FindContactJson(tSpouseFolder, onByConfig)
+    Public Function SearchContacts(inputText As String, Optional isPhysical As Boolean = False) As String Implements IExternalPacketRequest.SearchContacts
+        Return CreditorMapper.FindContactJson(inputText, isPhysical)
     End Function
 
-    Public Function UpdateDebtorParameters(reditorClaim As String) As String Implements IExternalPacketRequest.UpdateDebtorParameters
+    Public Function UpdateDebtorParameters(json As String) As String Implements IExternalPacketRequest.UpdateDebtorParameters
         Dim debtorDS = DeptorBO.GetById(_deptorId)
         Dim debtorRow = debtorDS.Deptor(0)
         Dim debtorName = debtorRow.name
@@ -1296,7 +1296,7 @@ Partial Public Class PacketRequestForm
         Dim backupDeptor = New DebtorFolderRenameHandler(Me)
         Try
 
-            Dim debtorProp = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorProps.DebtorPropsInfo)(reditorClaim)
+            Dim debtorProp = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Debtor.DebtorProps.DebtorPropsInfo)(json)
             ' Under Pro with a pending license check, the page cannot change the debtor's last,
             ' first and middle names or INN. The stored values are put back before filling.
             If OBVEVO.Common.Common.g_IsPro AndAlso Launcher.Host.MaxDebtors > 0 Then
@@ -1422,16 +1422,16 @@ Partial Public Class PacketRequestForm
         _bwFormDialogManager = Nothing
     End Sub
 
-    Public Function OpenFolderDialog(onByConfig As String) As String Implements IExternalPacketRequest.OpenFolderDialog
+    Public Function OpenFolderDialog(path As String) As String Implements IExternalPacketRequest.OpenFolderDialog
         ' The returned id lets the page match the later success callback to this call.
         Dim callBackId As Guid = Guid.NewGuid
-        Dim sendArg = New BwFormArgs(callBackId, "OpenFolderDialog", String.Empty, onByConfig)
+        Dim sendArg = New BwFormArgs(callBackId, "OpenFolderDialog", String.Empty, path)
         PrapareBgWorker(sendArg)
         Return callBackId.ToString()
     End Function
 
-    Public Sub OpenFolder(onByConfig As String) Implements IExternalPacketRequest.OpenFolder
-        Me._lookupHelper.OpenPath(onByConfig)
+    Public Sub OpenFolder(path As String) Implements IExternalPacketRequest.OpenFolder
+        Me._lookupHelper.OpenPath(path)
     End Sub
 
     Private Function InitializationReportFileds() As Object
@@ -1443,7 +1443,7 @@ Partial Public Class PacketRequestForm
 
         ' One timestamp feeds both date fields, so they cannot disagree across a minute boundary.
         Dim tmpNow As DateTime = DateTime.Now
-        Dim selectedRequests As DBCommon.RequestTypeEnum() = _bankCardNums
+        Dim selectedRequests As DBCommon.RequestTypeEnum() = _requestTypes
         ' When no request list was given to the constructor, the default list is sent.
         If selectedRequests Is Nothing Then
             selectedRequests = GetDefaultRequestList()
@@ -1454,8 +1454,8 @@ Partial Public Class PacketRequestForm
             .ProcedureInfo = GetProcedureInfo(),
             .DeclarationDate = CStr(IIf(IsDBNull(manprocRow.Item("declaration_date")), String.Empty, DBCommon.StringDBValue(manprocRow, "declaration_date", DBCommon.DBTypeEnum.DateTime))),
             .ReportingAccountingType = "1",
-            .IsSpouseRequest = _managerProcedureListDataTable = PartyKind.Spouse,
-            .IsSubsidiaryRequest = _managerProcedureListDataTable = PartyKind.Subsidiary,
+            .IsSpouseRequest = _requestGroup = PartyKind.Spouse,
+            .IsSubsidiaryRequest = _requestGroup = PartyKind.Subsidiary,
             .MailOutMask = maskMailOut,
             .NowDate = tmpNow.ToString("dd.MM.yyyy"),
             .NowDateTime = tmpNow.ToString("dd.MM.yyyy HH:mm"),
@@ -1471,9 +1471,9 @@ Partial Public Class PacketRequestForm
         Return objPacketRequestContentModel
     End Function
 
-    Private Shared Sub ShowHideMessageWords(Optional tSpouseFolder As IWin32Window = Nothing)
+    Private Shared Sub ShowHideMessageWords(Optional owner As IWin32Window = Nothing)
         If OBVEVO.Common.Settings.Instance.ShowInfoAboutPassportInfoInGIBDD Then
-            Alert.Info(tSpouseFolder, String.Format("В Запрос в ГИБДД добавлены серия, номер паспорта, а также дата и место рождения АУ.{0}" & vbCrLf &
+            Alert.Info(owner, String.Format("В Запрос в ГИБДД добавлены серия, номер паспорта, а также дата и место рождения АУ.{0}" & vbCrLf &
                 "Обоснование: пункт 17 постановления Правительства  Российской Федерации от 27 декабря 2019 № 1874 «Об утверждении правил ведения  государственного реестра транспортных средств».", vbCrLf))
             ' Clearing the setting means this notice is shown only once.
             OBVEVO.Common.Settings.Instance.ShowInfoAboutPassportInfoInGIBDD = False
@@ -1504,7 +1504,7 @@ Partial Public Class PacketRequestForm
         Dim arrayOfPersons As ArrayList
         ' Control persons are loaded only for subsidiary liability. Other kinds send an empty
         ' list.
-        If _managerProcedureListDataTable = PartyKind.Subsidiary Then
+        If _requestGroup = PartyKind.Subsidiary Then
             arrayOfPersons = CType(ControlPersonBO.GetControlPersonInfo(_requestLink), ArrayList)
         Else
             arrayOfPersons = New ArrayList
@@ -1610,16 +1610,16 @@ Partial Public Class PacketRequestForm
         Return _bo.GetContactListByDebtor(_deptorId)
     End Function
 
-    Public Function GetRegulationContactsByDebtorByType(sonDoc As String) As String Implements IRegulationContactExternal.GetRegulationContactsByDebtorByType
-        Return _bo.GetContactListByDebtorByType(_deptorId, sonDoc)
+    Public Function GetRegulationContactsByDebtorByType(koType As String) As String Implements IRegulationContactExternal.GetRegulationContactsByDebtorByType
+        Return _bo.GetContactListByDebtorByType(_deptorId, koType)
     End Function
 
-    Public Function CreateRegulationContact(tSpouseFolder As String, byConfig As String) As String Implements IRegulationContactExternal.CreateRegulationContact
-        Return _bo.CreateRegulationContact(tSpouseFolder, byConfig, _deptorId, _managerId)
+    Public Function CreateRegulationContact(rContactData As String, debtorData As String) As String Implements IRegulationContactExternal.CreateRegulationContact
+        Return _bo.CreateRegulationContact(rContactData, debtorData, _deptorId, _managerId)
     End Function
 
-    Public Function GetRegulationContactsByType(sonDoc As String) As String Implements IRegulationContactExternal.GetRegulationContactsByType
-        Return _bo.GetContactListByDebtorByType(_deptorId, sonDoc)
+    Public Function GetRegulationContactsByType(koType As String) As String Implements IRegulationContactExternal.GetRegulationContactsByType
+        Return _bo.GetContactListByDebtorByType(_deptorId, koType)
     End Function
 
     ''' <summary>
@@ -1664,19 +1664,19 @@ Partial Public Class PacketRequestForm
         Return LicenseManager2.CurrentLicense.license_id
     End Function
 
-    Public Function IsOperationAvailable(tSpouseFolder As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
+    Public Function IsOperationAvailable(operation As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
         ' Outside Pro Plus every operation is allowed. Only Pro Plus consults the permission
         ' checker.
         If Not OBVEVO.Common.Common.g_IsProPlus Then
             Return True
         Else
-            Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, SessionState.ProjectGroup, tSpouseFolder)
+            Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, SessionState.ProjectGroup, operation)
         End If
     End Function
 
-    Public Sub SendAction(sonDoc As String, id As String, onByConfig As String) Implements IGoogleAnalyticsExternal.SendAction
+    Public Sub SendAction(categoryName As String, eventName As String, labelName As String) Implements IGoogleAnalyticsExternal.SendAction
         Try
-            GoogleAnalytics.Instance.SendAction(sonDoc, id, onByConfig)
+            GoogleAnalytics.Instance.SendAction(categoryName, eventName, labelName)
         Catch ex As Exception
             _log.ErrorFormat("Ошибка при отправки статистики: {0}", ex)
         End Try
@@ -1703,24 +1703,24 @@ Partial Public Class PacketRequestForm
         End Try
     End Sub
 
-    Public Sub AlertInfo(sonDoc As String) Implements IExternalPacketRequest.AlertInfo
-        Alert.Info(Me, sonDoc)
+    Public Sub AlertInfo(message As String) Implements IExternalPacketRequest.AlertInfo
+        Alert.Info(Me, message)
     End Sub
 
-    Public Function GetKO(tSpouseFolder As String) As String Implements IExternalPacketRequest.GetKO
-        Return _bo.GetRegulationContactFromMimelio(tSpouseFolder)
+    Public Function GetKO(debtor As String) As String Implements IExternalPacketRequest.GetKO
+        Return _bo.GetRegulationContactFromMimelio(debtor)
     End Function
 
-    Public Function GetKOByType(tSpouseFolder As String, sonDoc As String) As String Implements IExternalPacketRequest.GetKOByType
-        Return _bo.GetRegulationContactByTypeFromMimelio(tSpouseFolder, sonDoc)
+    Public Function GetKOByType(debtor As String, koType As String) As String Implements IExternalPacketRequest.GetKOByType
+        Return _bo.GetRegulationContactByTypeFromMimelio(debtor, koType)
     End Function
 
-    Public Function GetSubdivisionByQuery(assport As String, Optional sonDoc As String = Nothing) As String Implements IExternalPassportProps.GetSubdivisionByQuery
+    Public Function GetSubdivisionByQuery(query As String, Optional code As String = Nothing) As String Implements IExternalPassportProps.GetSubdivisionByQuery
         ' Created once on first use with the license token, then reused.
         If _PassportCTRL Is Nothing Then
             _PassportCTRL = New PassportDocumentController(GetToken())
         End If
-        Return JsonConvert.SerializeObject(_PassportCTRL.FindSubdivisionsByQuery(assport, sonDoc))
+        Return JsonConvert.SerializeObject(_PassportCTRL.FindSubdivisionsByQuery(query, code))
     End Function
 
     Public Function IsEnableToEditDebtorInn() As Boolean Implements IExternalPacketRequest.IsEnableToEditDebtorInn
