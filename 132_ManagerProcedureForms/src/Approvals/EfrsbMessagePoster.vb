@@ -96,8 +96,8 @@ Public Class EfrsbMessagePoster
     End Sub
 
 
-    Public Sub SetOwner(ByVal tSpouseFolder As System.Windows.Forms.IWin32Window) Implements IEfrsbPostMessage.SetOwner
-        owner = tSpouseFolder
+    Public Sub SetOwner(ByVal ownerWindow As System.Windows.Forms.IWin32Window) Implements IEfrsbPostMessage.SetOwner
+        owner = ownerWindow
     End Sub
 
     Public Overridable Sub DoPostDemandMessage() Implements IEfrsbPostMessage.DoPostDemandMessage
@@ -114,26 +114,26 @@ Public Class EfrsbMessagePoster
         End If
     End Sub
 
-    Public Sub DoSendStatisticToDatamart(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.DoSendStatisticToDatamart
+    Public Sub DoSendStatisticToDatamart(ByVal statisticNumber As Integer) Implements IEfrsbPostMessage.DoSendStatisticToDatamart
         ' Only these three sections are forwarded to the controller. Any other value is ignored.
-        Select Case reditorClaim
+        Select Case statisticNumber
             Case Interop.Datamart.DMStatisticSections.FormDataAboutMessageEfrsbSave,
                     Interop.Datamart.DMStatisticSections.FindInfoByMessageNumber,
                     Interop.Datamart.DMStatisticSections.ProcedureFinishEFRSB
 
-                GetController.DoSendStatisticToDatamart(CType(reditorClaim, Interop.Datamart.DMStatisticSections), Nothing)
+                GetController.DoSendStatisticToDatamart(CType(statisticNumber, Interop.Datamart.DMStatisticSections), Nothing)
 
         End Select
     End Sub
 
 
-    Public Sub OpenInstruction(ByVal reditorClaim As Integer) Implements IEfrsbPostMessage.OpenInstruction
+    Public Sub OpenInstruction(ByVal instructionNumber As Integer) Implements IEfrsbPostMessage.OpenInstruction
         ' Zero picks the creditor meetings section by default.
-        If reditorClaim = 0 Then
-            reditorClaim = Interop.Instruction.InstructionUrlIds.ChapterMeeting
+        If instructionNumber = 0 Then
+            instructionNumber = Interop.Instruction.InstructionUrlIds.ChapterMeeting
         End If
         ' Opens the URL with the shell's default handler, usually the browser.
-        Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(reditorClaim))
+        Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(instructionNumber))
     End Sub
 
     Public Sub DoServiceFedresursArbitralDecree() Implements IEfrsbPostMessage.DoServiceFedresursArbitralDecree
@@ -194,7 +194,7 @@ Public Class EfrsbMessagePoster
     ''' <summary>
     ''' Получить сообщение из Эфира по номеру
     ''' </summary>
-    Public Function GetInfoByEfrsbMessageNumber(ByVal reditorClaim As String) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo Implements IEfrsbPostMessage.GetInfoByEfrsbMessageNumber
+    Public Function GetInfoByEfrsbMessageNumber(ByVal efrsbMessageNumber As String) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo Implements IEfrsbPostMessage.GetInfoByEfrsbMessageNumber
         ' base_url is shared, so every Client sees it. It is reassigned on each call so that a
         ' changed setting applies to the next request.
         Interop.Elrolor.Clients.Client.base_url = OBVEVO.Common.Settings.Instance.BaseEfrsbUrl
@@ -203,10 +203,10 @@ Public Class EfrsbMessagePoster
         ' Failures are logged but not rethrown. The caller then gets Nothing, the same result as
         ' when no message was returned.
         Try
-            nextTaskQueue = creditorClaimOrder.Получить_сообщение_по_номеру(reditorClaim)
+            nextTaskQueue = creditorClaimOrder.Получить_сообщение_по_номеру(efrsbMessageNumber)
         Catch ex As Exception
             ' The log line shows a placeholder in place of the license token.
-            logger.ErrorFormat("url - {0}/efrsb/ama-api.php/message?number={1}&auth=(Токен). Произошла ошибка при получении сообщения по номеру - {2}", Interop.Elrolor.Clients.Client.base_url, reditorClaim, ex)
+            logger.ErrorFormat("url - {0}/efrsb/ama-api.php/message?number={1}&auth=(Токен). Произошла ошибка при получении сообщения по номеру - {2}", Interop.Elrolor.Clients.Client.base_url, efrsbMessageNumber, ex)
         End Try
 
         Return ToClientInfo(nextTaskQueue)

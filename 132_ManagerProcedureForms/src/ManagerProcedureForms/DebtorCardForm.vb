@@ -114,17 +114,17 @@ Partial Public Class DebtorCardForm
                         })
     End Function
 
-    Public Sub SaveDebtorCardExternal(ByVal _bankCardNums As String) Implements IExternalDebtorCard.SaveDebtorCardExternal
+    Public Sub SaveDebtorCardExternal(ByVal debtorCardContent As String) Implements IExternalDebtorCard.SaveDebtorCardExternal
         ' Rights are checked again here because the page can call this method whatever
         ' GetAccessGranted returned.
         If Not _accessGranted Then
             Alert.Warning(Me, "Недостаточно прав")
             Return
         End If
-        _savedBankCardNums = _bankCardNums
+        _savedBankCardNums = debtorCardContent
 
         Dim serializer As New JavaScriptSerializer
-        Dim data = serializer.Deserialize(Of Object)(_bankCardNums)
+        Dim data = serializer.Deserialize(Of Object)(debtorCardContent)
 
         If _isNew Then
             Dim cardRow As DebtorBankCardDS.DebtorBankCardRow

@@ -75,7 +75,7 @@ Namespace ManagerProcedureForms
             Return Nothing
         End Function
 
-        Public Function GetLivingWageDeptor(bankCardNums As String) As String Implements ILivingWageBridge.GetLivingWageDeptor
+        Public Function GetLivingWageDeptor(addressText As String) As String Implements ILivingWageBridge.GetLivingWageDeptor
             Dim result = String.Empty
             Try
                 Dim reglamentID = ""
@@ -86,7 +86,7 @@ Namespace ManagerProcedureForms
                 ' Access holds if either the support date or the trial date has not yet passed.
                 Dim hasReglamentAccess As Boolean = WorkspaceState.MaxSupportDate >= DateTime.Now Or WorkspaceState.MaxTrialDate >= DateTime.Now
                 _livingWageInfo = New LivingWageInfo(WorkspaceState.CurrentManagerId, reglamentID, LicenseManager2.DefaultContractNumber, WorkspaceState.ProductEdition, hasReglamentAccess)
-                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(bankCardNums, WorkspaceState.CurrentManagerId)
+                Dim livingWageModel As SubLevelResponce = _livingWageInfo.GetLivingWageInfo(addressText, WorkspaceState.CurrentManagerId)
                 ' Returns an empty string when the service returns nothing or any error occurs.
                 ' Errors are only logged.
                 If livingWageModel IsNot Nothing Then

@@ -459,8 +459,8 @@ Namespace ManagerProcedureForms
       End If
     End Sub
 
-    Public Sub OpenKadArbitr(reditorClaim As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr, IManagerProcedureForm.OpenKadArbitr
-      OBVEVO.Interop.Arbitr.OpenPageOfActOnArbitr(reditorClaim)
+    Public Sub OpenKadArbitr(caseNumber As String) Implements IManagerProcedurePropsExternal.OpenKadArbitr, IManagerProcedureForm.OpenKadArbitr
+      OBVEVO.Interop.Arbitr.OpenPageOfActOnArbitr(caseNumber)
     End Sub
 
 #End Region

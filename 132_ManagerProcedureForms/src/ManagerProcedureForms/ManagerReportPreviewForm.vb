@@ -161,7 +161,7 @@ Namespace ManagerProcedureForms
 
 #End Region
 
-        Public Function GetViewContent(Optional assport As String = "") As String Implements IManagerReportPreviewExternal.GetViewContent
+        Public Function GetViewContent(Optional dateReportText As String = "") As String Implements IManagerReportPreviewExternal.GetViewContent
             ' Part of the shared preview interface that this form does not serve. Any call from
             ' the page throws.
             Throw New NotSupportedException()

@@ -115,12 +115,12 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Сохраняем дату приема заявления в БД
         ''' </summary>
-        ''' <param name="sonDoc"></param>
-        Public Sub SaveDateAcceptanceApp(sonDoc As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.SaveDateAcceptanceApp
+        ''' <param name="dateTimeAcceptance"></param>
+        Public Sub SaveDateAcceptanceApp(dateTimeAcceptance As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.SaveDateAcceptanceApp
 
             Dim managerProcedure As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
 
-            DBCommon.SetDbValue(managerProcedure.ManagerProcedure(0), "declaration_date", sonDoc, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(managerProcedure.ManagerProcedure(0), "declaration_date", dateTimeAcceptance, DBCommon.DBTypeEnum.Date)
 
             ManagerProcedureBO.Update(managerProcedure, Nothing)
         End Sub
@@ -300,12 +300,12 @@ Namespace ManagerProcedureForms
         ''' Prints synchronously on the UI thread. The temp name gets UTC ticks for uniqueness, and
         ''' invalid path characters in the debtor name become "_".
         ''' </summary>
-        Public Sub PrintBank(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintBank
+        Public Sub PrintBank(content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintBank
             Dim docName = "Пакет_запросов_в_банк_для_" & PathHelper2.ReplaceInvalidChars(_deptorName, "_"c) & "_" & DateTime.UtcNow.Ticks.ToString
             Dim FilePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), String.Format("{0}.html", docName))
             Using writer As New StreamWriter(FilePath, False, System.Text.Encoding.UTF8)
 
-                writer.Write(_bankCardNums)
+                writer.Write(content)
             End Using
 
             ComBO.PrintHtmlWordDocument(FilePath, Nothing, False, Nothing)
@@ -324,7 +324,7 @@ Namespace ManagerProcedureForms
         ''' ["a","b"] gives "a_b_". Parse or analytics errors are swallowed, and Finally always
         ''' starts the print.
         ''' </summary>
-        Public Sub PrintRequestArgs(getJson As String, _bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintRequestArgs
+        Public Sub PrintRequestArgs(getJson As String, content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintRequestArgs
             Try
                 Dim list = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of String())(getJson)
                 If list IsNot Nothing And list.Length > 0 Then
@@ -340,13 +340,13 @@ Namespace ManagerProcedureForms
                 End If
             Catch ex As Exception
             Finally
-                PrintRequest(_bankCardNums)
+                PrintRequest(content)
 
             End Try
 
         End Sub
 
-        Public Sub PrintRequest(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintRequest
+        Public Sub PrintRequest(content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.PrintRequest
             ' A new worker is created on every call and replaces the field, so IsBusy on it is
             ' always False at the check below.
             worker = New BackgroundWorker()
@@ -355,7 +355,7 @@ Namespace ManagerProcedureForms
             AddHandler worker.RunWorkerCompleted, AddressOf worker_RunWorkerCompleted
             If Not worker.IsBusy Then
                 Progress.Start(Me, "Печать запросов", "Формируем название файла", True, False)
-                worker.RunWorkerAsync(_bankCardNums)
+                worker.RunWorkerAsync(content)
 
             End If
             ' Pumps the message loop until the worker finishes, so the script call returns only
@@ -1077,7 +1077,7 @@ Namespace ManagerProcedureForms
         ''' Same pattern as PrintRequestArgs: analytics are optional, and Finally always builds and
         ''' opens the Word packet.
         ''' </summary>
-        Public Sub OpenRequestWordArgs(getJson As String, _bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequestWordArgs
+        Public Sub OpenRequestWordArgs(getJson As String, content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequestWordArgs
             Try
                 Dim list = New System.Web.Script.Serialization.JavaScriptSerializer().Deserialize(Of String())(getJson)
                 If list IsNot Nothing And list.Length > 0 Then
@@ -1094,7 +1094,7 @@ Namespace ManagerProcedureForms
                 End If
             Catch ex As Exception
             Finally
-                OpenRequrestWord(_bankCardNums)
+                OpenRequrestWord(content)
 
             End Try
         End Sub
@@ -1389,7 +1389,7 @@ Namespace ManagerProcedureForms
             Return onlypath
         End Function
 
-        Public Sub OpenRequrestWord(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequrestWord
+        Public Sub OpenRequrestWord(content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequrestWord
             worker = New BackgroundWorker()
             worker.WorkerSupportsCancellation = True
             AddHandler worker.DoWork, AddressOf BuildWordDocumentAsync
@@ -1400,7 +1400,7 @@ Namespace ManagerProcedureForms
                 ' OnWordBuildCompleted.
                 Me.Enabled = False
                 Progress.Start(Me, "Редактирование шаблона", "Формируем название файла", True, False)
-                worker.RunWorkerAsync(_bankCardNums)
+                worker.RunWorkerAsync(content)
 
             End If
             ' Pumps the message loop until the Word build finishes, so the script call returns

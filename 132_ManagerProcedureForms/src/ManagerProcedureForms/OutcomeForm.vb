@@ -158,7 +158,7 @@ Public Class OutcomeForm
         Return json.Serialize(_result)
     End Function
 
-    Public Function CreateOutcome(reditorClaim As String) As Boolean Implements IAccountTransactionOutcome.CreateOutcome
+    Public Function CreateOutcome(model As String) As Boolean Implements IAccountTransactionOutcome.CreateOutcome
 
 
         Try
@@ -196,7 +196,7 @@ Public Class OutcomeForm
         ' The page's JSON must have "outcome", "payment" and "commission" at the root. "outcome"
         ' needs "accountGroup" and "reason", and "payment" needs "claimQueue" and "sum". A missing
         ' key throws KeyNotFoundException.
-        Dim outcome = DirectCast(serializer.DeserializeObject(reditorClaim), IDictionary(Of String, Object))
+        Dim outcome = DirectCast(serializer.DeserializeObject(model), IDictionary(Of String, Object))
 
         Dim _outcome = DirectCast(outcome("outcome"), IDictionary(Of String, Object))
         m_AccountDS = New AccountDS

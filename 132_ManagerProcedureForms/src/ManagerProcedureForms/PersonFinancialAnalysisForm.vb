@@ -178,15 +178,15 @@ Public Class PersonFinancialAnalysisForm
     ''' as text, for example "1" gives pensioner_sum. Non-numeric text makes CType throw. Any other
     ''' number returns an empty string.
     ''' </summary>
-    Public Function GetLivingWageAfterChangeWorkerCategory(assport As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
+    Public Function GetLivingWageAfterChangeWorkerCategory(workerCategory As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
         Dim livingWage As String = String.Empty
         If (m_livingWageDeptor <> String.Empty) Then
             Dim values As Dictionary(Of String, Object) = New JavaScriptSerializer().Deserialize(Of Dictionary(Of String, Object))(m_livingWageDeptor)
             If (values IsNot Nothing) Then
-                If (values.ContainsKey("employable_sum") AndAlso values("employable_sum") IsNot Nothing AndAlso CType(assport, Double) = 2) Then
+                If (values.ContainsKey("employable_sum") AndAlso values("employable_sum") IsNot Nothing AndAlso CType(workerCategory, Double) = 2) Then
                     livingWage = values("employable_sum").ToString()
                 End If
-                If (values.ContainsKey("pensioner_sum") AndAlso values("pensioner_sum") IsNot Nothing AndAlso CType(assport, Double) = 1) Then
+                If (values.ContainsKey("pensioner_sum") AndAlso values("pensioner_sum") IsNot Nothing AndAlso CType(workerCategory, Double) = 1) Then
                     livingWage = values("pensioner_sum").ToString()
                 End If
             End If

@@ -189,9 +189,9 @@ Public Class RecipientsForm
     ''' This returns at once with a new callback id. The edited contact arrives later through
     ''' window.externalObj.success with the same id.
     ''' </summary>
-    Public Function OpenContactProps(sonDoc As String) As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.OpenContactProps
+    Public Function OpenContactProps(contact_id As String) As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.OpenContactProps
         Dim mcUuid As Guid = Guid.NewGuid()
-        RunDesctopFormBeginInvoke(New OBVEVO.WebForms.Model.BwFormArgs(mcUuid, "OpenContactProps", String.Empty, sonDoc))
+        RunDesctopFormBeginInvoke(New OBVEVO.WebForms.Model.BwFormArgs(mcUuid, "OpenContactProps", String.Empty, contact_id))
         Return mcUuid.ToString
     End Function
 
@@ -214,8 +214,8 @@ Public Class RecipientsForm
     ''' The argument is the JSON array of recipients from the page. If it does not parse, the
     ''' exception leaves the dialog open without setting DialogResult.
     ''' </summary>
-    Public Sub OkForm(_bankCardNums As String) Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.OkForm
-        Dim recipients As OBVEVO.RecipientsSerialization.RecipientsModel() = JsonConvert.DeserializeObject(Of OBVEVO.RecipientsSerialization.RecipientsModel())(_bankCardNums)
+    Public Sub OkForm(recipientsJson As String) Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.OkForm
+        Dim recipients As OBVEVO.RecipientsSerialization.RecipientsModel() = JsonConvert.DeserializeObject(Of OBVEVO.RecipientsSerialization.RecipientsModel())(recipientsJson)
         Me._selectedRecipients = recipients
         Me.DialogResult = DialogResult.OK
         Me.Close()
@@ -223,8 +223,8 @@ Public Class RecipientsForm
 
     Private _backgroundWorker As BackgroundWorker
 
-    Public Function GetKO(tSpouseFolder As String) As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.GetKO
-        Dim contact = _regulationContactsBO.GetRegulationContactFromMimelio(tSpouseFolder)
+    Public Function GetKO(debtor As String) As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.GetKO
+        Dim contact = _regulationContactsBO.GetRegulationContactFromMimelio(debtor)
         Return contact
     End Function
 End Class

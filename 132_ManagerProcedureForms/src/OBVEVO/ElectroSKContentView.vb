@@ -296,7 +296,7 @@ Public Class ElectroSKContentView
 
     End Sub
 
-    Public Function IsOperationAvailable(reditorClaim As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
+    Public Function IsOperationAvailable(operationName As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
         ' Without ProPlus every operation is allowed.
         If Not g_IsProPlus Then
             Return True
