@@ -55,34 +55,34 @@ Namespace Accounting
         ''' <summary>
         ''' Проверяет наличие всех необходимых данных для формирования и публикации сообщения.
         ''' </summary>
-        ''' <param name="onByConfig">Объект, который нужно проверить.</param>
+        ''' <param name="tabItem">Объект, который нужно проверить.</param>
         ''' <returns>Возвращает результат проверки.</returns>
-        Private Shared Function CheckTabItemInfoForExistData(onByConfig As TabItemInfo) As Boolean
+        Private Shared Function CheckTabItemInfoForExistData(tabItem As TabItemInfo) As Boolean
             ' Both ids must be non-empty; otherwise no dialog is shown and the result is False.
-            Return Not onByConfig Is Nothing AndAlso
-                onByConfig.ManagerProcedure.ManProcId <> Guid.Empty AndAlso
-                onByConfig.ManagerProcedure.DebtorId <> Guid.Empty
+            Return Not tabItem Is Nothing AndAlso
+                tabItem.ManagerProcedure.ManProcId <> Guid.Empty AndAlso
+                tabItem.ManagerProcedure.DebtorId <> Guid.Empty
         End Function
 
         ''' <summary>
         ''' Из вкладки получает данные по сообщению ЕФРСБ и возвращает его описание.
         ''' </summary>
-        ''' <param name="onByConfig">Вкладка, из которой нужно получить данные.</param>
+        ''' <param name="tabItem">Вкладка, из которой нужно получить данные.</param>
         ''' <returns>Возвращает описание сообщения ЕФРСБ.</returns>
-        Private Shared Function GetDataAboutMessageEfrsbModelBy(onByConfig As TabItemInfo) As GARTARO.AutomationEFRSB.Models.DataAboutMessageEfrsbModel
-            Dim publicationDemand As EfrsbDemandInfo = onByConfig.PublicationDemand
+        Private Shared Function GetDataAboutMessageEfrsbModelBy(tabItem As TabItemInfo) As GARTARO.AutomationEFRSB.Models.DataAboutMessageEfrsbModel
+            Dim publicationDemand As EfrsbDemandInfo = tabItem.PublicationDemand
             Dim ArbitralDecreeType As Interop.Elrolor.Model.ArbitralDecreeType = Nothing
-            ArbitralDecreeType = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetArbitralDecreeByProcedure(OBVEVO.Data.DBCommon.GetProcedureType(onByConfig.ManagerProcedure.ProcedureId, Nothing))
+            ArbitralDecreeType = GARTARO.AutomationEFRSB.Controllers.DataAboutMessageEfrsbController.GetArbitralDecreeByProcedure(OBVEVO.Data.DBCommon.GetProcedureType(tabItem.ManagerProcedure.ProcedureId, Nothing))
             Dim dataAboutMessage = New GARTARO.AutomationEFRSB.Models.DataAboutMessageEfrsbModel() With {
-                .DebtorId = onByConfig.ManagerProcedure.DebtorId,
-                .ManProcId = onByConfig.ManagerProcedure.ManProcId,
-                .ProcedureName = String.Format("{0}, {1}", onByConfig.ManagerProcedure.DebtorName, onByConfig.ManagerProcedure.ProcedureShortName),
+                .DebtorId = tabItem.ManagerProcedure.DebtorId,
+                .ManProcId = tabItem.ManagerProcedure.ManProcId,
+                .ProcedureName = String.Format("{0}, {1}", tabItem.ManagerProcedure.DebtorName, tabItem.ManagerProcedure.ProcedureShortName),
                 .MessageType = Interop.Elrolor.Model.MessageType.ArbitralDecree,
                 .ArbitralDecreeType = ArbitralDecreeType
             }
             With dataAboutMessage
                 ' The start date is used only when the resolution date is Nothing.
-                .NeedOccurrenceDate = If(onByConfig.ManagerProcedure.ProcedureStartResoluteDate, onByConfig.ManagerProcedure.ProcedureStartDate)
+                .NeedOccurrenceDate = If(tabItem.ManagerProcedure.ProcedureStartResoluteDate, tabItem.ManagerProcedure.ProcedureStartDate)
                 .MessageNumber = publicationDemand.MessageNumber
                 .MessageDate = publicationDemand.MessageDate
                 ' Removing hyphens gives the 32-digit form, the same as ToString("N") in the
@@ -99,23 +99,23 @@ Namespace Accounting
         ''' <summary>
         ''' Устанавливает все данные для формирования сообщения.
         ''' </summary>
-        ''' <param name="sonDoc">Сообщение, в котором нужно установить необходимые данные.</param>
-        ''' <param name="onByConfig">Вкладка из которой брать данные, по которым будем устанавливать данные в сообщение.</param>
-        Private Shared Sub SetMainDataInSonDoc(sonDoc As EfrsbMessagePoster, onByConfig As TabItemInfo)
-            sonDoc.ManProcId = onByConfig.ManagerProcedure.ManProcId
+        ''' <param name="messagePoster">Сообщение, в котором нужно установить необходимые данные.</param>
+        ''' <param name="tabItem">Вкладка из которой брать данные, по которым будем устанавливать данные в сообщение.</param>
+        Private Shared Sub SetMainDataInSonDoc(messagePoster As EfrsbMessagePoster, tabItem As TabItemInfo)
+            messagePoster.ManProcId = tabItem.ManagerProcedure.ManProcId
         End Sub
 
         ''' <summary>
         ''' Сохраняет данные в БД по информации о ПЮЛ из интерфейса в БД.
         ''' </summary>
-        ''' <param name="onByConfig">Вкладка, по которой будем сохранять данные.</param>
+        ''' <param name="tabItem">Вкладка, по которой будем сохранять данные.</param>
         ''' <param name="model">Модель, по которой будем сохранять состояние в БД.</param>
-        Private Shared Sub SaveEfrsbDemandToDB(onByConfig As TabItemInfo, model As GARTARO.AutomationEFRSB.Models.DataAboutMessageEfrsbModel)
+        Private Shared Sub SaveEfrsbDemandToDB(tabItem As TabItemInfo, model As GARTARO.AutomationEFRSB.Models.DataAboutMessageEfrsbModel)
             Dim efrsbDemandDS As New GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS
             Dim efrsbDemandRow = efrsbDemandDS.EfrsbDemand.NewEfrsbDemandRow()
             efrsbDemandRow.id = Guid.NewGuid()
             efrsbDemandDS.EfrsbDemand.AddEfrsbDemandRow(efrsbDemandRow)
-            Dim currentEfrsbDemandId = onByConfig.PublicationDemand.Id
+            Dim currentEfrsbDemandId = tabItem.PublicationDemand.Id
             If currentEfrsbDemandId <> Guid.Empty Then
                 ' An existing tab id replaces the new one, and AcceptChanges marks the row
                 ' Unchanged. The values set next then make it Modified, so UpdateAll updates that
@@ -130,16 +130,16 @@ Namespace Accounting
             GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.UpdateAll(efrsbDemandDS, dbConn, Nothing)
             CloseDbConnect(dbConn)
 
-            SetEfrsbDemandDataToTabItem(onByConfig, efrsbDemandRow)
+            SetEfrsbDemandDataToTabItem(tabItem, efrsbDemandRow)
         End Sub
 
         ''' <summary>
         ''' Устанавливает данные из датасета в состояние вкладки.
         ''' </summary>
-        ''' <param name="onByConfig">Вкладка, в которой нужно устанавливать данные.</param>
+        ''' <param name="tabItem">Вкладка, в которой нужно устанавливать данные.</param>
         ''' <param name="row">Датасет с данными, иоторые нужно установить.</param>
-        Private Shared Sub SetEfrsbDemandDataToTabItem(onByConfig As TabItemInfo, row As GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS.EfrsbDemandRow)
-            With onByConfig.PublicationDemand
+        Private Shared Sub SetEfrsbDemandDataToTabItem(tabItem As TabItemInfo, row As GARTARO.EFRSB.DB.Datasets.EfrsbDemandDS.EfrsbDemandRow)
+            With tabItem.PublicationDemand
                 .Id = row.id
                 .MessageNumber = If(row.Ismessage_numberNull, Nothing, row.message_number)
                 .MessageDate = If(row.Ismessage_dateNull, CType(Nothing, Date?), row.message_date)
@@ -150,27 +150,27 @@ Namespace Accounting
         ''' <summary>
         ''' Форма для показа пользователю которая позволяет указать все необходимые данные для формирования сообщения.
         ''' </summary>
-        ''' <param name="sonDoc">Сообщение, в котором уже должно быть заполнено все необходимые данные.</param>
-        ''' <param name="onByConfig">Вкладка, по которой показываем форму.</param>
+        ''' <param name="messagePoster">Сообщение, в котором уже должно быть заполнено все необходимые данные.</param>
+        ''' <param name="tabItem">Вкладка, по которой показываем форму.</param>
         ''' <returns>Возвращает True, если пользователь подтвердил данные, и False если пользователь отказался от формы.</returns>
-        Private Shared Function ShowDialogDataAboutMessageEfrsbFormBy(sonDoc As EfrsbMessagePoster,
+        Private Shared Function ShowDialogDataAboutMessageEfrsbFormBy(messagePoster As EfrsbMessagePoster,
                                                                   AFormDataAboutMessageEfrsbSetting As GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting,
-                                                                  onByConfig As TabItemInfo, ByRef ManagerProcedureListDataTable As Boolean,
+                                                                  tabItem As TabItemInfo, ByRef anyConfirmed As Boolean,
                                                                   Optional owner As System.Windows.Forms.IWin32Window = Nothing) As Boolean
-            ' One sonDoc is shared by all procedures, so its ManProcId is reassigned before each
+            ' One messagePoster is shared by all procedures, so its ManProcId is reassigned before each
             ' dialog.
-            SetMainDataInSonDoc(sonDoc, onByConfig)
-            Dim dataAboutMessageEfrsb = GetDataAboutMessageEfrsbModelBy(onByConfig)
-            Using formDataAboutMessageEfrsb As New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb(dataAboutMessageEfrsb, sonDoc, AFormDataAboutMessageEfrsbSetting)
+            SetMainDataInSonDoc(messagePoster, tabItem)
+            Dim dataAboutMessageEfrsb = GetDataAboutMessageEfrsbModelBy(tabItem)
+            Using formDataAboutMessageEfrsb As New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb(dataAboutMessageEfrsb, messagePoster, AFormDataAboutMessageEfrsbSetting)
                 If formDataAboutMessageEfrsb.ShowDialog(owner) = DialogResult.OK Then
                     ' This is set on any confirmed dialog and never reset, so the final result
                     ' means at least one message was confirmed.
-                    ManagerProcedureListDataTable = True
+                    anyConfirmed = True
                     Dim modelForSave = formDataAboutMessageEfrsb.GetDataInfo
                     'Сохраняем в БД данные о новой вкладке (тоже заливаем в отдельном потоке).
                     'Я не жду выполнения этой таски, так как это лишь вспомогательные данные, чтобы не загружать сеть, и увеличивать время ожидания отправки сообщения
                     'Итак, мы сейчас закончим отправлять это сообщение, и будет перерисовываться список. Так что можно не торопиться с сохранением состояния в БД по нашей вкладке.
-                    AddTaskInTasksDB(Task.Run(Sub() SaveEfrsbDemandToDB(onByConfig, modelForSave)))
+                    AddTaskInTasksDB(Task.Run(Sub() SaveEfrsbDemandToDB(tabItem, modelForSave)))
                     ' False ends the walk; True moves on to the next procedure.
                     Return formDataAboutMessageEfrsb.IsGoToNext
                 End If
@@ -179,8 +179,8 @@ Namespace Accounting
         End Function
 
         Private Shared Function ShowDialogDataAboutMessageEfrsbForms(queryInfo As QueryInfo, itemsByManProcId As Dictionary(Of Guid, TabItemInfo),
-                                                                     sonDoc As EfrsbMessagePoster, AFormDataAboutMessageEfrsbSetting As GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting,
-                                                                     ByRef ManagerProcedureListDataTable As Boolean,
+                                                                     messagePoster As EfrsbMessagePoster, AFormDataAboutMessageEfrsbSetting As GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting,
+                                                                     ByRef anyConfirmed As Boolean,
                                                                      Optional owner As System.Windows.Forms.IWin32Window = Nothing) As Boolean
             ' Keys are copied to an array because the loop assigns into the dictionary, and on
             ' .NET Framework that assignment invalidates a live Keys enumerator.
@@ -191,7 +191,7 @@ Namespace Accounting
                     itemsByManProcId(manProcId) = IntroductionOfTheProcedureTabController.GetTabItem(queryInfo, manProcId)
                     If itemsByManProcId(manProcId) Is Nothing Then Return False 'Что то пошло не так, валим с ошибкой из нашей функции.
                 End If
-                If Not ShowDialogDataAboutMessageEfrsbFormBy(sonDoc, AFormDataAboutMessageEfrsbSetting, itemsByManProcId(manProcId), ManagerProcedureListDataTable, owner) Then Return False
+                If Not ShowDialogDataAboutMessageEfrsbFormBy(messagePoster, AFormDataAboutMessageEfrsbSetting, itemsByManProcId(manProcId), anyConfirmed, owner) Then Return False
             Next
             Return True
         End Function
@@ -220,7 +220,7 @@ Namespace Accounting
         Private Shared Function ImplementDoMessageEfrsb(queryInfo As QueryInfo, Optional owner As System.Windows.Forms.IWin32Window = Nothing) As Boolean
             If Not CheckTabItemInfoForExistData(queryInfo.SelectedTabItem) Then Return False
             Dim itemsByManProcId = GetItemsByIdFrom(queryInfo)
-            Dim sonDoc As New EfrsbMessagePoster With {
+            Dim messagePoster As New EfrsbMessagePoster With {
                 .FormDataAboutMessageEfrsbSetting = New GARTARO.Data.CS.FedresursMessages.FormFedresursMessagePrepare.FormFedresursMessagePrepareSetting With {
                     .HideFedresursMessageNumber = True,
                     .HidePublishedCheckBox = True
@@ -229,13 +229,13 @@ Namespace Accounting
             Dim AFormDataAboutMessageEfrsbSetting = New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb.FormDataAboutMessageEfrsbSetting With {
                 .ShowGoToTheNextMessageBtn = If(itemsByManProcId.Count > 1, True, False)
             }
-            Dim ManagerProcedureListDataTable As Boolean = False
+            Dim anyConfirmed As Boolean = False
             ' The inner walk returns True only when every procedure was confirmed with go-to-next,
             ' and then it restarts from the first procedure. It ends only when a dialog is
             ' cancelled or not advanced, or when a tab cannot be loaded.
             Do
-            Loop While ShowDialogDataAboutMessageEfrsbForms(queryInfo, itemsByManProcId, sonDoc, AFormDataAboutMessageEfrsbSetting, ManagerProcedureListDataTable, owner) 'До тех пор,
-            Return ManagerProcedureListDataTable
+            Loop While ShowDialogDataAboutMessageEfrsbForms(queryInfo, itemsByManProcId, messagePoster, AFormDataAboutMessageEfrsbSetting, anyConfirmed, owner) 'До тех пор,
+            Return anyConfirmed
         End Function
 #End Region
 
