@@ -5,38 +5,38 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Получение полного имени топового каталога
         ''' </summary>
-        ''' <param name="onByConfig">Наименование каталога</param>
+        ''' <param name="folder">Наименование каталога</param>
         ''' <returns>Полное имя корневого каталога</returns>
         Public Shared Function GetTopLevelFolder( _
-            ByVal onByConfig As String) As String
+            ByVal folder As String) As String
             ' Example: "C:\Windows\System32" has root "C:\", and the loop climbs until the parent
             ' is the root, giving "C:\Windows". A root path is returned unchanged.
-            If (Not IsRootPath(onByConfig)) Then
-                Dim rootDir = Directory.GetDirectoryRoot(onByConfig)
-                Do While (Directory.GetParent(onByConfig).FullName <> rootDir)
-                    onByConfig = Directory.GetParent(onByConfig).FullName
+            If (Not IsRootPath(folder)) Then
+                Dim rootDir = Directory.GetDirectoryRoot(folder)
+                Do While (Directory.GetParent(folder).FullName <> rootDir)
+                    folder = Directory.GetParent(folder).FullName
                 Loop
             End If
 
-            Return onByConfig
+            Return folder
         End Function
 
         ''' <summary>
         ''' Проверка - является ли переданный каталог корневым
         ''' </summary>
-        ''' <param name="onByConfig">Наименование каталога</param>
+        ''' <param name="folder">Наименование каталога</param>
         Public Shared Function IsRootPath( _
-            ByVal onByConfig As String) As Boolean
+            ByVal folder As String) As Boolean
             ' This is an exact string comparison, so "C:\" is a root and "C:\Windows" is not.
-            Return onByConfig = Directory.GetDirectoryRoot(onByConfig)
+            Return folder = Directory.GetDirectoryRoot(folder)
         End Function
 
         ''' <summary>
         ''' Проверка, что выбранная директория не равна каталогу Windows
         ''' </summary>
-        ''' <param name="onByConfig">Каталог, указанный пользователем</param>
+        ''' <param name="folder">Каталог, указанный пользователем</param>
         Public Shared Function IsOutsideSystemFolder( _
-             ByVal onByConfig As String) As Boolean
+             ByVal folder As String) As Boolean
 
             Dim lndWindowsDir = Environment.GetFolderPath( _
                 Environment.SpecialFolder.System)
@@ -46,8 +46,8 @@ Namespace ManagerProcedureForms
 
             ' An empty choice counts as outside. Only an exact match after NormalizePath is
             ' rejected; a subfolder differs as a string and returns True.
-            If onByConfig <> String.Empty Then
-                Return Not PathHelper2.IsSamePath(onByConfig, WindowsDir)
+            If folder <> String.Empty Then
+                Return Not PathHelper2.IsSamePath(folder, WindowsDir)
             Else
                 Return True
             End If
@@ -56,9 +56,9 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Проверка, что выбранная директория не равна общесистемным каталогам
         ''' </summary>
-        ''' <param name="onByConfig">Каталог, указанный пользователем</param>
+        ''' <param name="folder">Каталог, указанный пользователем</param>
         Public Shared Function IsOutsideProgramFolders( _
-             ByVal onByConfig As String) As Boolean
+             ByVal folder As String) As Boolean
 
             Dim ProgramFilesDir = PathHelper2.GetTopLevelFolder(Environment.GetFolderPath( _
                  Environment.SpecialFolder.ProgramFiles))
@@ -69,12 +69,12 @@ Namespace ManagerProcedureForms
             Dim CommonDocsDir = PathHelper2.GetTopLevelFolder(Environment.GetFolderPath( _
                  Environment.SpecialFolder.CommonApplicationData))
 
-            If onByConfig <> String.Empty Then
+            If folder <> String.Empty Then
                 ' Each special folder is first reduced to its first level below the root. And does
                 ' not short-circuit, so all three are compared.
-                Return Not PathHelper2.IsSamePath(onByConfig, ProgramFilesDir) And _
-                    Not PathHelper2.IsSamePath(onByConfig, CommonProgramFilesDir) And _
-                    Not PathHelper2.IsSamePath(onByConfig, CommonDocsDir)
+                Return Not PathHelper2.IsSamePath(folder, ProgramFilesDir) And _
+                    Not PathHelper2.IsSamePath(folder, CommonProgramFilesDir) And _
+                    Not PathHelper2.IsSamePath(folder, CommonDocsDir)
             Else
                 Return True
             End If
@@ -83,9 +83,9 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Проверка, что выбранная директория не равна личным каталогам 
         ''' </summary>
-        ''' <param name="onByConfig">Каталог, указанный пользователем</param>
+        ''' <param name="folder">Каталог, указанный пользователем</param>
         Public Shared Function IsOutsideUserFolders( _
-             ByVal onByConfig As String) As Boolean
+             ByVal folder As String) As Boolean
 
             ' Unlike the checks above, these folders are compared as returned, without reducing
             ' them to the top level.
@@ -98,10 +98,10 @@ Namespace ManagerProcedureForms
             Dim DesktopDir = Environment.GetFolderPath( _
                  Environment.SpecialFolder.Desktop)
 
-            If onByConfig <> String.Empty Then
-                Return Not PathHelper2.IsSamePath(onByConfig, PersonalDir) And _
-                    Not PathHelper2.IsSamePath(onByConfig, AppdataDir) And _
-                    Not PathHelper2.IsSamePath(onByConfig, DesktopDir)
+            If folder <> String.Empty Then
+                Return Not PathHelper2.IsSamePath(folder, PersonalDir) And _
+                    Not PathHelper2.IsSamePath(folder, AppdataDir) And _
+                    Not PathHelper2.IsSamePath(folder, DesktopDir)
             Else
                 Return True
             End If
@@ -111,16 +111,16 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Получение родительского каталога
         ''' </summary>
-        ''' <param name="onByConfig">Наименование каталога</param>
+        ''' <param name="folder">Наименование каталога</param>
         ''' <returns>Полное имя родительского каталога</returns>
         Public Shared Function GetParentOrSelf( _
-              ByVal onByConfig As String) As String
+              ByVal folder As String) As String
             ' A root has no parent, so it is returned as is.
-            If (PathHelper2.IsRootPath(onByConfig)) Then
-                Return onByConfig
+            If (PathHelper2.IsRootPath(folder)) Then
+                Return folder
             Else
-                Dim lndParentDirName As String = Directory.GetParent(onByConfig).FullName
-                Return Directory.GetParent(onByConfig).FullName
+                Dim lndParentDirName As String = Directory.GetParent(folder).FullName
+                Return Directory.GetParent(folder).FullName
             End If
         End Function
 
@@ -145,14 +145,14 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Преобразование каталога в нижний регистр и удаление завершающего '\'
         ''' </summary>
-        ''' <param name="onByConfig">Преобразуемый каталог</param>
+        ''' <param name="folder">Преобразуемый каталог</param>
         ''' <returns>Преобразованный каталог</returns>
         Public Shared Function NormalizePath( _
-            ByVal onByConfig As String) As String
-            Dim normalizedPath As String = onByConfig.Replace("/", "\")
+            ByVal folder As String) As String
+            Dim normalizedPath As String = folder.Replace("/", "\")
             ' The empty check stops Substring from getting a length of -1. Only one trailing
             ' separator is removed, so "C:/Windows/" becomes "c:\windows" and "C:\" becomes "c:".
-            If onByConfig <> String.Empty AndAlso normalizedPath.LastIndexOf("\") = normalizedPath.Length - 1 Then
+            If folder <> String.Empty AndAlso normalizedPath.LastIndexOf("\") = normalizedPath.Length - 1 Then
                 normalizedPath = normalizedPath.Substring(0, normalizedPath.Length - 1)
             End If
             Return normalizedPath.ToLower
