@@ -5,8 +5,8 @@ Public Class CardIndexController : Inherits ManagerProcedureForms.AnalyticsContr
     ' Основной контролер
     Shared Property AnalyticsCardIndexControllerInstance As CardIndexController = Nothing
 
-    Public Sub New(ByVal assport As UIBase.IView)
-        MyBase.New(assport)
+    Public Sub New(ByVal view As UIBase.IView)
+        MyBase.New(view)
         ' The shared property holds the most recently constructed instance.
         AnalyticsCardIndexControllerInstance = Me
     End Sub

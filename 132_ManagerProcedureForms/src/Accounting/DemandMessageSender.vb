@@ -8,10 +8,10 @@ Public Class DemandMessageSender
     ''' <summary>
     ''' The owner window is optional and may stay Nothing.
     ''' </summary>
-    Sub New(ByVal sonDoc As Guid, ByVal _bankCardNums As GARTARO.CreditorRegistry.Models.CreditorStatementInfo, Optional ByVal tSpouseFolder As IWin32Window = Nothing)
+    Sub New(ByVal sonDoc As Guid, ByVal _bankCardNums As GARTARO.CreditorRegistry.Models.CreditorStatementInfo, Optional ByVal owner As IWin32Window = Nothing)
         Me.msgSonDocument = sonDoc
         getBankCardNums = _bankCardNums
-        bridgeTSpouseFolder = tSpouseFolder
+        bridgeTSpouseFolder = owner
     End Sub
 
 

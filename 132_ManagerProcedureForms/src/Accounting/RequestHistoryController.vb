@@ -5,8 +5,8 @@ Public Class RequestHistoryController : Inherits ManagerProcedureForms.Analytics
     ' Основной контролер
     Shared Property AnalyticsRequestHistoryWEBControllerInstance As RequestHistoryController = Nothing
 
-    Public Sub New(ByVal assport As UIBase.IView)
-        MyBase.New(assport)
+    Public Sub New(ByVal view As UIBase.IView)
+        MyBase.New(view)
         ' The shared property holds the most recently constructed instance.
         AnalyticsRequestHistoryWEBControllerInstance = Me
     End Sub
@@ -21,18 +21,18 @@ Public Class RequestHistoryController : Inherits ManagerProcedureForms.Analytics
     ''' Disabled commands are ignored. Every enabled command passes to the base. Errors are shown,
     ''' not rethrown, and the cursor is always restored.
     ''' </summary>
-    Public Overrides Sub DoCommand(sonDoc As String)
+    Public Overrides Sub DoCommand(command As String)
         ' Determ enabled
-        If EnabledCommand(sonDoc) Then
+        If EnabledCommand(command) Then
             Common.GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
                 ' Execute command
-                Select Case sonDoc
+                Select Case command
 
                 End Select
 
                 ' Пропускаем команду
-                MyBase.DoCommand(sonDoc)
+                MyBase.DoCommand(command)
 
             Catch ex As Exception
                 Common.Alert.ShowErrorBox(ex, Nothing)

@@ -213,20 +213,20 @@ Public Class EfrsbMessagePoster
     End Function
 
 
-    Public Shared Function ToClientInfo(ByVal assport As Interop.Elrolor.Clients.MessageRow) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo
+    Public Shared Function ToClientInfo(ByVal messageRow As Interop.Elrolor.Clients.MessageRow) As OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo
         ' A missing message maps to Nothing rather than to an empty info object.
-        If assport Is Nothing Then Return Nothing
+        If messageRow Is Nothing Then Return Nothing
         Return New OBVEVO.Domain.Efrsb.EfrsbMessageRowClientInfo With {
-                                .Revision = assport.Revision,
-                                .Body = assport.Body,
-                                .Id = assport.id,
-                                .BankruptID = assport.BankruptID,
-                                .ArbitrManagerID = assport.ArbitrManagerID,
-                                .PublishDate = assport.PublishDate,
-                                .MessageInfo_MessageType = assport.MessageInfo_MessageType,
-                                .DecisionType = assport.DecisionType,
-                                .Number = assport.Number,
-                                .MessageGUID = assport.MessageGUID
+                                .Revision = messageRow.Revision,
+                                .Body = messageRow.Body,
+                                .Id = messageRow.id,
+                                .BankruptID = messageRow.BankruptID,
+                                .ArbitrManagerID = messageRow.ArbitrManagerID,
+                                .PublishDate = messageRow.PublishDate,
+                                .MessageInfo_MessageType = messageRow.MessageInfo_MessageType,
+                                .DecisionType = messageRow.DecisionType,
+                                .Number = messageRow.Number,
+                                .MessageGUID = messageRow.MessageGUID
                                 }
     End Function
 

@@ -5,8 +5,8 @@ Public Class ProfileController : Inherits ManagerProcedureForms.AnalyticsControl
     ' Основной контролер
     Shared Property AnalyticsProfileControllerInstance As ProfileController = Nothing
 
-    Public Sub New(ByVal assport As UIBase.IView)
-        MyBase.New(assport)
+    Public Sub New(ByVal view As UIBase.IView)
+        MyBase.New(view)
         AnalyticsProfileControllerInstance = Me
     End Sub
 
@@ -19,13 +19,13 @@ Public Class ProfileController : Inherits ManagerProcedureForms.AnalyticsControl
     ''' <summary>
     ''' Disabled commands are ignored. No command is handled here; all pass to the base.
     ''' </summary>
-    Public Overrides Sub DoCommand(sonDoc As String)
-        If EnabledCommand(sonDoc) Then
+    Public Overrides Sub DoCommand(command As String)
+        If EnabledCommand(command) Then
             Common.GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
-                Select Case sonDoc
+                Select Case command
                 End Select
-                MyBase.DoCommand(sonDoc)
+                MyBase.DoCommand(command)
             Catch ex As Exception
                 ' Errors are shown to the user and not rethrown. Finally restores the cursor in
                 ' every case.

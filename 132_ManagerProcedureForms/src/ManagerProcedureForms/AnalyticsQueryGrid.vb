@@ -7,8 +7,8 @@ Namespace ManagerProcedureForms
 Public Class AnalyticsQueryGrid
         Inherits GridViewState
 
-        Public Sub New(ByVal assport As UIBase.IView)
-            MyBase.New(assport)
+        Public Sub New(ByVal view As UIBase.IView)
+            MyBase.New(view)
         End Sub
 
         Public Overrides ReadOnly Property DataSource() As DataTable

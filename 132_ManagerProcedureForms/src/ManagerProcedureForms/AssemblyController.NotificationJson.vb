@@ -251,9 +251,9 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Copies identity and address fields and leaves the recipient unchecked.
         ''' </summary>
-        Public Function ToNotifyMember(reditorClaim As CreditorMember) As NotifyMember
-            Return New NotifyMember() With {.IsChecked = False, .Id = reditorClaim.Id, .FullName = reditorClaim.FullName,
-                                            .Address = reditorClaim.Address, .Passport = reditorClaim.Passport}
+        Public Function ToNotifyMember(member As CreditorMember) As NotifyMember
+            Return New NotifyMember() With {.IsChecked = False, .Id = member.Id, .FullName = member.FullName,
+                                            .Address = member.Address, .Passport = member.Passport}
         End Function
 
         Public Function GetCommCreditorsFromLastAssembly(meetings As DataTable) As CommCreditorMember()

@@ -5,13 +5,13 @@ Partial Class DebtorCardsForm
 
     'Форма переопределяет метод Dispose для очистки списка компонентов.
     <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overrides Sub Dispose(ByVal onByConfig As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
-            If onByConfig AndAlso components IsNot Nothing Then
+            If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
         Finally
-            MyBase.Dispose(onByConfig)
+            MyBase.Dispose(disposing)
         End Try
     End Sub
 

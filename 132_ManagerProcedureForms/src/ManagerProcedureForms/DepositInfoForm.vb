@@ -16,13 +16,13 @@ Public Class DepositInfoForm
     ''' <summary>
     ''' Конструктор
     ''' </summary>
-    Public Sub New(ByVal reditorClaim As ManagerProcedure.InfoAboutDeposit)
+    Public Sub New(ByVal depositInfo As ManagerProcedure.InfoAboutDeposit)
 
         ' Этот вызов является обязательным для конструктора форм Windows.
         InitializeComponent()
 
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        Me._infoAboutDeposit = reditorClaim
+        Me._infoAboutDeposit = depositInfo
 
         ' A stored sum of zero or less shows the default 25000 instead.
         tbOnDeposit.Text = If(Me._infoAboutDeposit.TransferredToDeposit > 0, Util.FormatCurrency(Me._infoAboutDeposit.TransferredToDeposit), Util.FormatCurrency(25000D))

@@ -505,7 +505,7 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' When no owner window is given, the main form is used as the dialog owner.
         ''' </summary>
-        Public Sub ShowBackgroundTasks(Optional ByVal tSpouseFolder As IWin32Window = Nothing)
+        Public Sub ShowBackgroundTasks(Optional ByVal owner As IWin32Window = Nothing)
             ' The controller is bound to the current employer's Id. WorkspaceState.CurrentUser
             ' must be set before this is called.
             Dim tController As IBackgroudTasksController = New BackgroundTasksController(WorkspaceState.CurrentUser.Id,
@@ -530,7 +530,7 @@ Namespace ManagerProcedureForms
 
                 ' ShowDialog blocks until the user closes the window. The refresh that follows
                 ' therefore runs after close, while the form has not yet been disposed.
-                mForm.ShowDialog(If(tSpouseFolder, Me.AMAState.MainForm))
+                mForm.ShowDialog(If(owner, Me.AMAState.MainForm))
                 ' The refresh is called with Nothing after the dialog closes, on the manager
                 ' created in this call.
                 tBPMan.UpdateViewForNewData(Nothing)

@@ -213,43 +213,43 @@ Partial Public Class ManagerProcedureForm
     End Sub
 
 
-    Private Sub CreateMainAccount(ByVal reditorClaim As ManagerProcedureDS.ManagerProcedureRow, ByVal tSpouseFolder As OBVEVO.Data.AccountDS)
-        Dim res = AccountBO.NewAccountRow(tSpouseFolder)
-        res.manproc_id = reditorClaim.manproc_id
+    Private Sub CreateMainAccount(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow, ByVal accounts As OBVEVO.Data.AccountDS)
+        Dim res = AccountBO.NewAccountRow(accounts)
+        res.manproc_id = procedureRow.manproc_id
         res.inreport = True
         res.account_name = "Основной"
         res.account_group = 1
         res.is_main = True
         res.is_show_in_accounting_summary = True
-        tSpouseFolder.Account.AddAccountRow(res)
-        AccountBO.Create(tSpouseFolder, Decimal.Zero, Nothing)
+        accounts.Account.AddAccountRow(res)
+        AccountBO.Create(accounts, Decimal.Zero, Nothing)
     End Sub
 
 
-    Private Sub CreateCashAccount(ByVal reditorClaim As ManagerProcedureDS.ManagerProcedureRow, ByVal tSpouseFolder As OBVEVO.Data.AccountDS)
-        Dim res = AccountBO.NewAccountRow(tSpouseFolder)
-        res.manproc_id = reditorClaim.manproc_id
+    Private Sub CreateCashAccount(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow, ByVal accounts As OBVEVO.Data.AccountDS)
+        Dim res = AccountBO.NewAccountRow(accounts)
+        res.manproc_id = procedureRow.manproc_id
         res.inreport = True
         res.account_name = "Касса"
         res.account_group = 2
         res.is_main = False
         res.is_show_in_accounting_summary = True
-        tSpouseFolder.Account.AddAccountRow(res)
-        AccountBO.Create(tSpouseFolder, Decimal.Zero, Nothing)
+        accounts.Account.AddAccountRow(res)
+        AccountBO.Create(accounts, Decimal.Zero, Nothing)
     End Sub
 
 
-    Private Sub CreateOwnFundsAccount(ByVal reditorClaim As ManagerProcedureDS.ManagerProcedureRow, ByVal tSpouseFolder As OBVEVO.Data.AccountDS)
-        Dim res = AccountBO.NewAccountRow(tSpouseFolder)
-        res.manproc_id = reditorClaim.manproc_id
+    Private Sub CreateOwnFundsAccount(ByVal procedureRow As ManagerProcedureDS.ManagerProcedureRow, ByVal accounts As OBVEVO.Data.AccountDS)
+        Dim res = AccountBO.NewAccountRow(accounts)
+        res.manproc_id = procedureRow.manproc_id
         ' The own-funds account is left out of reports but still shows in the accounting summary.
         res.inreport = False
         res.account_name = "Собственные средства АУ"
         res.account_group = 0
         res.is_main = False
         res.is_show_in_accounting_summary = True
-        tSpouseFolder.Account.AddAccountRow(res)
-        AccountBO.Create(tSpouseFolder, Decimal.Zero, Nothing)
+        accounts.Account.AddAccountRow(res)
+        AccountBO.Create(accounts, Decimal.Zero, Nothing)
     End Sub
 
     Private Sub SyncCurrentRequirements(ByVal row As ManagerProcedureDS.ManagerProcedureRow)

@@ -4,13 +4,13 @@ Namespace ManagerProcedureForms
 
         'Form overrides dispose to clean up the component list.
         <System.Diagnostics.DebuggerNonUserCode()> _
-        Protected Overrides Sub Dispose(onByConfig As Boolean)
+        Protected Overrides Sub Dispose(disposing As Boolean)
             Try
-                If onByConfig AndAlso components IsNot Nothing Then
+                If disposing AndAlso components IsNot Nothing Then
                     components.Dispose()
                 End If
             Finally
-                MyBase.Dispose(onByConfig)
+                MyBase.Dispose(disposing)
             End Try
         End Sub
 

@@ -58,18 +58,18 @@ Public Class RecipientsForm
         Return jb
     End Function
 
-    Private Sub RunDesctopFormBeginInvoke(tSpouseFolder As OBVEVO.WebForms.Model.BwFormArgs)
+    Private Sub RunDesctopFormBeginInvoke(args As OBVEVO.WebForms.Model.BwFormArgs)
 
         _backgroundWorker = New ComponentModel.BackgroundWorker
         AddHandler _backgroundWorker.DoWork, AddressOf RunDesctopForm
 
         AddHandler _backgroundWorker.RunWorkerCompleted, AddressOf RunDesctopFormCompleted
-        _backgroundWorker.RunWorkerAsync(tSpouseFolder)
+        _backgroundWorker.RunWorkerAsync(args)
 
     End Sub
 
-    Private Sub RunDesctopForm(tSpouseFolder As Object, ManagerProcedureListDataTable As DoWorkEventArgs)
-        Dim tSpouseFolder1 = CType(ManagerProcedureListDataTable.Argument, OBVEVO.WebForms.Model.BwFormArgs)
+    Private Sub RunDesctopForm(sender As Object, e As DoWorkEventArgs)
+        Dim tSpouseFolder1 = CType(e.Argument, OBVEVO.WebForms.Model.BwFormArgs)
         Dim Data = New OBVEVO.WebForms.Model.BwFormArgs(tSpouseFolder1.CallbackId, tSpouseFolder1.FormName, tSpouseFolder1.FormOperation, String.Empty)
         Dim ak = String.Empty
         Try
@@ -147,21 +147,21 @@ Public Class RecipientsForm
                           ' If the FormName is unknown or the dialog is cancelled, ak stays empty,
                           ' and the page gets an empty string.
                           Data.Data = ak
-                          ManagerProcedureListDataTable.Result = Data
+                          e.Result = Data
                       End Sub)
         Catch ex As Exception
 
             Data.Data = "error"
-            ManagerProcedureListDataTable.Result = Data
+            e.Result = Data
 
             log.Error("Произошла ошибка выполнении фоновой операции", ex)
         End Try
     End Sub
 
-    Private Sub RunDesctopFormCompleted(tSpouseFolder As Object, ManagerProcedureListDataTable As RunWorkerCompletedEventArgs)
+    Private Sub RunDesctopFormCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
 
         Try
-            Dim resultData As OBVEVO.WebForms.Model.BwFormArgs = CType(ManagerProcedureListDataTable.Result, OBVEVO.WebForms.Model.BwFormArgs)
+            Dim resultData As OBVEVO.WebForms.Model.BwFormArgs = CType(e.Result, OBVEVO.WebForms.Model.BwFormArgs)
             ' The form may already be closed by the time the worker finishes, and calling script
             ' then would fail.
             If Browser.IsHandleCreated Then

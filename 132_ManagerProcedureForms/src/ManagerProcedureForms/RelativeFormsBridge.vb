@@ -19,8 +19,8 @@ Namespace ManagerProcedureForms
         Private ReadOnly _form As IWin32Window
         Dim _passportController As PassportDocumentController
 
-        Public Sub New(Optional tSpouseFolder As IWin32Window = Nothing)
-            _form = tSpouseFolder
+        Public Sub New(Optional owner As IWin32Window = Nothing)
+            _form = owner
         End Sub
 
 

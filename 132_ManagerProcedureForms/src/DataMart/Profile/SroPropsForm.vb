@@ -34,12 +34,12 @@ Partial Public Class SroPropsForm
         End Get
     End Property
 
-    Public Sub New(assport As OBVEVO.Data.ManagerDS.ManagerRow)
+    Public Sub New(managerRow As OBVEVO.Data.ManagerDS.ManagerRow)
         InitializeComponent()
         ' SetData runs before navigation so _SroProps already holds the row's data when the page
         ' first calls GetViewContent.
-        SetData(assport)
-        managerId = assport.manager_id
+        SetData(managerRow)
+        managerId = managerRow.manager_id
 
         Dim propsPath As String = IO.Path.Combine(OBVEVO.WebForms.Helpers.PathHelper.FormsPath, "sro_props.index.html")
         Dim uri As New Uri(propsPath)
@@ -369,28 +369,28 @@ Partial Public Class SroPropsForm
         Me.Close()
     End Sub
 
-    Private Sub SetData(assport As OBVEVO.Data.ManagerDS.ManagerRow)
+    Private Sub SetData(managerRow As OBVEVO.Data.ManagerDS.ManagerRow)
 
         _SroProps = New ManagerProfile()
-        _SroProps.Details.ShortName = assport.shortsro
-        _SroProps.Details.FullName = assport.memberof
-        _SroProps.Details.INN = assport.sro_inn
-        _SroProps.Details.OGRN = assport.sro_ogrn
-        _SroProps.Details.MemberNo = assport.member_no
+        _SroProps.Details.ShortName = managerRow.shortsro
+        _SroProps.Details.FullName = managerRow.memberof
+        _SroProps.Details.INN = managerRow.sro_inn
+        _SroProps.Details.OGRN = managerRow.sro_ogrn
+        _SroProps.Details.MemberNo = managerRow.member_no
 
         Try
             ' Unreadable JSON is only logged, and Address then keeps whatever ManagerProfile gives
             ' it by default.
-            _SroProps.Details.Address = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Address.AddressModel)(assport.sro_address_json)
+            _SroProps.Details.Address = JsonConvert.DeserializeObject(Of OBVEVO.Domain.Address.AddressModel)(managerRow.sro_address_json)
         Catch ex As Exception
             log.Error("Форма Информация о СРО - Произошла ошибка при десериализации адреса СРО.", ex)
         End Try
 
-        _SroProps.DataMartSettings.Email = assport.datamart_sro_email
-        _SroProps.DataMartSettings.HasAccess = assport.datamart_sro_has_access
+        _SroProps.DataMartSettings.Email = managerRow.datamart_sro_email
+        _SroProps.DataMartSettings.HasAccess = managerRow.datamart_sro_has_access
         ' The load date is copied only when the column holds a value.
-        If Not assport.Isdatamart_sro_access_load_dateNull Then
-            _SroProps.DataMartSettings.SetLoadDate(assport.datamart_sro_access_load_date)
+        If Not managerRow.Isdatamart_sro_access_load_dateNull Then
+            _SroProps.DataMartSettings.SetLoadDate(managerRow.datamart_sro_access_load_date)
         End If
     End Sub
 
