@@ -14,14 +14,14 @@ Public Class AccountTransactionIncomeForm
             Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
-    Sub New(sonDoc As Guid)
+    Sub New(accountId As Guid)
         Me.InitializeComponent()
 
         ' Overrides the 96 DPI baseline set in InitializeComponent, so these lines must stay after
         ' that call.
         AutoScaleDimensions = New Drawing.SizeF(120.0!, 120.0!)
         AutoScaleMode = Windows.Forms.AutoScaleMode.Dpi
-        _accountId = sonDoc
+        _accountId = accountId
 
 
     End Sub

@@ -23,11 +23,11 @@ Public Class DebtorCardsForm
     ''' </summary>
     Private ReadOnly _projectGroup As GARTARO.Domain.ProjectGroup = Nothing
 
-    Public Sub New(ByVal sonDoc As Guid, processesIDVar As Guid, processManagerId As Guid)
+    Public Sub New(ByVal debtorId As Guid, processesIDVar As Guid, processManagerId As Guid)
         InitializeComponent()
 
         _state = New CardState(Me)
-        _state.DebtorID = sonDoc
+        _state.DebtorID = debtorId
         _state.ProcedureID = processesIDVar
         _state.ManProcID = processManagerId
 

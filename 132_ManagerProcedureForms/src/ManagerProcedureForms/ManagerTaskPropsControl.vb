@@ -43,11 +43,11 @@ Namespace ManagerProcedureForms
         Private worker As BackgroundWorker
 
         ''' <summary>
-        ''' Reads row 0 of the procedure, so an unknown sonDoc throws before the control is built.
+        ''' Reads row 0 of the procedure, so an unknown manProcId throws before the control is built.
         ''' The ids are set before InitializeComponent and before the page can call back.
         ''' </summary>
-        Public Sub New(deptorId As Guid, sonDoc As Guid)
-            _manProcId = sonDoc
+        Public Sub New(deptorId As Guid, manProcId As Guid)
+            _manProcId = manProcId
             Dim managerProcedure As ManagerProcedureDS.ManagerProcedureRow = CType(ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure.Rows(0), ManagerProcedureDS.ManagerProcedureRow)
             _managerId = managerProcedure.manager_id
             _procedureId = managerProcedure.procedure_id

@@ -21,7 +21,7 @@ Public Class PersonFinancialAnalysisForm
     Inherits System.Windows.Forms.Form
     Implements IExternalPersonParamsFinanaliz
 
-    Public Sub New(sonDoc As Guid, _manProcId As Guid, manProcParentId As Guid)
+    Public Sub New(deptorId As Guid, _manProcId As Guid, manProcParentId As Guid)
         'This call is required by the designer.
         InitializeComponent()
         ' This is set before NavigateToParamsPage runs, so the page can call back into the form as
@@ -29,7 +29,7 @@ Public Class PersonFinancialAnalysisForm
         WebBrowserFinanalizPerson.ObjectForScripting = Me
         'Add any initialization after the InitializeComponent() call.
 
-        m_DeptorId = sonDoc
+        m_DeptorId = deptorId
 
         m_ManProcId = _manProcId
 

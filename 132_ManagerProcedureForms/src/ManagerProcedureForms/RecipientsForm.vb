@@ -25,7 +25,7 @@ Public Class RecipientsForm
     Private ReadOnly log As ILog = LogManager.GetLogger(GetType(RecipientsForm))
     Private ReadOnly _regulationContactsBO As RegulationContactsBO
 
-    Sub New(sonDoc As Guid)
+    Sub New(managerProcedureId As Guid)
 
         ' Этот вызов является обязательным для конструктора.
         InitializeComponent()
@@ -33,7 +33,7 @@ Public Class RecipientsForm
         _regulationContactsBO = New RegulationContactsBO(OBVEVO.Data.DB.g_Connection, Settings.Instance.ALinkAnalytics, licenseId)
 
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        amonVmodel = New RecipientsBuilder(sonDoc)
+        amonVmodel = New RecipientsBuilder(managerProcedureId)
         ' This is set before Navigate so the page can call the public members of this class
         ' through window.external as soon as it loads.
         Me.Browser.ObjectForScripting = Me

@@ -129,7 +129,7 @@ Partial Public Class UCProcedureSelector
     ''' Refused in offline mode and when no manager data exists. Otherwise runs the registrar and,
     ''' on success, the follow-up dialog.
     ''' </summary>
-    Private Sub RegisterNewProcedure(ByVal sonDoc As Guid)
+    Private Sub RegisterNewProcedure(ByVal managerId As Guid)
         If Settings.Instance.IsLocalDB Then
             Alert.Warning(Nothing, "Регистрация процедуры недоступна в автономном режиме. Для регистрации процедуры перейдите в основной режим.")
             Exit Sub
@@ -142,11 +142,11 @@ Partial Public Class UCProcedureSelector
 
         ' On the ProPlus path the folder arrives empty and is filled from the current manager when
         ' one is set.
-        If sonDoc = Guid.Empty AndAlso WorkspaceState.CurrentUser.ManagerId <> Guid.Empty Then
-            sonDoc = WorkspaceState.CurrentUser.ManagerId
+        If managerId = Guid.Empty AndAlso WorkspaceState.CurrentUser.ManagerId <> Guid.Empty Then
+            managerId = WorkspaceState.CurrentUser.ManagerId
         End If
 
-        Dim processor = New ProcedureRegistrar(sonDoc, WorkspaceState.CurrentUser.Id)
+        Dim processor = New ProcedureRegistrar(managerId, WorkspaceState.CurrentUser.Id)
         Dim registerResult As TempRecordsContainer = processor.RunRegistration()
 
         If registerResult.IsRegisterFinished Then
