@@ -180,7 +180,7 @@ Namespace ManagerProcedureForms
         ''' DocumentGenerationService, while the old path fills the parameters, handles the
         ''' registry, generates and opens the document here, and then restores the edited fields.
         ''' </summary>
-        Private Sub GenerateAndOpenDocument(assignor As Guid, sendCreditors As DateTime, Optional ByVal assport As String = "", Optional ByVal reditorClaim As String = "", Optional isGeneratePackage As Boolean = False, Optional ByVal mailNumber As String = Nothing, Optional ByVal setMailNumber As Boolean = False, Optional ByVal addManagerSign As Boolean = False)
+        Private Sub GenerateAndOpenDocument(assignor As Guid, sendCreditors As DateTime, Optional ByVal assport As String = "", Optional ByVal recipientsJson As String = "", Optional isGeneratePackage As Boolean = False, Optional ByVal mailNumber As String = Nothing, Optional ByVal setMailNumber As Boolean = False, Optional ByVal addManagerSign As Boolean = False)
 
             Dim claim As InternalDS.PropsRow
             Dim rejoinder As InternalDS.PropsRow
@@ -203,7 +203,7 @@ Namespace ManagerProcedureForms
                                                                                   ContinueReasonText,
                                                                                   IsRecepientCourt,
                                                                                   assignor,
-                                                                                  reditorClaim,
+                                                                                  recipientsJson,
                                                                                   addManagerSign,
                                                                                   Me)
                 ' Only the new path makes reloading the archive conditional. The old path always
@@ -219,13 +219,13 @@ Namespace ManagerProcedureForms
                     ' With no creditor claim passed, the recipient field is built from the current
                     ' recipient selection. Otherwise the passed value is formatted as recipients
                     ' JSON.
-                    If String.IsNullOrEmpty(reditorClaim) Then
+                    If String.IsNullOrEmpty(recipientsJson) Then
                         claim.value = RecipientsBuilder.GetSelectionText(Me._procedureId,
                                                                          assignor,
                                                                          Me._generator.GetDocumentExtend,
                                                                          GetRecipients())
                     Else
-                        claim.value = (New RecipientsLetterBuilder(Me._procedureId, "system", True, True)).FormatRecipientsJson(reditorClaim)
+                        claim.value = (New RecipientsLetterBuilder(Me._procedureId, "system", True, True)).FormatRecipientsJson(recipientsJson)
                     End If
                 End If
 
@@ -622,13 +622,13 @@ Namespace ManagerProcedureForms
         ''' list, the first element must be a PropsDataTable and is searched by field name. An empty
         ''' list gives Nothing.
         ''' </summary>
-        Private Function FindDocumentProps(Optional tSpouseFolder As ArrayList = Nothing) As InternalDS.PropsRow
+        Private Function FindDocumentProps(Optional paramFolders As ArrayList = Nothing) As InternalDS.PropsRow
 
-            If tSpouseFolder Is Nothing Then
+            If paramFolders Is Nothing Then
                 Return _generationContext.paramCache.Props.FirstOrDefault(AddressOf RowFilters.Instance.IsReportRecipient)
             Else
-                If tSpouseFolder.Count > 0 Then
-                    Dim typeProp As InternalDS.PropsDataTable = CType((tSpouseFolder(0)), InternalDS.PropsDataTable)
+                If paramFolders.Count > 0 Then
+                    Dim typeProp As InternalDS.PropsDataTable = CType((paramFolders(0)), InternalDS.PropsDataTable)
                     Return typeProp.FirstOrDefault(AddressOf RowFilters.Instance.IsReportRecipientName)
                 End If
             End If
@@ -639,13 +639,13 @@ Namespace ManagerProcedureForms
         ''' Follows the same lookup rules as FindDocumentProps, but for the procedure
         ''' continue-reason field.
         ''' </summary>
-        Private Function FindContinueReasonProps(Optional tSpouseFolder As ArrayList = Nothing) As InternalDS.PropsRow
+        Private Function FindContinueReasonProps(Optional paramFolders As ArrayList = Nothing) As InternalDS.PropsRow
 
-            If tSpouseFolder Is Nothing Then
+            If paramFolders Is Nothing Then
                 Return _generationContext.paramCache.Props.FirstOrDefault(AddressOf RowFilters.Instance.IsProcedureContinueReason)
             Else
-                If tSpouseFolder.Count > 0 Then
-                    Dim typeProp As InternalDS.PropsDataTable = CType((tSpouseFolder(0)), InternalDS.PropsDataTable)
+                If paramFolders.Count > 0 Then
+                    Dim typeProp As InternalDS.PropsDataTable = CType((paramFolders(0)), InternalDS.PropsDataTable)
                     Return typeProp.FirstOrDefault(AddressOf RowFilters.Instance.IsProcedureContinueReasonName)
                 End If
             End If

@@ -22,10 +22,10 @@ Partial Public Class ActionEditForm
 
 
 #Region "Копия параметров"
-    Private Sub ApplyFacsimileParams(ByVal reditorClaim As Boolean, Optional ByRef tSpouseFolder As System.Collections.ArrayList = Nothing)
+    Private Sub ApplyFacsimileParams(ByVal addManagerSign As Boolean, Optional ByRef paramFolders As System.Collections.ArrayList = Nothing)
         Try
 
-            If reditorClaim = False Then
+            If addManagerSign = False Then
                 Dim managerProcedureListCopiedDataRow As InternalDS.PropsRow = _generationContext.paramCache.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeAddressRecord)
 
                 '//если в кэше загружались (НЕ БЫЛИ сохранены) ранее 
@@ -64,12 +64,12 @@ Partial Public Class ActionEditForm
                 End If
 
                 '//удаляем параметры факсимиле
-                If tSpouseFolder IsNot Nothing Then
+                If paramFolders IsNot Nothing Then
 
 
                     ' Each item must be a PropsDataTable. A failed cast or removal is logged and
                     ' the loop moves on to the next table.
-                    For Each vVar In tSpouseFolder
+                    For Each vVar In paramFolders
                         Try
                             Dim rowOwner As InternalDS.PropsDataTable = CType(vVar, InternalDS.PropsDataTable)
                             If rowOwner.FirstOrDefault(Function(r) r.datasource = "bosssignature") IsNot Nothing Then
@@ -101,7 +101,7 @@ Partial Public Class ActionEditForm
 
             Else
                 ' The document's judge name, judge address and linkservices rows are copied back
-                ' to the cache and into every table in tSpouseFolder.
+                ' to the cache and into every table in paramFolders.
                 Dim bankCardNumsCopiedDataRow As InternalDS.PropsRow = _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeNameRecord)
 
                 Dim addressCardNumsCopiedDataRow As InternalDS.PropsRow = _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeAddressRecord)
@@ -137,8 +137,8 @@ Partial Public Class ActionEditForm
                 End If
 
 
-                If tSpouseFolder IsNot Nothing Then
-                    For Each va In tSpouseFolder
+                If paramFolders IsNot Nothing Then
+                    For Each va In paramFolders
                         Try
                             Dim dtProps As InternalDS.PropsDataTable = CType(va, InternalDS.PropsDataTable)
 
@@ -192,7 +192,7 @@ Partial Public Class ActionEditForm
     ''' <summary>
     ''' определение типа отправки, имени и адреса адресата для текущего документа
     ''' </summary>
-    Private Function ResolveDocumentParams(ByVal documentId As Guid, ByVal CreditorId As Guid, ByVal tSpouseFolder As InternalDS.PropsDataTable, ByRef ManagerProcedureListDataTable As Int32, ByRef _CreditorNames As String, ByRef _bankCardNums As String, ByRef idRecord As String, ByRef bankSelectCreditor As String) As Boolean
+    Private Function ResolveDocumentParams(ByVal documentId As Guid, ByVal CreditorId As Guid, ByVal props As InternalDS.PropsDataTable, ByRef mailType As Int32, ByRef _CreditorNames As String, ByRef creditorAddress As String, ByRef idRecord As String, ByRef bankSelectCreditor As String) As Boolean
 
         Dim nameCopiedFieldName As String = String.Empty
         Dim addressCopiedFieldName As String = String.Empty
@@ -206,15 +206,15 @@ Partial Public Class ActionEditForm
             With doc.Document(0)
                 idRecord = .name
                 If Not .Ismail_typeNull Then
-                    ManagerProcedureListDataTable = CInt(.mail_type)
+                    mailType = CInt(.mail_type)
 
                     '// если из-за совместимости тип отправки не указан - ставим по-умолчанию - Почта России
-                    If ManagerProcedureListDataTable = 0 Then
-                        ManagerProcedureListDataTable = 2
+                    If mailType = 0 Then
+                        mailType = 2
                     End If
                 Else
                     '// по-умолчанию - Почта России
-                    ManagerProcedureListDataTable = 2
+                    mailType = 2
                 End If
 
                 ResolveNameAddressParams(documentId, nameCopiedFieldName, addressCopiedFieldName)
@@ -222,17 +222,17 @@ Partial Public Class ActionEditForm
                 ' the address key stops the loop below from overwriting it.
                 If nameCopiedFieldName = "preconstructed.deptorname" Then
                     addressCopiedFieldName = String.Empty
-                    _bankCardNums = DeptorBO.GetDeptorAddress(CreditorId, Nothing, False)
+                    creditorAddress = DeptorBO.GetDeptorAddress(CreditorId, Nothing, False)
                 End If
             End With
         End If
 
-        For Each rowProps As InternalDS.PropsRow In tSpouseFolder
+        For Each rowProps As InternalDS.PropsRow In props
             Dim rowtSpou As String = rowProps.datasource + "." + rowProps.dataname
             ' Keys built in ResolveNameAddressParams are lower-case, while this key keeps the case
             ' stored in the row, so the comparison is case-sensitive.
             If rowtSpou = addressCopiedFieldName Then
-                _bankCardNums = rowProps.value
+                creditorAddress = rowProps.value
             ElseIf rowtSpou = nameCopiedFieldName Then
                 _CreditorNames = rowProps.value
 
@@ -241,9 +241,9 @@ Partial Public Class ActionEditForm
 
         Dim paramManager As New AddresseeForm(idRecord, DateTime.Now)
 
-        If Not String.IsNullOrEmpty(_bankCardNums) AndAlso Not String.IsNullOrEmpty(_CreditorNames) Then
+        If Not String.IsNullOrEmpty(creditorAddress) AndAlso Not String.IsNullOrEmpty(_CreditorNames) Then
 
-            paramManager.AddAddressee(_CreditorNames, _bankCardNums)
+            paramManager.AddAddressee(_CreditorNames, creditorAddress)
             returnValue = True
         End If
 
@@ -256,7 +256,7 @@ Partial Public Class ActionEditForm
             ' column order breaks this.
             Dim propsRowSource As String = CType(propsRow(2), String).ToLower()
             If propsRowSource = "judgeaddress" Then
-                _bankCardNums = propsRow(5).ToString()
+                creditorAddress = propsRow(5).ToString()
             End If
             If propsRowSource = "judgename" Then
                 _CreditorNames = propsRow(5).ToString()
@@ -266,9 +266,9 @@ Partial Public Class ActionEditForm
 
         ' When the cache holds only one of judge name and judge address, it is paired with the
         ' other value taken from the document parameters.
-        If Not String.IsNullOrEmpty(_bankCardNums) AndAlso Not String.IsNullOrEmpty(_CreditorNames) Then
+        If Not String.IsNullOrEmpty(creditorAddress) AndAlso Not String.IsNullOrEmpty(_CreditorNames) Then
 
-            paramManager.AddAddressee(_CreditorNames, _bankCardNums)
+            paramManager.AddAddressee(_CreditorNames, creditorAddress)
             returnValue = True
         End If
 
@@ -296,10 +296,10 @@ Partial Public Class ActionEditForm
         If paramManager.AddresseeMap.Count > 1 Then
             If paramManager.ShowDialog() = DialogResult.OK Then
                 _CreditorNames = paramManager.SelectedAddressee
-                _bankCardNums = paramManager.SelectedValue
+                creditorAddress = paramManager.SelectedValue
             Else
                 _CreditorNames = Nothing
-                _bankCardNums = Nothing
+                creditorAddress = Nothing
             End If
 
         End If
@@ -314,7 +314,7 @@ Partial Public Class ActionEditForm
     ''' <summary>
     ''' определение полных имен параметров имени и адреса, привязанных к документу
     ''' </summary>
-    Private Sub ResolveNameAddressParams(ByVal documentId As Guid, ByRef ManagerProcedureListDataTable As String, ByRef _bankCardNums As String)
+    Private Sub ResolveNameAddressParams(ByVal documentId As Guid, ByRef nameParam As String, ByRef addressParam As String)
         Dim copiedDoc As DocumentDS = DocumentBO.GetById(documentId)
         Dim nameParamDs As ParamsDS
         Dim isAllowedFileExt As Boolean = False
@@ -331,7 +331,7 @@ Partial Public Class ActionEditForm
 
                     nameParamDs = ParamBO.GetByParamId(.r_name)
                     ' Params(0) requires GetByParamId to return at least one row for this id.
-                    ManagerProcedureListDataTable = nameParamDs.Params(0).datasource.ToLower() + "." + nameParamDs.Params(0).dataname.ToLower()
+                    nameParam = nameParamDs.Params(0).datasource.ToLower() + "." + nameParamDs.Params(0).dataname.ToLower()
 
                 End If
 
@@ -339,7 +339,7 @@ Partial Public Class ActionEditForm
                 If Not .Isr_addrNull AndAlso Not isAllowedFileExt Then
 
                     nameParamDs = ParamBO.GetByParamId(.r_addr)
-                    _bankCardNums = nameParamDs.Params(0).datasource.ToLower() + "." + nameParamDs.Params(0).dataname.ToLower()
+                    addressParam = nameParamDs.Params(0).datasource.ToLower() + "." + nameParamDs.Params(0).dataname.ToLower()
 
                 End If
             End With
