@@ -44,7 +44,7 @@ Partial Public Class AssemblyController
     Public Sub SetDocumentsGenerationType(value As Boolean)
         _log.WarnFormat("AssemblyController начали выполнение SetDocumentsGenerationType")
         ' This is a process-wide setting, also forced to True by SendAssemblyDocument when
-        ' byConfig is set.
+        ' isPackage is set.
         OBVEVO.Common.Settings.Instance.ASomeContactInPackage = value
         _log.WarnFormat("AssemblyController закончили выполнение SetDocumentsGenerationType")
     End Sub
@@ -58,7 +58,7 @@ Partial Public Class AssemblyController
     ' The members the page sent with the last SendAssemblyDocument, for AfterFoprmClosedHandler.
     Private _sentPrintMembersJson As String
 
-    Public Sub SendAssemblyDocument(printMembersJson As String, Optional byConfig As Boolean = False)
+    Public Sub SendAssemblyDocument(printMembersJson As String, Optional isPackage As Boolean = False)
         _sentPrintMembersJson = printMembersJson
 
         Dim docGuid As Guid = Nothing
@@ -206,7 +206,7 @@ Partial Public Class AssemblyController
                 Dim document = New ActionEditForm(AMAState.ManProcId, row.action_id, row.document_id, CType(View, Form), True, Nothing, AddressOf AfterFoprmClosedHandler, "")
                 ' This is the same shared setting that SetDocumentsGenerationType writes. It is
                 ' set before ShowDialog so the form sees it while open.
-                If byConfig Then
+                If isPackage Then
                     Settings.Instance.ASomeContactInPackage = True
                 End If
                 document.ShowDialog(CType(View, Form))

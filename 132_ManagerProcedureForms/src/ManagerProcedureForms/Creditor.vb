@@ -222,14 +222,14 @@ Namespace ManagerProcedureForms
         ''' <summary>
         ''' Создание кредитора
         ''' </summary>
-        Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal _bankCardNums As OBVEVO.Analytics.Serialization.ContactLite, ByVal reditorClaim As Boolean, Optional ByVal tSpouseFolder As Boolean = True) As DataRow
+        Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal contact As OBVEVO.Analytics.Serialization.ContactLite, ByVal showForms As Boolean, Optional ByVal forcedShowForms As Boolean = True) As DataRow
 
             ' Builds a creditor contact from analytics data, saves it at once, and may then ask
             ' the user to confirm it in ContactEditForm. Returns the saved row, or Nothing when
             ' ResolveContact gives Nothing or the dialog is not confirmed. In the second case the
             ' saved record has already been deleted again.
             Dim objContactFull As OBVEVO.Analytics.Serialization.ContactFull
-            objContactFull = ResolveContact(_bankCardNums)
+            objContactFull = ResolveContact(contact)
             If Not IsNothing(objContactFull) Then
                 Dim bLockSpouseFolder As Boolean = False 'Устанавливаем признак нужно ли создавать папку под кредирора для бухгалтера
                 'Выполняем добавление в ДатаСет
@@ -265,7 +265,7 @@ Namespace ManagerProcedureForms
                 ' Without a name the contact has to be completed by the user, so an empty lastname
                 ' forces the confirmation dialog even when the caller passed False.
                 If String.IsNullOrEmpty(dr.lastname) Then
-                    reditorClaim = True
+                    showForms = True
                 End If
 
                 Call SplitAddresses(objContactFull, _
@@ -292,15 +292,15 @@ Namespace ManagerProcedureForms
                 ContactController.AddLogsForDataSet(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
                 'Вопросы могут возникнуть, но делаем общий для всех кодеке =)
-                If reditorClaim Then
-                    bLockSpouseFolder = reditorClaim
+                If showForms Then
+                    bLockSpouseFolder = showForms
                 End If
 
 
-                ' The dialog appears only when the caller allows it through tSpouseFolder and a
-                ' claim is flagged. With tSpouseFolder False the contact stays saved without
+                ' The dialog appears only when the caller allows it through forcedShowForms and a
+                ' claim is flagged. With forcedShowForms False the contact stays saved without
                 ' confirmation, even if its name is empty.
-                If tSpouseFolder AndAlso bLockSpouseFolder Then
+                If forcedShowForms AndAlso bLockSpouseFolder Then
                     'Форма выбора папки под кредитора
                     Dim formClSF As New ContactEditForm(True, dr.contact_id, Me.ManProcId, False, False)
                     ' Any result other than OK, including closing the window, removes the contact
@@ -373,10 +373,10 @@ Namespace ManagerProcedureForms
         ''' Same flow as in ContactCreditors. Here the contact type comes from the constructor, and
         ''' the name check below depends on that type.
         ''' </summary>
-        Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal _bankCardNums As OBVEVO.Analytics.Serialization.ContactLite, ByVal reditorClaim As Boolean, Optional ByVal tSpouseFolder As Boolean = True) As DataRow
+        Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal contact As OBVEVO.Analytics.Serialization.ContactLite, ByVal showForms As Boolean, Optional ByVal forcedShowForms As Boolean = True) As DataRow
 
             Dim objContactFull As OBVEVO.Analytics.Serialization.ContactFull
-            objContactFull = ResolveContact(_bankCardNums)
+            objContactFull = ResolveContact(contact)
             If Not IsNothing(objContactFull) Then
                 Dim bLockSpouseFolder As Boolean = False 'Устанавливаем признак нужно ли создавать папку под кредирора для бухгалтера
                 'Выполняем добавление в ДатаСет
@@ -426,12 +426,12 @@ Namespace ManagerProcedureForms
                      dr.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
 
                     If String.IsNullOrEmpty(dr.lastname) OrElse String.IsNullOrEmpty(dr.firstname) Then
-                        reditorClaim = True
+                        showForms = True
                     End If
                 Else
 
                     If String.IsNullOrEmpty(dr.lastname) Then
-                        reditorClaim = True
+                        showForms = True
                     End If
 
                 End If
@@ -443,12 +443,12 @@ Namespace ManagerProcedureForms
 
                 ContactController.AddLogsForDataSet(ds, "Создана запись ", DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
                 'Вопросы могут возникнуть, но делаем общий для всех кодеке =)
-                If reditorClaim Then
-                    bLockSpouseFolder = reditorClaim
+                If showForms Then
+                    bLockSpouseFolder = showForms
                 End If
 
 
-                If tSpouseFolder AndAlso bLockSpouseFolder Then
+                If forcedShowForms AndAlso bLockSpouseFolder Then
                     'Форма выбора папки под кредитора
                     Dim formClSF As New ContactEditForm(True, dr.contact_id, Me.ManProcId, False, False)
                     ' The cancel path mirrors ContactCreditors. The record is deleted, the

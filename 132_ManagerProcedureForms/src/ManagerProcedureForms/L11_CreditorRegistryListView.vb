@@ -35,8 +35,8 @@ Namespace ManagerProcedureForms
             viewReview = True
         End Sub
 
-        Public Overrides Sub BuildView(sonDoc As Boolean)
-            MyBase.BuildView(sonDoc)
+        Public Overrides Sub BuildView(resetGroups As Boolean)
+            MyBase.BuildView(resetGroups)
         End Sub
 
         Public Overrides Sub OnSettingsSaved()

@@ -328,11 +328,11 @@ Namespace ManagerProcedureForms
 
     ''' <summary>
     ''' Builds one read-only measure for each outgoing letter sent between the start of the
-    ''' procedure and now, with its replies. reditorClaim is the number already used by saved
+    ''' procedure and now, with its replies. savedCount is the number already used by saved
     ''' measures, so these measures continue the numbering. With 3 saved measures, the letters get
     ''' 4, 5, and so on.
     ''' </summary>
-    Private Sub LoadAllMeasures(reditorClaim As Integer)
+    Private Sub LoadAllMeasures(savedCount As Integer)
       _mailMeasures.Clear()
       Dim selReporter = ManagerProcedureBO.GetByManProcId(ManProcId)
       Dim proc As ManagerProcedureDS.ManagerProcedureRow = selReporter.ManagerProcedure(0)
@@ -352,8 +352,8 @@ Namespace ManagerProcedureForms
 
         For Each pack In lstPackagesWithSendDate
           Dim measure As New MeasureInfo
-          reditorClaim += 1
-          measure.Номер = reditorClaim
+          savedCount += 1
+          measure.Номер = savedCount
           measure.ВидМеры = "Иные меры"
           measure.ИзДелопроизводства = True
 

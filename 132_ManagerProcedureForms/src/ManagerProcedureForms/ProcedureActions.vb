@@ -69,16 +69,16 @@ Public Class ProcedureActions
 
     End Class
 
-    Public Shared Function GetDocumentGroupValues(ByVal sonDoc As String, Optional assemblyDocuments As Boolean = False, Optional assport As String = Nothing) As DocumentGroupValuesDS
+    Public Shared Function GetDocumentGroupValues(ByVal filterKey As String, Optional assemblyDocuments As Boolean = False, Optional assport As String = Nothing) As DocumentGroupValuesDS
 
         ' A position of 0 means the key starts with the prefix. For example, "Procedure.<guid>" is
         ' parsed from character 10 on, and such lists skip the parent-procedure removal below.
-        If sonDoc.IndexOf(FilterKeys.ProcedurePrefix) = 0 Then
-            Return BO.DocumentGroupValuesBO.GetTemplatesByProcedureID(Util.ParseGuid(sonDoc.Substring(FilterKeys.ProcedurePrefix.Length)), True, assemblyDocuments, True, assport)
+        If filterKey.IndexOf(FilterKeys.ProcedurePrefix) = 0 Then
+            Return BO.DocumentGroupValuesBO.GetTemplatesByProcedureID(Util.ParseGuid(filterKey.Substring(FilterKeys.ProcedurePrefix.Length)), True, assemblyDocuments, True, assport)
         End If
 
         Dim ds As DocumentGroupValuesDS = Nothing
-        Select Case sonDoc
+        Select Case filterKey
             Case FilterKeys.SystemFilterName
                 ds = BO.DocumentGroupValuesBO.GetTemplatesByCustomDoc(False, assemblyDocuments, assport)
             Case FilterKeys.UserFilterName
@@ -125,15 +125,15 @@ Public Class ProcedureActions
         Return retVal
     End Function
 
-    Public Shared Function GetDocumentTitle(ByVal sonDoc As String) As String
+    Public Shared Function GetDocumentTitle(ByVal filterKey As String) As String
         Dim retVal As String
-        If sonDoc.IndexOf(FilterKeys.ProcedurePrefix) = 0 Then
+        If filterKey.IndexOf(FilterKeys.ProcedurePrefix) = 0 Then
             ' If the id is not found, the table has no row 0 and this line throws instead of
             ' returning a title.
-            Return BO.ProcedureBO.GetById(Util.ParseGuid(sonDoc.Substring(FilterKeys.ProcedurePrefix.Length)), Nothing, Nothing).Procedure(0).readablename
+            Return BO.ProcedureBO.GetById(Util.ParseGuid(filterKey.Substring(FilterKeys.ProcedurePrefix.Length)), Nothing, Nothing).Procedure(0).readablename
         End If
 
-        Select Case sonDoc
+        Select Case filterKey
             Case FilterKeys.FiltersName : retVal = "Фильтры"
             Case FilterKeys.SystemFilterName : retVal = "Системные шаблоны"
             Case FilterKeys.UserFilterName : retVal = "Пользовательские шаблоны"
