@@ -66,9 +66,9 @@ Partial Public Class ClaimQueueForm
     ''' <summary>
     ''' True keeps the fourth queue for a builder debtor; False hides and disables it.
     ''' </summary>
-    Public Sub New(reditorClaim As Boolean)
+    Public Sub New(builderDebtor As Boolean)
         Me.New
-        _isBuilderDebtor = reditorClaim
+        _isBuilderDebtor = builderDebtor
         If Not IsBuilderDebtor Then
             SetComponentsDebtor()
         End If

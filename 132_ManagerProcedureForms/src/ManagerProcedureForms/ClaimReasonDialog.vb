@@ -5,13 +5,13 @@ Public Partial Class ClaimReasonDialog
     Public SubmittedReason As String
     Private ReadOnly defaultReason As String
 
-    Public Sub New(reditorClaim As String)
+    Public Sub New(reason As String)
         MyBase.New()
 
         InitializeComponent()
 
         ' Kept for the dialog's lifetime; the reset button and Load both restore this text.
-        defaultReason = reditorClaim
+        defaultReason = reason
     End Sub
 
     Private Sub btnSetDefaultClaimReason_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSetDefaultClaimReason.Click

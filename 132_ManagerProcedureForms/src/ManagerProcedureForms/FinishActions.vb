@@ -9,8 +9,8 @@ Namespace ManagerProcedureForms
         Private ReadOnly m_TempRecords As GARTARO.Data.CS.ProcedureRegister.Model.TempRecordsContainer
         Private Shared s_Log As log4net.ILog = log4net.LogManager.GetLogger(GetType(ProcedureInitializer))
 
-        Public Sub New(tSpouseFolder As GARTARO.Data.CS.ProcedureRegister.Model.TempRecordsContainer)
-            m_TempRecords = tSpouseFolder
+        Public Sub New(tempRecords As GARTARO.Data.CS.ProcedureRegister.Model.TempRecordsContainer)
+            m_TempRecords = tempRecords
         End Sub
 
         ''' <summary>

@@ -254,10 +254,10 @@ Public Class ManagerLookupForm
     ''' <summary>
     '''     Установка текущей строки
     ''' </summary>
-    Private Sub CorrectCurentRow(ByVal _bankCardNums As ArrayList)
+    Private Sub CorrectCurentRow(ByVal matchingRows As ArrayList)
         ' With no match, the current row and selection stay where they were.
-        If (_bankCardNums.Count <> 0) Then
-            ManagerSelectorGrid.Grid.CurrentRow = CType(_bankCardNums(0), Xceed.Grid.DataRow)
+        If (matchingRows.Count <> 0) Then
+            ManagerSelectorGrid.Grid.CurrentRow = CType(matchingRows(0), Xceed.Grid.DataRow)
             ManagerSelectorGrid.Grid.SelectedRows.Clear()
             ManagerSelectorGrid.Grid.SelectedRows.Add(ManagerSelectorGrid.Grid.CurrentRow)
             ' This scrolls the first match to the top of the visible area.

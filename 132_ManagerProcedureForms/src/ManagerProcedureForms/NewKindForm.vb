@@ -4,7 +4,7 @@ Public Class NewKindForm
 
     Private ProcedureTypeLoc As String
 
-    Public Sub New(ByVal ProcedureType As String, ByVal onByConfig As Boolean)
+    Public Sub New(ByVal ProcedureType As String, ByVal forConfig As Boolean)
         Dim ListValues As List(Of String) = GetValues(ProcedureType)
 
         If ProcedureType = "C" Then
@@ -31,7 +31,7 @@ Public Class NewKindForm
         ' text as the new name.
         txtParam.Text = Text
 
-        cbNonVoting.Visible = onByConfig
+        cbNonVoting.Visible = forConfig
     End Sub
 
     ''' <summary>
