@@ -1,17 +1,17 @@
 Namespace Accounting
 Public Class DemandMessageSender
     Inherits Approvals.EfrsbMessagePoster
-    Private bridgeTSpouseFolder As IWin32Window
-    Private msgSonDocument As Guid
-    Private getBankCardNums As GARTARO.CreditorRegistry.Models.CreditorStatementInfo
+    Private _owner As IWin32Window
+    Private _manProcId As Guid
+    Private _creditorStatement As GARTARO.CreditorRegistry.Models.CreditorStatementInfo
 
     ''' <summary>
     ''' The owner window is optional and may stay Nothing.
     ''' </summary>
-    Sub New(ByVal sonDoc As Guid, ByVal _bankCardNums As GARTARO.CreditorRegistry.Models.CreditorStatementInfo, Optional ByVal owner As IWin32Window = Nothing)
-        Me.msgSonDocument = sonDoc
-        getBankCardNums = _bankCardNums
-        bridgeTSpouseFolder = owner
+    Sub New(ByVal manProcId As Guid, ByVal creditorStatement As GARTARO.CreditorRegistry.Models.CreditorStatementInfo, Optional ByVal owner As IWin32Window = Nothing)
+        Me._manProcId = manProcId
+        _creditorStatement = creditorStatement
+        _owner = owner
     End Sub
 
 
@@ -20,7 +20,7 @@ Public Class DemandMessageSender
     ''' document, with no emptiness test.
     ''' </summary>
     Overrides Sub DoPostDemandMessage()
-        OBVEVO.Interop.Elrolor.PostDemandMessage(msgSonDocument, getBankCardNums, bridgeTSpouseFolder)
+        OBVEVO.Interop.Elrolor.PostDemandMessage(_manProcId, _creditorStatement, _owner)
     End Sub
 End Class
 End Namespace

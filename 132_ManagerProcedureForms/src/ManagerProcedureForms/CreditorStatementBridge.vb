@@ -59,8 +59,8 @@ Namespace ManagerProcedureForms
 
             Dim AFormDataAboutMessageEfrsbSetting = CreateFor(creditorStatement)
             Dim dataAboutMessageEfrsb = CreateDataAboutMessageEfrsbBy(creditorStatement, efrsbDemandDS.EfrsbDemand(0))
-            Dim sonDoc As New Accounting.DemandMessageSender(creditorStatement.ManProcId, creditorStatement, owner)
-            Dim formDataAboutMessageEfrsb As New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb(dataAboutMessageEfrsb, sonDoc, AFormDataAboutMessageEfrsbSetting)
+            Dim messageSender As New Accounting.DemandMessageSender(creditorStatement.ManProcId, creditorStatement, owner)
+            Dim formDataAboutMessageEfrsb As New GARTARO.AutomationEFRSB.Forms.FormDataAboutMessageEfrsb(dataAboutMessageEfrsb, messageSender, AFormDataAboutMessageEfrsbSetting)
             If formDataAboutMessageEfrsb.ShowDialog(owner) = DialogResult.OK Then
                 Dim model = formDataAboutMessageEfrsb.GetDataInfo
                 ' Saved synchronously on the caller's connection before returning. The caller gets
