@@ -172,7 +172,7 @@ Public Class ManagerLookupForm
         ' Every row's colours were reset just before this. Empty or whitespace-only text therefore
         ' leaves all rows plain and the current row unchanged.
         If (searchControl.IsSearch AndAlso searchControl.VirtualTextBox.Text.Trim() <> String.Empty) Then
-            Dim _bankCardNums As ArrayList = New ArrayList()
+            Dim matchingRows As ArrayList = New ArrayList()
             For Each currentRow As Xceed.Grid.DataRow In Me.ManagerSelectorGrid.Grid.DataRows
                 ' The match is a case-insensitive substring test on the cell's painted text, not
                 ' on its raw value. The column is the one picked in the search control.
@@ -182,11 +182,11 @@ Public Class ManagerLookupForm
 
                     ' Rows are collected in grid order, which is sorted by surname, so the first
                     ' entry is the topmost match.
-                    _bankCardNums.Add(currentRow)
+                    matchingRows.Add(currentRow)
                 End If
             Next
 
-            Me.CorrectCurentRow(_bankCardNums)
+            Me.CorrectCurentRow(matchingRows)
         End If
     End Sub
 

@@ -135,14 +135,14 @@ Namespace ManagerProcedureForms
       End Try
 
       Dim onReadOnly As Boolean = False
-      Dim onByConfig As New PropertyMeasureForm(_procedureTypeId, onReadOnly, Nothing)
-      If onByConfig.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+      Dim measureForm As New PropertyMeasureForm(_procedureTypeId, onReadOnly, Nothing)
+      If measureForm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
         ' A new measure is added to the binding source first. RefreshMeasureList then serializes
         ' it into the procedure row.
-        MeasureBindings.Add(onByConfig._measureInfo)
+        MeasureBindings.Add(measureForm._measureInfo)
         RefreshMeasureList()
 
-        onByConfig.Close()
+        measureForm.Close()
         Call UpdateFields()
       End If
     End Sub
