@@ -17,7 +17,7 @@ Namespace ManagerProcedureForms
         Private _logger As ILog = LogManager.GetLogger(GetType(LivingWageBridge))
 
         Private _livingWageInfo As LivingWageInfo = Nothing
-        Private ReadOnly _sonDoc As Guid
+        Private ReadOnly _manProcId As Guid
 
         Private ReadOnly _debtorID As Guid
 
@@ -26,12 +26,12 @@ Namespace ManagerProcedureForms
         ''' do not affect this instance.
         ''' </summary>
         Public Sub New()
-            _sonDoc = AMAState.ManProcId
+            _manProcId = AMAState.ManProcId
             _debtorID = AMAState.DebtorID
         End Sub
 
-        Public Sub New(ByVal sonDoc As Guid, ByVal debtorID As Guid)
-            Me._sonDoc = sonDoc
+        Public Sub New(ByVal manProcId As Guid, ByVal debtorID As Guid)
+            Me._manProcId = manProcId
             Me._debtorID = debtorID
         End Sub
 
@@ -57,9 +57,9 @@ Namespace ManagerProcedureForms
             If Not String.IsNullOrEmpty(debtorFio) Then
                 ' The form is opened for the procedure document, but the returned row is reloaded
                 ' by _debtorID.
-                frm = New DebtorForm(_sonDoc, debtorFio)
+                frm = New DebtorForm(_manProcId, debtorFio)
             Else
-                frm = New DebtorForm(_sonDoc)
+                frm = New DebtorForm(_manProcId)
             End If
 
             Using frm
