@@ -3,7 +3,7 @@ Imports GARTARO.Filters.Core
 Namespace ManagerProcedureForms
 Public Class NamedFilterFinder
 
-#Region "Задача 8985: Формирование sql запросов: Шаг 3"
+#Region "Формирование sql запросов"
 
    ''' <summary> Ищет фильтр с заданным именем в коллекции </summary>
    Public Shared Function FindFilterByName(ByVal name As String, ByVal collectionFilter As System.Collections.IList) As NamedCustomDBFilter
