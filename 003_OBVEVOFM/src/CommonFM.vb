@@ -212,7 +212,7 @@ Public Module CommonFM
     ByVal subFolder As String, _
     Optional ByVal Extension As String = "doc") As Boolean
 
-        Dim dlg As New SaveFileDialog()
+        Using dlg As New SaveFileDialog()
         dlg.DefaultExt = Extension
         dlg.Filter = String.Format("Файл {0} |*.{0}", Extension)
 
@@ -254,6 +254,7 @@ Public Module CommonFM
         Else
             Return False
         End If
+        End Using
     End Function
 
 #End Region
