@@ -108,8 +108,8 @@ Public Class PhotoBO
             End If
         End If
 
-        ' The list is built once; afterwards only the Add and Delete methods keep photoData in
-        ' step with the disk.
+        ' The list is built here and again on Rollback; otherwise only the Add and Delete
+        ' methods keep photoData in step with the disk.
         FillFiles()
     End Sub
 
@@ -157,10 +157,14 @@ Public Class PhotoBO
         opDeletePhoto.Clear()
         DeleteNewFiles(opAddPhoto)
         opAddPhoto.Clear()
+        photoData.Clear()
+        If Directory.Exists(sRootFolder) Then FillFiles()
     End Sub
 
     Public Sub Commit()
         DeleteNewFiles(opDeletePhoto)
+        opDeletePhoto.Clear()
+        opAddPhoto.Clear()
     End Sub
 
     ''' <summary>
@@ -257,6 +261,7 @@ Public Class PhotoBO
             ' An image that already fits within w by h is copied as its own preview unchanged,
             ' with its original bytes under a ".jpeg" name.
             If img.Width <= w AndAlso img.Height <= h Then
+                img.Dispose()
                 Try
                     File.Copy(FullFileName, fn, True)
                 Catch
@@ -276,6 +281,7 @@ Public Class PhotoBO
             ' 160x160 scales by 0.1 and 0.1333.
             g.ScaleTransform(CSng(w / img.Width), CSng(h / img.Height))
             g.DrawImage(img, 0, 0)
+            g.Dispose()
             If File.Exists(fn) Then
                 File.Delete(fn)
             End If
@@ -345,6 +351,7 @@ Public Class PhotoBO
         full_name2 = Path.Combine(sRootFolder, fileName)
         If Not File.Exists(full_name2) Then
             Try
+                If Not Directory.Exists(sRootFolder) Then Directory.CreateDirectory(sRootFolder)
                 File.Copy(file2, full_name2, True)
             Catch ex As Exception
                 Alert.Error("Не могу скопировать файл " & file2 & ". Возможно файл удален или занят другой программой", ex)
@@ -354,6 +361,7 @@ Public Class PhotoBO
             ' Recorded so Rollback can delete the copy.
             opAddPhoto.Add(full_name2)
             photoData.Add(fileName)
+            CreateThumbnail(full_name2, w, h)
             Return True
         End If
         Return False
@@ -498,7 +506,7 @@ Public Class PhotoBO
             Next
         Catch ex As Exception
             Alert.Error("Не могу скопировать фотографии в новую директорию", ex)
-            Directory.Delete(DestDir)
+            Directory.Delete(DestDir, True)
         End Try
     End Sub
 
