@@ -77,15 +77,21 @@ Public Class OfficeConnection
 
     Public Sub OnStartupComplete(ByRef custom As System.Array) Implements Extensibility.IDTExtensibility2.OnStartupComplete
         ' If OnConnection caught an error, m_WordPlugin may still be Nothing here, and
-        ' SetEvents will throw.
-        Me.m_WordPlugin.SetEvents()
+        ' events are then not set.
+        If Me.m_WordPlugin IsNot Nothing Then
+            Me.m_WordPlugin.SetEvents()
+        End If
     End Sub
 
     Public Function IsInstalled() As Boolean
         ' The key is per-user under HKCU and is opened for writing. Registry key names are
         ' case-insensitive, so this matches the key written by RestorePluginSettings.
         Dim hKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Office\Word\Addins\AMAOfficeAddIn.OfficeConnection", True)
-        Return Not hKey Is Nothing
+        If hKey Is Nothing Then
+            Return False
+        End If
+        hKey.Close()
+        Return True
     End Function
 
     ''' <summary>
@@ -185,6 +191,7 @@ Public Class OfficeConnection
         Dim configPath As String = Path.GetTempFileName()
         xml.Save(configPath)
         XmlConfigurator.Configure(New FileInfo(configPath))
+        File.Delete(configPath)
         Log.Info("Started")
     End Sub
 
