@@ -37,7 +37,12 @@ Public MustInherit Class BaseUpdateUserSettings
 		Dim UpdateColumns As Hashtable = GetUpdateColumn(GridName)
 		Dim DeleteColumns As Specialized.StringCollection = GetDeleteColumn(GridName)
 
+		Dim ColumnNodes As New List(Of XmlNode)
 		For Each xnde As XmlNode In ColumnNodeList
+			ColumnNodes.Add(xnde)
+		Next
+
+		For Each xnde As XmlNode In ColumnNodes
 			Dim FieldNode As XmlNode = GetChildColumNode(xnde, "field")
 			Dim TitleNode As XmlNode = GetChildColumNode(xnde, "title")
 			Dim widthNode As XmlNode = GetChildColumNode(xnde, "minwidth")
@@ -146,7 +151,7 @@ Public MustInherit Class BaseUpdateUserSettings
 	''' </summary>
 	Public ReadOnly Property RootNode() As XmlNode
 		Get
-			Return m_SettingDoc.ChildNodes(0)
+			Return m_SettingDoc.DocumentElement
 		End Get
 	End Property
 
