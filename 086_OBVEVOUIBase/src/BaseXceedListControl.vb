@@ -171,8 +171,8 @@ Public Class BaseXceedListControl
                 persentWidth.Add(columns.Item(i).Width / sumWidth)
             Next
             ' Room for the scrollbar plus differenceScrollbar is kept only when ScrollBars is
-            ' Horizontal or Both.
-            Dim ind_vScroll As Integer = IIf(grid.ScrollBars = GridScrollBars.Horizontal _
+            ' Vertical or Both.
+            Dim ind_vScroll As Integer = IIf(grid.ScrollBars = GridScrollBars.Vertical _
                                              OrElse grid.ScrollBars = GridScrollBars.Both, _
                                              SystemInformation.VerticalScrollBarWidth + differenceScrollbar, _
                                              0)
