@@ -97,9 +97,9 @@ Public Class CustomToolAddSettings
         If _isPrintPlus Then
             ' With the plus, text starts at 22; without it, text starts at 16 and keeps the full
             ' width.
-            Return New Rectangle(x_plus, bounds.Y + 1, bounds.Width - x_plus, bounds.Height)
+            Return New Rectangle(bounds.X + x_plus, bounds.Y + 1, bounds.Width - x_plus, bounds.Height)
         End If
-        Return New Rectangle(x_plus - 6, bounds.Y + 1, bounds.Width, bounds.Height)
+        Return New Rectangle(bounds.X + x_plus - 6, bounds.Y + 1, bounds.Width, bounds.Height)
     End Function
 
     Private Function GetImageClipRectangle(ByVal bounds As Rectangle) As Rectangle
@@ -155,8 +155,12 @@ Public Class CustomToolAddSettings
         Dim back_rect As Rectangle = GetImageBackgroundRectangle(e.Bounds)
         ' Two 1-pixel vertical lines, a darker one and then a lighter one, draw the divider just
         ' left of the arrow.
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(205, 79, 83)), rectangle.X - 7, back_rect.Y + 1, rectangle.X - 7, back_rect.Y + back_rect.Height - 5)
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(232, 113, 117)), rectangle.X - 6, back_rect.Y + 1, rectangle.X - 6, back_rect.Y + back_rect.Height - 5)
+        Using dark_pen As New Pen(Color.FromArgb(205, 79, 83))
+            e.Graphics.DrawLine(dark_pen, rectangle.X - 7, back_rect.Y + 1, rectangle.X - 7, back_rect.Y + back_rect.Height - 5)
+        End Using
+        Using light_pen As New Pen(Color.FromArgb(232, 113, 117))
+            e.Graphics.DrawLine(light_pen, rectangle.X - 6, back_rect.Y + 1, rectangle.X - 6, back_rect.Y + back_rect.Height - 5)
+        End Using
     End Sub
 End Class
 
