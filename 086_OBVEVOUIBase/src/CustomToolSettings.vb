@@ -85,7 +85,7 @@ Public Class CustomToolSettings
     End Function
 
     Private Function GetTextRectangle(ByVal bounds As Rectangle) As Rectangle
-        Return New Rectangle(ImageWidth, bounds.Y + 1, bounds.Width - ImageWidth - ImageClipWidth, bounds.Height)
+        Return New Rectangle(bounds.X + ImageWidth, bounds.Y + 1, bounds.Width - ImageWidth - ImageClipWidth, bounds.Height)
     End Function
 
     Private Function GetImageClipRectangle(ByVal bounds As Rectangle) As Rectangle
@@ -119,10 +119,11 @@ Public Class CustomToolSettings
 
     Private Sub PaintString(ByVal e As SmartItemPaintEventArgs)
         Dim rectangle As Rectangle = GetTextRectangle(e.Bounds)
-        Dim stringFormat As StringFormat = GetStringFormat()
-        Dim brush As Brush = CType(IIf(_smart.HasMouseOver, Brushes.DarkGray, Brushes.Black), Brush)
+        Using stringFormat As StringFormat = GetStringFormat()
+            Dim brush As Brush = CType(IIf(_smart.HasMouseOver, Brushes.DarkGray, Brushes.Black), Brush)
 
-        e.Graphics.DrawString(_smart.Text, _smart.Font, brush, rectangle, stringFormat)
+            e.Graphics.DrawString(_smart.Text, _smart.Font, brush, rectangle, stringFormat)
+        End Using
     End Sub
 
     Private Sub PaintClip(ByVal e As SmartItemPaintEventArgs)
