@@ -51,7 +51,7 @@ Public Class FormAskContractExpirationDate
         If isTest Then
             Return ending
         Else
-            Dim form As FormAskContractExpirationDate = New FormAskContractExpirationDate(ending, contract)
+            Using form As FormAskContractExpirationDate = New FormAskContractExpirationDate(ending, contract)
 
             ' Closing with the window's close box also gives Cancel. Nothing is Date's default,
             ' which callers must treat as "no date".
@@ -61,6 +61,7 @@ Public Class FormAskContractExpirationDate
                 ' Parsed with the same dmY format that the constructor used to display the date.
                 Return Util.ParseDate(form.txtDate.Text, Util.DateFormat.dmY)
             End If
+            End Using
         End If
     End Function
 
