@@ -291,7 +291,9 @@ Public Class IconList
         ' The stream is not disposed. With the default cache option the bitmap may still read from
         ' it after EndInit, and closing it early would leave the image undecodable.
         Dim memoryStream As New System.IO.MemoryStream()
-        GetImage(imageName).Save(memoryStream, System.Drawing.Imaging.ImageFormat.Png)
+        Using sourceImage As Image = GetImage(imageName)
+            sourceImage.Save(memoryStream, System.Drawing.Imaging.ImageFormat.Png)
+        End Using
         ' Save leaves the position at the end of the written data; without rewinding, the bitmap
         ' would find no image data to read.
         memoryStream.Seek(0, System.IO.SeekOrigin.Begin)
