@@ -93,7 +93,7 @@ Public Class FormLightLookup
         pbButtonSearch.Image = IconList.GetImage("button_search_in_lookup_hover.png")
 
         Search.VirtualTextBox.BackColor = System.Drawing.Color.White
-        Search.VirtualTextBox.ForeColor = System.Drawing.Color.White
+        Search.VirtualTextBox.ForeColor = If(Search.IsWatermark, _watermarkColor, System.Drawing.Color.Black)
 
     End Sub
 
