@@ -131,7 +131,12 @@ Public Class LightLookupController
         ' Snapshot of the row keys before the dialog. After the refresh, the created row is the
         ' key that is missing from this snapshot.
         _prevSelectValue = _ПолучитьЗначенияКолонокИзГрида()
-        If form.ShowDialog(Lookup) <> DialogResult.OK Then Exit Sub
+        Dim result As DialogResult = form.ShowDialog(Lookup)
+        form.Dispose()
+        If result <> DialogResult.OK Then
+            _prevSelectValue = Nothing
+            Exit Sub
+        End If
         Обновить()
     End Sub
     Private Sub ЭлементУдалить()
@@ -284,7 +289,10 @@ Public Class LightLookupController
                             MyState.ArrRows = DirectCast(kvp.Value.Clone, ArrayList)
                             _EnterToGrid()
                         Else
-                            If IsNothing(MyState.Source) Then Return
+                            If IsNothing(MyState.Source) Then
+                                Lookup.ContentViewGrid.Grid.ResumeLayout()
+                                Return
+                            End If
 
                             Dim col As ICollection(Of KeyValuePair(Of DataRow, DataRow)) =
                                     TryCast(portion, ICollection(Of KeyValuePair(Of DataRow, DataRow)))
