@@ -228,9 +228,13 @@ Public Class UCListLookup
         If e.Index >= 0 Then
             Dim li As ListItemLookup = DirectCast(cbItemsList.Items.Item(e.Index), ListItemLookup)
             If li.IsNewObject Then
-                e.Graphics.DrawString(li.ToString, New Font(cbItemsList.Font, FontStyle.Underline), Brushes.Blue, e.Bounds)
+                Using underlineFont As New Font(cbItemsList.Font, FontStyle.Underline)
+                    e.Graphics.DrawString(li.ToString, underlineFont, Brushes.Blue, e.Bounds)
+                End Using
             Else
-                e.Graphics.DrawString(li.ToString, cbItemsList.Font, New SolidBrush(e.ForeColor), e.Bounds)
+                Using foreBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(li.ToString, cbItemsList.Font, foreBrush, e.Bounds)
+                End Using
             End If
             ' Shows the wrapped text of the highlighted entry below and to the right of it.
             If ((e.State And DrawItemState.Selected) = DrawItemState.Selected) Then
