@@ -85,17 +85,20 @@ Namespace Lookup
             ' The flag makes timer checks skip the authorization query while results are being
             ' read.
             isSearch = True
-            Progress()
-            For Each contact In ContactAPI.Instance.SearchContragents(txt, options)
-                analyticsList.Add(contact)
-                count += 1
-                ' Reading stops at the limit, so with the default of 25 at most 25 contacts are
-                ' taken.
-                If count >= MaximumNumberResults Then
-                    Exit For
-                End If
-            Next
-            isSearch = False
+            Try
+                Progress()
+                For Each contact In ContactAPI.Instance.SearchContragents(txt, options)
+                    analyticsList.Add(contact)
+                    count += 1
+                    ' Reading stops at the limit, so with the default of 25 at most 25 contacts are
+                    ' taken.
+                    If count >= MaximumNumberResults Then
+                        Exit For
+                    End If
+                Next
+            Finally
+                isSearch = False
+            End Try
             CheckProcess()
             Return analyticsList
         End Function
