@@ -33,15 +33,16 @@ Namespace Lookup.Searcher
 
             If Not IsNothing(filter) Then
                 For Each col As ColumnInfo In filter.Columns
-                    ' A name also present in ColumnsAnalytics makes Columns.Add throw
-                    ' DuplicateNameException, because no existence check is made here.
+                    ' A name also present in ColumnsAnalytics is added only once, below.
                     _analyticsTable.Columns.Add(col.FieldName)
                 Next
             End If
 
             'Добавляем в таблицу результатов колонки, которые есть в аналитики, а в справочнике их нет.
             For Each col As ColumnInfo In LookupFilter.ColumnsAnalytics
-                _analyticsTable.Columns.Add(col.FieldName)
+                If Not _analyticsTable.Columns.Contains(col.FieldName) Then
+                    _analyticsTable.Columns.Add(col.FieldName)
+                End If
             Next
         End Sub
 
@@ -55,9 +56,10 @@ Namespace Lookup.Searcher
                 'Если объект не отменен, то выполняем поиск и возвращаем результат
 
                 Dim search As String = CStr(otxt)
-                ' Reads _lookupFilter.Analytics, so a filter is required here even though
-                ' LoadDataSearch accepts Nothing.
-                Yield find_analytics(_lookupAnalyticsAPI.Search(search, New SearchOptions() With {.Category = _lookupFilter.Analytics.CategorySearch}))
+                ' Reads _lookupFilter.Analytics for the category only when a filter was given.
+                Dim options As New SearchOptions()
+                If Not IsNothing(_lookupFilter) Then options.Category = _lookupFilter.Analytics.CategorySearch
+                Yield find_analytics(_lookupAnalyticsAPI.Search(search, options))
 
             End If
         End Function
