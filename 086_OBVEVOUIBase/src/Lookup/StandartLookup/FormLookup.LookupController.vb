@@ -452,6 +452,7 @@ Namespace Lookup.StandartLookup
                                                                ' result have no table to merge into, so they are
                                                                ' dropped.
                                                                If IsNothing(MyState.Source) Then
+                                                                   Me.Lookup.ContentViewGrid.Grid.ResumeLayout()
                                                                    Return
                                                                Else
                                                                    Dim mapRows As ICollection(Of KeyValuePair(Of DataRow, DataRow)) = TryCast(found, ICollection(Of KeyValuePair(Of DataRow, DataRow)))
