@@ -97,7 +97,7 @@ Namespace Lookup.StandartLookup
             Me.AutoScaleDimensions = New SizeF(96.0F, 96.0F)
             Me.AutoScaleMode = AutoScaleMode.Dpi
             _searchControl.VirtualTextBox.BackColor = Color.White
-            _searchControl.VirtualTextBox.ForeColor = Color.White
+            _searchControl.VirtualTextBox.ForeColor = Color.Black
             listBoxFilters.AutoSize = True
             pnlLabelFilters.AutoSize = True
         End Sub
@@ -325,14 +325,14 @@ Namespace Lookup.StandartLookup
                 ' Rows hidden in the grid get no preview, even when they are selected.
                 If Not IsNothing(ContentViewGrid.Grid.SelectedRows(0)) AndAlso ContentViewGrid.Grid.SelectedRows(0).Visible Then
                     Dim row As DataRow = CType(MyState.SelectRows(False)(0), DataRow)
-                    Dim nameFont As New Font("Tahoma", 16)
-                    Dim typeFontCaption As New Font("Tahoma", 11)
-                    Dim typeFontData As New Font("Tahoma", 11, FontStyle.Italic)
-                    Dim dataFontCaption As New Font("Tahoma", 11)
-                    Dim dataFontData As New Font("Tahoma", 11, FontStyle.Italic)
-                    Dim rowFontCaption As New Font("Tahoma", 11)
-                    Dim rowFontData As New Font("Tahoma", 11, FontStyle.Italic)
-                    Dim innogrnFont As New Font("Tahoma", 11)
+                    Static nameFont As New Font("Tahoma", 16)
+                    Static typeFontCaption As New Font("Tahoma", 11)
+                    Static typeFontData As New Font("Tahoma", 11, FontStyle.Italic)
+                    Static dataFontCaption As New Font("Tahoma", 11)
+                    Static dataFontData As New Font("Tahoma", 11, FontStyle.Italic)
+                    Static rowFontCaption As New Font("Tahoma", 11)
+                    Static rowFontData As New Font("Tahoma", 11, FontStyle.Italic)
+                    Static innogrnFont As New Font("Tahoma", 11)
 
 
                     ' The first matching type wins and each branch returns. Only the generic
@@ -375,7 +375,7 @@ Namespace Lookup.StandartLookup
                             AddInfoPreview(New InfoPreviewItem(drow.a_address, Color.Black, typeFontData))
                         End If
 
-                        Dim fio As String = String.Concat(drow.manager_lastname, " ", drow.manager_firstname, " ", drow.manager_firstname)
+                        Dim fio As String = String.Concat(drow.manager_lastname, " ", drow.manager_firstname, " ", If(drow.Ismanager_middlenameNull, String.Empty, drow.manager_middlename)).Trim()
 
                         If (Not String.IsNullOrEmpty(fio)) Then
                             listBoxPreview.Items.Add(New InfoPreviewItem())
@@ -665,10 +665,17 @@ Namespace Lookup.StandartLookup
                 If _connectState <> ConnectState.connect AndAlso Not _isClosed AndAlso Not MyState.Settings.IsUnderTesting Then
                     ' A new bitmap the size of the client area is created on every state change;
                     ' the designer makes it 10 by 10.
+                    Dim oldImage As Image = pictureBoxIndicator.Image
                     pictureBoxIndicator.Image = New Bitmap(pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
-                    Dim g = Graphics.FromImage(pictureBoxIndicator.Image)
-                    g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-                    g.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
+                    If _connectState = ConnectState.disconnect AndAlso oldImage IsNot Nothing Then
+                        oldImage.Dispose()
+                    End If
+                    Using g = Graphics.FromImage(pictureBoxIndicator.Image)
+                        g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+                        Using fillBrush As New SolidBrush(Color.LimeGreen)
+                            g.FillEllipse(fillBrush, 0, 0, pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
+                        End Using
+                    End Using
                     _connectState = ConnectState.connect
                 End If
             Else
@@ -776,8 +783,9 @@ Namespace Lookup.StandartLookup
                 e.DrawFocusRectangle()
                 ' Items are read late-bound through _color, _item and _font, so every item added
                 ' to listBoxPreview must be an InfoPreviewItem.
-                Dim brush As SolidBrush = New SolidBrush(CType(listBoxPreview.Items(e.Index)._color, Color))
-                e.Graphics.DrawString(CStr(listBoxPreview.Items(e.Index)._item), CType(listBoxPreview.Items(e.Index)._font, Font), brush, e.Bounds)
+                Using brush As SolidBrush = New SolidBrush(CType(listBoxPreview.Items(e.Index)._color, Color))
+                    e.Graphics.DrawString(CStr(listBoxPreview.Items(e.Index)._item), CType(listBoxPreview.Items(e.Index)._font, Font), brush, e.Bounds)
+                End Using
                 ' The flag is set in MeasureItem only when the list holds exactly one item. The
                 ' height then changes by one pixel only once per such measurement.
                 If (Me.m_resizeListBoxPreview) Then
@@ -911,7 +919,11 @@ Namespace Lookup.StandartLookup
                 ' becomes 6.
                 g.DrawImage(_imagePointer, New Point(linkLabelFilters.Width + 1, pnlLabelFilters.Height / 2 - _imagePointer.Height / 2))
             End Using
+            Dim oldBackGround As Image = pnlLabelFilters.BackgroundImage
             pnlLabelFilters.BackgroundImage = backGround
+            If oldBackGround IsNot Nothing Then
+                oldBackGround.Dispose()
+            End If
         End Sub
 
 
