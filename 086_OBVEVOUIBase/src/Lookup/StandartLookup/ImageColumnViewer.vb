@@ -27,7 +27,7 @@ Namespace Lookup.StandartLookup
                 If Not IsDBNull(cell.ParentRow.Cells(LookupAnalyticsColumnInfo.id).Value) AndAlso _
                     Not String.IsNullOrEmpty(CStr(cell.ParentRow.Cells(LookupAnalyticsColumnInfo.id).Value)) Then
                     e.Graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-                    e.Graphics.FillEllipse(New SolidBrush(Color.LimeGreen), CInt(cell.ParentColumn.Width / 1.5), CInt(cell.ParentRow.Height / 2.5), 5, 5)
+                    e.Graphics.FillEllipse(Brushes.LimeGreen, CInt(cell.ParentColumn.Width / 1.5), CInt(cell.ParentRow.Height / 2.5), 5, 5)
                 End If
             End If
             Return True
