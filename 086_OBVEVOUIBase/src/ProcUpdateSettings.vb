@@ -235,6 +235,16 @@ Public Class ProcUpdateSettings
 	End Sub
 
 	Public Sub RevertSetting()
+		Dim BakFileName As String = UserSettings.Instance.FullPath & "$"
+		If File.Exists(BakFileName) Then
+			If File.Exists(UserSettings.Instance.FullPath) Then
+				Util.SetNotReadOnly(UserSettings.Instance.FullPath)
+				File.Delete(UserSettings.Instance.FullPath)
+			End If
+			File.Move(BakFileName, UserSettings.Instance.FullPath)
+			UserSettings.Instance.Reload()
+			Exit Sub
+		End If
 		Util.SetNotReadOnly(UserSettings.Instance.FullPath)
 		UserSettings.Instance.Save()
 	End Sub
@@ -258,7 +268,7 @@ Public Class ProcUpdateSettings
 
 			Return True
 		Catch ex As Exception
-			File.Move(BakFileName, OldFileName)
+			If File.Exists(BakFileName) AndAlso Not File.Exists(OldFileName) Then File.Move(BakFileName, OldFileName)
 			Throw
 		End Try
 	End Function
