@@ -165,7 +165,7 @@ Public Class SearchControl : Inherits Xceed.SmartUI.Controls.ToolBar.TextBoxTool
             e.SmartPaint.DrawThemePart(Xceed.SmartUI.UIStyle.ThemePart.TextBox, r)
 
             Dim rr As New Drawing.Rectangle(r.X + 1, r.Y + 1, r.Width, r.Height - 2)
-            e.Graphics.FillRectangle(New SolidBrush(SystemColors.Window), rr)
+            e.Graphics.FillRectangle(SystemBrushes.Window, rr)
 
             Dim r2 As New Drawing.Rectangle(r.X + 19, r.Y + 1, 5, r.Height - 2)
             e.SmartPaint.DrawThemePart(Xceed.SmartUI.UIStyle.ThemePart.LineNumberDivider, r2)
