@@ -307,7 +307,7 @@ Public Class ToolBarHelper
                     CreateSubItems(si, action.PrSubAction, imageResources)
             End Select
 
-            If TypeOf action Is ActionToolbar Then
+            If TypeOf action Is ActionToolbar AndAlso Not si Is Nothing Then
                 si.Font = New Font(si.Font, CType(action, ActionToolbar).FontStyle)
             End If
 
