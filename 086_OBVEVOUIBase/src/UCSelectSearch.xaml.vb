@@ -67,10 +67,10 @@ Public Class UCSelectSearch
         Next
 
         cbSearch.Focus()
+        m_maxDropDownHeight = cbSearch.MaxDropDownHeight
         If (Not String.IsNullOrEmpty(Me.cbSearch.Text)) Then
             OnTextChanged()
         End If
-        m_maxDropDownHeight = cbSearch.MaxDropDownHeight
     End Sub
 
     Private Sub AddItem(ByVal row As DataRow)
