@@ -148,7 +148,7 @@ Public Class UCCommitment
         If Not cbSearch.SelectedItem Is Nothing AndAlso DirectCast(cbSearch.SelectedItem, SelectCommitment).IsNewObject = True Then
             IsTextInput = False
             'Увеличиваем справочник, если есть для этого возможность
-            Dim frm = filter.CreateDialogNewObject()
+            Using frm = filter.CreateDialogNewObject()
             If Not frm Is Nothing Then
                 'Отрабатываем добавление нового значения
                 If frm.ShowDialog() = Windows.Forms.DialogResult.OK Then
@@ -164,6 +164,7 @@ Public Class UCCommitment
                     Exit Sub
                 End If
             End If
+            End Using
         End If
         ' Remembered so that cancelling the add dialog can return here.
         idxSelect = cbSearch.SelectedIndex
@@ -217,7 +218,7 @@ Public Class UCCommitment
         Else
             ' A change not typed by the user refills the list when a search had narrowed it. A
             ' full list holds one more item than the tree because of the new-record entry.
-            If cbSearch.Items.Count > 0 AndAlso cbSearch.Items.Count < treeCommitment.Count Then
+            If cbSearch.Items.Count > 0 AndAlso cbSearch.Items.Count <= treeCommitment.Count Then
                 cbSearch.Items.RemoveAt(cbSearch.Items.Count - 1)
                 For Each item In treeCommitment
                     Dim find = (From subItem In cbSearch.Items.Cast(Of Object) Where subItem.ToString() = item.ToString()).FirstOrDefault()
