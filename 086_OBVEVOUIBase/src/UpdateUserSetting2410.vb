@@ -46,17 +46,19 @@ Public Class UpdateUserSetting2410
 
 	''' <summary>
 	''' Shifts visibleIndex by one for "include" and for every later node in document order,
-	''' whichever layout that node belongs to. Example: include at 2, next at 3 becomes 3 and 4.
+	''' within the same layout. Example: include at 2, next at 3 becomes 3 and 4.
 	''' </summary>
 	Private Sub UpdateField(ByVal FieldBeforeItem As String, ByVal GridName As String)
 		Dim ColumnNodeList As Xml.XmlNodeList = GetSectionColumnSettings(GridName)
 
-		Dim bIsFound As Boolean
+		' The layouts (key_grid) in which the field has been met.
+		Dim FoundLayouts As New StringCollection
 
 		For Each xnde As Xml.XmlNode In ColumnNodeList
 			Dim FieldNode As Xml.XmlNode = GetChildColumNode(xnde, "field")
-			If bIsFound OrElse FieldNode.InnerText = FieldBeforeItem Then
-				bIsFound = True
+			Dim LayoutKey As String = GetChildColumNode(xnde, "key_grid").InnerText
+			If FieldNode.InnerText = FieldBeforeItem Then FoundLayouts.Add(LayoutKey)
+			If FoundLayouts.Contains(LayoutKey) Then
 				Dim visibleIndexNode As Xml.XmlNode = GetChildColumNode(xnde, "visibleIndex")
 				' visibleIndex must exist and hold an integer, or this throws.
 				visibleIndexNode.InnerText = CInt(visibleIndexNode.InnerText) + 1
