@@ -19,7 +19,7 @@ Public Class UpdateUserSettings32100
 #End Region
 #Region " Constructors "
 	Public Sub New()
-		m_Log = log4net.LogManager.GetLogger(GetType(UpdateUserSetting32001))
+		m_Log = log4net.LogManager.GetLogger(GetType(UpdateUserSettings32100))
 		m_version = New Version(3, 21, 0, 0)
 	End Sub
 #End Region
