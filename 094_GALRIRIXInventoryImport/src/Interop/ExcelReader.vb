@@ -65,6 +65,9 @@ Namespace Interop
          If fileName.Length = 0 Then
             Throw New ArgumentException("fileName is empty")
          End If
+         If _IsOpen Then
+            Throw New InvalidOperationException("Can`t opened: state is open")
+         End If
          _FileName = fileName
          Open(1)
       End Sub
@@ -165,8 +168,14 @@ Namespace Interop
          End Try
 
 
-         ' An index beyond the sheet count throws here, before the document is marked open.
-         ActivateSheet(indexSheet)
+         ' An index beyond the sheet count throws here, before the document is marked open;
+         ' Excel is released before rethrowing.
+         Try
+            ActivateSheet(indexSheet)
+         Catch
+            Me.Disjoin()
+            Throw
+         End Try
 
          _IsOpen = True
          Return True
@@ -373,10 +382,12 @@ Namespace Interop
       ''' </summary>
       Public ReadOnly Property LastRowIndex() As Integer
          Get
-            ' This is the number of rows in the used range. It equals the last row index only when
-            ' the range starts at row 1; for B3:D10 it returns 8, not 10.
-            Dim rows As Excel.Range = Me.UsedRange.Rows
-            Return CInt(rows.GetType().InvokeMember("Count", BindingFlags.[GetProperty], Nothing, rows, Nothing, m_CultureInfo))
+            ' The first row of the used range plus its row count, less one; for B3:D10 it
+            ' returns 10.
+            Dim used As Excel.Range = Me.UsedRange
+            Dim rows As Excel.Range = used.Rows
+            Dim firstRow As Integer = CInt(used.GetType().InvokeMember("Row", BindingFlags.[GetProperty], Nothing, used, Nothing, m_CultureInfo))
+            Return firstRow + CInt(rows.GetType().InvokeMember("Count", BindingFlags.[GetProperty], Nothing, rows, Nothing, m_CultureInfo)) - 1
          End Get
       End Property
 
@@ -385,7 +396,7 @@ Namespace Interop
       ''' </summary>
       Public ReadOnly Property LastColumnIndex() As Integer
          Get
-            ' As with rows, this is a count: a used range starting at column C is two short of the
+            ' Unlike rows, this is a count: a used range starting at column C is two short of the
             ' last column index.
             Dim columns As Excel.Range = Me.UsedRange.Columns
             Return CInt(columns.GetType().InvokeMember("Count", BindingFlags.[GetProperty], Nothing, columns, Nothing, m_CultureInfo))

@@ -152,7 +152,7 @@ Namespace KmImport.FromExcel.Inventory
          Dim used As Excel.Range = m_DocReader.UsedRange
          Dim firstColumn As Integer = used.Column
          Dim lastColumn As Integer = firstColumn + m_DocReader.LastColumnIndex - 1
-         m_LastRow = used.Row + m_DocReader.LastRowIndex - 1
+         m_LastRow = m_DocReader.LastRowIndex
 
          For row As Integer = used.Row To Math.Min(m_LastRow, used.Row + HeaderRowsSearched - 1)
             Dim upper As String() = ReadCaptions(row, firstColumn, lastColumn)
