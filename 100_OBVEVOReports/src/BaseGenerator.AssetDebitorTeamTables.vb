@@ -212,7 +212,7 @@ Partial Public MustInherit Class BaseGenerator
                 End If
 
 
-                s.AppendFormat("<td>{0}</td></tr>",
+                s.AppendFormat("<td>{0}</td>",
                                 If(row.IscommentNull OrElse row.comment.Trim.Length < 1,
                                    "&#0151;",
                                    HttpUtility.HtmlEncode(row.comment)))
@@ -223,7 +223,7 @@ Partial Public MustInherit Class BaseGenerator
         Next
         ' The loop writes a subtotal only when the group changes, so the last group's subtotal
         ' is written here.
-        If ItemListCache.ItemList.Count > 0 Then
+        If Not (tempGroupname = String.Empty) Then
             s.Append("<tr align=""center""><td>")
             s.Append("&#xA0;")
             s.Append("</td>")
@@ -351,7 +351,7 @@ Partial Public MustInherit Class BaseGenerator
         Dim digitcount As Integer = 3
         Try
             For Each drr In DDDS.DeptorsDebt
-                tsr = drr.Summ / ThousandDivider
+                tsr = If(drr.IsSummNull, 0.0, drr.Summ) / ThousandDivider
                 ' A share is the amount over the unconverted total, scaled back by the divider
                 ' so it does not depend on the unit. For example, 250 000 becomes 250 in
                 ' thousands, and 250 / 1 000 000 * 100 * 1000 = 25%. Adding Double.Epsilon
@@ -396,7 +396,7 @@ Partial Public MustInherit Class BaseGenerator
                 s.Append(XmlUtils.EscapeTags(cntStr))
                 s.Append("</td>")
 
-                tSumm = dr.Summ / ThousandDivider
+                tSumm = If(dr.IsSummNull, 0.0, dr.Summ) / ThousandDivider
                 s.Append("<td  align=""right"">")
                 s.Append(String.Format(ThousandStringFormat, tSumm))
                 s.Append("</td>")
@@ -458,12 +458,12 @@ Partial Public MustInherit Class BaseGenerator
                         totalsumm += infoDic("cost")
                     End If
                     If (infoDic("accounts_receivable_status") = 1 Or infoDic("accounts_receivable_status") = 3) AndAlso Not infoDic("object_sale_value") = String.Empty Then
-                        totalDebtSum += infoDic("object_sale_value")
+                        totalDebtSum += CDbl(infoDic("object_sale_value")) / ThousandDivider
                     End If
                 End If
             Next
-            Try
-                For Each row In PersonalPropertyInfoList
+            For Each row In PersonalPropertyInfoList
+                Try
                     Dim infoDic As IDictionary(Of String, Object) = jss.Deserialize(Of IDictionary(Of String, Object))(row.ItemInfo)
                     If CType(infoDic("object_not_sale"), Boolean) = True Then
                         s.AppendFormat("<tr><td align=""left"">{0}</td>", i + 1)
@@ -494,10 +494,10 @@ Partial Public MustInherit Class BaseGenerator
                         s.Append("</tr>")
                         i += 1
                     End If
-                Next
-            Catch ex As Exception
-
-            End Try
+                Catch ex As Exception
+                    gg.ErrorFormat("Ошибка при обработке данных о движимом имуществе: {0}", ex)
+                End Try
+            Next
         End If
         Try
             ' When the total is zero, a placeholder row of dashes is added before the total
