@@ -188,8 +188,7 @@ Partial Public MustInherit Class BaseGenerator
     Private Sub RemoveKdlDuplicate(ByRef creditorClaims As List(Of CreditorClaimRow), mp As ManagerProcedureRow)
         Dim accountsDS As AccountDS = AccountTransactionBO.GetIdsAndOutcomeIsConfirmedByManProcId(mp.manproc_id)
         Dim creditorClaims1 = creditorClaims
-        Dim filteredClaims = creditorClaims1 _
-                    .Where(Function(item) item.Iscredit_regNull OrElse item.credit_reg).ToList()
+        Dim filteredClaims = New List(Of CreditorClaimRow)()
 
         ' Without any account transactions, the caller's list is left unchanged.
         If accountsDS.AccountTransaction.Count <> 0 Then
