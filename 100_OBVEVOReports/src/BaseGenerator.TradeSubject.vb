@@ -15,10 +15,10 @@ Partial Public MustInherit Class BaseGenerator
 
         If dict IsNot Nothing Then
             ' Each of these sections is a nested dictionary read by the keys "дата" and "время".
-            Dim start_bids As Dictionary(Of String, Object) = CType(IIf(dict.ContainsKey("Начало_приёма_заявок"), dict("Начало_приёма_заявок"), Nothing), Dictionary(Of String, Object))
-            Dim finish_bids As Dictionary(Of String, Object) = CType(IIf(dict.ContainsKey("Окончание_приёма_заявок"), dict("Окончание_приёма_заявок"), Nothing), Dictionary(Of String, Object))
-            Dim start_tor As Dictionary(Of String, Object) = CType(IIf(dict.ContainsKey("Начало_торгов"), dict("Начало_торгов"), Nothing), Dictionary(Of String, Object))
-            Dim etp_dict As Dictionary(Of String, Object) = CType(IIf(dict.ContainsKey("ЭТП"), dict("ЭТП"), Nothing), Dictionary(Of String, Object))
+            Dim start_bids As Dictionary(Of String, Object) = CType(If(dict.ContainsKey("Начало_приёма_заявок"), dict("Начало_приёма_заявок"), Nothing), Dictionary(Of String, Object))
+            Dim finish_bids As Dictionary(Of String, Object) = CType(If(dict.ContainsKey("Окончание_приёма_заявок"), dict("Окончание_приёма_заявок"), Nothing), Dictionary(Of String, Object))
+            Dim start_tor As Dictionary(Of String, Object) = CType(If(dict.ContainsKey("Начало_торгов"), dict("Начало_торгов"), Nothing), Dictionary(Of String, Object))
+            Dim etp_dict As Dictionary(Of String, Object) = CType(If(dict.ContainsKey("ЭТП"), dict("ЭТП"), Nothing), Dictionary(Of String, Object))
 
             ' dict is late-bound. "Лоты" is read directly and is expected to be an array of
             ' Dictionary(Of String, Object), one per lot, in notice order. Lot numbers printed are
@@ -76,11 +76,11 @@ Partial Public MustInherit Class BaseGenerator
             ' An absent or empty date or time prints a blank in the "__.__._____" / "__:__" form,
             ' to be filled in by hand.
             datet = "__.__._____"
-            If (start_tor.ContainsKey("дата") AndAlso Not (start_tor("дата").Equals(String.Empty))) Then
+            If (start_tor IsNot Nothing AndAlso start_tor.ContainsKey("дата") AndAlso Not (start_tor("дата").Equals(String.Empty))) Then
                 datet = start_tor("дата")
             End If
             timet = "__:__"
-            If (start_tor.ContainsKey("время") AndAlso Not (start_tor("время").Equals(String.Empty))) Then
+            If (start_tor IsNot Nothing AndAlso start_tor.ContainsKey("время") AndAlso Not (start_tor("время").Equals(String.Empty))) Then
                 timet = start_tor("время")
             End If
             ' This sentence declares Moscow time for every time that follows in the notice,
@@ -91,20 +91,20 @@ Partial Public MustInherit Class BaseGenerator
             ' from start_bids. datet_bids and timet_bids hold its end, taken from finish_bids. The
             ' start of trading was already printed from datet and timet.
             datet_tor = "__.__._____"
-            If (start_bids.ContainsKey("дата") AndAlso Not (start_bids("дата").Equals(String.Empty))) Then
+            If (start_bids IsNot Nothing AndAlso start_bids.ContainsKey("дата") AndAlso Not (start_bids("дата").Equals(String.Empty))) Then
                 datet_tor = start_bids("дата")
             End If
             timet_tor = "__:__"
-            If (start_bids.ContainsKey("время") AndAlso Not (start_bids("время").Equals(String.Empty))) Then
+            If (start_bids IsNot Nothing AndAlso start_bids.ContainsKey("время") AndAlso Not (start_bids("время").Equals(String.Empty))) Then
                 timet_tor = start_bids("время")
             End If
 
             datet_bids = "__.__._____"
-            If (finish_bids.ContainsKey("дата") AndAlso Not (finish_bids("дата").Equals(String.Empty))) Then
+            If (finish_bids IsNot Nothing AndAlso finish_bids.ContainsKey("дата") AndAlso Not (finish_bids("дата").Equals(String.Empty))) Then
                 datet_bids = finish_bids("дата")
             End If
             timet_bids = "__:__"
-            If (finish_bids.ContainsKey("время") AndAlso Not (finish_bids("время").Equals(String.Empty))) Then
+            If (finish_bids IsNot Nothing AndAlso finish_bids.ContainsKey("время") AndAlso Not (finish_bids("время").Equals(String.Empty))) Then
                 timet_bids = finish_bids("время")
             End If
 
@@ -130,7 +130,7 @@ Partial Public MustInherit Class BaseGenerator
             Else
                 Dim one_name_zadat As Boolean = False
                 Dim one_in_zad As Boolean = False
-                Dim reardy_one_name_zad As Dictionary(Of String, Object) = lots(0)
+                Dim reardy_one_name_zad As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 ' Every later lot is compared with lot 0, first on the deposit unit and then on
                 ' the amount. The loop stops at the first mismatch. Both flags stay True only when
                 ' all lots equal lot 0 in both fields. The comparison is textual, so "10" and
@@ -214,7 +214,7 @@ Partial Public MustInherit Class BaseGenerator
 
                 Dim one_name_shag As Boolean = False
                 Dim one_in_shag As Boolean = False
-                Dim reardy_one_name_shag As Dictionary(Of String, Object) = lots(0)
+                Dim reardy_one_name_shag As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 ' This is the same all-lots-equal test as for the deposit, applied to the auction
                 ' step. A shared step is printed without any "лот №" prefix.
                 For j As Integer = 1 To lots.Length - 1
@@ -301,7 +301,7 @@ Partial Public MustInherit Class BaseGenerator
                 End If
             Else
                 Dim result As Boolean = False
-                Dim reardy As Dictionary(Of String, Object) = lots(0)
+                Dim reardy As Dictionary(Of String, Object) = If(lots.Length > 0, lots(0), Nothing)
                 For t As Integer = 1 To lots.Length - 1
                     ' Only Точный_адрес is compared across lots, as text. When every lot matches
                     ' lot 0, one shared clause is built from lot 0 alone, so lot 0's
