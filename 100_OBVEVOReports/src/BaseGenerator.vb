@@ -213,7 +213,7 @@ Partial Public MustInherit Class BaseGenerator
         Next
 
         ' Пишем последнюю итоговую строку
-        If ItemListCache.ItemList.Count > 0 Then
+        If lastGroupItemName <> "" Then
             result.Append("<tr align=""center""><td>&#xA0;</td>")
             result.Append("<td align=""right""><b>Итого по группе:</b></td>")
             result.Append("<td>&#xA0;</td><td>&#xA0;</td><td>&#xA0;</td>")
@@ -416,7 +416,7 @@ Partial Public MustInherit Class BaseGenerator
         Next
 
         ' Пишем последнюю итоговую строку
-        If ItemListCache.ItemList.Count > 0 Then
+        If lastGroupItemName <> "" Then
             result.Append("<tr align=""center""><td>&#xA0;</td>")
             result.Append("<td align=""right""><b>Итого по группе:</b></td>")
             result.Append("<td>&#xA0;</td><td>&#xA0;</td><td>&#xA0;</td>")
