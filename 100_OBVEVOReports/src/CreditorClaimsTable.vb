@@ -180,7 +180,7 @@ Public Class CreditorClaimsTable
                 If creditorClaimRow.Isclaim_group_idNull Then
                     ' For status 1 claims, both the total and the paid amount use the confirmed
                     ' paid sum, so their unpaid part in the header is zero.
-                    If creditorClaimRow.status() = 1 Then
+                    If Not creditorClaimRow.IsstatusNull AndAlso creditorClaimRow.status() = 1 Then
                         If Not creditorClaimRow.Is_sum_paidNull Then
                             claimSum += If(Not creditorClaimRow.Is_confirmed_sum_paidNull, creditorClaimRow._confirmed_sum_paid, 0)
                             claimPaidSumOrig += If(Not creditorClaimRow.Is_confirmed_sum_paidNull, creditorClaimRow._confirmed_sum_paid, 0)
