@@ -121,7 +121,7 @@ Public Class EManagerRegAddress
         InitFullAddress()
     End Sub
 
-    Protected Friend Shared _ParamIdentities() As Long = New Long() {47, 48, 49}
+    Protected Friend Shared _ParamIdentities() As Long = New Long() {47, 48, 49, 562}
 End Class
 
 <OfficeAddin.Action("Домашний адрес", "Дом_адрес")>
@@ -324,7 +324,8 @@ Public Class EManager
                 ' Image.FromStream needs its stream open for as long as the image is used, so
                 ' this MemoryStream must not be disposed before DrawImage below. Raster data
                 ' yields a Bitmap; a metafile would fail this CType.
-                Dim signBitmap = CType(Image.FromStream(New MemoryStream(manager.sign_image)), Bitmap)
+                Using signStream = New MemoryStream(manager.sign_image)
+                Using signBitmap = CType(Image.FromStream(signStream), Bitmap)
                 Dim scale As Double
                 ' The scale factor comes back through the last argument and feeds
                 ' ScaleTransform below; the box is 210 by 210.
@@ -350,6 +351,8 @@ Public Class EManager
                     g.DrawImage(signBitmap, 0, 0)
                     managerSign.Value = signImage
                 End Using
+                End Using
+                End Using
             Else
                 ' An empty string stands in for the image when the manager row or its
                 ' sign_image is missing.
@@ -366,13 +369,14 @@ Public Class EManager
 
     ''' <summary>
     ''' Builds a new array on each call from this element's ids followed by those of the
-    ''' passport, SRO, insurance and both address blocks. Duplicates are not removed.
+    ''' passport, bank details, SRO, insurance and both address blocks. Duplicates are not removed.
     ''' </summary>
     Public Overrides ReadOnly Property ParamIdentities As Long()
         Get
             Dim al As New ArrayList
             al.AddRange(_ParamIdentities)
             al.AddRange(EManagerPassport._ParamIdentities)
+            al.AddRange(EManagerBankDetails._ParamIdentities)
             al.AddRange(EManagerSRO._ParamIdentities)
             al.AddRange(EManagerInsurance._ParamIdentities)
             al.AddRange(EManagerRegAddress._ParamIdentities)
