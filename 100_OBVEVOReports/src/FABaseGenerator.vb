@@ -444,7 +444,7 @@ Partial Public Class FABaseGenerator
                    Dim rows As ArrayList = GetFormatedRows("date_pick", "Баланс. стоим. на")
                    sb.Append(headerStart)
                    Dim cap As String = "<b>Основные средства</b>"
-                   ' Here the shares are taken against b1150, not against total assets.
+                   ' Here the shares are taken against b1150 + b1130 + b1140, not against total assets.
                    Dim InpRows = GetFormatedRows("b1150", "Значение <br>(уд. вес, %)", True, "vsego")
                    AddString(cap, sb, rows, InpRows)
                    cap = "<b>Нематериальные поисковые активы</b>"
@@ -655,18 +655,18 @@ Partial Public Class FABaseGenerator
 			End If
 
 			' The share is value as a percentage of the base field, rounded to 2 places. With
-			' value 250 and b1600 = 1000 it shows 25.00. fracBasename "vsego" uses b1150 as
+			' value 250 and b1600 = 1000 it shows 25.00. fracBasename "vsego" uses b1150 + b1130 + b1140 as
 			' the base and "b1600" uses b1600. Any other name leaves the base at 0.
 			If fmtFraction Then
 				Dim valueD As Double = 0
 				If (fracBasename = "vsego") Then
-					valueD = curfld.b1150
+					valueD = curfld.b1150 + curfld.b1130 + curfld.b1140
 				ElseIf (fracBasename = "b1600") Then
 					valueD = curfld.b1600
 				End If
 				Dim v As Double = 100.0 * value / valueD
-				' A zero value over a zero base gives NaN, which is shown as a share of 0.
-				If (Double.IsNaN(v)) Then v = 0
+				' A zero base gives NaN or infinity, which is shown as a share of 0.
+				If (Double.IsNaN(v) OrElse Double.IsInfinity(v)) Then v = 0
 				v = Math.Round(v, 2)
 				' The totals row shows the base itself with a fixed share of 100, whatever the
 				' component rows add up to.
