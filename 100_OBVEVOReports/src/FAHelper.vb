@@ -64,6 +64,8 @@ Module FAHelper
             Return s
         Finally
             ms.Close()
+            picture.Dispose()
+            font.Dispose()
         End Try
     End Function
 
@@ -89,7 +91,7 @@ Module FAHelper
         ' row came before it.
         If (i Mod 6 <> 0) Then
             If (header_array.Count > 0) Then
-                s = s & "<td colspan=" & CStr(7 - (i Mod 6)) & ">&nbsp;</td>"
+                s = s & "<td colspan=" & CStr(6 - (i Mod 6)) & ">&nbsp;</td>"
             End If
             s = s & "</tr>" & vbNewLine
             header_array.Add(s)
@@ -129,7 +131,7 @@ Module FAHelper
         Next
         If (i Mod 6 <> 0) Then
             If (values_array.Count > 0) Then
-                s = s & "<td colspan=" & CStr(7 - (i Mod 6)) & ">&nbsp;</td>"
+                s = s & "<td colspan=" & CStr(6 - (i Mod 6)) & ">&nbsp;</td>"
             End If
             s = s & "</tr>" & vbNewLine
             values_array.Add(s)
