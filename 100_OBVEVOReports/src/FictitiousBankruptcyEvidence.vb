@@ -4,10 +4,10 @@ Imports OBVEVO.Common
 Imports OBVEVO.Data
 
 Public Class FictitiousBankruptcyEvidence
-    Private Shared Property _manProcRow As ManagerProcedureDS.ManagerProcedureRow
+    Private Property _manProcRow As ManagerProcedureDS.ManagerProcedureRow
 
     ''' <summary>
-    ''' The row is stored in the Shared property, not in an instance field.
+    ''' The row is stored in an instance property, one per object.
     ''' </summary>
     Public Sub New(ByVal manProcRow As ManagerProcedureDS.ManagerProcedureRow)
         _manProcRow = manProcRow
