@@ -65,10 +65,10 @@ Public Class FinancialAnalyzer
         Dim startValue As Double = GetStartValue(field)
         Dim endValue As Double = GetEndValue(field)
         Dim Res As Double = 0.0
-        If (isk > 0) AndAlso (startValue <> 0.0R) Then
+        If (isk > 1) AndAlso (startValue <> 0.0R) Then
             ' Average growth factor per interval between neighbouring states, times 100. For 3
             ' states with start 100 and end 121 it gives (1.21)^(1/2) = 1.1, returned as 110,
-            ' not 10. With no states or a zero start value it returns 0.
+            ' not 10. With fewer than two states or a zero start value it returns 0.
             Res = ((endValue / startValue) ^ (1 / (isk - 1)))
         End If
         Res = Math.Round(100 * Res, 2)
