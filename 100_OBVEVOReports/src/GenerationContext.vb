@@ -35,5 +35,6 @@ Public Class GenerationContext
 		End If
 		creditorRowNumber = -1
 		deptorRowNumber = -1
+		uchsobrRowNumber = -1
 	End Sub
 End Class
