@@ -475,25 +475,26 @@ Public Module GeneratorUtil
                                              Optional ByVal isWordDoc As Boolean = True) As String
 
         Dim text_file_name = SetHtmlExtension(folderName)
-        ' Names longer than 244 characters keep their first 244. The cut is taken from the
-        ' end, which is where the ".html" added above sits. The folder name is not shortened.
+        ' Names longer than 244 characters are cut to 244, keeping the ".html" added above.
+        ' The cut is taken just before that extension. The folder name is not shortened.
         If text_file_name.Length > 244 Then
-            text_file_name = text_file_name.Remove(244, text_file_name.Length - 244)
+            text_file_name = text_file_name.Remove(239, text_file_name.Length - 244)
         End If
         WriteContentToFile(text_file_name, content, zipped_data)
         Dim imgArray = New ArrayList
         WriteLogo(manager_id, folderName, imgArray)
         ' The signature must be on disk before the manifest is written, because
         ' WriteImageManifest lists manager_sign.png only if the file exists.
-        WriteManagerSignToDisk(manager_id, folderName)
+        Using sign = WriteManagerSignToDisk(manager_id, folderName)
+        End Using
         WriteImageManifest(imgArray, document_id, folderName, text_file_name)
 
         If Not String.IsNullOrEmpty(text_file_name) Then
             Dim old_html_file_name = text_file_name
             If (isWordDoc) Then
-                ' IIf evaluates both arguments, so HtmlToWord runs whatever
-                ' AGenerateDocsInHtml says. The setting only picks which path is returned.
-                text_file_name = IIf(Settings.Instance.AGenerateDocsInHtml, text_file_name, BO.ComBO.HtmlToWord(text_file_name, False, False))
+                ' If evaluates only the chosen argument, so HtmlToWord runs only when
+                ' AGenerateDocsInHtml is off.
+                text_file_name = If(Settings.Instance.AGenerateDocsInHtml, text_file_name, BO.ComBO.HtmlToWord(text_file_name, False, False))
             End If
 
             ' Only the HTML file is deleted. The folder with the images and filelist.xml stays
@@ -683,7 +684,9 @@ Public Module GeneratorUtil
 
             Using ImageStream As New MemoryStream(mR.sign_image)
 
-                sign = Drawing.Image.FromStream(ImageStream)
+                Using streamImage = Drawing.Image.FromStream(ImageStream)
+                    sign = New Drawing.Bitmap(streamImage)
+                End Using
             End Using
 
             If Not IsNothing(sign) Then
@@ -768,10 +771,10 @@ Public Module GeneratorUtil
         ' The shape id and the v:shapes value on the img below must match so Word pairs the
         ' VML shape with its fallback image.
         tag.Append("<v:shape id=""_x0000_i" & ImageIndex & """")
-        tag.Append("type=""#_x0000_t75""")
+        tag.Append(" type=""#_x0000_t75""")
         ' "position: absolute;" превращает сразу все изображения в фон!
-        tag.Append("style='width:" & width & "px; height:" & height & "px; color: ffffff;'")
-        tag.Append("o:allowoverlap=""f"">")
+        tag.Append(" style='width:" & width & "px; height:" & height & "px; color: ffffff;'")
+        tag.Append(" o:allowoverlap=""f"">")
         tag.Append("<v:imagedata src=""" & FolderName & "\" & ImageFileName & """ o:title=""img" & ImageIndex & """ />")
         tag.Append("</v:shape>")
         tag.Append("<![endif]-->")
@@ -855,7 +858,9 @@ Public Module GeneratorUtil
                                            ByVal width As Integer,
                                            Optional ByRef ratio As Double = 0) As Drawing.Size
 
-        Return ProportionalScaleImage(Drawing.Image.FromStream(imageData), height, width, ratio)
+        Using streamImage = Drawing.Image.FromStream(imageData)
+            Return ProportionalScaleImage(streamImage, height, width, ratio)
+        End Using
     End Function
 
     ''' <summary>
@@ -929,10 +934,10 @@ Public Module GeneratorUtil
             Using sr = File.CreateText(Path.Combine(folderName, "filelist.xml"))
 
                 sr.WriteLine("<xml xmlns:o=""urn:schemas-microsoft-com:office:office"">")
-                ' The name is collapsed and then ".html" is appended, so "C:\T\act.html" gives
-                ' "../act.html.html", while WriteImageManifest2 writes "../act.html". The
+                ' ".html" is appended and a doubled extension collapsed, so "C:\T\act.html"
+                ' gives "../act.html", as WriteImageManifest2 writes. The
                 ' "../" expects the main file to sit beside the folder.
-                sr.WriteLine(" <o:MainFile HRef=""../" & Path.GetFileName(fileName.Replace(".html.html", ".html")) & ".html""/>")
+                sr.WriteLine(" <o:MainFile HRef=""../" & Path.GetFileName(SetHtmlExtension(fileName).Replace(".html.html", ".html")) & """/>")
 
                 For Each image In imageList
                     sr.WriteLine(" <o:File HRef=""" & image & """/>")
