@@ -52,7 +52,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _manProcRow() As Data.ManagerProcedureDS.ManagerProcedureRow
+    Private Property _manProcRow() As Data.ManagerProcedureDS.ManagerProcedureRow
 
     ''' <summary>
     ''' Поле данных текущего арбитражного управляющего
@@ -60,7 +60,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _managerRow() As Data.ManagerDS.ManagerRow
+    Private Property _managerRow() As Data.ManagerDS.ManagerRow
 
     ''' <summary>
     ''' Поле данных текущего должника
@@ -68,7 +68,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _debtorRow() As Data.DeptorDS.DeptorRow
+    Private Property _debtorRow() As Data.DeptorDS.DeptorRow
 
     ''' <summary>
     ''' Поле данных текущей процедуры
@@ -76,7 +76,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _procedureRow() As Data.ProcedureDS.ProcedureRow
+    Private Property _procedureRow() As Data.ProcedureDS.ProcedureRow
 
     ''' <summary>
     ''' Идентификатор документа 
@@ -84,7 +84,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _documentId() As Guid
+    Private Property _documentId() As Guid
 
     ''' <summary>
     ''' Записть из таблицы документов
@@ -92,7 +92,7 @@ Public Class HeaderCourtDocument
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Shared Property _documentRow() As Data.DocumentDS.DocumentRow
+    Private Property _documentRow() As Data.DocumentDS.DocumentRow
 
     ''' <summary>
     ''' Caches the type after the first non-empty result. A missing row or an empty extend
