@@ -7,7 +7,7 @@ Public Class InvestmentsFinancialTable
     Private Property _dt As DataTable
     ''' <summary>
     ''' Running totals for the total row. FillRowWithData adds to them on every call, and
-    ''' nothing in this class resets them.
+    ''' GetTable resets them at the start of each call.
     ''' </summary>
     Private Property totalStartingSum As Double = 0.0
     Private Property totalInitialSum As Double = 0.0
@@ -40,6 +40,8 @@ Public Class InvestmentsFinancialTable
     Public Function [GetTable]() As DataTable
         _textFont = New Font("Times New Roman", 10)
         _dt = New DataTable
+        totalStartingSum = 0.0
+        totalInitialSum = 0.0
         ' Eight columns: every row below adds exactly eight cells, in the same order as
         ' headerTexts.
         _dt.Columns = 8
