@@ -226,9 +226,12 @@ Public Class ManagerFeeN
             'если выбран один месяц, то расчитываем с учетом дней
             If item.Year = pDateBegin.Year AndAlso item.Month = pDateBegin.Month Then
                 ' The start month is prorated over the days from the start date through month
-                ' end inclusive, so a start of 10 March gives 30000 / 31 * 22 ≈ 21290.32.
+                ' end inclusive, or up to the finish date when both fall in that month, so a
+                ' start of 10 March gives 30000 / 31 * 22 ≈ 21290.32.
                 sum = (feeSimple / DateTime.DaysInMonth(item.Year, item.Month)) _
-                        * (DateTime.DaysInMonth(pDateBegin.Year, pDateBegin.Month) - pDateBegin.Day + 1)
+                        * If(item.Year = pDateEnd.Year AndAlso item.Month = pDateEnd.Month,
+                             pDateEnd.Day - pDateBegin.Day,
+                             DateTime.DaysInMonth(pDateBegin.Year, pDateBegin.Month) - pDateBegin.Day + 1)
             Else
                 ' The finish month counts only the days before the finish date, so the finish
                 ' day itself is not paid. A finish of 15 May gives 30000 / 31 * 14 ≈ 13548.39.
