@@ -1427,23 +1427,11 @@ Public Class MasterDialogs
         If (Not dn.Contains(".")) OrElse (dnSplit.Length < 2) Then Return
 
         Select Case dnSplit(1)
-            Case "account"
-            Case "bank"
-            Case "address"
-            Case "bik"
-            Case "ks"
-            Case "reg_index"
-            Case "reg_region"
-            Case "reg_city"
-            Case "reg_address"
-            Case "full_address"
-            Case "full_address_new"
+            Case "account", "bank", "address", "bik", "ks", "reg_index", "reg_region", "reg_city", "reg_address", "full_address", "full_address_new"
                 SetNull(row)
             Case "closedate"
                 SetEmptyDateRow(row)
-            Case "bankinn"
-            Case "bankkpp"
-            Case "ogrn"
+            Case "bankinn", "bankkpp", "ogrn"
                 SetEmptyRow(row)
 
         End Select
