@@ -747,7 +747,7 @@ Public Class OutOfRegistryGenerator
 
 		Dim claimClaim As CreditorRegistryDS.CreditorClaimDataTable = Data.BO.CreditorClaimBO.GetByClaimGroupId(claimRow.claim_group_id, Nothing).CreditorClaim
 		If claimClaim.Count > 0 Then
-			Dim sortClaimClaim As IList(Of CreditorRegistryDS.CreditorClaimRow) = claimClaim.OrderBy(Function(x) x._creditor_no).ToList()
+			Dim sortClaimClaim As IList(Of CreditorRegistryDS.CreditorClaimRow) = claimClaim.Where(Function(x) Not x.Is_creditor_noNull()).OrderBy(Function(x) x._creditor_no).ToList()
 			For Each claimLine As CreditorRegistryDS.CreditorClaimRow In sortClaimClaim
 				If Not claimLine.Is_creditor_noNull() Then
 					If Not String.IsNullOrEmpty(value) Then
