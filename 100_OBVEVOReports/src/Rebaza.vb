@@ -460,7 +460,7 @@ Public Class EDeptorDirector
     <CS.ReportLib.OfficeAddin.Action("ФИО")> _
     Protected fullName As OBVEVO.Reports.CS.ReportLib.Attribute
 
-    Protected Friend Shared _ParamIdentities As Long() = {19, 49}
+    Protected Friend Shared _ParamIdentities As Long() = {19, 40}
 
 
     Sub New()
