@@ -513,6 +513,10 @@ Public Class RegistryGenerator
                 part = 4
         End Select
 
+        If _newRegistryList IsNot Nothing Then
+            _newRegistryList.RemoveAll(Function(r) r.queue = queue AndAlso r.part = part)
+        End If
+
         Dim sb As New StringBuilder
         Dim doc As New XmlDocument
         Dim data As IList(Of String) = Nothing
@@ -652,16 +656,16 @@ Public Class RegistryGenerator
             End If
 
             ' The loop merges consecutive rows that share claim_group_id into the first row of
-            ' that run. Ungrouped rows come last in newlist, so they form the final run.
-            Dim oldff As Guid = newlist.Item(0).claim_group_id
+            ' that run. Ungrouped rows come last in newlist, and each is kept as its own row.
+            Dim oldff As Guid = If(newlist.Item(0).Isclaim_group_idNull, Guid.Empty, newlist.Item(0).claim_group_id)
             Dim oldclaim As CreditorRegistryDS.CreditorClaimRow = newlist.Item(0)
             Dim str As String = String.Empty
 
             For Each claim As CreditorRegistryDS.CreditorClaimRow In newlist
-                If Not claim.claim_group_id = oldff Then
+                If Not claim Is oldclaim AndAlso (claim.Isclaim_group_idNull OrElse Not claim.claim_group_id = oldff) Then
                     oldclaim._creditor_numbers = str
                     newlist2.Add(oldclaim)
-                    oldff = claim.claim_group_id
+                    oldff = If(claim.Isclaim_group_idNull, Guid.Empty, claim.claim_group_id)
                     oldclaim = claim
                     str = String.Empty
                 End If
@@ -1200,9 +1204,8 @@ Public Class RegistryGenerator
             Return 0
         End If
 
-        ' FirstOrDefault takes the first list added for this queue and part. _newRegistryList
-        ' is Shared and only grows, so later lists for the same pair are ignored until
-        ' SetNewRegistryListForTest resets it.
+        ' FirstOrDefault takes the list added for this queue and part. _newRegistryList is
+        ' Shared, and PrepareRegistryNewQueueInfo replaces any earlier list for the same pair.
         Dim rl As List(Of CreditorRegistryDS.CreditorRegistryRow) = (From n In _newRegistryList _
                                     Where n.queue = queue AndAlso n.part = part _
                                     Select n.registryList).FirstOrDefault
