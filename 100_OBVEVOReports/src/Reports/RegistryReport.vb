@@ -213,7 +213,7 @@ Class RegistryReport
                                         creditorClaims As IEnumerable(Of CreditorRegistryDS.CreditorClaimRow),
                                         creditorClaimsAll As IEnumerable(Of Outcome)) As Double
         Try
-            log.WarnFormat("{4}Начали подсчитывать сумму погашений TotalSumPaid({0},{1},{2}", processTypeId, queueType, date1.ToString("dd.MM.yyyy"), vbTab)
+            log.WarnFormat("{3}Начали подсчитывать сумму погашений TotalSumPaid({0},{1},{2}", processTypeId, queueType, date1.ToString("dd.MM.yyyy"), vbTab)
             ' includeLastAction is False here, so no percents or creditor references are filled.
             ' The action filter applies only to process 3 with queue 3.
             Dim histories = RegistryFacade.GetRootHistories(
@@ -228,7 +228,7 @@ Class RegistryReport
                     End If
                 Next
             End If
-            log.WarnFormat("{4}Закончили подсчитывать сумму погашений TotalSumPaid({0},{1},{2}", processTypeId, queueType, date1.ToString("dd.MM.yyyy"), vbTab)
+            log.WarnFormat("{3}Закончили подсчитывать сумму погашений TotalSumPaid({0},{1},{2}", processTypeId, queueType, date1.ToString("dd.MM.yyyy"), vbTab)
 
             Return sum_paid
         Catch ex As Exception
