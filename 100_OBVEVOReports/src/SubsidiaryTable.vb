@@ -139,7 +139,7 @@ FIN:
             ' The total adds each value after rounding, so it matches the printed figures.
             ' Example, in thousands: 1000.4 + 1000.4 roubles gives 1.000 + 1.000 = 2.000, not
             ' 2.001.
-            sum += Math.Round(prosecution.ClaimSum.Value / _thousand, _sumRound)
+            sum += Math.Round(prosecution.ClaimSum.Value / _thousand, _sumRound, MidpointRounding.AwayFromZero)
         Else
             sb.Append("<td align='right'>&#xA0;</td>")
         End If
@@ -167,7 +167,7 @@ FIN:
         If subsidiary.СуммаТребований.HasValue Then
             sb.AppendFormat("<td align='right'>{0}</td>", String.Format(_sumFormat, subsidiary.СуммаТребований.Value / _thousand))
             ' Rounded before summing, for the same reason as in the prosecution overload.
-            sum += Math.Round(subsidiary.СуммаТребований.Value / _thousand, _sumRound)
+            sum += Math.Round(subsidiary.СуммаТребований.Value / _thousand, _sumRound, MidpointRounding.AwayFromZero)
         Else
             sb.Append("<td align='right'>&#xA0;</td>")
         End If
