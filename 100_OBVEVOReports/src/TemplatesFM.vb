@@ -16,13 +16,13 @@ Public Class TemplatesFM
 
     ''' <summary>
     ''' Uses name + ".doc" when it is a valid file name not yet in the folder. Otherwise it falls
-    ''' back to a numbered name, so this path never picks an existing template's name. The match is
-    ''' an exact string comparison against full paths.
+    ''' back to a numbered name, so this path never picks an existing template's name. The match
+    ''' checks whether that file already exists in the folder.
     ''' </summary>
     Public Shared Function UserTemplateFileName(ByVal name As String) As String
         Dim result As String = name + ".doc"
         If (FM.CommonFM.IsValidFileName(result) AndAlso _
-            (System.Array.IndexOf(TemplateFileNames, System.IO.Path.Combine(Common.Settings.Instance.UserTemplateFolder, result)) = -1) _
+            (Not System.IO.File.Exists(System.IO.Path.Combine(Common.Settings.Instance.UserTemplateFolder, result))) _
             ) Then
             Return result
         Else
