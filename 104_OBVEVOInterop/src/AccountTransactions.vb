@@ -41,7 +41,7 @@ Public Class AccountTransaction
     End Property
     Public Property GroupName As String Implements GALRIRIX.Economic.Objects.IAccountTransaction.GroupName
         Get
-            Return _account_transaction.notes
+            Return _account_transaction.category
         End Get
         Set(value As String)
             _account_transaction.category = value
