@@ -40,9 +40,15 @@ Public Module Arbitr
 
     Private Sub showForm(ByVal actionName As String)
         Dim wb As New System.Windows.Forms.WebBrowser()
+        Dim browserMajor As Integer
+        Try
+            browserMajor = wb.Version.Major
+        Finally
+            wb.Dispose()
+        End Try
         ' The embedded WebBrowser must report version 10 or higher. For 9 or lower the user gets a
         ' message and no form opens.
-        If wb.Version.Major <= 9 Then
+        If browserMajor <= 9 Then
             System.Windows.Forms.MessageBox.Show("Вы используете устаревшую версию браузера. Для того, чтобы использовать сервис, необходима версия не ранее IE10", "Помощник арбитражного управляющего", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             Exit Sub
         End If
