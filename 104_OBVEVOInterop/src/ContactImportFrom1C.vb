@@ -62,6 +62,7 @@ Namespace OBVEVO.Interop
                 log.Info("Не удалось инициализировать объект 1С.Предприятие")
                 m_writeLog.WriteLogText("Не удалось инициализировать объект 1С.Предприятие")
                 CType(m_1C, IDisposable).Dispose()
+                m_1C = Nothing
                 m_writeLog.WriteLogText("")
                 m_writeLog.WriteLogText("Импорт из 1С закончен.")
                 Return False
@@ -441,6 +442,7 @@ Namespace OBVEVO.Interop
                                 'наимнование банка
                                 contactRow.bank_name = hBank.Description.Trim
                             End If
+                            CType(hBank, BaseObject).Dispose()
                         End If
 
                         'ИНН
