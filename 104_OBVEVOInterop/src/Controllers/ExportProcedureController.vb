@@ -347,11 +347,16 @@ Namespace OBVEVO.Interop.Controllers
         ''' <summary>
         ''' Builds the contact list for the file. It starts from all contacts found for the
         ''' procedure and debtor, then adds every contact referred to by the debtor, its accounts,
-        ''' the procedure row and the workers, once per contact_id. Each row added here has its
-        ''' description nulled when notes are off.
+        ''' the procedure row and the workers, once per contact_id. Every row, loaded or added, has
+        ''' its description nulled when notes are off.
         ''' </summary>
         Public Shared Function GetProcedureContactDS(exportProcedureSetting As ExportProcedureSetting, ByVal procedureId As Guid, ByVal debtorId As Guid, ByVal manProcId As Guid) As ContactDS
             Dim ds As ContactDS = BO.ContactBO.GetByFilter(New ContactDS, procedureId, debtorId, String.Empty, New ArrayList, True)  'все контакты
+            If Not exportProcedureSetting.ExportNotes Then
+                For Each loadedContact As ContactDS.ContactRow In ds.Contact
+                    loadedContact.SetdescriptionNull()
+                Next
+            End If
 
             '01    ИФНС
             Dim debtor = BO.DeptorBO.GetById(debtorId)
