@@ -1042,7 +1042,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 					importProcedureData.FinanalizOld.Add(origId, item)
 				Next
-				For Each item In importProcedureData.FinanalizDataNbDS.FinanalizDataNb
+				For Each item In importProcedureData.FinanalizDataNbDS.FinanalizDataNb.ToArray
 					item.data_id = Guid.NewGuid
 					If importProcedureData.FinanalizOld.ContainsKey(item.finanaliz_id) Then
 						item.finanaliz_id = importProcedureData.FinanalizOld(item.finanaliz_id).finanaliz_id
@@ -1613,7 +1613,7 @@ Namespace OBVEVO.Interop.Controllers
 					End If
 				Next
 				BO.MailOutBO.UpdateAll(importProcedureData.MailOutDS, tr)
-				importProcedureData.ContactDS.AcceptChanges()
+				importProcedureData.MailOutDS.AcceptChanges()
 			End If
 			If (importProcedureSetting.ImportMassa AndAlso importProcedureSetting.ImportCurrentCreditorRegistry) Then
 				OBVEVO.Data.ItemListCreditorClaim.BO.ItemListCreditorClaimBO.UpdateAll(importProcedureData.ItemListCreditorClaimDS, tr)
