@@ -777,16 +777,16 @@ Namespace OBVEVO.Interop
                     actionController.ParamsVault.AddData("TradeMessage", messageText)
                     actionController.ParamsVault.AddData("TradeRuleMessage", ManagerProcedureBO.GetTradeRuleMessage)
                     If Not biddingObject Is Nothing Then
-                        Dim beginFilling As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Начало_приёма_заявок"), biddingObject("Начало_приёма_заявок"), Nothing)
-                        Dim endFilling As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Окончание_приёма_заявок"), biddingObject("Окончание_приёма_заявок"), Nothing)
-                        Dim beginAuction As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Начало_торгов"), biddingObject("Начало_торгов"), Nothing)
-                        Dim etp As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("ЭТП"), biddingObject("ЭТП"), Nothing)
-                        actionController.ParamsVault.AddData("DateBeginFilling", IIf(beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("дата"), beginFilling("дата"), String.Empty))
-                        actionController.ParamsVault.AddData("TimeBeginFilling", IIf(beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("время"), beginFilling("время"), String.Empty))
-                        actionController.ParamsVault.AddData("DateEndFilling", IIf(endFilling IsNot Nothing AndAlso beginFilling.ContainsKey("дата"), endFilling("дата"), String.Empty))
-                        actionController.ParamsVault.AddData("TimeEndFilling", IIf(endFilling IsNot Nothing AndAlso beginFilling.ContainsKey("время"), endFilling("время"), String.Empty))
-                        actionController.ParamsVault.AddData("AuctionDate", IIf(beginFilling IsNot Nothing AndAlso beginAuction.ContainsKey("дата"), beginAuction("дата"), String.Empty))
-                        actionController.ParamsVault.AddData("AuctionTime", IIf(beginFilling IsNot Nothing AndAlso beginAuction.ContainsKey("время"), beginAuction("время"), String.Empty))
+                        Dim beginFilling As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Начало_приёма_заявок"), biddingObject("Начало_приёма_заявок"), Nothing)
+                        Dim endFilling As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Окончание_приёма_заявок"), biddingObject("Окончание_приёма_заявок"), Nothing)
+                        Dim beginAuction As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Начало_торгов"), biddingObject("Начало_торгов"), Nothing)
+                        Dim etp As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("ЭТП"), biddingObject("ЭТП"), Nothing)
+                        actionController.ParamsVault.AddData("DateBeginFilling", If(beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("дата"), beginFilling("дата"), String.Empty))
+                        actionController.ParamsVault.AddData("TimeBeginFilling", If(beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("время"), beginFilling("время"), String.Empty))
+                        actionController.ParamsVault.AddData("DateEndFilling", If(endFilling IsNot Nothing AndAlso endFilling.ContainsKey("дата"), endFilling("дата"), String.Empty))
+                        actionController.ParamsVault.AddData("TimeEndFilling", If(endFilling IsNot Nothing AndAlso endFilling.ContainsKey("время"), endFilling("время"), String.Empty))
+                        actionController.ParamsVault.AddData("AuctionDate", If(beginAuction IsNot Nothing AndAlso beginAuction.ContainsKey("дата"), beginAuction("дата"), String.Empty))
+                        actionController.ParamsVault.AddData("AuctionTime", If(beginAuction IsNot Nothing AndAlso beginAuction.ContainsKey("время"), beginAuction("время"), String.Empty))
                         ' Only the exact text "Публичное предложение" gives PublicOffer. Any other
                         ' trade form is posted as an open auction.
                         If biddingObject("Форма_торгов").Equals("Публичное предложение") Then
@@ -2329,12 +2329,12 @@ Namespace OBVEVO.Interop
 
             Dim manProcRow As ManagerProcedureDS.ManagerProcedureRow = dsManProc.ManagerProcedure(0)
             Dim dsDebtor As DeptorDS = DeptorBO.GetById(manProcRow.deptor_id)
-            Dim debtorRow As DeptorDS.DeptorRow = dsDebtor.Deptor(0)
 
             Dim dsManager As ManagerDS = ManagerBO.GetById(manProcRow.manager_id)
-            Dim managerRow As ManagerDS.ManagerRow = dsManager.Manager(0)
 
             If IsElrolorMessageAvailable(dsManager, dsManProc, dsDebtor) Then
+                Dim debtorRow As DeptorDS.DeptorRow = dsDebtor.Deptor(0)
+                Dim managerRow As ManagerDS.ManagerRow = dsManager.Manager(0)
 
                 Dim isPhysical As Boolean = DeptorBO.IsPhysical(debtorRow)
 
@@ -2502,10 +2502,10 @@ Namespace OBVEVO.Interop
             ' and only the account details are filled in.
             If biddingObject IsNot Nothing Then
 
-                Dim beginFilling As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Начало_приёма_заявок"), biddingObject("Начало_приёма_заявок"), Nothing)
-                Dim endFilling As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Окончание_приёма_заявок"), biddingObject("Окончание_приёма_заявок"), Nothing)
-                Dim beginAuction As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("Начало_торгов"), biddingObject("Начало_торгов"), Nothing)
-                Dim etp As Dictionary(Of String, Object) = IIf(biddingObject.ContainsKey("ЭТП"), biddingObject("ЭТП"), Nothing)
+                Dim beginFilling As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Начало_приёма_заявок"), biddingObject("Начало_приёма_заявок"), Nothing)
+                Dim endFilling As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Окончание_приёма_заявок"), biddingObject("Окончание_приёма_заявок"), Nothing)
+                Dim beginAuction As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("Начало_торгов"), biddingObject("Начало_торгов"), Nothing)
+                Dim etp As Dictionary(Of String, Object) = If(biddingObject.ContainsKey("ЭТП"), biddingObject("ЭТП"), Nothing)
 
                 Dim lots = biddingObject("Лоты")
 
@@ -2546,11 +2546,11 @@ Namespace OBVEVO.Interop
                 ' Dates pass through Common.Util.GetDate in document format. Times are copied as
                 ' they are, and missing values stay as underscore masks.
                 Dim auctionStartDate As String = "__.__._____"
-                If beginAuction.ContainsKey("дата") AndAlso Not beginAuction("дата").Equals(String.Empty) Then
+                If beginAuction IsNot Nothing AndAlso beginAuction.ContainsKey("дата") AndAlso Not beginAuction("дата").Equals(String.Empty) Then
                     auctionStartDate = Common.Util.GetDate(beginAuction("дата"), Common.Util.DateFormat.forDocumentDDMMMytextYYYYg)
                 End If
                 Dim auctionStartTime As String = "__:__"
-                If beginAuction.ContainsKey("время") AndAlso Not beginAuction("время").Equals(String.Empty) Then
+                If beginAuction IsNot Nothing AndAlso beginAuction.ContainsKey("время") AndAlso Not beginAuction("время").Equals(String.Empty) Then
                     auctionStartTime = beginAuction("время")
                 End If
                 result.AppendFormat("Дата и время начала представления предложений о цене: {0} в {1} (здесь и далее по тексту – время московское). ", auctionStartDate, auctionStartTime)
@@ -2558,21 +2558,21 @@ Namespace OBVEVO.Interop
                 result.Append("Заявка на участие в торгах направляется с помощью программно-аппаратных средств сайта электронной площадки, в форме электронного сообщения, подписанного квалифицированной электронной подписью заявителя. ")
 
                 Dim dateStart As String = "__.__._____"
-                If beginFilling.ContainsKey("дата") AndAlso Not beginFilling("дата").Equals(String.Empty) Then
+                If beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("дата") AndAlso Not beginFilling("дата").Equals(String.Empty) Then
                     dateStart = Common.Util.GetDate(beginFilling("дата"), Common.Util.DateFormat.forDocumentDDMMMytextYYYYg)
                 End If
                 Dim timeStart As String = "__:__"
-                If beginFilling.ContainsKey("время") AndAlso Not beginFilling("время").Equals(String.Empty) Then
+                If beginFilling IsNot Nothing AndAlso beginFilling.ContainsKey("время") AndAlso Not beginFilling("время").Equals(String.Empty) Then
                     timeStart = beginFilling("время")
                 End If
 
                 Dim dateEnd As String = "__.__._____"
-                If endFilling.ContainsKey("дата") AndAlso Not endFilling("дата").Equals(String.Empty) Then
+                If endFilling IsNot Nothing AndAlso endFilling.ContainsKey("дата") AndAlso Not endFilling("дата").Equals(String.Empty) Then
                     dateEnd = Common.Util.GetDate(endFilling("дата"), Common.Util.DateFormat.forDocumentDDMMMytextYYYYg)
                 End If
 
                 Dim timeEnd As String = "__:__"
-                If endFilling.ContainsKey("время") AndAlso Not endFilling("время").Equals(String.Empty) Then
+                If endFilling IsNot Nothing AndAlso endFilling.ContainsKey("время") AndAlso Not endFilling("время").Equals(String.Empty) Then
                     timeEnd = endFilling("время")
                 End If
 
