@@ -351,11 +351,12 @@ Namespace OBVEVO.Interop.FA
 
 		Public ReadOnly Property Document As Xml.XmlDocument
 			Get
-				' The document object is assigned before Load runs. If Load throws, later reads
-				' return that unloaded object and do not load the file again.
+				' The document object is assigned only after Load succeeds. If Load throws, the
+				' next read tries to load the file again.
 				If _document Is Nothing Then
-					_document = New Xml.XmlDocument
-					_document.Load(_file)
+					Dim doc As New Xml.XmlDocument
+					doc.Load(_file)
+					_document = doc
 				End If
 				Return _document
 			End Get
@@ -381,9 +382,9 @@ Namespace OBVEVO.Interop.FA
 					Dim node As Xml.XmlNode = Document.DocumentElement.ChildNodes.Cast(Of Xml.XmlNode).FirstOrDefault(Function(n) n.Name.ToLower = "документ")
 					Dim v As Integer
 					' A matching element is expected to carry ОтчетГод. The attribute indexer
-					' returns Nothing for a missing name, so .Value would then fail. Text that
+					' returns Nothing for a missing name, which leaves the year unset. Text that
 					' does not parse as an integer leaves the year unset.
-					If node IsNot Nothing AndAlso node.Attributes IsNot Nothing AndAlso Integer.TryParse(node.Attributes("ОтчетГод").Value, v) = True Then
+					If node IsNot Nothing AndAlso node.Attributes IsNot Nothing AndAlso node.Attributes("ОтчетГод") IsNot Nothing AndAlso Integer.TryParse(node.Attributes("ОтчетГод").Value, v) = True Then
 						_year = v
 					End If
 				End If
@@ -409,9 +410,9 @@ Namespace OBVEVO.Interop.FA
 					' first match.
 					Dim node As Xml.XmlNode = Document.DocumentElement.ChildNodes.Cast(Of Xml.XmlNode).FirstOrDefault(Function(n) n.Name.ToLower = "документ")
 					Dim v As Integer
-					' The same requirement as in Year: the matching element must carry the ОКЕИ
-					' attribute.
-					If node IsNot Nothing AndAlso node.Attributes IsNot Nothing AndAlso Integer.TryParse(node.Attributes("ОКЕИ").Value, v) = True Then
+					' The same check as in Year: a missing ОКЕИ attribute leaves the default
+					' of 1000.
+					If node IsNot Nothing AndAlso node.Attributes IsNot Nothing AndAlso node.Attributes("ОКЕИ") IsNot Nothing AndAlso Integer.TryParse(node.Attributes("ОКЕИ").Value, v) = True Then
 						' Only the value 385 selects 1,000,000. Every other parsed value gives
 						' 1000. For example, a form figure of 5 stands for 5,000 by default and
 						' for 5,000,000 under 385.
