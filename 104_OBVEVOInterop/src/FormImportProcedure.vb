@@ -309,6 +309,7 @@ Public Class FormImportProcedure
         xmlSettings.ConformanceLevel =
             System.Xml.ConformanceLevel.Fragment
         xmlFile = System.Xml.XmlReader.Create(fileName, xmlSettings)
+        Try
         While (xmlFile.Read())
             Select Case xmlFile.NodeType
                 Case System.Xml.XmlNodeType.Element
@@ -353,6 +354,9 @@ Public Class FormImportProcedure
                     End If
             End Select
         End While
+        Finally
+            xmlFile.Close()
+        End Try
         ' Notes belong to every section, so they are turned off only when all six sections are
         ' disabled.
         IsCheckBoxNotes()
