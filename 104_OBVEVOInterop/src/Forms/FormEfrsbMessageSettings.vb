@@ -104,7 +104,7 @@ Public Class FormEfrsbMessageSettings
     End Sub
 
     Private Sub pbHelpAll_MouseLeave(sender As Object, e As EventArgs) Handles pbHeaderHelp.MouseLeave, pbDateNextCourtHearingHelp.MouseLeave
-        ttHelp.Hide(Me)
+        ttHelp.Hide(CType(sender, Control))
     End Sub
 
 End Class
