@@ -128,6 +128,7 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                 'Загрузка всех данных
                 _deptors = BO.DeptorBO.GetAll(True)
                 _managerProcedures = BO.ManagerProcedureBO.GetAll(True)
+                _activeManProcIds.Clear()
                 For Each manproc As ManagerProcedureDS.ManagerProcedureRow In _managerProcedures.ManagerProcedure
                     ' Only open procedures are collected. Export later skips appointments tied to
                     ' any other procedure.
@@ -154,9 +155,8 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
                 'Обновление событий LORDATEC в Google календаре
                 UpdateCalendarEvents(allApp, loadedEvents, calendarName)
 
-                ' This list is passed as erroredEvents, so EventToGoogle in the result holds the
-                ' appointments whose upload failed with 400, 404 or 409, not the ones that were
-                ' sent.
+                ' This list is passed as erroredEvents and collects the appointments whose upload
+                ' failed with 400, 404 or 409.
                 Dim oldEvents As New List(Of Appointment)()
                 Dim updatedEvents As List(Of Appointment)
 
@@ -169,13 +169,13 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
 
                 RaiseEvent SendingStarted()
 
-                ExportGoogleCalendarEvents(allApp, loadedEvents, calendarName, oldEvents)
+                Dim sentEvents As List(Of Appointment) = ExportGoogleCalendarEvents(allApp, loadedEvents, calendarName, oldEvents)
 
                 RaiseEvent SendingEnded()
 
                 ' This is the result shape on success. Failures return Success = False with either
                 ' Cancaled or ErrorMessage.
-                Return New JavaScriptSerializer().Serialize(New With {.Success = True, .EventFromGoogle = updatedEvents, .EventToGoogle = oldEvents})
+                Return New JavaScriptSerializer().Serialize(New With {.Success = True, .EventFromGoogle = updatedEvents, .EventToGoogle = sentEvents})
 
             Catch oce As OperationCanceledException
                 logger.Info("Синхронизация с Google календарём была прервана")
@@ -356,9 +356,8 @@ Namespace OBVEVO.Interop.GoogleCalendarSync
             ' them.
             gEvent.extendedProperties.SetExtendedProperties(gEvent.extendedProperties.[private], extProp)
 
-            ' This edits the event in the calendar of the event's creator, not in the calendar
-            ' passed to DoSync.
-            gEvent = _client.EditEvent(gEvent.creator.email, gEvent.id, gEvent, False)
+            ' This edits the event in the user's primary calendar, the same one DoSync reads.
+            gEvent = _client.EditEvent("primary", gEvent.id, gEvent, False)
 
             ' Taking Google's updated time keeps the export step from pushing this appointment
             ' straight back.
