@@ -37,6 +37,8 @@ Namespace OBVEVO.Interop
         Private dictPrevClaim As New Dictionary(Of Guid, Guid)
         ' проверка на совпадение номера требования из реестра и штрихкода.
         Private dicExistClaimNo As New Dictionary(Of String, Guid)
+        ' Queue/part pairs processed in a full import; their stored claims are replaced in SaveData.
+        Private importedQueueParts As New List(Of KeyValuePair(Of Long, Long))
 
         ''' <summary>
         ''' Report log whose file is exposed by LogReportFile. Prepare replaces this instance.
@@ -314,6 +316,10 @@ Namespace OBVEVO.Interop
                             ' processed; the rest are skipped without a log entry.
                             If Me.tables.Cast(Of Object)().Select(Function(x) CType(x, ImportCreditorTable)).Where(Function(tbl) tbl.QueueNo = Me.queueNo AndAlso tbl.Part = Me.part).Any Then
                                 Me.SelectTables()
+                                ' Stored claims are replaced only for pairs with a table found in the document.
+                                If Me.tables.Cast(Of ImportCreditorTable)().Any(Function(tbl) tbl.QueueNo = Me.queueNo AndAlso tbl.Part = Me.part AndAlso tbl.StartRowIndex <> NotFoundTable) Then
+                                    Me.importedQueueParts.Add(New KeyValuePair(Of Long, Long)(Me.queueNo, Me.part))
+                                End If
                             End If
                         Next
                     Next
@@ -616,16 +622,18 @@ Namespace OBVEVO.Interop
 
                         If _idUser = Guid.Empty Then
                             _log.WriteLogText("Строка №" & (curRow + table.StartRowIndex).ToString & ": Кредитор «" & li.CreditorName & "» не найден")
-                            ' An unmatched creditor ends the whole table with Return, so the rows
-                            ' after it are not processed.
-                            Return
+                            ' An unmatched creditor is logged and skipped; the rows after it are
+                            ' still processed.
+                            curRow += 1
+                            Continue For
                         End If
                     Else
                         _idUser = findContactList(0).contact_id
                     End If
                 Else
                     _log.WriteLogText("Строка №" & (curRow + table.StartRowIndex).ToString & ": Кредитор «" & li.CreditorName & "» не найден")
-                    Return
+                    curRow += 1
+                    Continue For
                 End If
 
                 Dim dsCred2 = New CreditorDataSet
@@ -737,8 +745,8 @@ Namespace OBVEVO.Interop
 
                 addressContact3 = StringUtils.Address(postIndexContact, regionContact, cityContact, adressContact2, StringUtils.AddressForm.OneString)
 
-                If (serieTable = contactSerie AndAlso numberTable = contactNumber) OrElse
-                    (numberAccount = contactNumberAccount OrElse addressContact = addressContact3) Then
+                If (numberTable <> String.Empty AndAlso serieTable = contactSerie AndAlso numberTable = contactNumber) OrElse
+                    ((numberAccount <> String.Empty AndAlso numberAccount = contactNumberAccount) OrElse (addressContact <> String.Empty AndAlso addressContact = addressContact3)) Then
                     cont = contactRow
                     Exit For
                 Else
@@ -924,7 +932,7 @@ Namespace OBVEVO.Interop
                     End If
 
                     ' 3. Номер требования принадлежит ли указанному коду процедуры 
-                    If claim._Queue <> 3 AndAlso pc._Queue <> 10 Then
+                    If claim._Queue <> 3 AndAlso claim._Queue <> 10 Then
                         sb.Append(ImportCreditorHelper.RowNumberString(curRow + table.StartRowIndex) + String.Format("Номер требования должен быть только из третьей очереди. Найденная очередь: {0}", claim._Queue) + Environment.NewLine)
                     End If
                     ' 4. Номер требования не может быть из третьей части третьей очереди.
@@ -933,7 +941,7 @@ Namespace OBVEVO.Interop
                     End If
 
                     ' 5. Номера очереди и части реестра совпадают с свединиями о требовании.
-                    If pc._Queue <> claim._Queue And pc._Part <> claim._Part Then
+                    If pc._Queue <> claim._Queue OrElse pc._Part <> claim._Part Then
                         sb.Append(ImportCreditorHelper.RowNumberString(curRow + table.StartRowIndex) + String.Format("Номера очереди и части реестра в сведениях о кредиторе и требовании должны совпадать.Найденные номера: кредитор - {0}P, {1}Ч, требование - {2}Р, {3}Ч", pc._Queue, pc._Part, claim._Queue, claim._Part) + Environment.NewLine)
                     End If
                 End If
@@ -1053,7 +1061,7 @@ Namespace OBVEVO.Interop
                     Dim claim_key As String = Me.queueNo.ToString + "_" + Me.part.ToString + "_" + li.InterestClaimNumber
 
                     ' The first dataset stored for an interest claim key is kept. SaveData saves
-                    ' these datasets in part 3 of queues 3 and 10 and in full imports.
+                    ' these datasets in part 3 of queues 3, 10, 43 and 44 and in full imports.
                     If Not Me.dictClaim.ContainsKey(claim_key) Then
                         Me.dictClaim.Add(claim_key, dsCred2)
                     End If
@@ -1481,7 +1489,7 @@ Namespace OBVEVO.Interop
                     ' Only new contacts are written in this mode; no registry data is touched.
                     BO.ContactBO.Create(Me.dsContact, Nothing)
                 Else
-                    If (Me.queueNo = 3 OrElse Me.queueNo = 10) And Me.part = 3 Then
+                    If (Me.queueNo = 3 OrElse Me.queueNo = 10 OrElse Me.queueNo = 43 OrElse Me.queueNo = 44) And Me.part = 3 Then
                         ' The progress total counts one step per dataset saved plus one per
                         ' prev/next pair.
                         Me.ProcArgs.Count = Me.dictClaim.Values.Count + Me.dictPrevClaim.Count
@@ -1495,18 +1503,27 @@ Namespace OBVEVO.Interop
                     Me.ProcArgs.Position = 1
 
                     ' Загружаем существующие данные 
-                    Dim cr As New CreditorDataSet
+                    Dim queueParts As New List(Of KeyValuePair(Of Long, Long))
+                    If Me.isFirstCalMeetImported Then
+                        queueParts.AddRange(Me.importedQueueParts)
+                    Else
+                        queueParts.Add(New KeyValuePair(Of Long, Long)(Me.queueNo, Me.part))
+                    End If
 
-                    ' Existing claims are loaded for Me.queueNo/Me.part and deleted before the new
-                    ' data is written, so this replaces the stored data of that queue and part
-                    ' rather than merging into it.
-                    BO.CreditorClaimBO.GetList(Me.manprocId, CType(Me.queueNo, Byte),
-                        CType(Me.part, Byte), cr, False, Nothing)
-
+                    ' Existing claims are loaded for Me.queueNo/Me.part, or for every processed
+                    ' queue and part in a full import, and deleted before the new data is written,
+                    ' so this replaces the stored data of those queues and parts rather than
+                    ' merging into it.
                     Dim crcColl As ArrayList = New ArrayList
 
-                    For Each rowCredclaim As CreditorDataSet.CreditorClaimRow In cr.CreditorClaim
-                        crcColl.Add(rowCredclaim)
+                    For Each qp As KeyValuePair(Of Long, Long) In queueParts
+                        Dim cr As New CreditorDataSet
+                        BO.CreditorClaimBO.GetList(Me.manprocId, CType(qp.Key, Byte),
+                            CType(qp.Value, Byte), cr, False, Nothing)
+
+                        For Each rowCredclaim As CreditorDataSet.CreditorClaimRow In cr.CreditorClaim
+                            crcColl.Add(rowCredclaim)
+                        Next
                     Next
 
                     Dim manProcRow As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(Me.manprocId).ManagerProcedure(0)
@@ -1524,7 +1541,7 @@ Namespace OBVEVO.Interop
 
                     _log.WriteLogText("Сохранение данных очереди")
 
-                    If (Me.queueNo = 3 OrElse Me.queueNo = 10) And Me.part = 3 Then
+                    If (Me.queueNo = 3 OrElse Me.queueNo = 10 OrElse Me.queueNo = 43 OrElse Me.queueNo = 44) And Me.part = 3 Then
                         For Each ds As CreditorDataSet In Me.dictClaim.Values
                             Me.ProcArgs.Position += 1
                             Try
@@ -1533,13 +1550,16 @@ Namespace OBVEVO.Interop
                                 End If
                             Catch ex As Exception
                                 ' Interest-claim datasets built in ProcessClaimSpecial have no
-                                ' CreditorRegistry row, so a failure while saving one leaves no
-                                ' entry in either log.
+                                ' CreditorRegistry row, so a failure while saving one is reported
+                                ' by its claim number.
                                 If DirectCast(ds.CreditorRegistry, DataTable).Rows.Count > 0 Then
                                     _log.WriteLogText(String.Format("Ошибка в кредиторе {0} или в его требованиях",
                                                                      ds.CreditorRegistry(0).creditor_no))
-                                    log.Error(ex)
+                                Else
+                                    _log.WriteLogText(String.Format("Ошибка в требовании по процентам {0}",
+                                                                     ds.CreditorClaim(0).claim_no))
                                 End If
+                                log.Error(ex)
                             End Try
                         Next
                     Else
@@ -1580,8 +1600,11 @@ Namespace OBVEVO.Interop
                                         If DirectCast(ds.CreditorRegistry, DataTable).Rows.Count > 0 Then
                                             _log.WriteLogText(String.Format("Ошибка в кредиторе {0} или в его требованиях",
                                                                              ds.CreditorRegistry(0).creditor_no))
-                                            log.Error(ex)
+                                        Else
+                                            _log.WriteLogText(String.Format("Ошибка в требовании по процентам {0}",
+                                                                             ds.CreditorClaim(0).claim_no))
                                         End If
+                                        log.Error(ex)
                                     End Try
                                 End If
                             Next
