@@ -28,9 +28,10 @@ Public Class ImportNDS
     ''' Shown modally over the owner form. Import returns this dialog result.
     ''' </summary>
     Protected Overrides Function ShowDialog(import_settings As Economic.Import.ImportSettings) As System.Windows.Forms.DialogResult
-        Dim form = New Economic.Objects.Import.Massa.WizardForm(import_settings)
+        Using form = New Economic.Objects.Import.Massa.WizardForm(import_settings)
 
-        Return form.ShowDialog(Me._owner_form)
+            Return form.ShowDialog(Me._owner_form)
+        End Using
     End Function
 
 End Class
