@@ -37,6 +37,8 @@ Public Class ImportProcedure
     ''' <summary>Обернутая транзакция для отката импорта, если что-то пойдет не так.</summary>
     Private _transaction As IDbTransaction
 
+    Private ReadOnly _transactionLock As New Object()
+
     Public Function GetUser() As User
         Return Me._user
     End Function
@@ -88,7 +90,7 @@ Public Class ImportProcedure
     ''' </summary>
     Public Sub Import()
         Me.CurrentThread = New Thread(AddressOf Me.StartImport)
-        ' A new event is made for each run. The worker closes it only on success.
+        ' A new event is made for each run. The worker closes it when the run ends.
         _importEvent = New ManualResetEvent(False)
         Me.CurrentThread.Start(_importEvent)
 
@@ -106,14 +108,14 @@ Public Class ImportProcedure
         Me.ProcArgs.State = State.CancelProcess
         Me.ProcArgs.CanCanceled = True
 
-        ' The rollback happens before the thread is aborted, so no open transaction is left on the
-        ' shared connection.
-        Me.RollbackTransaction()
-
         ' убиваем процесс
         If Not Me.CurrentThread Is Nothing Then
             Me.CurrentThread.Abort()
         End If
+
+        ' The rollback waits for the worker to leave the transaction, so no open transaction is
+        ' left on the shared connection.
+        Me.RollbackTransaction()
 
     End Sub
 
@@ -122,8 +124,8 @@ Public Class ImportProcedure
     '''   Запуск импорта общих сведений
     ''' </summary>
     Public Sub StartImport(ByVal objectToEvent As Object)
+        Dim prEv As ManualResetEvent = CType(objectToEvent, ManualResetEvent)
         Try
-            Dim prEv As ManualResetEvent = CType(objectToEvent, ManualResetEvent)
             ' Импортируем процедуру
             _log.Info("Импорт процедуры")
             _log.Info("")
@@ -182,25 +184,26 @@ Public Class ImportProcedure
             ' 3 сохраняем в БД
             _log.Info("Импорт процедуры - сохранение данных в базу..")
 
-            Try
-                ' All saves share one transaction, so a failure leaves nothing in the database.
-                Me._transaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                ImportProcedureController.SaveDataInDB(GetImportProcedureData, Me._originalData, GetImportProcedureSetting, Me._transaction)
-                Me._transaction.Commit()
+            SyncLock _transactionLock
+                Try
+                    ' All saves share one transaction, so a failure leaves nothing in the database.
+                    Me._transaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
+                    ImportProcedureController.SaveDataInDB(GetImportProcedureData, Me._originalData, GetImportProcedureSetting, Me._transaction)
+                    Me._transaction.Commit()
 
-            Catch ex As Exception
-                ' The rollback comes first. The rethrow lets the outer handler mark the import
-                ' Failed and report it.
-                Me.RollbackTransaction()
+                Catch ex As Exception
+                    ' The rollback comes first. The rethrow lets the outer handler mark the import
+                    ' Failed and report it.
+                    Me.RollbackTransaction()
 
-                Throw
-            End Try
+                    Throw
+                End Try
+            End SyncLock
 
 
             _log.Info("Импорт процедуры - сохранение данных в базу - успешно")
 
             Me.ProcArgs.Count += 30
-            prEv.Close()
 
             Me.ProcArgs.State = State.EndProcess
             _log.Info("Импорт закончен.")
@@ -218,6 +221,8 @@ Public Class ImportProcedure
             _writeLog.WriteLogText(ex.Message)
 
             Alert.Error(String.Format("Произошла ошибка во время импорта процедуры. Причина - ""{0}"".", ex.Message), ex, Nothing)
+        Finally
+            prEv.Close()
         End Try
     End Sub
 
@@ -226,13 +231,15 @@ Public Class ImportProcedure
     ''' Откатываем транзакцию если такая есть
     ''' </summary>
     Private Sub RollbackTransaction()
-        Try
-            ' ?. skips the call when no transaction was started. A Rollback after Commit throws,
-            ' and that error is ignored here.
-            Me._transaction?.Rollback()
-            Me._transaction = Nothing
-        Catch
-        End Try
+        SyncLock _transactionLock
+            Try
+                ' ?. skips the call when no transaction was started. A Rollback after Commit throws,
+                ' and that error is ignored here.
+                Me._transaction?.Rollback()
+                Me._transaction = Nothing
+            Catch
+            End Try
+        End SyncLock
     End Sub
 End Class
 End Namespace
