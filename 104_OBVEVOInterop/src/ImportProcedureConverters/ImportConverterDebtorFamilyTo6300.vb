@@ -86,7 +86,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                 ' Values not listed here match no case and stay as they are. That includes numbers
                 ' from an earlier run, which ToObject reads as "0", "1" or "2", so a second pass
                 ' changes nothing.
-                Select Case dependent(DEPENDENT_LIVING_WAGE_TYPE).ToObject(Of String)
+                Select Case dependent(DEPENDENT_LIVING_WAGE_TYPE)?.ToObject(Of String)
                     Case "полный"
                         dependent(DEPENDENT_LIVING_WAGE_TYPE) = 0
                     Case "половина"
@@ -95,7 +95,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                         dependent(DEPENDENT_LIVING_WAGE_TYPE) = 2
                 End Select
 
-                Select Case dependent(DEPENDENT_NOTIFICATION_REACH_AGE).ToObject(Of String)
+                Select Case dependent(DEPENDENT_NOTIFICATION_REACH_AGE)?.ToObject(Of String)
                     Case "noNotify"
                         dependent(DEPENDENT_NOTIFICATION_REACH_AGE) = 0
                     Case "age18"
@@ -241,8 +241,8 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
                 ' Nulled first so a missing date leaves DBNull, and the column is then left out of
                 ' the XML.
                 row.Setpassport_given_dateNull()
-                If Not String.IsNullOrEmpty(spouse6200.Passport.Date) Then
-                    row.passport_given_date = GetDateFromString(spouse6200.Passport.Date)
+                If GetDateFromString(spouse6200.Passport.Date).HasValue Then
+                    row.passport_given_date = GetDateFromString(spouse6200.Passport.Date).Value
                 End If
 
             End If
@@ -250,9 +250,9 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
             'ViewEntity View.DebtorFamily.BirthDate
             'FEDRESURS.DebtorFamily.birth_date
             row.Setbirth_dateNull()
-            ' birth_date was nulled just above and is overwritten only when text is present.
-            If Not String.IsNullOrEmpty(spouse6200.BirthDate) Then
-                row.birth_date = GetDateFromString(spouse6200.BirthDate)
+            ' birth_date was nulled just above and is overwritten only when the text parses.
+            If GetDateFromString(spouse6200.BirthDate).HasValue Then
+                row.birth_date = GetDateFromString(spouse6200.BirthDate).Value
             End If
 
             'ViewEntity View.DebtorFamily.BirthPlace
@@ -394,7 +394,7 @@ Namespace OBVEVO.Interop.ImportProcedureConverters
             Dim def As To6300.Models.SpouseDeathDataEntryModel6200 = New To6300.Models.SpouseDeathDataEntryModel6200
             Dim value As To6300.Models.SpouseDeathDataEntryModel6200 = spouse6200.DeathDataEntry
 
-            If def.DeathDate.HasValue And value.DeathDate.HasValue AndAlso def.DeathDate <> value.DeathDate Then
+            If Not Nullable.Equals(def.DeathDate, value.DeathDate) Then
                 Return True
             End If
 
