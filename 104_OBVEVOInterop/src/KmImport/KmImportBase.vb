@@ -287,6 +287,7 @@ Namespace OBVEVO.Interop.KmImport
                     result = False
                 ElseIf item_Money.PriceBalance < 0 Then
                     _logReport.WriteLogText("Остаток в кассе меньше нуля.")
+                    CountError += 1
                     result = False
                 Else
                     result = True
@@ -333,7 +334,7 @@ Namespace OBVEVO.Interop.KmImport
 
                 'проверка наличия этого расчетного счета в конкурсной массе
                 If item_check AndAlso m_ExistItemKm.ItemList.Select(
-                    String.Format("name='{0}' and type6=1", item_Money.Name)).Length > 0 Then
+                    String.Format("name='{0}' and type6=1", item_Money.Name.Replace("'", "''"))).Length > 0 Then
                     ' The account and bank prefix is cleared, so the log line for a duplicate
                     ' holds only this message.
                     strError.Remove(0, strError.Length)
@@ -349,7 +350,7 @@ Namespace OBVEVO.Interop.KmImport
                 End If
 
                 ' For bank accounts each failure is counted here once. The cash branch above
-                ' counts only the duplicate case.
+                ' counts its own failures.
                 If Not item_check Then
                     CountError += 1
                 End If
@@ -449,9 +450,10 @@ Namespace OBVEVO.Interop.KmImport
                 result = False
             End If
 
-            ' Only one VAT row per group is allowed. Any existing row named НДС in the group
-            ' blocks the new one.
-            If result AndAlso m_ExistItemKm.ItemList.Select("name='НДС'").Length > 0 Then
+            ' Only one VAT row per group is allowed. Any existing or already accepted row named
+            ' НДС in the group blocks the new one.
+            If result AndAlso (m_ExistItemKm.ItemList.Select("name='НДС'").Length > 0 OrElse
+                m_NewItemKm.ItemList.Select("name='НДС'").Length > 0) Then
                 strError.Append("не добавлена, т.к.")
                 strError.Append("т.к. в конкурсной массе она уже существует.")
                 result = False
@@ -703,7 +705,7 @@ Namespace OBVEVO.Interop.KmImport
             Else
                 strError.AppendFormat("'{0}' № {1} ", item.Name, item.InventoryNumber)
                 ' The duplicate lookup by name runs only when a name is present.
-                If m_ExistItemKm.ItemList.Select(String.Format("name = '{0}'", item.Name)).Length > 0 Then
+                If m_ExistItemKm.ItemList.Select(String.Format("name = '{0}'", item.Name.Replace("'", "''"))).Length > 0 Then
                     strError.Append(" уже существует.")
                     result = False
                 End If
