@@ -140,7 +140,7 @@ Namespace OBVEVO.Interop
                 ' Null and Date.MinValue both count as no date and leave the row unchanged.
                 If value.HasValue AndAlso value.Value > Date.MinValue Then
                     _transaction.date_sold = value.Value
-                    _transaction.is_write_off = True
+                    _transaction.item_sold = True
                 End If
             End Set
         End Property
