@@ -74,7 +74,7 @@ Public Class ProcedureExport
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub Dispose()
-        Writer.Close()
+        If Writer IsNot Nothing Then Writer.Close()
         _deptorId = Guid.Empty
         _manProcGuid = Guid.Empty
         _thisProcedure = Guid.Empty
@@ -174,6 +174,7 @@ Public Class ProcedureExport
             Log.Error("Произошла ошибка во время экспорта процедуры:", ex)
             WriterLog.WriteLogText("Произошла ошибка:")
             WriterLog.WriteLogText(ex.Message)
+            If Writer IsNot Nothing Then Writer.Close()
             ' Aborting the current thread raises ThreadAbortException here, and the Finally block
             ' below still runs.
             CurrentThread.Abort()
