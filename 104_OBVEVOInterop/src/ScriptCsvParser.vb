@@ -306,6 +306,7 @@ Public Class ScriptCsvParser
 
                     Case Else
                         _lastError = "Неверный формат файла (ошибка в строке 1)."
+                        Close()
                         Open = False
                         Exit Function
                 End Select
@@ -315,12 +316,14 @@ Public Class ScriptCsvParser
             ' Only the number of columns is checked: it must be 3 or 5.
             If fields.Count <> 5 AndAlso fields.Count <> 3 Then
                 _lastError = "Неверный формат файла (ошибка в строке 1)."
+                Close()
                 Open = False
                 Exit Function
             End If
             Open = True
         Catch ex As Exception
             _lastError = "Неверный формат файла (ошибка в строке 1)."
+            Close()
             Open = False
         End Try
     End Function
