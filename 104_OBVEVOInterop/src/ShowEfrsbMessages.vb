@@ -9,8 +9,8 @@ Public Module ShowEfrsbMessages
         ElrolorForm.textBoxDebtorName.Text = debtorRow.name
         ElrolorForm.txtInn.Text = debtorRow.inn
         ElrolorForm.txtJudgeName.Text = manProcRow.judge_name
-        ElrolorForm.txtOgrn.Text = debtorRow.ogrn
-        ElrolorForm.txtSnils.Text = debtorRow.snils
+        If Not debtorRow.IsogrnNull Then ElrolorForm.txtOgrn.Text = debtorRow.ogrn
+        If Not debtorRow.IssnilsNull Then ElrolorForm.txtSnils.Text = debtorRow.snils
         ElrolorForm.txtCaseNumber.Text = manProcRow.verdict_def_id
 
         Dim ds = ManagerBO.GetById(manProcRow.manager_id)
@@ -38,6 +38,7 @@ Public Module ShowEfrsbMessages
                                              End Sub
         ' ShowDialog blocks until the form closes, so both handlers must be attached before it.
         ElrolorForm.ShowDialog()
+        ElrolorForm.Dispose()
     End Sub
 
 End Module
