@@ -125,7 +125,12 @@ Namespace Interop
                 Throw
             End Try
 
-            ActivateSheet(indexSheet)
+            Try
+                ActivateSheet(indexSheet)
+            Catch
+                Me.Disjoin()
+                Throw
+            End Try
             _IsOpen = True
             Return True
         End Function
@@ -266,9 +271,10 @@ Namespace Interop
 		Public ReadOnly Property LastRowIndex() As Integer
 			Get
 				Dim rows As Range = UsedRange.Rows
-				' This is the number of rows in UsedRange, not a row number. A used range of
-				' A3:C10 gives 8, which equals the last row only when the range starts at row 1.
-				Return CInt(rows.GetType().InvokeMember("Count", Reflection.BindingFlags.GetProperty, Nothing, rows, Nothing, m_CultureInfo))
+				' This is the row number of the last row in UsedRange. A used range of
+				' A3:C10 gives 10.
+				Dim firstRow As Integer = CInt(rows.GetType().InvokeMember("Row", Reflection.BindingFlags.GetProperty, Nothing, rows, Nothing, m_CultureInfo))
+				Return firstRow + CInt(rows.GetType().InvokeMember("Count", Reflection.BindingFlags.GetProperty, Nothing, rows, Nothing, m_CultureInfo)) - 1
 			End Get
 		End Property
 
