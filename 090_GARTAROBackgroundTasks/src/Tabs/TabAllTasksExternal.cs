@@ -151,17 +151,24 @@ namespace GARTARO.BackgroundTasks.Tabs
                 }
 
                 // For every status except Waiting, the worker is stopped before the update and
-                // restarted after it, so the status is written while the worker is not running.
+                // restarted after it, also when the update fails, so the status is written while
+                // the worker is not running.
                 if (establishedStatus != TaskCurrentStatusType.Waiting)
                 {
                     _bridge.StopTasksWorker();
                 }
 
-                var info = UpdateTasksStatusById(id, establishedStatus);
-
-                if (establishedStatus != TaskCurrentStatusType.Waiting)
+                AllTasksInfo info;
+                try
                 {
-                    _bridge.RunTasksWorker();
+                    info = UpdateTasksStatusById(id, establishedStatus);
+                }
+                finally
+                {
+                    if (establishedStatus != TaskCurrentStatusType.Waiting)
+                    {
+                        _bridge.RunTasksWorker();
+                    }
                 }
 
                 return GetJson(info);

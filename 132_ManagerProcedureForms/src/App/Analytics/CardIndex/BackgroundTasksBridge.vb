@@ -60,7 +60,7 @@ Namespace App.Analytics.CardIndex
             Dim tran As IDbTransaction = Nothing
             Try
                 ' The deletes, mark clearing and task update commit or roll back together. An
-                ' exception is not rethrown, so the caller is not told the cancel failed.
+                ' exception is rethrown after rollback, so the caller is told the cancel failed.
                 tran = DB.g_Connection.BeginTransaction()
                 Dim massReportDao = New MassReportDAO(DB.g_Connection)
                 ' The quarter is computed once, so every batch is deleted against the same end
@@ -75,6 +75,7 @@ Namespace App.Analytics.CardIndex
                 tran.Commit()
             Catch ex As Exception
                 If tran IsNot Nothing Then tran.Rollback()
+                Throw
             End Try
         End Sub
     End Class
