@@ -103,13 +103,13 @@ Namespace App.Analytics.CardIndex
 
             ' Only an exact "да", in any letter case, counts as yes. Surrounding spaces make the
             ' value false.
-            BuildingWasPassed = (Not String.IsNullOrEmpty(buildingDataRow(37))) AndAlso buildingDataRow(37).ToLower = "да"
-            BuildingHasCompensation = Not (String.IsNullOrEmpty(buildingDataRow(38))) AndAlso buildingDataRow(38).ToLower = "да"
+            BuildingWasPassed = buildingDataRow.Length > 37 AndAlso (Not String.IsNullOrEmpty(buildingDataRow(37))) AndAlso buildingDataRow(37).ToLower = "да"
+            BuildingHasCompensation = buildingDataRow.Length > 38 AndAlso Not (String.IsNullOrEmpty(buildingDataRow(38))) AndAlso buildingDataRow(38).ToLower = "да"
 
             ' A value above zero makes the importer give a co-owner row a damage claim group.
-            AmountOfDamage = CleanSum(buildingDataRow(39))
+            AmountOfDamage = CleanSum(If(buildingDataRow.Length > 39, buildingDataRow(39), Nothing))
             ' При экспорте подставляют латинскую C
-            IsCoOwner = (Not String.IsNullOrEmpty(buildingDataRow(40))) AndAlso (buildingDataRow(40).Trim.ToUpper = "C" OrElse buildingDataRow(40).Trim.ToUpper = "С" OrElse buildingDataRow(40).Trim.ToUpper = "ДА")
+            IsCoOwner = buildingDataRow.Length > 40 AndAlso (Not String.IsNullOrEmpty(buildingDataRow(40))) AndAlso (buildingDataRow(40).Trim.ToUpper = "C" OrElse buildingDataRow(40).Trim.ToUpper = "С" OrElse buildingDataRow(40).Trim.ToUpper = "ДА")
         End Sub
 
 
@@ -147,7 +147,7 @@ Namespace App.Analytics.CardIndex
             ' This catches the numbering row under the headers. A real record whose column 1 is
             ' "2" or column 3 is "4" is skipped as well.
             If buildingDataRow(1) = "2" OrElse
-                buildingDataRow(3) = "4" Then
+                (buildingDataRow.Length > 3 AndAlso buildingDataRow(3) = "4") Then
                 Return Nothing
             End If
 
