@@ -34,6 +34,7 @@ Namespace App.Analytics.History
         ''' Holds pending background saves and caps them at 10 at a time.
         ''' </summary>
         Private Shared Property TasksDB As New List(Of Task)
+        Private Shared ReadOnly SaveLock As New Object
         Private Shared Sub AddTask(newTask As Task)
 
             If TasksDB.Count >= 10 Then
@@ -135,7 +136,14 @@ Namespace App.Analytics.History
         End Sub
 
         Private Shared Sub FillRevocationMark(aboutMessageEfrsb As Approvals.EfrsbMessagePoster, tag As TabItemInfo)
-            aboutMessageEfrsb.BridgeCreditorRegistryDS = CreditorClaimBO.GetById(GetConnectionByConfig(), tag.Claim.ClaimId)
+            SyncLock SaveLock
+                Dim connection = GetConnectionByConfig()
+                Try
+                    aboutMessageEfrsb.BridgeCreditorRegistryDS = CreditorClaimBO.GetById(connection, tag.Claim.ClaimId)
+                Finally
+                    If connection IsNot DB.g_Connection Then connection.Dispose()
+                End Try
+            End SyncLock
             aboutMessageEfrsb.ManProcId = tag.ManagerProcedure.ManProcId
         End Sub
 
@@ -146,20 +154,27 @@ Namespace App.Analytics.History
             Dim rowEfrsb = dataSetEfrsb.EfrsbDemand.NewEfrsbDemandRow()
             rowEfrsb.id = Guid.NewGuid
             dataSetEfrsb.EfrsbDemand.AddEfrsbDemandRow(rowEfrsb)
-            Dim efrsbId = If(isFirst, tag.CreditorsDemandRegistered.Id, tag.ReceivingCreditorDemand.Id)
-            If (efrsbId <> Guid.Empty) Then
-                ' For an existing message the row takes the stored id, and AcceptChanges marks it
-                ' Unchanged. The values set next then mark it Modified, so saving updates instead
-                ' of inserting.
-                rowEfrsb.id = efrsbId
-                rowEfrsb.AcceptChanges()
-            End If
+            SyncLock SaveLock
+                Dim efrsbId = If(isFirst, tag.CreditorsDemandRegistered.Id, tag.ReceivingCreditorDemand.Id)
+                If (efrsbId <> Guid.Empty) Then
+                    ' For an existing message the row takes the stored id, and AcceptChanges marks it
+                    ' Unchanged. The values set next then mark it Modified, so saving updates instead
+                    ' of inserting.
+                    rowEfrsb.id = efrsbId
+                    rowEfrsb.AcceptChanges()
+                End If
 
-            DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(rowEfrsb, messageModel)
-            EfrsbDemandController.UpdateAll(dataSetEfrsb, GetConnectionByConfig(), Nothing)
-            ' Copies the saved ids back into the tab item. This runs on the background task
-            ' started by AddTask.
-            FillTab(tag, rowEfrsb, isFirst)
+                DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(rowEfrsb, messageModel)
+                Dim connection = GetConnectionByConfig()
+                Try
+                    EfrsbDemandController.UpdateAll(dataSetEfrsb, connection, Nothing)
+                Finally
+                    If connection IsNot DB.g_Connection Then connection.Dispose()
+                End Try
+                ' Copies the saved ids back into the tab item. This runs on the background task
+                ' started by AddTask.
+                FillTab(tag, rowEfrsb, isFirst)
+            End SyncLock
         End Sub
 
         Private Shared Sub FillTab(tag As TabItemInfo, rowEfrsb As EfrsbDemandDS.EfrsbDemandRow,
@@ -184,7 +199,10 @@ Namespace App.Analytics.History
             FillRevocationMark(efrsbBridge, selectedClaim)
 
             Dim predictiveResult As Boolean
-            Dim newDataAboutMessageEfrsbForm = GetOkEfrsbModel(selectedClaim, isFirst)
+            Dim newDataAboutMessageEfrsbForm As DataAboutMessageEfrsbModel
+            SyncLock SaveLock
+                newDataAboutMessageEfrsbForm = GetOkEfrsbModel(selectedClaim, isFirst)
+            End SyncLock
 
             Using messageForm = New FormDataAboutMessageEfrsb(newDataAboutMessageEfrsbForm, efrsbBridge,
                                                               dataAboutMessageEfrsb)
@@ -299,8 +317,11 @@ Namespace App.Analytics.History
             ' Waits for all background saves before returning, so the caller sees the saved data.
             ' A failed save surfaces here as an AggregateException from WaitAll.
             If TasksDB.Any Then
-                Task.WaitAll(TasksDB.ToArray)
-                TasksDB.Clear()
+                Try
+                    Task.WaitAll(TasksDB.ToArray)
+                Finally
+                    TasksDB.Clear()
+                End Try
             End If
             Return isSuccess
         End Function
@@ -332,7 +353,9 @@ Namespace App.Analytics.History
             ' Loading and saving each open their own connection through
             ' GetAndOpenConnectionByConfig. A missing claim returns Nothing without showing the
             ' form.
-            Dim creditorClaimDs = CreditorClaimBO.GetById(DbConnectionUtils.GetAndOpenConnectionByConfig(), itemId)
+            Dim loadConnection = DbConnectionUtils.GetAndOpenConnectionByConfig()
+            Dim creditorClaimDs = CreditorClaimBO.GetById(loadConnection, itemId)
+            loadConnection.Dispose()
             Dim creditorClaimRow = creditorClaimDs.CreditorClaim.FirstOrDefault
             If creditorClaimRow Is Nothing Then
                 Return Nothing
@@ -346,7 +369,9 @@ Namespace App.Analytics.History
                 End If
                 ManagerProcedureForms.ClaimWorkflow.ApplyRevocationMarkData(dlg.RevocationMarkData, creditorClaimRow)
 
-                CreditorClaimBO.UpdateAll(creditorClaimDs, Nothing, DbConnectionUtils.GetAndOpenConnectionByConfig)
+                Using saveConnection = DbConnectionUtils.GetAndOpenConnectionByConfig()
+                    CreditorClaimBO.UpdateAll(creditorClaimDs, Nothing, saveConnection)
+                End Using
             End Using
 
 
