@@ -61,6 +61,7 @@ Public Class RequestSentBrowserPage
                 RemoveHandler Me.addFinishBtn.Click, AddressOf AddFinishBtn_Click
             End If
         End If
+        MyBase.Dispose(isDisposing)
     End Sub
 
     Private Sub AddFinishBtn_Click(sender As Object, e As HtmlElementEventArgs)
