@@ -365,6 +365,7 @@ Partial Public Class FinanalysisPropsForm
 
                     If Not isAvailable Then
                         Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel())
+                        Me.DialogResult = Windows.Forms.DialogResult.None
                         Return
                     End If
                 End If
