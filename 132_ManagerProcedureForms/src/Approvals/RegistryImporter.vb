@@ -320,14 +320,14 @@ Public Class RegistryImporter
     ''' <summary>
     ''' When PassportGiven is empty or PassportCode has the form ddd-ddd, the MIA type is returned
     ''' and the series and number are left as they are. Otherwise PassportSeries and PassportNumber
-    ''' are overwritten from PassportGiven. Regex.IsMatch throws if PassportCode is Nothing.
+    ''' are overwritten from PassportGiven. A PassportCode of Nothing is matched as an empty string.
     ''' </summary>
     Private Shared Function GetIdPassport(ByRef buildingInfo As RegistryBuildingImportInfo) As Guid
         Dim code As String = buildingInfo.PassportCode
         Dim given As String = buildingInfo.PassportGiven
 
         Dim rn As New Text.RegularExpressions.Regex("^\d{3}-\d{3}$")
-        Dim isMatch As Boolean = rn.IsMatch(code)
+        Dim isMatch As Boolean = rn.IsMatch(If(code, String.Empty))
 
         If (String.IsNullOrEmpty(given) OrElse isMatch) Then _
             Return TypeOfPassport_MIA
