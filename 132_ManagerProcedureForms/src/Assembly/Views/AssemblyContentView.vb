@@ -1005,7 +1005,7 @@ Namespace Assembly.Views
                 res.ok = False
             Catch ex As Exception
                 Logger.[Error](ex.Message, ex)
-                res.ok = True
+                res.ok = False
                 res.message = ex.Message
                 res.id_Meeting_can_be_forgotten = False
             End Try
@@ -1208,16 +1208,19 @@ Namespace Assembly.Views
         ''' page calls GenerateReport or GenerateReportForIndividualDocuments.
         ''' </summary>
         Private Sub SaveNotificationAsPDF(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
-            Try
-                Enabled = False
-                ' Setting ObjectForScripting to this view lets the notification page's script call
-                ' this view's public members through window.external. It must be set before
-                ' Navigate so the page can call back as soon as it loads.
-                Document.ObjectForScripting = Me
-                Document.Navigate(PathHelper.CreditorMeetingNotification)
-            Catch ex As Exception
-                Progress.ShowError(Me, ex.Message, ex)
-            End Try
+            Invoke(New MethodInvoker(
+                Sub()
+                    Try
+                        Enabled = False
+                        ' Setting ObjectForScripting to this view lets the notification page's script call
+                        ' this view's public members through window.external. It must be set before
+                        ' Navigate so the page can call back as soon as it loads.
+                        Document.ObjectForScripting = Me
+                        Document.Navigate(PathHelper.CreditorMeetingNotification)
+                    Catch ex As Exception
+                        Progress.ShowError(Me, ex.Message, ex)
+                    End Try
+                End Sub))
         End Sub
 
         Sub CheckRosreestrInProcedure() Implements IAssembly.CheckRosreestrInProcedure
