@@ -790,7 +790,8 @@ Public Class PersonalItemPage
             End If
 
             Return JsonConvert.SerializeObject(resultClaim)
-        Catch
+        Catch ex As Exception
+            Logger.ErrorFormat("Ошибка при открытии формы расходов на обеспечение сохранности залогового имущества: {0}", ex)
             Return String.Empty
         End Try
     End Function
@@ -857,7 +858,7 @@ Public Class PersonalItemPage
             Base64Content = String.Empty
 
             ' Only these extensions get inline base64 content; any other file is listed with an
-            ' empty string. The list has ".tiff" but not ".tif", so .tif uploads get no content.
+            ' empty string. The list has both ".tif" and ".tiff", so either spelling gets content.
             ' The whole file is held in memory, and base64 adds a third: a 3 MB photo becomes a 4
             ' MB string.
             If GetFileExtensions.FindIndex(Function(ext) ext = sourceFileInfo.Extension.ToLower()) >= 0 Then
@@ -876,7 +877,7 @@ Public Class PersonalItemPage
                 If FileExtensions Is Nothing Then
                     ' The extension list is built once on first access. Entries carry the leading
                     ' dot and are compared against the lowercased extension.
-                    FileExtensions = New List(Of String) From {".bmp", ".jpg", ".jpeg", ".png", ".gif", ".tiff", ".tga"}
+                    FileExtensions = New List(Of String) From {".bmp", ".jpg", ".jpeg", ".png", ".gif", ".tif", ".tiff", ".tga"}
                 End If
                 Return FileExtensions
             End Get
@@ -1004,7 +1005,9 @@ Public Class PersonalItemPage
     Private Sub pDoc_PrintPage(ByVal sender As Object, ByVal e As Drawing.Printing.PrintPageEventArgs)
         ' The image is drawn once at the page origin at its native size. HasMorePages stays False,
         ' so one page prints.
-        e.Graphics.DrawImage(Image.FromFile(_fileInfoForPrint.FullName), New Point(0, 0))
+        Using img As Image = Image.FromFile(_fileInfoForPrint.FullName)
+            e.Graphics.DrawImage(img, New Point(0, 0))
+        End Using
     End Sub
 
     Public Function CheckPinnedFiles(itemId As String) As Boolean Implements IExternalPersonalItem.CheckPinnedFiles
