@@ -49,10 +49,11 @@ Public Class TerminationDateValidator
         If listValidContract.Any Then
             Dim dateMaxTerminated = CDate(listValidContract(0).DateFinish)
 
-            ' This compares the row's saved terminated_date, not the box text. Strictly earlier
+            ' This compares the date typed in the box. Strictly earlier
             ' passes, and an equal date fails.
-            If ManagerProcedureTeamRow.Isterminated_dateNull OrElse
-                ManagerProcedureTeamRow.terminated_date < dateMaxTerminated Then
+            Dim typedDate As Date
+            If Date.TryParse(Terminated_date_contract.Text, typedDate) AndAlso
+                typedDate < dateMaxTerminated Then
 
                 vc.MarkValid(Terminated_date_contract)
                 Return
