@@ -105,6 +105,9 @@ Public Class DepositInfoService
          newClasDocumentNeedToFill = New Guid("{00002931-0000-0000-0000-000000000000}")
       End If
       Dim fadoc = ActionDocumentBO.GetByDocumentAndProcedure(procedureId, newClasDocumentNeedToFill)
+      If fadoc.ActionDocument.Count = 0 Then
+         Return
+      End If
 
       Using frm = New ActionEditForm(manProcId, fadoc.ActionDocument.Item(0).action_id,
       newClasDocumentNeedToFill, owner, True, Nothing, Nothing, "")
