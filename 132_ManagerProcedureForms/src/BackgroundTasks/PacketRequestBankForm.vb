@@ -272,8 +272,10 @@ Namespace BackgroundTasks
             AddHandler BackgroundWorkerGenerationNotice.DoWork,
                 Sub(sender, _e)
                     Try
-                        Cursor = Cursors.WaitCursor
-                        Enabled = False
+                        Invoke(Sub()
+                                   Cursor = Cursors.WaitCursor
+                                   Enabled = False
+                               End Sub)
                         If BackgroundWorkerGenerationNotice.CancellationPending Then
                             pr = False
                             Return
@@ -331,7 +333,7 @@ Namespace BackgroundTasks
                                                                            ActionType.GenerateDocument, SectionType.Documents, "Document")
                     Catch ex As Exception
                         pr = False
-                        Alert.ErrorMessage(Me, ex)
+                        Invoke(Sub() Alert.ErrorMessage(Me, ex))
                         myLog.Error("Возникла ошибка при формировании уведомлений в формате .doc", ex)
                     End Try
                 End Sub
@@ -658,6 +660,14 @@ Namespace BackgroundTasks
             Using bw As New BackgroundWorker
                 bw.WorkerSupportsCancellation = True
                 AddHandler bw.DoWork, AddressOf BwGeneratePDF_DoWork
+                AddHandler bw.RunWorkerCompleted,
+                    Sub(s, ev)
+                        If ev.Error IsNot Nothing Then
+                            Progress.CloseP()
+                            myLog.Error("Возникла ошибка при формировании запросов в формате .pdf", ev.Error)
+                            Alert.ErrorMessage(Me, ev.Error)
+                        End If
+                    End Sub
                 Dim bwInputPrintArgs As New CreditorClaims.PacketDocumentRequest()
                 bwInputPrintArgs.DocNames = JsonConvert.DeserializeObject(Of List(Of String))(docNamesJson)
                 bwInputPrintArgs.PathToSave = pathToSave
