@@ -333,6 +333,10 @@ Namespace BackgroundTasks
                 ' Message carries the string returned by DoSync. It is handed to the page
                 ' unchanged.
                 e.Result = New SyncState(operationId, addedEventIds)
+            Catch ex As Exception
+                ' The page still receives the id, with an empty message, so it stops waiting.
+                Logger.ErrorFormat("Ошибка при синхронизации с Google календарём: {0}", ex)
+                e.Result = New SyncState(operationId, String.Empty)
             Finally
                 RemoveHandler Me.m_GoogleCalendarSync.DownloadEnded, AddressOf Me.m_GoogleCalendarSync_DownloadEnded
                 RemoveHandler Me.m_GoogleCalendarSync.SendingStarted, AddressOf Me.m_GoogleCalendarSync_SendingStarted
@@ -608,9 +612,10 @@ Namespace BackgroundTasks
 
 
             Catch ex As Exception
-                ' Every failure ends here, including a failed DeleteByID or a bad id. The page is
-                ' never told. rowid stays Guid.Empty if the id could not be parsed.
-                Logger.ErrorFormat("Ошибка при удалении - {0}", rowid)
+                ' Every failure ends here, including a failed DeleteByID or a bad id. It is logged
+                ' and rethrown to the page. rowid stays Guid.Empty if the id could not be parsed.
+                Logger.ErrorFormat("Ошибка при удалении - {0}: {1}", rowid, ex)
+                Throw New BOException("Ошибка при удалении", ex)
             End Try
         End Sub
 
