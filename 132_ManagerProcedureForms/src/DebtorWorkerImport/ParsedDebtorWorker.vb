@@ -115,6 +115,7 @@ Inherits DebtorWorker
     Private Numbervallid As MinLengthRule
     Private CodeValid As MinLengthRule
     Private SetDateROZ As DateRule
+    Private DateParseFailed As Boolean
     Private Function FixName(value As String) As String
         value = value.Replace(vbCrLf, String.Empty).Trim()
         ' Digits, any character other than a letter, whitespace or hyphen, and runs of hyphens set
@@ -139,6 +140,7 @@ Inherits DebtorWorker
             Return parsedDate
         Else
             Me.HasError = True
+            Me.DateParseFailed = True
             Return Date.MinValue
         End If
     End Function
@@ -179,11 +181,13 @@ Inherits DebtorWorker
     End Function
 
     ''' <summary>
-    ''' HasError is reset first, so flags set while the columns were parsed do not carry over.
+    ''' HasError is reset first, so flags set while the columns were parsed do not carry over,
+    ''' except an unparsable date, which keeps the row in error.
     ''' Checks stop at the first failure.
     ''' </summary>
     Private Sub Validate()
-        Me.HasError = False
+        Me.HasError = Me.DateParseFailed
+        If Me.HasError Then Return
 
         Me.HasError = Not Me.ValidateModel(Me.LastName, Setrrequired) OrElse Not ValidateModel(Me.LastName, ValidNums) OrElse Not ValidateModel(Me.LastName, SetSynvol)
         If Me.HasError Then Return
