@@ -208,7 +208,7 @@ Namespace Hashing
       Private Shared Function getTmpFolder(deptor As DeptorDS.DeptorRow, shortName As String, baseFolder As String) As String
          ' The stamp is accurate only to the second. Exporting the same case twice within one
          ' second reuses the folder and overwrites its files.
-         Dim tNow As String = Date.UtcNow.ToString("yyyy.MM.dd") & "_" & Date.Now.ToLongTimeString()
+         Dim tNow As String = Date.Now.ToString("yyyy.MM.dd") & "_" & Date.Now.ToLongTimeString()
          tNow = tNow.Replace(":", "").Replace(".", "")
          tNow &= "_" & shortName & "_" & deptor.name
          tNow = tNow.Replace("."c, "_"c).Replace(" "c, "_"c).Replace(":"c, "_"c)
