@@ -32,11 +32,9 @@ Public Class PetitionGenerator
                 Dim docTypeId As Guid = GetDocumentTypeId(procRow)
                 Dim manager As ManagerDS.ManagerRow = BO.ManagerBO.GetById(procRow.manager_id).Manager(0)
 
-                ' Once a manager without a signature image is met, withSign stays False for every
-                ' later procedure in this call, even if their managers have images.
-                If withSign Then
-                    withSign = Not manager.Issign_imageNull
-                End If
+                ' A manager without a signature image turns the signature off for that procedure
+                ' only; later procedures whose managers have images still get it.
+                Dim signThis As Boolean = withSign AndAlso Not manager.Issign_imageNull
 
                 Dim generator As BaseGenerator = New DocumentGenerator(templateId, procRow.manproc_id, procRow.manager_id,
                                                    procRow.procedure_id, procRow.deptor_id,
@@ -66,8 +64,8 @@ Public Class PetitionGenerator
 
 
                 '21466 подпись
-                ApplySignParams(withSign, context)
-                AnalyticsEvendSend(withSign)
+                ApplySignParams(signThis, context)
+                AnalyticsEvendSend(signThis)
 
                 ' An empty mailOut leaves the template's mail_out value as it is.
                 Dim mailValue As String = CStr(IIf(String.IsNullOrEmpty(mailOut), Nothing, mailOut))
@@ -106,11 +104,15 @@ Public Class PetitionGenerator
 
                 fileName = String.Format("{0}_{1}_{2}", docTitle, debtorName, procedureName)
 
-                ' The suffix counts the files whose path contains both the base name and the
-                ' extension. For example, with "X.pdf" and "X(1).pdf" present the count is 2,
-                ' giving "X(2)".
+                ' The suffix starts from the count of files whose path contains both the base name
+                ' and the extension, and moves up past any number already taken. For example, with
+                ' "X.pdf" and "X(1).pdf" present the count is 2, giving "X(2)".
                 If File.Exists(Path.Combine(folder, fileName + ext)) Then
-                    Dim sameNamesSuffix As String = String.Format("({0})", CountSameNameFiles(folder, fileName, ext))
+                    Dim suffixNumber As Integer = CInt(CountSameNameFiles(folder, fileName, ext))
+                    While File.Exists(Path.Combine(folder, String.Format("{0}({1}){2}", fileName, suffixNumber, ext)))
+                        suffixNumber += 1
+                    End While
+                    Dim sameNamesSuffix As String = String.Format("({0})", suffixNumber)
                     fileName = fileName + sameNamesSuffix
                     fileName = Path.Combine(folder, fileName)
                     ' The Word path always ends in ".doc", even for PDF output, while outputPath
