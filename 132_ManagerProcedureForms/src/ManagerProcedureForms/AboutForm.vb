@@ -67,7 +67,7 @@ Public Class AboutForm
                 If dsManager.Manager.Count > 0 Then
                     Dim cur_Manager As ManagerDS.ManagerRow = dsManager.Manager(0)
 
-                    If Not cur_Manager.Isefir_regnumNull Then
+                    If Not cur_Manager.Iselrolor_regnumNull Then
                         strefir_regnum = cur_Manager.elrolor_regnum
                     End If
 
