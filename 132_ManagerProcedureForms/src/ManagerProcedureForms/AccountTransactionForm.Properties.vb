@@ -360,11 +360,11 @@ Partial Public Class AccountTransactionForm
             End If
             ' The stored first row overrides the account and type given to the constructor.
             If _accountData.AccountTransaction.Count > 0 Then
-                Me._accountId = _accountData.AccountTransaction(0).account_id
+                Me._accountId = If(_accountData.AccountTransaction(0).Isaccount_idNull, Guid.Empty, _accountData.AccountTransaction(0).account_id)
                 Me._accountingType = CType(_accountData.AccountTransaction(0).transaction_type, AccountingTypeEnum)
             End If
             If Settings.Instance.ASaveLog Then _accountSourceText = "Изменена запись "
-            If _accountData.AccountTransaction.Count > 0 Then
+            If _accountData.AccountTransaction.Count > 0 AndAlso Not _accountData.AccountTransaction(0).Isaccount_idNull Then
                 Dim accountDSAccount As AccountDS = BO.AccountBO.GetByIdWithoutOpenTransaction(_accountData.AccountTransaction(0).account_id, Nothing)
                 Dim groupId As Integer
                 ' An account with no group maps to -1, and that value is cast to the enum even
