@@ -326,7 +326,7 @@ Partial Public Class AccountTransactionForm
         Else
             ' The loop never runs past its first item: the first result is either saved and
             ' returned, or the save fails and Nothing is returned. No results also gives Nothing.
-            For Each found As ContactLite In ContactAPI.Instance.SearchContragents(ogrn, New SearchOptions())
+            For Each found As ContactLite In ContactAPI.Instance.SearchContragents(If(String.IsNullOrEmpty(ogrn), inn, ogrn), New SearchOptions())
                 Dim row As ContactDS.ContactRow = ContactBO.NewContactRow(contacts)
                 row.inn = found.inn
                 row.ogrn = found.ogrn
@@ -391,7 +391,7 @@ Partial Public Class AccountTransactionForm
         Return result
     End Function
 
-    Private Sub CreateAccountTransactions(ByRef transactionRow As AccountDS.AccountTransactionRow, pairedRow As AccountDS.AccountTransactionRow)
+    Private Sub CreateAccountTransactions(ByRef transactionRow As AccountDS.AccountTransactionRow, ByRef pairedRow As AccountDS.AccountTransactionRow)
         ' This replaces _accountData, so any rows loaded earlier are discarded.
         _accountData = New AccountDS()
         transactionRow = AccountTransactionBO.NewAccountTransactionRow(_accountData)
