@@ -406,7 +406,7 @@ Partial Public Class AccountTransactionForm
 											If _isExtendedLabels Then
 												lblFullNameClaimQuque.Text = FourthQueueOtherNoteText
 											Else
-												lblFullNameClaimQuque.Text = FourthQueueOtherNoteText
+												lblFullNameClaimQuque.Text = FourthQueueNoteText
 											End If
 											cmbCurClaimsQueue.SelectedIndex = _priorityThree
 										Case 15
