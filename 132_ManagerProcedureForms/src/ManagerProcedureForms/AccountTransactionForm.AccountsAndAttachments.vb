@@ -18,6 +18,8 @@ Partial Public Class AccountTransactionForm
 
 #Region " Data "
 
+    Private _attachedPreviewImage As Image
+
 #End Region
 
     ''' <summary>
@@ -192,6 +194,8 @@ Partial Public Class AccountTransactionForm
                         cmbCategory.SetTextAndResetFilter(frmAddCategory.Category)
                     Catch ex As OBVEVO.Data.BOException
                         _log.Error("Произошла ошибка при создании нового вида денежной операции", ex)
+                        OBVEVO.Common.Alert.Warning(Me, "Произошла ошибка при создании нового вида денежной операции")
+                        Exit Sub
                     End Try
 
                 End If
@@ -211,11 +215,11 @@ Partial Public Class AccountTransactionForm
     Public Sub BuildChangeDescription()
         _hasChanges = True
 
-        ' With no selected text in the account combo, the main account label is used.
-        If String.IsNullOrEmpty(cmbAccountTarget.SelectedText) Then
+        ' With no text in the account combo, the main account label is used.
+        If String.IsNullOrEmpty(cmbAccountTarget.Text) Then
             _accountTargetText &= " Основной"
         Else
-            _accountTargetText &= cmbAccountTarget.SelectedText
+            _accountTargetText &= cmbAccountTarget.Text
         End If
 
         If Not String.IsNullOrEmpty(tbAmount.Text) Then
@@ -420,6 +424,7 @@ Partial Public Class AccountTransactionForm
                 ' The follow-up form's checkbox, not this form's, decides whether the claim dialog
                 ' opens afterwards.
                 showClaimDialog = Not frm.cbOpenFormDialogCreateClaimCur.Checked
+                frm.Dispose()
             Else
                 Me.DialogResult = System.Windows.Forms.DialogResult.Retry
 
@@ -440,6 +445,7 @@ Partial Public Class AccountTransactionForm
 
                 frm.ShowDialog(CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.MainForm)
                 showClaimDialog = Not frm.cbOpenFormDialogCreateClaimCur.Checked
+                frm.Dispose()
             End If
 
             ' The claim dialog opens only when the follow-up form left its box unchecked, the
@@ -452,6 +458,7 @@ Partial Public Class AccountTransactionForm
                 Dim frm As New ClaimEditForm(Me.GetCreditorRegistryDS.CreditorClaim(0), _manProcId, False)
 
                 frm.ShowDialog()
+                frm.Dispose()
             End If
             ' Retry is set only while the follow-up form is shown; the caller finally sees OK.
             Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -477,11 +484,13 @@ Partial Public Class AccountTransactionForm
 
             ' Texts over 150 characters get a rectangle two item-heights tall so DrawString can
             ' wrap them onto a second line. 150 characters or fewer use one line.
-            If l <= 150 Then
-                e.Graphics.DrawString(itemText, New Font(Me.cmbCurClaimsQueue.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight))
-            Else
-                e.Graphics.DrawString(itemText, New Font(Me.cmbCurClaimsQueue.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight * 2))
-            End If
+            Using itemFont As New Font(Me.cmbCurClaimsQueue.Font, FontStyle.Regular)
+                If l <= 150 Then
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight))
+                Else
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight * 2))
+                End If
+            End Using
         End If
 
     End Sub
@@ -686,13 +695,25 @@ Partial Public Class AccountTransactionForm
         If lbAttachedFiles.SelectedItem IsNot Nothing Then
             Dim selFile = CType(lbAttachedFiles.SelectedItem, GARTARO.Data.CS.AttachedFile.AttachedFileInfo)
 
+            Dim oldPreview As Image = _attachedPreviewImage
+
             If selFile.IsImage Then
-                Dim fs As New IO.FileStream(selFile.Info.FullName, IO.FileMode.Open)
-                pbAttachedFile.Image = Drawing.Image.FromStream(fs)
-                fs.Close()
+                Dim previewImage As Image
+                Using fs As New IO.FileStream(selFile.Info.FullName, IO.FileMode.Open)
+                    Using img As Image = Drawing.Image.FromStream(fs)
+                        previewImage = New Drawing.Bitmap(img)
+                    End Using
+                End Using
+                pbAttachedFile.Image = previewImage
+                _attachedPreviewImage = previewImage
             Else
                 ' Non-image files show a generic preview icon instead of their content.
                 pbAttachedFile.Image = OBVEVO.UIBase.IconList.GetImage("preview.png")
+                _attachedPreviewImage = Nothing
+            End If
+
+            If oldPreview IsNot Nothing Then
+                oldPreview.Dispose()
             End If
         End If
     End Sub
