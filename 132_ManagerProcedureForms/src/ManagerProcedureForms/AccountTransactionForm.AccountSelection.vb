@@ -40,15 +40,19 @@ Partial Public Class AccountTransactionForm
             Dim acc As AccountEntry = items(e.Index)
 
             If acc.DebtorAccount Is Nothing AndAlso Not acc.IsEmpty Then
-                e.Graphics.DrawString(acc.ToString(),
-                                      New Font(combo.Font, FontStyle.Underline),
-                                      Brushes.Blue,
-                                      e.Bounds)
+                Using underlineFont As New Font(combo.Font, FontStyle.Underline)
+                    e.Graphics.DrawString(acc.ToString(),
+                                          underlineFont,
+                                          Brushes.Blue,
+                                          e.Bounds)
+                End Using
             Else
-                e.Graphics.DrawString(acc.ToString(),
-                                      combo.Font,
-                                      New SolidBrush(e.ForeColor),
-                                      e.Bounds)
+                Using foreBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(acc.ToString(),
+                                          combo.Font,
+                                          foreBrush,
+                                          e.Bounds)
+                End Using
             End If
 
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
@@ -496,7 +500,7 @@ Partial Public Class AccountTransactionForm
 
             ' A missing bank name is filled from the account's contact and written into the row
             ' itself. GetById must return at least one contact row.
-            If Me.DebtorAccount IsNot Nothing AndAlso String.IsNullOrEmpty(Me.DebtorAccount.bank_fullname) Then
+            If Me.DebtorAccount IsNot Nothing AndAlso (Me.DebtorAccount.Isbank_fullnameNull() OrElse String.IsNullOrEmpty(Me.DebtorAccount.bank_fullname)) Then
                 Dim contact As ContactDS.ContactRow = ContactBO.GetById(Me.DebtorAccount.account_contact_id, Nothing, Nothing).Contact(0)
                 Me.DebtorAccount.bank_fullname = contact.ContactFullName
             End If
