@@ -293,7 +293,8 @@ Public Class AccountTransactionHelper
         ' require the payer to be the manager.
         If Not claim.Istransaction_idNull _
             AndAlso Not claim.transaction_id.Equals(Guid.Empty) Then
-            If OBVEVO.Data.BO.AccountTransactionBO.GetById(claim.transaction_id, Nothing).AccountTransaction.Count > 0 _
+            If groupAccount IsNot Nothing _
+                AndAlso OBVEVO.Data.BO.AccountTransactionBO.GetById(claim.transaction_id, Nothing).AccountTransaction.Count > 0 _
                 AndAlso OBVEVO.Data.BO.AccountTransactionBO.GetById(claim.transaction_id, Nothing).AccountTransaction(0).account_id.Equals(groupAccount.account_id) _
                 AndAlso outcome.payer = managerName Then
                 AddMergedTransaction(result, outcome, groupAccount)
