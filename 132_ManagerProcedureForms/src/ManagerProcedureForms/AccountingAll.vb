@@ -144,10 +144,10 @@ Namespace ManagerProcedureForms
 
         End Sub
         Protected Overrides Sub OnAddingDataRow(ByVal sender As Object, ByVal e As Xceed.Grid.AddingDataRowEventArgs)
-            ' The op value is read from the bound DataTable at the grid row's index. Opening
+            ' The op value is read from the grid row's own "op" cell. Opening
             ' balance rows keep the default colour. For other rows a zero amount falls to the red
             ' branch, like spending.
-            If Not (CType(CType(ContentViewGrid.Grid.DataSource, System.Data.DataTable).Rows(e.DataRow.Index), InternalDS.AccountingAllRow)("op").ToString() = "Начальное сальдо") Then
+            If Not (Convert.ToString(CType(e.DataRow, Xceed.Grid.CellRow).Cells("op").Value) = "Начальное сальдо") Then
                 If CType(CType(e.DataRow, Xceed.Grid.CellRow).Cells("amount").Value, Decimal) > Decimal.Zero Then
                     e.DataRow.Cells("amount").ForeColor = Color.Green
                 Else
