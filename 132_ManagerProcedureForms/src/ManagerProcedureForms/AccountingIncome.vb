@@ -109,9 +109,9 @@ Public Class AccountingIncomeGrid
 
 
     ''' <summary>
-    ''' Every row of the whole table whose category equals the title is summed, not only the rows
-    ''' inside the group. A category group nested under an account group therefore shows the
-    ''' category's overall total. Example: rows of 100 and 50 in "Rent" give "Rent: 150 руб." in the
+    ''' Every row of the whole table whose category equals the title and whose values match the keys
+    ''' of the enclosing groups is summed. A category group nested under an account group therefore
+    ''' shows only that account's total. Example: rows of 100 and 50 in "Rent" give "Rent: 150 руб." in the
     ''' decimal's default format, not "n".
     ''' </summary>
     Protected Overrides Sub OnGroupAdded(ByVal sender As Object, ByVal e As Xceed.Grid.GroupAddedEventArgs)
@@ -125,10 +125,26 @@ Public Class AccountingIncomeGrid
                 String.Format(": {0} руб.",
                               ContentViewState2.DS_AccountingIncome.AccountingIncome.Sum(
                                   Function(row As AccountingIncomeRow) _
-                                      If(Not row.IscategoryNull AndAlso row.category = e.Group.Title,
+                                      If(Not row.IscategoryNull AndAlso row.category = e.Group.Title AndAlso
+                                         MatchesParentGroups(row, grp),
                                          row.amount, 0D)))
         End If
     End Sub
+
+    Private Function MatchesParentGroups(ByVal row As AccountingIncomeRow, ByVal grp As Xceed.Grid.Group) As Boolean
+        Dim parent As Xceed.Grid.Group = TryCast(grp.ParentGroup, Xceed.Grid.Group)
+        While parent IsNot Nothing
+            If Not String.IsNullOrEmpty(parent.GroupBy) Then
+                Dim value As Object = row(parent.GroupBy)
+                Dim key As Object = parent.Key
+                If Convert.IsDBNull(value) Then value = Nothing
+                If Convert.IsDBNull(key) Then key = Nothing
+                If Not Object.Equals(value, key) Then Return False
+            End If
+            parent = TryCast(parent.ParentGroup, Xceed.Grid.Group)
+        End While
+        Return True
+    End Function
 
     ''' <summary>
     ''' The viewers are set after the base call, so they replace whatever the base assigned to these
