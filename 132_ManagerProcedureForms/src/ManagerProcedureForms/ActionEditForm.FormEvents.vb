@@ -158,12 +158,13 @@ Namespace ManagerProcedureForms
       ' deletes it and returns Nothing. OK returns the number from the dialog's text box, which
       ' may differ from the reserved MailNumber.
       If showPropsDialog Then
-        Dim ff = New MailOutPropsForm(_procedureId, mailOudUID, Guid.Empty, Nothing, False, True, Nothing, 0)
-        If ff.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
-          Return New MailOutResult(MailRow.mail_id, ff.txtMailNumber.Text)
-        Else
-          MailOutBO.Delete(mailOudUID)
-        End If
+        Using ff = New MailOutPropsForm(_procedureId, mailOudUID, Guid.Empty, Nothing, False, True, Nothing, 0)
+          If ff.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
+            Return New MailOutResult(MailRow.mail_id, ff.txtMailNumber.Text)
+          Else
+            MailOutBO.Delete(mailOudUID)
+          End If
+        End Using
       Else
         LogMailOutCreation(MailRow)
         Return New MailOutResult(MailRow.mail_id, MailNumber)
@@ -363,12 +364,13 @@ Namespace ManagerProcedureForms
             ManagerProcedureBO.Update(ProcedureCache, Nothing)
             AMABaseController.Instance.DoCommand("Refresh")
           End If
+          entryForm.Dispose()
         End If
       End If
 
       ' Type 5 documents take the short path. They skip the substitution prompt, statistics,
       ' warnings, the cash-account check and analytics.
-      If GetSelectedDocument.type = 5 Then
+      If GetSelectedDocument IsNot Nothing AndAlso GetSelectedDocument.type = 5 Then
         GenerateDocument()
         Return
       End If
@@ -380,6 +382,7 @@ Namespace ManagerProcedureForms
           FillRequestParams(rowIndex)
         End If
         Settings.Instance.ShowWarningAboutSubstitutionOfDataInTheApplication = Not substitutionMessage.DontShowAgain
+        substitutionMessage.Dispose()
       End If
 
       If IsItemOfKindE() Then
@@ -428,6 +431,7 @@ Namespace ManagerProcedureForms
         Dim warningForm As New FormMessageWithCheckBox(warningText, Nothing, MessageBoxIcon.Exclamation, MessageBoxButtons.OK, 450)
         warningForm.ShowDialog()
         Settings.Instance.ShowWarningFromManagerIO = Not warningForm.DontShowAgain
+        warningForm.Dispose()
       End If
 
       If State.State.CurrentItem IsNot Nothing Then
@@ -440,6 +444,7 @@ Namespace ManagerProcedureForms
           If State.StateT.CurrentItemT.Kind = DBCommon.DocumentType.CreditorRegistry Then
             Dim registryForm As New RegistryParamsForm(_procedureId, _managerId, _procedureId2, ContextId, FolderId)
             registryForm.ShowDialog(Me)
+            registryForm.Dispose()
             Return
           End If
 
@@ -534,7 +539,7 @@ Namespace ManagerProcedureForms
         ' done date, which in turn drives OnDoneDateChanged.
         txtActionReport.ReadOnly = Not chkDone.Checked
         If chkDoneClone.Checked Then
-          txtDate_Done.Text = DateTime.Now.ToShortDateString()
+          If String.IsNullOrEmpty(txtDate_Done.Text) Then txtDate_Done.Text = DateTime.Now.ToShortDateString()
         Else
           txtDate_Done.Text = String.Empty
         End If
@@ -637,16 +642,19 @@ Namespace ManagerProcedureForms
 
 #End Region
 
+    Private Shared ReadOnly _linkCellFont As New Font("Segoe UI", 10.25F, FontStyle.Underline, GraphicsUnit.Point, 204)
+    Private Shared ReadOnly _plainCellFont As New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, 204)
+
     Private Sub ApplyValueCellStyle(sender As Object, e As EventArgs)
       Dim cell As Xceed.Grid.Cell = CType(sender, Xceed.Grid.Cell)
       If cell.Value IsNot Nothing AndAlso CStr(cell.Value) = "Выбрать…" Then
         ' Charset 204 is the GDI Cyrillic charset. The "Выбрать…" placeholder is drawn like a
         ' link, and any other value reverts to plain black.
-        cell.Font = New Font("Segoe UI", 10.25F, FontStyle.Underline, GraphicsUnit.Point, 204)
+        cell.Font = _linkCellFont
         Dim linkColor As Color = Color.FromArgb(50, 137, 182)
         cell.ForeColor = linkColor
       Else
-        cell.Font = New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, 204)
+        cell.Font = _plainCellFont
         cell.ForeColor = Color.Black
       End If
     End Sub
