@@ -449,7 +449,7 @@ Namespace ManagerProcedureForms
                         ' In Visual Basic, comparing a string with Nothing treats Nothing as "",
                         ' so this condition requires a non-empty number.
                         If item IsNot Nothing AndAlso
-                           item.MailNumber <> "________________" And
+                           item.MailNumber <> "________________" AndAlso
                            item.MailNumber <> Nothing AndAlso
                            item.MailId <> Guid.Empty Then
 
