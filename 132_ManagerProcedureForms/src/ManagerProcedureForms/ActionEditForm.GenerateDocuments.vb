@@ -313,6 +313,8 @@ Namespace ManagerProcedureForms
                         Dim listContact As New System.Collections.Generic.List(Of Dictionary(Of String, String))
                         Dim sCourtName As String = String.Empty
                         Dim nCourtAddr As String = String.Empty
+                        Dim packageMails As New List(Of KeyValuePair(Of Integer, Guid))
+                        Dim packageMailType As Integer = 0
 
                         For Each Id As System.Guid In sIds
                             Dim aId As Guid
@@ -446,6 +448,11 @@ Namespace ManagerProcedureForms
                                         Call OBVEVO.Data.BO.MailOtherBO.Update(mailDs)
                                 End Select
 
+                                If OBVEVO.Common.Settings.Instance.ASomeContactInPackage Then
+                                    packageMails.Add(New KeyValuePair(Of Integer, Guid)(nIndex - 1, result.MailId))
+                                    packageMailType = DocMailType
+                                End If
+
                                 ' In package mode the numbers are left in place for the combined
                                 ' generation after the loop. Only per-document mode resets the
                                 ' field after each contact.
@@ -462,7 +469,7 @@ Namespace ManagerProcedureForms
                         ' generated again for every contact, starting from index 0.
                         If OBVEVO.Common.Settings.Instance.ASomeContactInPackage Then
                             Me.ApplyFolderValues(listContact, paramFolders)
-                            OBVEVO.Reports.BO.GenerationBO.GenerateDocumentForListContact(
+                            Dim packageIds As List(Of Guid) = OBVEVO.Reports.BO.GenerationBO.GenerateDocumentForListContact(
                                 _procedureId,
                                 _managerId,
                                 _procedureId2,
@@ -480,6 +487,11 @@ Namespace ManagerProcedureForms
                                 0,
                                 True
                                 )
+
+                            ' With cbCopyFile the package is not archived and no ids come back.
+                            For Each pm As KeyValuePair(Of Integer, Guid) In packageMails
+                                If pm.Key < packageIds.Count Then Me.SetOriginalDocumentId(packageMailType, pm.Value, packageIds(pm.Key))
+                            Next
 
                         End If
                     End If
@@ -540,6 +552,23 @@ Namespace ManagerProcedureForms
 
             LoadArchive()
 
+        End Sub
+
+        Private Sub SetOriginalDocumentId(docMailType As Integer, mailId As Guid, docId As Guid)
+            Select Case docMailType
+                Case OBVEVO.Data.DBCommon.MailType.OrderMail
+                    Dim mailDs As OBVEVO.Data.MailOrderDS = OBVEVO.Data.BO.MailOrderBO.GetById(mailId)
+                    Call OBVEVO.Data.DBCommon.SetDbValue(mailDs.MailOrder.FindBymail_id(mailId), "original_document_id", OBVEVO.Common.Util.FormatGuid(docId), OBVEVO.Data.DBCommon.DBTypeEnum.Guid)
+                    Call OBVEVO.Data.BO.MailOrderBO.Update(mailDs)
+                Case OBVEVO.Data.DBCommon.MailType.DocumentMail
+                    Dim mailDs As OBVEVO.Data.MailOutDS = OBVEVO.Data.BO.MailOutBO.GetById(mailId)
+                    Call OBVEVO.Data.DBCommon.SetDbValue(mailDs.MailOut.FindBymail_id(mailId), "original_document_id", OBVEVO.Common.Util.FormatGuid(docId), OBVEVO.Data.DBCommon.DBTypeEnum.Guid)
+                    Call OBVEVO.Data.BO.MailOutBO.Update(mailDs, Nothing, Nothing)
+                Case OBVEVO.Data.DBCommon.MailType.OtherDocument
+                    Dim mailDs As OBVEVO.Data.MailOtherDS = OBVEVO.Data.BO.MailOtherBO.GetById(mailId)
+                    Call OBVEVO.Data.DBCommon.SetDbValue(mailDs.MailOther.FindBymail_id(mailId), "original_document_id", OBVEVO.Common.Util.FormatGuid(docId), OBVEVO.Data.DBCommon.DBTypeEnum.Guid)
+                    Call OBVEVO.Data.BO.MailOtherBO.Update(mailDs)
+            End Select
         End Sub
 
         ''' <summary>
