@@ -167,8 +167,8 @@ Partial Public Class ActionEditForm
                                 ' "1500,50" and reads as 1500.5 only where the comma is the
                                 ' decimal separator; where the comma groups thousands the same
                                 ' text reads as 150050.
-                                deal.Договор.Сумма = deal.Договор.Сумма.Replace(".", ",")
                                 If Not String.IsNullOrEmpty(deal.Договор.Сумма) Then
+                                    deal.Договор.Сумма = deal.Договор.Сумма.Replace(".", ",")
                                     Dim dblDealSumm As Double = 0
                                     If Double.TryParse(deal.Договор.Сумма, dblDealSumm) Then
                                         pr.value = StringUtils.FormatCurrency(Double.Parse(deal.Договор.Сумма))
