@@ -32,7 +32,7 @@ Partial Public Class ActionEditForm
                 '// параметры адреса выгружаем в dts для чтения пользователю
                 If managerProcedureListCopiedDataRow IsNot Nothing Then
 
-                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeAddressRecord) IsNot Nothing Then
+                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeAddressRecord) Is Nothing Then
                         ' ItemArray copies the values into a new row, because a DataRow already
                         ' owned by the cache table cannot be added to a second table.
                         CType(_internalData.Props, DataTable).Rows.Add(managerProcedureListCopiedDataRow.ItemArray)
@@ -48,7 +48,7 @@ Partial Public Class ActionEditForm
                 '//если в кэше загружались (НЕ БЫЛИ сохранены) ранее параметры фамилии судьи
                 '// параметры выгружаем в dts для чтения пользователю
                 If bankCardNumsCopiedDataRow IsNot Nothing Then
-                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeNameRecord) IsNot Nothing Then
+                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = EditorConst.JudgeNameRecord) Is Nothing Then
                         CType(_internalData.Props, DataTable).Rows.Add(bankCardNumsCopiedDataRow.ItemArray)
                     End If
                     _generationContext.paramCache.Props.RemovePropsRow(bankCardNumsCopiedDataRow)
@@ -57,7 +57,7 @@ Partial Public Class ActionEditForm
                 Dim linkServicestCopiedDataRow As InternalDS.PropsRow = _generationContext.paramCache.Props.FirstOrDefault(Function(prow) prow.datasource = "linkservices")
                 If linkServicestCopiedDataRow IsNot Nothing Then
 
-                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = "linkservices") IsNot Nothing Then
+                    If _internalData.Props.FirstOrDefault(Function(prow) prow.datasource = "linkservices") Is Nothing Then
                         CType(_internalData.Props, DataTable).Rows.Add(linkServicestCopiedDataRow.ItemArray)
                     End If
                     _generationContext.paramCache.Props.RemovePropsRow(linkServicestCopiedDataRow)
@@ -148,7 +148,7 @@ Partial Public Class ActionEditForm
                             If dtProps.FirstOrDefault(Function(r) r.datasource = "bosssignature") Is Nothing Then
                                 If bankCardNumsCopiedDataRow IsNot Nothing Then
 
-                                    dtProps.Rows.Add(bankCardNumsCopiedDataRow.ItemArray)
+                                    CType(dtProps.Rows.Add(bankCardNumsCopiedDataRow.ItemArray), InternalDS.PropsRow).datasource = "bosssignature"
                                 End If
                             End If
 
@@ -156,14 +156,14 @@ Partial Public Class ActionEditForm
                             If dtProps.FirstOrDefault(Function(r) r.datasource = "elemsignature") Is Nothing Then
                                 If addressCardNumsCopiedDataRow IsNot Nothing Then
 
-                                    dtProps.Rows.Add(addressCardNumsCopiedDataRow.ItemArray)
+                                    CType(dtProps.Rows.Add(addressCardNumsCopiedDataRow.ItemArray), InternalDS.PropsRow).datasource = "elemsignature"
                                 End If
                             End If
 
                             If dtProps.FirstOrDefault(Function(r) r.datasource = "bosspostsignature") Is Nothing Then
                                 If linkServicestCopiedDataRow IsNot Nothing Then
 
-                                    dtProps.Rows.Add(linkServicestCopiedDataRow.ItemArray)
+                                    CType(dtProps.Rows.Add(linkServicestCopiedDataRow.ItemArray), InternalDS.PropsRow).datasource = "bosspostsignature"
                                 End If
                             End If
 
@@ -280,7 +280,9 @@ Partial Public Class ActionEditForm
 
                 paramManager.AddAddressee(va.Value, va.Key)
             Next
-            bankSelectCreditor = creditorEntries(0).Value
+            If creditorEntries.Count > 0 Then
+                bankSelectCreditor = creditorEntries(0).Value
+            End If
 
         End If
 
