@@ -50,12 +50,13 @@ Namespace ManagerProcedureForms
                         End If
                         ' The form starts from the current recipient list. The list is replaced
                         ' only on OK, so Cancel keeps the previous recipients.
-                        Dim frm As New RecipientsForm(_procedureId)
+                        Using frm As New RecipientsForm(_procedureId)
                         frm._selectedRecipients = _generationContext.mailOutList
                         If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                             _generationContext.mailOutList = frm._selectedRecipients
                             CType(ctlParamGrid.Grid.DataRows(binderIndex), Xceed.Grid.CellRow).Cells("value").Value = RecipientsBuilder.DescribeRecipients(_generationContext.mailOutList)
                         End If
+                        End Using
                     Else
                         Alert.Warning(Me, "Документ не найден")
                     End If
@@ -80,7 +81,7 @@ Namespace ManagerProcedureForms
                     End If
 
                 ElseIf dataName = "spouse.info" Then
-                    Dim form As New SpouseSelectForm(_procedureId)
+                    Using form As New SpouseSelectForm(_procedureId)
                     If form.ShowDialog(Me) = DialogResult.OK Then
                         ' OK with no spouse selected changes nothing.
                         If Not form.SelectedSpouse Is Nothing Then
@@ -181,6 +182,7 @@ Namespace ManagerProcedureForms
                             CType(ctlParamGrid.Grid.DataRows(binderIndex), Xceed.Grid.CellRow).Cells("value").Value = SpouseFormatter.FormatFullName(fam)
                         End If
                     End If
+                    End Using
                 ElseIf dataName = "data_from_request" Then
                     FillRequestParams(binderIndex)
                 Else
@@ -208,7 +210,7 @@ Namespace ManagerProcedureForms
 
         Private Sub FillRequestParams(rowIndex As Integer)
             ' The previous choice is passed in so the dialog can start from it.
-            Dim form As New RequestSelectForm(_procedureId, SelectedMailOut)
+            Using form As New RequestSelectForm(_procedureId, SelectedMailOut)
             ' Both statistics go out only for items of kind G. The second is sent only after a
             ' request is actually picked.
             Dim statsended As Boolean = IsItemOfKindG()
@@ -299,6 +301,7 @@ Namespace ManagerProcedureForms
                     Next
                 End If
             End If
+            End Using
         End Sub
 
         ''' <summary>
