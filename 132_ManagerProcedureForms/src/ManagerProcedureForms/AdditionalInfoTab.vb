@@ -128,7 +128,7 @@ Public Class AdditionalInfoTab
             End If
             Return Newtonsoft.Json.JsonConvert.SerializeObject(addTab)
         Catch ee As System.Exception
-            Log.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация':", ee)
+            Log.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация': {0}", ee)
         End Try
         Return "{}"
     End Function
