@@ -20,7 +20,13 @@ Partial Class AnalyticsBrowserPage
         RemoveHandler Browser.Navigating, New WebBrowserNavigatingEventHandler(AddressOf Browser_Navigating)
         RemoveHandler Resize, New EventHandler(AddressOf OnPanel1SizeChanged)
         RemoveHandler Browser.Navigated, New WebBrowserNavigatedEventHandler(AddressOf Browser_Navigated)
-
+        Try
+            If isDisposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(isDisposing)
+        End Try
     End Sub
 
     Private Sub InitializeComponent()
