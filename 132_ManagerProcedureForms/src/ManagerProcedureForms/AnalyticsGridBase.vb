@@ -72,12 +72,19 @@ Public MustInherit Class AnalyticsGridBase
         Me.ContentViewGrid.Grid.Columns.Item("date_start").DataComparer = (New DateStringComparer2())
     End Sub
 
+    Private boldRowFont As Font
+    Private boldRowBaseFont As Font
+
     Private Sub Grid_AddingDataRow(ByVal sender As Object, ByVal e As AddingDataRowEventArgs)
         Dim gc As GridControl = DirectCast(sender, GridControl)
         ' Rows still waiting in the queue are drawn entirely in bold, derived from the grid font.
         If CodeAndDescriptionAttribute.GetValueByCode(GetType(StatusRequest), e.DataRow.Cells("status").Value.ToString()) = StatusRequest.InProcess Then
+            If boldRowFont Is Nothing OrElse boldRowBaseFont IsNot gc.Font Then
+                boldRowBaseFont = gc.Font
+                boldRowFont = New Font(gc.Font, FontStyle.Bold)
+            End If
             For Each gridCell As Cell In e.DataRow.Cells
-                gridCell.Font = New Font(gc.Font, FontStyle.Bold)
+                gridCell.Font = boldRowFont
             Next
         End If
     End Sub
