@@ -81,6 +81,7 @@ Namespace ManagerProcedureForms
             Else
                 res = Nothing
             End If
+            lForm.Dispose()
             Return res
         End Function
 
@@ -346,6 +347,7 @@ Namespace ManagerProcedureForms
             Else
                 res = Nothing
             End If
+            lForm.Dispose()
             Return res
         End Function
 
@@ -368,6 +370,7 @@ Namespace ManagerProcedureForms
                 Else
                     res = Nothing
                 End If
+                contactForm.Dispose()
             End If
             Return res
         End Function
