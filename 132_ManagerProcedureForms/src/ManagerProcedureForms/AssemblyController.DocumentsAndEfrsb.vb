@@ -191,9 +191,8 @@ Partial Public Class AssemblyController
             ' Any failure while finding the template shows the same "template not found" alert.
             ' That includes an empty ActionDocument or DocumentGroupValues table, where indexing
             ' row 0 throws.
-            actionGuid = BO.ActionDocumentBO.GetByDocumentAndProcedure(AMAState.ProcedureID, docGuid).ActionDocument(0).action_id
-
             If docGuid <> Guid.Empty Then
+                actionGuid = BO.ActionDocumentBO.GetByDocumentAndProcedure(AMAState.ProcedureID, docGuid).ActionDocument(0).action_id
                 Dim row = BO.DocumentGroupValuesBO.GetByDocumentIdAndActionID(docGuid, actionGuid).DocumentGroupValues(0)
 
                 ' The stored current meeting date and ID are rewritten together, and only when the
