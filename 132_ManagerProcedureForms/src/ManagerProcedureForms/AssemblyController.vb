@@ -90,7 +90,7 @@ Partial Public Class AssemblyController
         If EnabledCommand(command) Then
             GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
-                MyBase.DoCommand(command)
+                MyBase.DoCommand(command, param)
             Catch ex As Exception
                 Alert.ShowErrorBox(ex, Nothing)
             Finally
@@ -160,15 +160,15 @@ Partial Public Class AssemblyController
         _log.WarnFormat("AssemblyController - начали выполнение SaveJsonToDB")
 
         Dim currentAssembly As AssemblyAdapter
-        If CurrentState.AssemblySourceCache.Json IsNot Nothing Then
+        If CurrentState.AssemblySourceCache IsNot Nothing AndAlso CurrentState.AssemblySourceCache.Json IsNot Nothing Then
             currentAssembly = CurrentState.AssemblySourceCache
         Else
             currentAssembly = DirectCast(CurrentState.Adapter, AssemblyAdapter)
         End If
 
-        ' The date is taken from the cache before the update, so the comparison after UpdateToDB
-        ' can tell that the meeting date changed.
-        Dim currentAssemblyDate As DateTime = CurrentState.AssemblySourceCache.AssemblyDate
+        ' The date is taken from the cache, or from the adapter when there is no cache, before the
+        ' update, so the comparison after UpdateToDB can tell that the meeting date changed.
+        Dim currentAssemblyDate As DateTime = If(CurrentState.AssemblySourceCache IsNot Nothing, CurrentState.AssemblySourceCache.AssemblyDate, currentAssembly.AssemblyDate)
 
         Dim assembly As Meeting = JsonConvert.DeserializeObject(Of Meeting)(json)
         ' The absentee parameters kept here persist. The IsAbsentee flag is decided again by the
