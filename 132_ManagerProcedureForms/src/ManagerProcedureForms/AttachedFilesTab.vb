@@ -232,7 +232,9 @@ Public Class AttachedFilesTab
     Private Sub PrintImageTask(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs)
         ' Draws the image at native size from the top-left corner. HasMorePages is never set, so
         ' exactly one page is printed.
-        e.Graphics.DrawImage(System.Drawing.Image.FromFile(_SelectedFileInfo.FullName), New Point(0, 0))
+        Using img = System.Drawing.Image.FromFile(_SelectedFileInfo.FullName)
+            e.Graphics.DrawImage(img, New Point(0, 0))
+        End Using
     End Sub
     ''' <summary>
     ''' Detaches both preview controls; neither is disposed.
