@@ -459,13 +459,16 @@ Namespace ManagerProcedureForms
             ' mark.
             Dim am_file As New IO.StreamWriter(path_file & ".html", False, System.Text.Encoding.UTF8)
 
-            ' A write failure is only logged; the conversion and open steps still run.
+            ' A write failure is logged and shown, and the conversion and open steps do not run.
             Try
                 _log.DebugFormat("Начинаю запись в файл {0}", path_file & ".html")
                 am_file.Write(html)
-                am_file.Dispose()
             Catch ex As Exception
                 _log.DebugFormat("Неудалось записать данныe в файл {0} {1}", path_file & ".html", ex.Message)
+                Alert.Error("Не удалось сохранить документ", ex, Nothing)
+                Exit Sub
+            Finally
+                am_file.Dispose()
             End Try
 
 
