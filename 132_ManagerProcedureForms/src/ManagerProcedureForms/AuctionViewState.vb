@@ -22,8 +22,8 @@ Namespace ManagerProcedureForms
 
         Public Overrides ReadOnly Property Adapter As BaseAdapter
             Get
-                ' Every read of Adapter overwrites the cache with the GetBiddingsByMPId result.
-                _AuctionSourceCache = GetBiddingsByMPId()
+                ' An empty cache is filled with the GetBiddingsByMPId result.
+                If _AuctionSourceCache Is Nothing Then _AuctionSourceCache = GetBiddingsByMPId()
                 Return _AuctionSourceCache
             End Get
         End Property
