@@ -305,22 +305,23 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub RequestCancel()
-            If exchangeProcess IsNot Nothing Then
+            Dim proc As Process = exchangeProcess
+            If proc IsNot Nothing Then
                 ' Reading StartTime throws InvalidOperationException when no process is associated
                 ' yet, for example before Start has run on the pool thread. In that case there is
                 ' nothing to cancel.
-                exchangeProcess.Refresh()
+                proc.Refresh()
                 Try
-                    Dim started = exchangeProcess.StartTime
+                    Dim started = proc.StartTime
                 Catch e As InvalidOperationException
                     Return
                 End Try
 
-                If Not exchangeProcess.HasExited Then
+                If Not proc.HasExited Then
                     ' The console is asked to stop through its redirected standard input; the
                     ' process is not killed. Completion is still reported through
                     ' OnExchangeFinished.
-                    exchangeProcess.StandardInput.WriteLine("cancel")
+                    proc.StandardInput.WriteLine("cancel")
                 End If
             End If
         End Sub
@@ -793,6 +794,10 @@ Namespace ManagerProcedureForms
                     Dim timeStart As DateTime = GetFullStartTime(dateTimeStart)
                     Dim timeEnd As DateTime = GetFullFinishTime(dateTimeStart)
 
+                    If DateTime.Compare(timeStart, timeEnd) > 0 Then
+                        timeEnd = timeEnd.AddDays(1)
+                    End If
+
                     If DateTime.Compare(startTime, timeStart) >= 0 AndAlso DateTime.Compare(startTime, timeEnd) <= 0 Then
                         isPartial = False
                     Else
@@ -984,7 +989,11 @@ Namespace ManagerProcedureForms
             Else
                 ' A failed run also updates the stored and in-memory last exchange time, so the
                 ' conflict-free interval counts from the failure.
-                WriteErrorLog(runningSettings.IsAutomatic)
+                Try
+                    WriteErrorLog(runningSettings.IsAutomatic)
+                Catch ex As Exception
+                    log.[Error]("Произошла ошибка при записи журнала обмена данных", ex)
+                End Try
             End If
 
             runningSettings = Nothing
@@ -1015,7 +1024,7 @@ Namespace ManagerProcedureForms
                 logRow.user_id = WorkspaceState.CurrentUser.Id
                 logRow.description = "Ошибка при обновлении данных."
                 Dim moment As DateTime = DateTime.Now
-                logRow.filepath = GetLogFilePath(moment)
+                logRow.filepath = If(String.IsNullOrEmpty(runningSettings.LogFilePath), GetLogFilePath(moment), runningSettings.LogFilePath)
                 logRow.start_date = moment
                 logRow.finish_date = moment
                 logRow.is_started_by_timer = isStartedByTimer
