@@ -134,13 +134,17 @@ Public MustInherit Class BrowserContentView
     End Sub
 
     ''' <summary>
-    ''' Detaches the context menu handler and restores navigation.
+    ''' Detaches the context menu handler and restores navigation. The browser is the shared
+    ''' Browser.SectionInstance, so it is taken out of Panel2 before the view's own controls are
+    ''' released; the next section's view hosts it again.
     ''' </summary>
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If Not Me._browser.Document Is Nothing Then
             RemoveHandler Me._browser.Document.ContextMenuShowing, AddressOf OnContextMenuShowing
         End If
         Me._browser.AllowNavigation = True
+        Me.Panel2.Controls.Remove(Me._browser)
+        MyBase.Dispose(disposing)
     End Sub
 
     Private Sub HideTopPanel()
