@@ -92,7 +92,9 @@ Partial Public Class BudgetForm
         End If
 
         ' The form is not yet visible here, so mtbDateModif_TextChanged does not save this value.
-        Me.mtbDateModif.Text = Me.m_BudgetDS.Budget(0).date_composition.ToShortDateString
+        If Not Me.m_BudgetDS.Budget(0).Isdate_compositionNull() Then
+            Me.mtbDateModif.Text = Me.m_BudgetDS.Budget(0).date_composition.ToShortDateString
+        End If
 
         ' In read-only budget mode the composition date cannot be edited. The grid cells use the
         ' same check.
@@ -659,7 +661,7 @@ Partial Public Class BudgetForm
 
         ' A negative remainder is shown as 0. For example, a plan of 1000 with 1200 recorded gives
         ' -200, which is shown as 0.
-        projectedCell.Value = CInt(IIf(CType(projectedCell.Value, Decimal) <= 0, 0, CType(projectedCell.Value, Decimal)))
+        projectedCell.Value = CDec(IIf(CType(projectedCell.Value, Decimal) <= 0, 0, CType(projectedCell.Value, Decimal)))
 
     End Sub
 
