@@ -114,6 +114,7 @@ Partial Public Class ClaimQueueForm2
                 AMAState.GridContentView.ContentViewGrid.Grid.CurrentRow = claimGridRow
             End If
         End If
+        claimDialog.Dispose()
     End Sub
 
     ''' <summary>
