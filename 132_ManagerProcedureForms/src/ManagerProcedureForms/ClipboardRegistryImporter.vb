@@ -44,12 +44,13 @@ Namespace ManagerProcedureForms
             End If
 
             ' Вызываем форму настройки импорта
-            Dim setsForm As ClaimReasonDialog = New ClaimReasonDialog(_initDocumentID)
+            Using setsForm As ClaimReasonDialog = New ClaimReasonDialog(_initDocumentID)
 
-            ' Cancelling returns before the wait cursor is set, so there is nothing to restore.
-            If setsForm.ShowDialog(CurrentState.MainForm) <> DialogResult.OK Then Return
-            ' Определения и решения
-            _initDocumentID = setsForm.SubmittedReason
+                ' Cancelling returns before the wait cursor is set, so there is nothing to restore.
+                If setsForm.ShowDialog(CurrentState.MainForm) <> DialogResult.OK Then Return
+                ' Определения и решения
+                _initDocumentID = setsForm.SubmittedReason
+            End Using
 
             ' Импорт РЖП
             CurrentState.MainForm.Cursor = Cursors.WaitCursor
