@@ -15,6 +15,7 @@ Namespace ManagerProcedureForms
             Dim isReadOnly As Boolean = True
             Dim form As New ContactEditForm(contactId, isReadOnly)
             form.ShowDialog(owner)
+            form.Dispose()
         End Sub
 
         ''' <summary>
