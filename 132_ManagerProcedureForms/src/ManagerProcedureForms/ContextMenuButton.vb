@@ -159,6 +159,7 @@ Public Class ContextMenuButton
             Dim points As Point() = {New Point(x, y), New Point(x + 7, y), New Point(x + 3, y + 4)}
 
             e.Graphics.FillPolygon(color, points)
+            color.Dispose()
         End If
     End Sub
 
