@@ -28,6 +28,9 @@ Public Class ContractAddendumForm
     Dim _regularityChanged As Boolean = False
     Dim _holidayPaySet As Boolean = False
     Dim _infoPaymentSet As Boolean = False
+    Dim _lastRegularityIndex As Integer = -1
+    Dim _lastHolidayPayIndex As Integer = -1
+    Dim _lastInfoPaymentIndex As Integer = -1
     Dim _startDateEdited As Boolean = False
 
     Public Sub New()
@@ -192,7 +195,7 @@ Public Class ContractAddendumForm
     Private Sub cmbRegularity_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbRegularity.SelectionChangeCommitted
         If Not _isNew Then
             If _withClaims AndAlso Not cmbRegularity.SelectedIndex = 0 AndAlso cmbPaymentType.Text.ToLower.Equals("фиксированная сумма") Then
-                cmbRegularity.SelectedIndex = CInt(_regularityChanged)
+                cmbRegularity.SelectedIndex = _lastRegularityIndex
                 Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
             Else
                 UpdatePaymentTypeControls()
@@ -205,7 +208,7 @@ Public Class ContractAddendumForm
     Private Sub cmbHolidayPay_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbHolidayPay.SelectionChangeCommitted
         If Not _isNew Then
             If _withClaims AndAlso Not cmbHolidayPay.SelectedIndex = 0 AndAlso cmbPaymentType.Text.ToLower.Equals("фиксированная сумма") Then
-                cmbHolidayPay.SelectedIndex = CInt(_holidayPaySet)
+                cmbHolidayPay.SelectedIndex = _lastHolidayPayIndex
                 Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
             End If
         End If
@@ -213,12 +216,13 @@ Public Class ContractAddendumForm
 
     Private Sub cmbHolidayPay_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbHolidayPay.SelectedIndexChanged
         _holidayPaySet = cmbHolidayPay.SelectedIndex <> 0
+        _lastHolidayPayIndex = cmbHolidayPay.SelectedIndex
     End Sub
 
     Private Sub cmbInfoPayment_SelectionChangeCommitted(ByVal sender As Object, ByVal e As EventArgs) Handles cmbInfoPayment.SelectionChangeCommitted
         If Not _isNew Then
             If _withClaims AndAlso Not cmbInfoPayment.SelectedIndex = 0 AndAlso cmbPaymentType.Text.ToLower.Equals("фиксированная сумма") Then
-                cmbInfoPayment.SelectedIndex = CInt(_infoPaymentSet)
+                cmbInfoPayment.SelectedIndex = _lastInfoPaymentIndex
                 Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
             End If
         End If
@@ -226,6 +230,7 @@ Public Class ContractAddendumForm
 
     Private Sub cmbInfoPayment_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbInfoPayment.SelectedIndexChanged
         _infoPaymentSet = cmbInfoPayment.SelectedIndex <> 0
+        _lastInfoPaymentIndex = cmbInfoPayment.SelectedIndex
     End Sub
 
     Private Sub CreateCurrentClaims()
@@ -261,11 +266,14 @@ Public Class ContractAddendumForm
             End If
 
         End If
-        ' Pay days 29–31 are checked against every month, one month ahead of the term. A shorter
-        ' month would make CreateClaim build a date that does not exist, which throws.
-        If cmbRegularity.SelectedIndex = 1 AndAlso (cmbDateOnContractPay.SelectedItem = "29" OrElse cmbDateOnContractPay.SelectedItem = "30" OrElse cmbDateOnContractPay.SelectedItem = "31") Then
-            For Each item In Util.GetMonthsBetweenTwoDate(MonthStart.AddMonths(1), MonthFinish.AddMonths(1))
-                If Date.DaysInMonth(item.Year, item.Month) < CInt(cmbDateOnContractPay.SelectedItem) Then
+        ' Pay days 29–31 are checked against every month that gets a claim: one month ahead of the
+        ' term for monthly pay in the following month, and the quarter-end and finish months for
+        ' quarterly pay. A shorter month would make CreateClaim build a date that does not exist,
+        ' which throws.
+        If (cmbRegularity.SelectedIndex = 1 OrElse cmbRegularity.SelectedIndex = 2) AndAlso (cmbDateOnContractPay.SelectedItem = "29" OrElse cmbDateOnContractPay.SelectedItem = "30" OrElse cmbDateOnContractPay.SelectedItem = "31") Then
+            Dim monthShift As Integer = If(cmbRegularity.SelectedIndex = 1 AndAlso cmbInfoPayment.SelectedIndex = 0, 1, 0)
+            For Each item In Util.GetMonthsBetweenTwoDate(MonthStart.AddMonths(monthShift), MonthFinish.AddMonths(monthShift))
+                If (cmbRegularity.SelectedIndex = 1 OrElse item.Month Mod 3 = 0 OrElse (item.Year = MonthFinish.Year AndAlso item.Month = MonthFinish.Month)) AndAlso Date.DaysInMonth(item.Year, item.Month) < CInt(cmbDateOnContractPay.SelectedItem) Then
                     Alert.Info(Me, "Выбранный вариант даты оплаты " + cmbDateOnContractPay.SelectedItem + " число - не может быть применен ко всему сроку действия договора " + MonthStart.ToShortDateString + " - " + MonthFinish.ToShortDateString)
                     DialogResult = Windows.Forms.DialogResult.None
                     Cursor = Cursors.Default
@@ -431,9 +439,15 @@ Public Class ContractAddendumForm
             ' Nothing is written unless at least one claim and one registry row were built.
             If _creditorRegistryDS.CreditorClaim.Count > 0 AndAlso _creditorRegistryDS.CreditorRegistry.Count > 0 Then
                 CreditorClaimBO.Create(_creditorRegistryDS, "", claimParams.transaction)
+                claimParams.transaction.Commit()
                 AMABaseController.Instance.DoCommand("Refresh")
+            Else
+                claimParams.transaction.Rollback()
             End If
         Catch ex As Exception
+            If Not claimParams.transaction Is Nothing AndAlso Not claimParams.transaction.Connection Is Nothing Then
+                claimParams.transaction.Rollback()
+            End If
             _log.Error("Ошибка при создании текущих требований для дополнительного соглашения к договору привлеченного специалиста", ex)
             Alert.Error("Ошибка при создании текущих требований для дополнительного соглашения к договору привлеченного специалиста", ex, Nothing)
         End Try
@@ -727,7 +741,7 @@ Public Class ContractAddendumForm
             lblAmount.Visible = toVisible
             txtSalary.Visible = toVisible
             lblAmountRub.Visible = toVisible
-            cmbRegularity.Visible = toVisible
+            cmbRegularity.Visible = toVisible AndAlso cmbPaymentType.Text.ToLower.Equals("фиксированная сумма")
         End If
     End Sub
 
@@ -743,9 +757,10 @@ Public Class ContractAddendumForm
     End Sub
 
     Private Sub cmbRegularity_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbRegularity.SelectedIndexChanged
-        ' This records whether a periodic regularity is selected.
-        ' cmbRegularity_SelectionChangeCommitted reverts using it.
+        ' This records whether a periodic regularity is selected, and the index that
+        ' cmbRegularity_SelectionChangeCommitted reverts to.
         _regularityChanged = Not (cmbRegularity.SelectedIndex = 0)
+        _lastRegularityIndex = cmbRegularity.SelectedIndex
         If cmbRegularity.SelectedIndex = 0 Then
             cmbDateOnContractPay.Visible = False
             cmbInfoPayment.Visible = False
