@@ -193,9 +193,8 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private ReadOnly Property SplitterBase() As Integer
             Get
-                ' MouseUp compares against the boundary plus the panel margin, while MouseMove
-                ' uses it without. With width 200 and the designer's MarginWidth of 10, clicks run
-                ' the command below 184, but the hand cursor shows only below 174.
+                ' The boundary plus the panel margin. With width 200 and the designer's
+                ' MarginWidth of 10, this gives 184.
                 Dim gap As Integer = CType(ParentSmartControl, SmartExplorerTaskPane).MarginWidth
                 Return SplitterLocal + gap
             End Get
@@ -287,10 +286,10 @@ Namespace ManagerProcedureForms
                         '
                         ' Добавим в таг текст
                         '
-                        folder.Tag = folder.Items(1).Text
+                        folder.Tag = folder.Items(0).Text
                         ' The Tag set above holds the full caption that TruncatingMenuTool
-                        ' shortens on every paint. Items(1) is the second command, so a folder
-                        ' needs at least two children.
+                        ' shortens on every paint. Items(0) is the first command, so a folder
+                        ' needs at least one child.
                         MyBase.Items.Add(folder)
                     ElseIf item.Command.ActionType = ActionTypes.Empty Then
                         ' Separators are kept out of m_commandItems, so RefreshItems never touches
@@ -424,8 +423,8 @@ Namespace ManagerProcedureForms
         Private m_CurrentGroup As SectionGroup
         Public Property CurrentGroup() As SectionGroup
             Get
-                If (m_CurrentGroup Is Nothing AndAlso Items.Count > 0) Then
-                    Return CType(Items(0), SectionGroup)
+                If (m_CurrentGroup Is Nothing AndAlso Items.Count > 1) Then
+                    Return CType(Items(1), SectionGroup)
                 Else
                     Return m_CurrentGroup
                 End If
