@@ -30,9 +30,14 @@ Namespace ManagerProcedureForms
         Public Sub NavigateToIndex()
             ' Page address for NavigateToIndex; it must be an absolute URI, or New Uri throws
             ' UriFormatException.
+            RemoveHandler _browser.DocumentCompleted, AddressOf Browser_DocumentCompleted
+            AddHandler _browser.DocumentCompleted, AddressOf Browser_DocumentCompleted
             _browser.Navigate(New Uri(PathToIndex, UriKind.Absolute))
+        End Sub
 
+        Private Sub Browser_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs)
             If _browser.Document IsNot Nothing Then
+                RemoveHandler _browser.Document.ContextMenuShowing, AddressOf DisableDefaultContextMenu
                 AddHandler _browser.Document.ContextMenuShowing, AddressOf DisableDefaultContextMenu
             End If
         End Sub
