@@ -357,9 +357,9 @@ Public Class CreditorClaimController
   Private Sub DeleteManagerProcedureList(ByVal isSingleClaim As Boolean, ByVal listIdAccountTransactionForDelete As List(Of Guid), ByVal listIdAccountTransactionExists As List(Of Guid), ByVal deleteLinkedExpenses As Boolean)
     Dim lc As New LogsController()
     If deleteLinkedExpenses Then
-      ' Repayment expenses found through claim history are removed only when the claims also have
-      ' their own transactions; otherwise only the claim-linked transactions go.
-      If listIdAccountTransactionForDelete.Count > 0 AndAlso listIdAccountTransactionExists.Count > 0 Then
+      ' Repayment expenses found through claim history are removed whenever there are any, along
+      ' with the claim-linked transactions.
+      If listIdAccountTransactionExists.Count > 0 Then
 
         Dim mess As String
         If isSingleClaim Then
