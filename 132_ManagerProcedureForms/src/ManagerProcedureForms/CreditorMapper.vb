@@ -345,11 +345,11 @@ Namespace ManagerProcedureForms
 
         ''' <summary>
         ''' A structured bank with an empty name, BIK or correspondent account is completed from the
-        ''' linked bank contact (account_contact_id), which costs one extra database read. Only the
-        ''' empty fields are candidates. A value is taken only when the linked row has a non-empty
-        ''' one. For the name, shortname wins over ContactFullName. Branch and account always come
-        ''' from this contact's own columns. Nothing is looked up when the link is null or
-        ''' Guid.Empty.
+        ''' linked bank contact (account_contact_id), which costs one extra database read. Each
+        ''' non-empty value of the linked row then replaces this contact's, filled or not, so the
+        ''' three come from one bank. For the name, shortname wins over ContactFullName. Branch and
+        ''' account always come from this contact's own columns. Nothing is looked up when the link
+        ''' is null or Guid.Empty.
         ''' </summary>
         Private Shared Function BuildContactBank(ByVal contact As OBVEVO.Data.ContactDS.ContactRow, ByVal includeDetails As Boolean) As БанкКредитора
             Dim tmpResult As БанкКредитора
@@ -514,7 +514,7 @@ Namespace ManagerProcedureForms
             If (String.IsNullOrEmpty(result.fio)) Then
                 Dim ct As String = searchResult.ContactType
 
-                If (Not String.IsNullOrEmpty(ct) AndAlso ct <> "person") Then
+                If (Not String.IsNullOrEmpty(ct) AndAlso ct <> "natural") Then
                     Alert.Info(Nothing, "Данные о руководителе (уполномоченном представителе) заполнить не удалось, заполните данные вручную.")
                 End If
             End If
@@ -522,14 +522,16 @@ Namespace ManagerProcedureForms
             result.ogrn = searchResult.OGRN
 
             ' Region here is the region1 text of the contact. A value that is not numeric is
-            ' logged and leaves region unset.
+            ' taken as the region name.
             If (Not String.IsNullOrEmpty(searchResult.Region)) Then
                 Dim regionCode As Integer = -1
 
                 Try
-                    regionCode = CType(searchResult.Region, Integer)
-
-                    result.region = RegionAddressHelper.RegionByCode(regionCode)
+                    If Integer.TryParse(searchResult.Region, regionCode) Then
+                        result.region = RegionAddressHelper.RegionByCode(regionCode)
+                    Else
+                        result.region = searchResult.Region
+                    End If
                 Catch ex As InvalidCastException
                     Logger.ErrorFormat("Ошибка во время приведения код региона к числу, во время сохранения организации, полученной с сервиса mimelio.ru. Код региона: {0}", searchResult.Region)
                 End Try
@@ -699,7 +701,7 @@ Namespace ManagerProcedureForms
             ' The issue date and the issuer are stored together in one column, separated by a
             ' space. BuildPersonCreditor reads the whole column back as issuer text and leaves the
             ' issue date empty.
-            contact.passport_given = creditor.Паспорт.ДатаВыдачи + " " + creditor.Паспорт.КемВыдан.Текст
+            contact.passport_given = If(String.IsNullOrEmpty(creditor.Паспорт.ДатаВыдачи), creditor.Паспорт.КемВыдан.Текст, creditor.Паспорт.ДатаВыдачи + " " + creditor.Паспорт.КемВыдан.Текст)
             ' An empty birth date clears the column instead of storing an empty value.
             If Not String.IsNullOrEmpty(creditor.ДатаРождения) Then
                 contact.date_birth = creditor.ДатаРождения
