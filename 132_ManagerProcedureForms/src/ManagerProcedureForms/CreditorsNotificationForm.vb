@@ -656,6 +656,16 @@ Partial Public Class CreditorsNotificationForm
                                                                                SectionType.CreditorClaims,
                                                                                "Document")
                         End If
+                    Else
+                        retVal = False
+                        _logger.ErrorFormat("Не удалось преобразовать документ в PDF: {0}", total_pdfPath)
+                        Try
+                            Directory.Delete(Path.GetDirectoryName(filePath), True)
+                        Catch ex As Exception
+                            _logger.ErrorFormat("Ошибка при удалении директории с временными файлами: {0}",
+                                                ex.Message)
+                        End Try
+                        Alert.Warning(Me, "Не удалось сохранить уведомления в PDF.")
                     End If
 
                 Catch ex As Exception
@@ -1005,7 +1015,7 @@ Partial Public Class CreditorsNotificationForm
         ' callers fall back from ShortTitle to Title.
         suffix = suffix.Replace(" "c, "_"c)
         suffix = suffix.Replace(".", String.Empty)
-        Dim bannedSymbols = New Char() {"*"c, "?"c, """"c, "<"c, ">"c, "|"c}
+        Dim bannedSymbols = New Char() {"*"c, "?"c, """"c, "<"c, ">"c, "|"c, "/"c, "\"c, ":"c}
         suffix = String.Join(String.Empty, suffix.Split(bannedSymbols))
         ' No extension is added here; callers add .html, .doc or .pdf.
         Return _
@@ -1223,7 +1233,7 @@ Partial Public Class CreditorsNotificationForm
     End Sub
 
     Public Function AskAndCreateDirectory(folderPath As String) As String Implements IPdfForm.AskAndCreateDirectory
-        If Alert.OkCancel(Me, String.Format("Папки с названием {0} не существует. Создать и продолжить?", Path.GetDirectoryName(folderPath))) Then
+        If Alert.OkCancel(Me, String.Format("Папки с названием {0} не существует. Создать и продолжить?", folderPath)) Then
             Try
                 Directory.CreateDirectory(folderPath)
             Catch ex As Exception
