@@ -2451,7 +2451,7 @@ namespace OBVEVO.DataExchange
             {
                 managerInfo.MiddleName = managerRow.middlename;
             }
-            if (!managerRow.Isefir_regnumNull())
+            if (!managerRow.Iselrolor_regnumNull())
             {
                 managerInfo.ElrolorRegNum = managerRow.elrolor_regnum;
             }
