@@ -41,7 +41,7 @@ namespace OBVEVO.DataExchange.Procedures
                 return new List<Procedure>();
 
             string efrsbRegnum = string.Empty;
-            if (!mngRow.Isefir_regnumNull())
+            if (!mngRow.Iselrolor_regnumNull())
             {
                 efrsbRegnum = mngRow.elrolor_regnum;
             }
