@@ -49,7 +49,7 @@ namespace OBVEVO.CaseBook.Procedures
                 return new List<Procedure>();
 
             string efrsbNumber = string.Empty;
-            if (!mngRow.Isefir_regnumNull())
+            if (!mngRow.Iselrolor_regnumNull())
             {
                 efrsbNumber = mngRow.elrolor_regnum;
             }
