@@ -92,12 +92,12 @@ Public NotInheritable Class ImportRow
         SetDate2(rows(36), DateOfNotificationCreditor)
 
         ' Only "да" in any letter case counts as yes; surrounding spaces make it no.
-        BuildingWasPassed = (Not String.IsNullOrEmpty(rows(37)) AndAlso rows(37).ToLower = "да")
-        BuildingHasCompensation = (Not String.IsNullOrEmpty(rows(38)) AndAlso rows(38).ToLower = "да")
-        AmountOfDamage = GetDecimal(rows(39))
+        BuildingWasPassed = rows.Length > 37 AndAlso (Not String.IsNullOrEmpty(rows(37)) AndAlso rows(37).ToLower = "да")
+        BuildingHasCompensation = rows.Length > 38 AndAlso (Not String.IsNullOrEmpty(rows(38)) AndAlso rows(38).ToLower = "да")
+        AmountOfDamage = GetDecimal(If(rows.Length > 39, rows(39), Nothing))
         ' Latin "C", Cyrillic "С" and "да" are accepted, trimmed and in any case; the two C
         ' letters look identical in a spreadsheet.
-        IsCoOwner = (Not String.IsNullOrEmpty(rows(40)) AndAlso (rows(40).Trim.ToUpper = "C" OrElse rows(40).Trim.ToUpper = "С" OrElse rows(40).Trim.ToUpper = "ДА"))
+        IsCoOwner = rows.Length > 40 AndAlso (Not String.IsNullOrEmpty(rows(40)) AndAlso (rows(40).Trim.ToUpper = "C" OrElse rows(40).Trim.ToUpper = "С" OrElse rows(40).Trim.ToUpper = "ДА"))
     End Sub
 
     ''' <summary>
@@ -162,7 +162,7 @@ Public NotInheritable Class ImportRow
 
         ' Drops the caption row and the row of column numbers that a copied template carries.
         If rows(0) = "№ п/п" OrElse rows(1) = "Дата внесения записи о кредиторе" Then Return Nothing
-        If rows(1) = "2" OrElse rows(3) = "4" Then Return Nothing
+        If rows(1) = "2" OrElse (rows.Length > 3 AndAlso rows(3) = "4") Then Return Nothing
         Return New ImportRow(paramInfo)
     End Function
 
