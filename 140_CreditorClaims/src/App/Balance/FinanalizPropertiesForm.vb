@@ -395,6 +395,7 @@ Public Class FinanalizPropertiesForm
                     End If
                     If Not enabling Then
                         Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel)
+                        Me.DialogResult = DialogResult.None
                         Exit Sub
                     End If
                 End If
