@@ -324,9 +324,8 @@ Public Class RegistryImporter
         Dim codeRegex As New Text.RegularExpressions.Regex("^\d{3}-\d{3}$")
 
         Dim typeId As Guid
-        ' PassportCode must not be Nothing here, because Regex.IsMatch throws
-        ' ArgumentNullException on a null input.
-        Dim isCode As Boolean = codeRegex.IsMatch(passportCode)
+        ' A PassportCode of Nothing is matched as an empty string.
+        Dim isCode As Boolean = codeRegex.IsMatch(If(passportCode, String.Empty))
         ' An empty PassportGiven or a code of the form "ddd-ddd" selects the RF passport type and
         ' keeps the imported series and number.
         If String.IsNullOrEmpty(passportGiven) OrElse isCode Then
