@@ -1054,7 +1054,7 @@ Namespace App.Hashing
 
             Catch ex As Exception
                 _log.Error(ex.Message, ex)
-                resp.ok = True
+                resp.ok = False
                 resp.message = ex.Message
                 resp.id_Meeting_can_be_forgotten = False
 
@@ -1246,17 +1246,20 @@ Namespace App.Hashing
         End Sub
 
         Private Sub Worker_DoWork(sender As Object, e As DoWorkEventArgs)
-            Try
-                Me.Enabled = False
-                ' Setting the hidden browser's script object to this view lets the notification
-                ' page call GetContentData, GetLastMailOutNumber and the GenerateReport methods.
-                ' Those methods then read the fields filled in SaveNotificationAsPDF. An exception
-                ' here is shown through Progress.ShowError instead of being left in e.Error.
-                _notificationBrowser.ObjectForScripting = Me
-                _notificationBrowser.Navigate(PathHelper.CreditorMeetingNotification)
-            Catch ex As Exception
-                Progress.ShowError(Me, ex.Message, ex)
-            End Try
+            Invoke(New MethodInvoker(
+                Sub()
+                    Try
+                        Me.Enabled = False
+                        ' Setting the hidden browser's script object to this view lets the notification
+                        ' page call GetContentData, GetLastMailOutNumber and the GenerateReport methods.
+                        ' Those methods then read the fields filled in SaveNotificationAsPDF. An exception
+                        ' here is shown through Progress.ShowError instead of being left in e.Error.
+                        _notificationBrowser.ObjectForScripting = Me
+                        _notificationBrowser.Navigate(PathHelper.CreditorMeetingNotification)
+                    Catch ex As Exception
+                        Progress.ShowError(Me, ex.Message, ex)
+                    End Try
+                End Sub))
         End Sub
 
     End Class
