@@ -750,6 +750,7 @@ Public Class PersonalItemPage
             If modelResult Is Nothing Then Return String.Empty
             Return JsonConvert.SerializeObject(modelResult)
         Catch ex As Exception
+            _log.ErrorFormat("Ошибка при открытии формы расходов на обеспечение сохранности залогового имущества: {0}", ex)
             Return String.Empty
         End Try
     End Function
@@ -886,7 +887,9 @@ Public Class PersonalItemPage
 
     Private Sub PrintPage(sender As Object, e As PrintPageEventArgs)
         ' The image is drawn unscaled at the page origin.
-        e.Graphics.DrawImage(Image.FromFile(PictureToPrint.FullName), New Point(0, 0))
+        Using img As Image = Image.FromFile(PictureToPrint.FullName)
+            e.Graphics.DrawImage(img, New Point(0, 0))
+        End Using
     End Sub
 
     ''' <summary>
@@ -945,7 +948,7 @@ Public Class PersonalItemPage
         Public Shared ReadOnly Property GetFileExtensions As List(Of String)
             Get
                 ' Entries are lower case. Callers lowercase the file extension before comparing.
-                If _fileExtensions Is Nothing Then _fileExtensions = New List(Of String) From {".bmp", ".jpg", ".jpeg", ".png", ".gif", ".tiff", ".tga"}
+                If _fileExtensions Is Nothing Then _fileExtensions = New List(Of String) From {".bmp", ".jpg", ".jpeg", ".png", ".gif", ".tif", ".tiff", ".tga"}
                 Return _fileExtensions
             End Get
         End Property
