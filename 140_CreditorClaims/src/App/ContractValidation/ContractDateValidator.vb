@@ -50,10 +50,10 @@ Namespace App.ContractValidation
                                                                             Order By CDate(ac.DateFinish) Descending).ToList
                     If lastContracts.Any Then
                         Dim mDateFinish As Date = CType(lastContracts(0).DateFinish, Date)
-                        ' This check uses row.terminated_date, not the text in ib, so the row must
-                        ' already hold the entered date. A date equal to the last finish date is
-                        ' an error.
-                        If row.Isterminated_dateNull OrElse row.terminated_date < mDateFinish Then
+                        ' This check uses the date typed in ib. A date equal to the last finish
+                        ' date is an error.
+                        Dim typedDate As Date
+                        If Date.TryParse(ib.Text, typedDate) AndAlso typedDate < mDateFinish Then
                             range.MarkValid(ib)
                         Else
                             ' The wording depends on how many agreements have a finish date, not
