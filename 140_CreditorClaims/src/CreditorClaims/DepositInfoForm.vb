@@ -177,7 +177,7 @@ Public Class DepositInfoForm
         ' the second.
         If Not Me._documentTypeId.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)) Then DocId = New Guid("{00002931-0000-0000-0000-000000000000}")
 
-        ' ActionDocument(0) below requires at least one row here.
+        ' With no row, the form closes with OK after the save, without the petition.
         Dim addition As ActionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(Me._documentTypeId, DocId)
 
         ' The record is saved before the petition opens. ReciveDate is not read from
@@ -187,6 +187,10 @@ Public Class DepositInfoForm
         _depositInfo.IsReceived = chbReceived.Checked
         _depositInfo.ReceivedSum = CDbl(tbReceived.Text)
         ManagerProcedureBO.UpdateInfoAboutDeposit(Me._depositInfoId, JsonConvert.SerializeObject(_depositInfo), Nothing)
+        If addition.ActionDocument.Count = 0 Then
+            DialogResult = Windows.Forms.DialogResult.OK
+            Return
+        End If
 
         Dim props As New ActionDocumentForm(Me._depositInfoId, _
                    addition.ActionDocument(0).action_id, _
