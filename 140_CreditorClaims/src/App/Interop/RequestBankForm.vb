@@ -245,8 +245,10 @@ Public Class RequestBankForm
         AddHandler BWorker.DoWork,
             Sub()
                 Try
-                    Cursor = Cursors.WaitCursor
-                    Enabled = False
+                    Invoke(Sub()
+                               Cursor = Cursors.WaitCursor
+                               Enabled = False
+                           End Sub)
                     If BWorker.CancellationPending Then
                         statusOk = False
                         Exit Sub
@@ -309,7 +311,7 @@ Public Class RequestBankForm
                      "Document")
                 Catch ex As Exception
                     statusOk = False
-                    OBVEVO.Common.Alert.ErrorMessage(Me, ex)
+                    Invoke(Sub() OBVEVO.Common.Alert.ErrorMessage(Me, ex))
                     log.Error("Возникла ошибка при формировании уведомлений в формате .doc", ex)
                 End Try
             End Sub
@@ -703,6 +705,14 @@ Public Class RequestBankForm
             BW.WorkerSupportsCancellation = True
 
             AddHandler BW.DoWork, AddressOf saveByWorkerAs
+            AddHandler BW.RunWorkerCompleted,
+                Sub(s, ev)
+                    If ev.Error IsNot Nothing Then
+                        OBVEVO.Common.CS.Progress.CloseP()
+                        log.Error("Возникла ошибка при формировании запросов в формате .pdf", ev.Error)
+                        OBVEVO.Common.Alert.ErrorMessage(Me, ev.Error)
+                    End If
+                End Sub
 
             Dim BkReq As New CreditorClaims.PacketDocumentRequest
 
