@@ -59,6 +59,7 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
 ''' Правило проверки даты
 ''' </summary>
    Private ReadOnly DateRul As New DateRule With {.CanBeEmpty = True, .MinDate = Date.Parse("01.01.1970").Date}
+   Private DateParseFailed As Boolean
 #End Region
 #Region "Public Properties"
    Public Property ID As Guid
@@ -169,8 +170,8 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
          'Работник считается уволенным при наличии даты приказа об увольнении
          IsFired = (OrderDate <> Date.MinValue)
          IsAssemblyMember = True
-         ' PerformCheck starts by setting HasError to False, so its result replaces any flag
-         ' raised by the format helpers above.
+         ' PerformCheck starts from an unparsable date's flag alone, so its result replaces any
+         ' other flag raised by the format helpers above.
          PerformCheck()
       Else
          HasError = True
@@ -268,6 +269,7 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
          Return parsedDate
       Else
          HasError = True
+         DateParseFailed = True
          Return Date.MinValue
       End If
    End Function
@@ -325,7 +327,8 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
       ' Checks run in order: names, then INN and SNILS, then dates, then the document, returning
       ' at the first failure. MiddleName has no RequireRule, so it may be empty.
       Dim noError As Boolean = True
-      HasError = False
+      HasError = DateParseFailed
+      If HasError Then Return
       noError = IsValid(LastName, RequireRule) AndAlso IsValid(LastName, NotDigitRule) AndAlso _
                 IsValid(LastName, SymbolsRule)
       If noError = False Then
