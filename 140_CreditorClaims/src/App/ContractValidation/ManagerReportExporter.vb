@@ -193,7 +193,7 @@ Public Class ManagerReportExporter
     ''' give "&lt;date&gt;_140709_КП_A__B".
     ''' </summary>
     Private Shared Function PrepareExportFolder(debtor As OBVEVO.Data.DeptorDS.DeptorRow, procedureName As String, commonFolder As String) As String
-        Dim reportFolderName As String = DateTime.UtcNow.ToString("yyyy.MM.dd") & "_" & DateTime.Now.ToLongTimeString
+        Dim reportFolderName As String = DateTime.Now.ToString("yyyy.MM.dd") & "_" & DateTime.Now.ToLongTimeString
         reportFolderName = reportFolderName.Replace(":", "").Replace(".", "")
         reportFolderName = reportFolderName & "_" & procedureName & "_" & debtor.name
         reportFolderName = reportFolderName.Replace("."c, "_"c).Replace(" "c, "_"c).Replace(":"c, "_"c)
