@@ -23,11 +23,9 @@ Public Class PetitionGenerator
             For Each row In procedures
                 Dim procType = Me.GetRegistryCode(row)
                 Dim manager = ManagerBO.GetById(row.manager_id).Manager(0)
-                ' Once a manager without a signature image is met, withSign stays False for every
-                ' later procedure in this call.
-                If withSign Then
-                    withSign = Not manager.Issign_imageNull
-                End If
+                ' A manager without a signature image turns the signature off for that procedure
+                ' only; later procedures whose managers have images still get it.
+                Dim signThis As Boolean = withSign AndAlso Not manager.Issign_imageNull
 
                 'получаем необходимые данные
                 Dim generator As BaseGenerator = New DocumentGenerator(ManagerID, row.manproc_id, row.manager_id, row.procedure_id, row.deptor_id, procType, regionID, False, False)
@@ -50,8 +48,8 @@ Public Class PetitionGenerator
                 Next
                 ' No propsTables are passed here, so only the context's own parameters are
                 ' changed.
-                ApplyManagerSign(withSign, context)
-                SendSignAnalytics(withSign)
+                ApplyManagerSign(signThis, context)
+                SendSignAnalytics(signThis)
 
 
                 ' An empty mailOut leaves the mail_out parameter at the value the generator
@@ -91,10 +89,14 @@ Public Class PetitionGenerator
                 Dim fileName = String.Format("{0}_{1}_{2}", docname, deptorName, procedureName)
                 'проверяем файл с таким именем
                 If IO.File.Exists(IO.Path.Combine(filePath, fileName & ext)) Then
-                    ' Suffix is the count of files whose path contains both the name and the
-                    ' extension. For example, if "X.doc" exists, this gives "X(1)"; once
-                    ' "X(1).doc" also exists, it gives "X(2)".
-                    Dim datecount = String.Format("({0})", CountExistingFiles(filePath, fileName, ext))
+                    ' Suffix starts from the count of files whose path contains both the name and
+                    ' the extension, and moves up past any number already taken. For example, if
+                    ' "X.doc" exists, this gives "X(1)"; once "X(1).doc" also exists, it gives "X(2)".
+                    Dim suffixNumber As Integer = CInt(CountExistingFiles(filePath, fileName, ext))
+                    While IO.File.Exists(IO.Path.Combine(filePath, String.Format("{0}({1}){2}", fileName, suffixNumber, ext)))
+                        suffixNumber += 1
+                    End While
+                    Dim datecount = String.Format("({0})", suffixNumber)
                     fileName += datecount
                     fileName = IO.Path.Combine(filePath, fileName)
                     ' The file path always ends in ".doc", even for PDF. ext only drives the
