@@ -399,7 +399,7 @@ Partial Public Class AccountTransactionForm
 
             ' запоминаем старые значения
             If _accountData.AccountTransaction.Count > 0 Then
-                _accountId = _accountData.AccountTransaction(0).account_id
+                _accountId = If(_accountData.AccountTransaction(0).Isaccount_idNull, Guid.Empty, _accountData.AccountTransaction(0).account_id)
                 _accountingType = _accountData.AccountTransaction(0).transaction_type
             End If
 
@@ -408,7 +408,7 @@ Partial Public Class AccountTransactionForm
             ' The target list is filtered by the first row's account group and the source list by
             ' the second row's (the other transfer leg). When the account has no group, -1 is
             ' passed, the same value used for new operations.
-            If _accountData.AccountTransaction.Count > 0 Then
+            If _accountData.AccountTransaction.Count > 0 AndAlso Not _accountData.AccountTransaction(0).Isaccount_idNull Then
                 Dim acc_ds As AccountDS = BO.AccountBO.GetByIdWithoutOpenTransaction(_accountData.AccountTransaction(0).account_id, Nothing)
                 Dim groupID As Integer = If(acc_ds.Account(0).Isaccount_groupNull, -1, CInt(acc_ds.Account(0).account_group))
                 DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, CType(groupID, AccountingGroupsEnum))
