@@ -36,6 +36,7 @@ Public Class RequestBrowser
             If btnOpenDialogModal IsNot Nothing Then _
                 RemoveHandler btnOpenDialogModal.Click, AddressOf Me.OpenButton_Click
         End If
+        MyBase.Dispose(cal_group_title)
     End Sub
 
     Private btnClose As System.Windows.Forms.HtmlElement = Nothing
