@@ -393,7 +393,7 @@ Partial Public Class AccountTransactionForm
          Return bestDs.Contact(0).ContactFullName
       Else
          'Вставляем этот контакт!
-         For Each postRussia As ContactLite In ContactAPI.Instance.SearchContragents(orgn, New SearchOptions())
+         For Each postRussia As ContactLite In ContactAPI.Instance.SearchContragents(If(String.IsNullOrEmpty(orgn), inn, orgn), New SearchOptions())
             Dim row = ContactBO.NewContactRow(bestDs)
 
             row.inn = postRussia.inn
