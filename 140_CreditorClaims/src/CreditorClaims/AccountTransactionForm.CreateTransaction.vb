@@ -413,7 +413,7 @@ Partial Public Class AccountTransactionForm
                                             If _isPhysicalDebtor Then
                                                 lblFullNameClaimQuque.Text = _fourthQueueNoteOther
                                             Else
-                                                lblFullNameClaimQuque.Text = _fourthQueueNoteOther
+                                                lblFullNameClaimQuque.Text = _fourthQueueNote
                                             End If
 
                                             cmbCurClaimsQueue.SelectedIndex = _queueIndex14
