@@ -292,14 +292,16 @@ Partial Public Class AccountTransactionForm
 
                         Catch exc As BOException
 
-                            ' A BOException is logged and not shown. Other exception types
-                            ' propagate.
+                            ' A BOException is logged and shown, and the name is not put in the
+                            ' combo. Other exception types propagate.
                             _log.Error("Произошла ошибка при создании нового вида денежной операции", exc)
+                            Alert.Warning(Me, "Произошла ошибка при создании нового вида денежной операции")
+                            Exit Sub
 
                         End Try
                     End If
-                    ' Runs for existing names and after a failed creation too, so the typed name
-                    ' is always put in the combo.
+                    ' Runs for existing and newly created names, so the typed name is put in the
+                    ' combo.
                     cmbCategory.SetTextAndResetFilter(.Category)
 
                 End If
@@ -317,10 +319,10 @@ Partial Public Class AccountTransactionForm
 
         _hasChanges = True
 
-        If String.IsNullOrEmpty(cmbAccountTarget.SelectedText) Then
+        If String.IsNullOrEmpty(cmbAccountTarget.Text) Then
             _logDetailPrefix &= " Основной"
         Else
-            _logDetailPrefix &= cmbAccountTarget.SelectedText
+            _logDetailPrefix &= cmbAccountTarget.Text
         End If
 
         If Not String.IsNullOrEmpty(tbAmount.Text) Then
@@ -533,6 +535,7 @@ Partial Public Class AccountTransactionForm
                 frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, MainController).AMAState.MainForm)
 
                 shd = Not frmDebtorTransaction.cbOpenFormDialogCreateClaimCur.Checked
+                frmDebtorTransaction.Dispose()
             Else
                 DialogResult = DialogResult.Retry
 
@@ -541,6 +544,7 @@ Partial Public Class AccountTransactionForm
                 frmDebtorTransaction.ShowDialog(CType(AMABaseController.Instance, MainController).AMAState.MainForm)
 
                 shd = Not frmDebtorTransaction.cbOpenFormDialogCreateClaimCur.Checked
+                frmDebtorTransaction.Dispose()
             End If
 
             ' The claim form opens for the first claim only when the follow-up form's checkbox was
@@ -551,6 +555,7 @@ Partial Public Class AccountTransactionForm
                     If Not UserBO.GetById(WorkspaceState.CurrentUser.Id).User(0).open_create_form_claim_cur = True Then
                         Dim frmCreditorClaim = New ClaimEditForm(GetCreditorRegistryDS.CreditorClaim(0), _manProcId, False)
                         frmCreditorClaim.ShowDialog()
+                        frmCreditorClaim.Dispose()
                     End If
                 End If
             End If
@@ -576,11 +581,13 @@ Partial Public Class AccountTransactionForm
             End If
 
             'Draw the ComboBox items
-            If itemText.Length <= 150 Then
-                e.Graphics.DrawString(itemText, New Font(cmbCurClaimsQueue.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight))
-            Else
-                e.Graphics.DrawString(itemText, New Font(cmbCurClaimsQueue.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight * 2))
-            End If
+            Using itemFont As New Font(cmbCurClaimsQueue.Font, FontStyle.Regular)
+                If itemText.Length <= 150 Then
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight))
+                Else
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, cmbCurClaimsQueue.ItemHeight * 2))
+                End If
+            End Using
         End If
     End Sub
 
