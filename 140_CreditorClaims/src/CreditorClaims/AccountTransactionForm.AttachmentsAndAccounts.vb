@@ -23,6 +23,8 @@ Partial Public Class AccountTransactionForm
 
 #End Region
 #Region "Attached files"
+    Private _attachedPreviewImage As Image
+
     Private Sub OnFolderLabelEnter(ByVal sender As Object, ByVal e As EventArgs) Handles lblOpenAttachFolder.MouseEnter
         Dim lb As Label = DirectCast(sender, Label)
         lb.Image = IconList.GetImage("TOpenFolder2.png")
@@ -121,14 +123,20 @@ Partial Public Class AccountTransactionForm
     Private Sub UpdatePreview(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbAttachedFiles.SelectedIndexChanged
         If lbAttachedFiles.SelectedItem IsNot Nothing Then
             Dim SelectedAttachedFile As AttachedFileInfo = DirectCast(lbAttachedFiles.SelectedItem, AttachedFileInfo)
+            Dim oldPreview As Image = _attachedPreviewImage
             ' Non-image files show a generic preview picture instead of their content.
             If SelectedAttachedFile.IsImage Then
-                Dim fs As New System.IO.FileStream(SelectedAttachedFile.Info.FullName, System.IO.FileMode.Open)
-                Me.pbAttachedFile.Image = System.Drawing.Bitmap.FromStream(fs)
-                fs.Close()
+                Using fs As New System.IO.FileStream(SelectedAttachedFile.Info.FullName, System.IO.FileMode.Open)
+                    Using img As Image = System.Drawing.Image.FromStream(fs)
+                        _attachedPreviewImage = New System.Drawing.Bitmap(img)
+                    End Using
+                End Using
+                Me.pbAttachedFile.Image = _attachedPreviewImage
             Else
                 Me.pbAttachedFile.Image = IconList.GetImage("preview.png")
+                _attachedPreviewImage = Nothing
             End If
+            If oldPreview IsNot Nothing Then oldPreview.Dispose()
         End If
     End Sub
 
@@ -160,9 +168,13 @@ Partial Public Class AccountTransactionForm
             ' The create item (no row, not empty) is drawn underlined in blue so it reads as a
             ' link.
             If cmboInfo.DebtorAccount Is Nothing AndAlso Not cmboInfo.IsEmpty Then
-                e.Graphics.DrawString(cmboInfo.ToString, New Font(cmb.Font, FontStyle.Underline), Brushes.Blue, e.Bounds)
+                Using underlineFont As New Font(cmb.Font, FontStyle.Underline)
+                    e.Graphics.DrawString(cmboInfo.ToString, underlineFont, Brushes.Blue, e.Bounds)
+                End Using
             Else
-                e.Graphics.DrawString(cmboInfo.ToString, cmb.Font, New SolidBrush(e.ForeColor), e.Bounds)
+                Using foreBrush As New SolidBrush(e.ForeColor)
+                    e.Graphics.DrawString(cmboInfo.ToString, cmb.Font, foreBrush, e.Bounds)
+                End Using
             End If
 
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
@@ -530,7 +542,7 @@ Partial Public Class AccountTransactionForm
             Me.IsEmpty = emptyItem
             ' A missing bank name is filled from the account's contact and written into the row
             ' itself. The contact must exist, because Item(0) throws on an empty table.
-            If Me.DebtorAccount IsNot Nothing AndAlso String.IsNullOrEmpty(Me.DebtorAccount.bank_fullname) Then
+            If Me.DebtorAccount IsNot Nothing AndAlso (Me.DebtorAccount.Isbank_fullnameNull() OrElse String.IsNullOrEmpty(Me.DebtorAccount.bank_fullname)) Then
                 Dim resultContact As ContactDS.ContactRow = ContactBO.GetById(Me.DebtorAccount.account_contact_id).Contact.Item(0)
                 Me.DebtorAccount.bank_fullname = resultContact.ContactFullName
             End If
