@@ -123,9 +123,9 @@ Namespace CreditorClaims
         End Sub
 
         Protected Overrides Sub OnAddingDataRow(ByVal sender As Object, ByVal e As Xceed.Grid.AddingDataRowEventArgs)
-            ' Looks up the bound DataTable row by the grid row's index, so the two orders must
-            ' match. Opening-balance rows keep the default colour.
-            If DirectCast(DirectCast(ContentViewGrid.Grid.DataSource, DataTable).Rows(e.DataRow.Index), InternalDS.AccountingAllRow)("op").ToString <> "Начальное сальдо" Then
+            ' The op value is read from the grid row's own "op" cell. Opening-balance rows keep
+            ' the default colour.
+            If Convert.ToString(CType(e.DataRow, Xceed.Grid.CellRow).Cells("op").Value) <> "Начальное сальдо" Then
                 If CType(CType(e.DataRow, Xceed.Grid.CellRow).Cells("amount").Value, Decimal) > 0 Then
                     CType(e.DataRow, Xceed.Grid.CellRow).Cells("amount").ForeColor = Color.Green
                 Else
@@ -139,12 +139,29 @@ Namespace CreditorClaims
             ' Untitled groups and groupings other than by source are left unchanged.
             If Not String.IsNullOrEmpty(e.Group.Title) AndAlso e.Group.GroupBy = "category" Then
                 Dim group_title = e.Group
-                ' The total covers all loaded rows whose category equals the title, and rows with
-                ' a null category add zero. For example, rows of 500 and -200 in one source turn
-                ' the title "X" into "X: 300 руб.", with the decimals following the stored values.
-                group_title.Title = group_title.Title & String.Format(": {0} руб.", ContentViewState2.DS_AccountingAll.AccountingAll.Sum(Function(row) If(Not row.IscategoryNull AndAlso row.category = e.Group.Title, row.amount, 0D)))
+                ' The total covers the loaded rows whose category equals the title and that fall in
+                ' the enclosing groups, and rows with a null category add zero. For example, rows
+                ' of 500 and -200 in one source turn the title "X" into "X: 300 руб.", with the
+                ' decimals following the stored values.
+                group_title.Title = group_title.Title & String.Format(": {0} руб.", ContentViewState2.DS_AccountingAll.AccountingAll.Sum(Function(row) If(Not row.IscategoryNull AndAlso row.category = e.Group.Title AndAlso IsInParentGroups(row, e.Group), row.amount, 0D)))
             End If
         End Sub
+
+        ''' <summary>
+        ''' Whether the row's values match the keys of the groups that enclose the group.
+        ''' </summary>
+        Friend Shared Function IsInParentGroups(ByVal row As DataRow, ByVal group As Xceed.Grid.Group) As Boolean
+            Dim parent As Xceed.Grid.Group = TryCast(group.ParentGroup, Xceed.Grid.Group)
+            While parent IsNot Nothing
+                Dim value As Object = row(parent.GroupBy)
+                Dim key As Object = parent.Key
+                If Convert.IsDBNull(value) Then value = Nothing
+                If Convert.IsDBNull(key) Then key = Nothing
+                If Not Object.Equals(value, key) Then Return False
+                parent = TryCast(parent.ParentGroup, Xceed.Grid.Group)
+            End While
+            Return True
+        End Function
 
         Public Overrides Sub LoadInterface(ByVal applyFilter As Boolean)
             ' This runs before the viewers are assigned, so the columns looked up by name must
