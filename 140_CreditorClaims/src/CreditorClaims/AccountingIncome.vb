@@ -119,7 +119,7 @@ Namespace CreditorClaims
                 ' Sum() runs the query right away, so the filter compares against the title before
                 ' the suffix is appended below. The sum uses default decimal formatting, not the
                 ' "n" format of the overall total.
-                Dim totalS As Decimal = dtAccountingIncome.Where(Function(row As AccountingIncomeRow) (Not row.IscategoryNull AndAlso row.category = e.Group.Title)).Select(Function(row As AccountingIncomeRow) row.amount).Sum()
+                Dim totalS As Decimal = dtAccountingIncome.Where(Function(row As AccountingIncomeRow) (Not row.IscategoryNull AndAlso row.category = e.Group.Title AndAlso AccountingAllView.IsInParentGroups(row, e.Group))).Select(Function(row As AccountingIncomeRow) row.amount).Sum()
                 e.Group.Title &= ($": {totalS} руб.")
             End If
 
