@@ -116,7 +116,7 @@ Namespace CreditorClaims
                 Dim dtAccountingOutcome As AccountingOutcomeDataTable = Me.ContentViewState2.DS_AccountingOutcome.AccountingOutcome
                 ' Sum() runs the query right away, so the filter compares against the title before
                 ' the suffix is appended below.
-                Dim totalS As Decimal = dtAccountingOutcome.Where(Function(row As AccountingOutcomeRow) (Not row.IscategoryNull AndAlso row.category = e.Group.Title)).Select(Function(row As AccountingOutcomeRow) row.amount).Sum()
+                Dim totalS As Decimal = dtAccountingOutcome.Where(Function(row As AccountingOutcomeRow) (Not row.IscategoryNull AndAlso row.category = e.Group.Title AndAlso AccountingAllView.IsInParentGroups(row, e.Group))).Select(Function(row As AccountingOutcomeRow) row.amount).Sum()
                 e.Group.Title &= ($": {totalS} руб.")
             End If
 
