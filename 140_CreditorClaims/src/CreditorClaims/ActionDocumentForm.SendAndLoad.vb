@@ -205,6 +205,8 @@ Namespace CreditorClaims
                 If Not generateWhenAllforOne Then
                     If cbMailOut.Checked AndAlso YesNo(Me, "Перенести выбранные документы в реестр исходящей корреспонденции?") Then
                         Dim docsMailOut As New List(Of Dictionary(Of String, String))
+                        Dim packageMails As New List(Of KeyValuePair(Of Integer, Guid))
+                        Dim packageMailType As Integer = 0
                         Dim crdName As String = String.Empty
                         Dim crdAdres As String = String.Empty
                         ' Each pass uses lng as one index into contacts and into the id arrays, so
@@ -322,6 +324,11 @@ Namespace CreditorClaims
 
                                 End Select
 
+                                If Settings.Instance.ASomeContactInPackage Then
+                                    packageMails.Add(New KeyValuePair(Of Integer, Guid)(lng - 1, planDocId.MailOutId))
+                                    packageMailType = docTypeFrom
+                                End If
+
                                 If Not Settings.Instance.ASomeContactInPackage Then
                                     'Если нужно класть в реестр по одному контакту рассылки на одно действие
                                     mergeFields.Item("mail_out") = "________________"
@@ -335,7 +342,11 @@ Namespace CreditorClaims
                         If Settings.Instance.ASomeContactInPackage Then
                             ApplyDictionaryListValues(docsMailOut, propsList)
 
-                            GenerationBO.GenerateDocumentForListContact(_managerProcedureId, _managerId, _procedureId, _actionId, templateID, ObjectId, _generator, documentDate, contacts, propsList, cbCopyFile.Checked, _ownerId, Settings.Instance.ASomeContactInPackage, True, 0, True)
+                            Dim packageIds As List(Of Guid) = GenerationBO.GenerateDocumentForListContact(_managerProcedureId, _managerId, _procedureId, _actionId, templateID, ObjectId, _generator, documentDate, contacts, propsList, cbCopyFile.Checked, _ownerId, Settings.Instance.ASomeContactInPackage, True, 0, True)
+                            ' With cbCopyFile the package is not archived and no ids come back.
+                            For Each pm As KeyValuePair(Of Integer, Guid) In packageMails
+                                If pm.Key < packageIds.Count Then SetOriginalDocumentId(packageMailType, pm.Value, packageIds(pm.Key))
+                            Next
                         End If
 
                     End If
@@ -381,6 +392,23 @@ Namespace CreditorClaims
                 LoadArchive()
             End If
 
+        End Sub
+
+        Private Sub SetOriginalDocumentId(ByVal docType As Integer, ByVal mailId As Guid, ByVal archiveId As Guid)
+            Select Case docType
+                Case 4
+                    Dim mailOrder = MailOrderBO.GetById(mailId)
+                    SetDbValue(mailOrder.MailOrder.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
+                    MailOrderBO.Update(mailOrder)
+                Case 2
+                    Dim mailOut = MailOutBO.GetById(mailId)
+                    SetDbValue(mailOut.MailOut.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
+                    MailOutBO.Update(mailOut)
+                Case 5
+                    Dim mailOther = MailOtherBO.GetById(mailId)
+                    SetDbValue(mailOther.MailOther.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
+                    MailOtherBO.Update(mailOther)
+            End Select
         End Sub
 
         ''' <summary>
