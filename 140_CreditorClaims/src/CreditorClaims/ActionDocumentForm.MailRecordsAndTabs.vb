@@ -312,12 +312,13 @@ Partial Public Class ActionDocumentForm
                         AMABaseController.Instance.DoCommand("Refresh")
                     End If
                 End If
+                nextSessionWindow.Dispose()
             End If
         End If
 
         ' Plain documents are generated and the handler returns, skipping the statistics and
         ' warnings below.
-        If GetSelectedDocument.type = DBCommon.TabElementType.Document Then
+        If GetSelectedDocument IsNot Nothing AndAlso GetSelectedDocument.type = DBCommon.TabElementType.Document Then
             GenerateDocument()
             Return
         Else
@@ -332,6 +333,7 @@ Partial Public Class ActionDocumentForm
                 End If
 
                 Settings.Instance.ShowWarningAboutSubstitutionOfDataInTheApplication = Not messageWarningFrom.DontShowAgain
+                messageWarningFrom.Dispose()
             End If
 
             If IsCurrentItemInGroupFive() Then
@@ -389,6 +391,7 @@ Partial Public Class ActionDocumentForm
                 messageCheckbox.ShowDialog()
 
                 Settings.Instance.ShowWarningFromManagerIO = Not messageCheckbox.DontShowAgain
+                messageCheckbox.Dispose()
             End If
 
             If _state.State.CurrentItem IsNot Nothing Then
@@ -400,6 +403,7 @@ Partial Public Class ActionDocumentForm
                     If _state.StateT.CurrentItemT.ItemDocumentType = DBCommon.DocumentType.DeliveryIsExpected Then
                         Dim registryForm As New RegistryParamsForm(_managerProcedureId, _managerId, _procedureId, ObjectId, _projectGroupId)
                         registryForm.ShowDialog(Me)
+                        registryForm.Dispose()
                     Else
                         Cursor = Cursors.WaitCursor
                         Try
@@ -496,9 +500,10 @@ Partial Public Class ActionDocumentForm
             txtActionReport.ReadOnly = Not chkDone.Checked
 
             If chkDoneClone.Checked Then
-                ' Checking fills today's date and unchecking clears it. OnDoneTextChanged then
-                ' sets the clone box from the text, which keeps both in agreement.
-                txtDate_Done.Text = Date.Now.ToShortDateString
+                ' Checking fills today's date into an empty box and unchecking clears it.
+                ' OnDoneTextChanged then sets the clone box from the text, which keeps both in
+                ' agreement.
+                If String.IsNullOrEmpty(txtDate_Done.Text) Then txtDate_Done.Text = Date.Now.ToShortDateString
 
             Else
                 txtDate_Done.Text = String.Empty
@@ -612,6 +617,8 @@ Partial Public Class ActionDocumentForm
 
 #Region "Others"
 
+    Private Shared ReadOnly _linkCellFont As New Font("Segoe UI", 10.25F, FontStyle.Underline, GraphicsUnit.Point, CType(204, Byte))
+    Private Shared ReadOnly _plainCellFont As New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, CType(204, Byte))
 
     Private Sub OnParamValueChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim cell As Xceed.Grid.Cell = DirectCast(sender, Xceed.Grid.Cell)
@@ -619,11 +626,11 @@ Partial Public Class ActionDocumentForm
         ' The match uses the single ellipsis character, so three periods do not count. Matching
         ' cells are shown underlined in blue like a link.
         If Not cell.Value Is Nothing AndAlso CStr(cell.Value) = "Выбрать…" Then
-            cell.Font = New Font("Segoe UI", 10.25F, FontStyle.Underline, GraphicsUnit.Point, CType(204, Byte))
+            cell.Font = _linkCellFont
             Dim blueColor As Color = Color.FromArgb(50, 137, 182)
             cell.ForeColor = blueColor
         Else
-            cell.Font = New Font("Segoe UI", 10.25F, FontStyle.Regular, GraphicsUnit.Point, CType(204, Byte))
+            cell.Font = _plainCellFont
             cell.ForeColor = Color.Black
         End If
     End Sub
