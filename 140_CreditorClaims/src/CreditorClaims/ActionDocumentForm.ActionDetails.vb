@@ -130,8 +130,8 @@ Partial Public Class ActionDocumentForm
                                 ' The value is parsed with the current culture, so the dot becomes
                                 ' a comma for cultures whose decimal separator is a comma. Under
                                 ' such a culture "1500.50" becomes "1500,50" and parses as 1500.5.
-                                model.Договор.Сумма = model.Договор.Сумма.Replace(".", ",")
                                 If Not String.IsNullOrEmpty(model.Договор.Сумма) Then
+                                    model.Договор.Сумма = model.Договор.Сумма.Replace(".", ",")
                                     Dim num As Double = 0
                                     If Double.TryParse(model.Договор.Сумма, num) Then
                                         ' The generator's value is replaced only when parsing
