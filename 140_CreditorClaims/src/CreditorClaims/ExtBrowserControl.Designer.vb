@@ -13,6 +13,13 @@ Partial Class ExtBrowserControl
         RemoveHandler Browser.Navigating, AddressOf Browser_Navigating
         RemoveHandler Me.Resize, AddressOf BaseExtBrowserControl_Resize
         RemoveHandler Browser.Navigated, AddressOf Browser_Navigated
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
     End Sub
 
     Private Sub InitializeComponent()
