@@ -181,11 +181,11 @@ Namespace ManagerProcedureForms
             End If
 
             Try
-                ' This lookup runs before the Guid.Empty check. Any failure here, including
+                ' Without a template nothing happens. Any failure in the lookups, including
                 ' indexing (0) of an empty result, ends in the catch below with the "template not
                 ' found" alert and no form.
-                actionId = BO.ActionDocumentBO.GetByDocumentAndProcedure(AMAState.ProcedureID, documentType).ActionDocument(0).action_id
                 If documentType <> Guid.Empty Then
+                    actionId = BO.ActionDocumentBO.GetByDocumentAndProcedure(AMAState.ProcedureID, documentType).ActionDocument(0).action_id
                     Dim dg As DocumentGroupValuesDS.DocumentGroupValuesRow
                     dg = BO.DocumentGroupValuesBO.GetByDocumentIdAndActionID(documentType, actionId).DocumentGroupValues(0)
 
