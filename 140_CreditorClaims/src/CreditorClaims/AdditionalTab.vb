@@ -120,7 +120,7 @@ Namespace CreditorClaims
 
                 result = JsonConvert.SerializeObject(tabData)
             Catch ex As Exception
-                l.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация':", ex)
+                l.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация': {0}", ex)
                 ' Any failure while building the tab still yields valid JSON.
                 result = "{}"
             End Try
