@@ -129,7 +129,7 @@ Namespace CreditorClaims
                 End If
                 result = JsonConvert.SerializeObject(tabData)
             Catch ex As Exception
-                l.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация':", ex)
+                l.ErrorFormat("Ошибка при подготовке данных для формы 'Свойства процедуры', вкладка 'Общая информация': {0}", ex)
                 result = "[]"
             End Try
             Return result
@@ -209,7 +209,7 @@ Namespace CreditorClaims
                 GoogleAnalytics.Instance().SendAction("Свойства процедуры", "Удалить файл", "Удаление файла в Свойствах процедуры")
                 result = IsClick
             Catch ex As Exception
-                l.ErrorFormat("Ошибка при удалении файла на форме 'Свойства процедуры', вкладка 'Общая информация':", ex)
+                l.ErrorFormat("Ошибка при удалении файла на форме 'Свойства процедуры', вкладка 'Общая информация': {0}", ex)
                 result = False
             End Try
             Return result
