@@ -281,6 +281,7 @@ Partial Public Class ActionDocumentForm
                _generationContext.mailOutList = RecipientForm._recipients
                v.Cells("value").Value = RecipientsBuilder.GetRecipientsSummary(CType(_generationContext.mailOutList, IEnumerable(Of RecipientsModel)))
             End If
+            RecipientForm.Dispose()
          Else
             ' Reached when no document row exists for the current item id. The recipient dialog is
             ' then not shown.
@@ -404,6 +405,7 @@ Partial Public Class ActionDocumentForm
             ' The grid cell always shows the full name, whatever other spouse fields were filled.
             v.Cells("value").Value = SpouseFormatter.FormatFullName(Sp)
          End If
+         SpService.Dispose()
       ElseIf sdataname = "data_from_request" Then
          RefreshMailParameters(i)
       Else
