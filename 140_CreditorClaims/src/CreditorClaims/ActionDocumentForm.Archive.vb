@@ -114,6 +114,7 @@ Partial Public Class ActionDocumentForm
                 Next
             End If
         End If
+        requestForm.Dispose()
     End Sub
 
     ''' <summary>
