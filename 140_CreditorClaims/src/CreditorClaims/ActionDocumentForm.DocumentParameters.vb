@@ -55,7 +55,7 @@ Namespace CreditorClaims
                                                                    ch.dataname = "managefax")
                     If faxRow IsNot Nothing Then
                         If InternalData.Props.FirstOrDefault(Function(ch) ch.datasource = "officesign" And
-                                                                 ch.dataname = "managefax") IsNot Nothing Then InternalData.Props.Rows.Add(faxRow.ItemArray)
+                                                                 ch.dataname = "managefax") Is Nothing Then InternalData.Props.Rows.Add(faxRow.ItemArray)
                         ' The row is removed from the cache whether or not it was copied, so after
                         ' this branch the cache has no managefax, judge address or judge name
                         ' rows.
@@ -66,7 +66,7 @@ Namespace CreditorClaims
                                                                    ch.dataname = "address")
                     If judgeAddressRow IsNot Nothing Then
                         If InternalData.Props.FirstOrDefault(Function(ch) ch.datasource = "judge" And
-                                                                 ch.dataname = "address") IsNot Nothing Then InternalData.Props.Rows.Add(judgeAddressRow.ItemArray)
+                                                                 ch.dataname = "address") Is Nothing Then InternalData.Props.Rows.Add(judgeAddressRow.ItemArray)
                         _generationContext.paramCache.Props.RemovePropsRow(judgeAddressRow)
                     End If
 
@@ -74,7 +74,7 @@ Namespace CreditorClaims
                                                                    ch.dataname = "name")
                     If judgeNameRow IsNot Nothing Then
                         If InternalData.Props.FirstOrDefault(Function(ch) ch.datasource = "judge" And
-                                                                 ch.dataname = "name") IsNot Nothing Then InternalData.Props.Rows.Add(judgeNameRow.ItemArray)
+                                                                 ch.dataname = "name") Is Nothing Then InternalData.Props.Rows.Add(judgeNameRow.ItemArray)
                         _generationContext.paramCache.Props.RemovePropsRow(judgeNameRow)
                     End If
 
