@@ -71,6 +71,9 @@ Public MustInherit Class RequestGridBase
         Me.ContentViewGrid.Grid.Columns("date_start").DataComparer = New DateTimeComparer
     End Sub
 
+    Private _boldRowFont As Font
+    Private _boldRowBaseFont As Font
+
     Private Sub ContentViewGrid_AddingDataRowEventArgs(ByVal sender As Object, ByVal e As AddingDataRowEventArgs)
 
         Dim Control As GridControl = sender
@@ -83,8 +86,12 @@ Public MustInherit Class RequestGridBase
             Case OBVEVO.Data.StatusRequest.InProcess
                 ' In-progress rows get bold cells based on the grid control's font. Rows with
                 ' other statuses keep their fonts.
+                If _boldRowFont Is Nothing OrElse _boldRowBaseFont IsNot Control.Font Then
+                    _boldRowBaseFont = Control.Font
+                    _boldRowFont = New Font(Control.Font, FontStyle.Bold)
+                End If
                 For Each cell As Cell In Row.Cells
-                    cell.Font = New Font(Control.Font, FontStyle.Bold)
+                    cell.Font = _boldRowFont
                 Next
 
         End Select
