@@ -306,8 +306,8 @@ Namespace ManagerProcedureForms
                     ' edit was cancelled or not allowed. Callers can tell these apart.
                     Return ""
                 End If
-                With New ContactEditForm(member.Id.Value)
-                    If .ShowDialog = DialogResult.OK Then
+                Using contactForm As New ContactEditForm(member.Id.Value)
+                    If contactForm.ShowDialog = DialogResult.OK Then
 
                         ' The notification flag is kept only when the member is also checked. A
                         ' null flag counts as False.
@@ -316,7 +316,7 @@ Namespace ManagerProcedureForms
                     Else
                         Return Nothing
                     End If
-                End With
+                End Using
             End If
         End Function
 
