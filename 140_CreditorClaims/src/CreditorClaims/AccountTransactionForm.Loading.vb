@@ -475,7 +475,7 @@ Partial Public Class AccountTransactionForm
    ''' share a fresh merge_id and copy account, type, dates and amount. Income or transfer stays a
    ''' single row. mainRow is ByRef because it is replaced with the new row.
    ''' </summary>
-   Private Sub CreateAccountTransactionRows(ByRef mainRow As AccountDS.AccountTransactionRow, tmpRow As AccountDS.AccountTransactionRow)
+   Private Sub CreateAccountTransactionRows(ByRef mainRow As AccountDS.AccountTransactionRow, ByRef tmpRow As AccountDS.AccountTransactionRow)
 
       _accountData = New AccountDS
       mainRow = AccountTransactionBO.NewAccountTransactionRow(_accountData)
