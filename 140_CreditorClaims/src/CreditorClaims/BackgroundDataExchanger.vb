@@ -339,23 +339,24 @@ Namespace CreditorClaims
         ''' Отменяет текущий обмен данных
         ''' </summary>
         Private Sub CancelAutomaticTransfer()
-            If Me.autoDataTransferProcess IsNot Nothing Then
+            Dim transferProcess As Process = Me.autoDataTransferProcess
+            If transferProcess IsNot Nothing Then
                 ' Refresh drops the cached process state, so HasExited and StartTime reflect the
                 ' current process.
-                Me.autoDataTransferProcess.Refresh()
+                transferProcess.Refresh()
                 Try
                     ' StartTime throws InvalidOperationException while the process has not been
                     ' started. RunProcess calls Start on a pool thread, so a cancel that arrives
                     ' before that returns without sending anything.
-                    Dim startTime As DateTime = Me.autoDataTransferProcess.StartTime
+                    Dim startTime As DateTime = transferProcess.StartTime
                 Catch ex As InvalidOperationException
                     Return
                 End Try
                 'Если процесс запущен
-                If Me.autoDataTransferProcess.HasExited = False Then
+                If transferProcess.HasExited = False Then
                     ' A "cancel" line on the redirected standard input is how the console process
                     ' is asked to stop. No kill is used.
-                    Me.autoDataTransferProcess.StandardInput.WriteLine("cancel")
+                    transferProcess.StandardInput.WriteLine("cancel")
                 End If
             End If
         End Sub
@@ -866,6 +867,10 @@ Namespace CreditorClaims
                     End If
                     Dim fullStart As DateTime = GetFullExchangeStart(nextFullDay)
                     Dim fullFinish As DateTime = GetFullExchangeFinish(nextFullDay)
+                    'Если интервал переходит через полночь, конец переносим на следующий день
+                    If fullStart > fullFinish Then
+                        fullFinish = fullFinish.AddDays(1)
+                    End If
 
                     If nextStart >= fullStart AndAlso nextStart <= fullFinish Then
                         'Обмен попадает в интервал полного обмена
@@ -1111,7 +1116,11 @@ Namespace CreditorClaims
                 End If
             Else
                 'ошибка при обмене данными
-                Me.WriteLogErrorOccurredDuringDataExchange(DataTransferSettings.IsAutomatic)
+                Try
+                    Me.WriteLogErrorOccurredDuringDataExchange(DataTransferSettings.IsAutomatic)
+                Catch ex As Exception
+                    logger.Error("Произошла ошибка при записи журнала обмена данных", ex)
+                End Try
             End If
 
             Me.DataTransferSettings = Nothing
@@ -1144,7 +1153,7 @@ Namespace CreditorClaims
                 logRow.user_id = WorkspaceState.CurrentUser.Id
                 logRow.description = "Ошибка при обновлении данных."
                 Dim moment As DateTime = DateTime.Now
-                logRow.filepath = GetNewAutomaticDataExchangeLogFilePath(moment)
+                logRow.filepath = If(String.IsNullOrEmpty(DataTransferSettings.LogFilePath), GetNewAutomaticDataExchangeLogFilePath(moment), DataTransferSettings.LogFilePath)
                 logRow.start_date = moment
                 logRow.finish_date = moment
                 logRow.is_started_by_timer = isAutomatic
