@@ -158,13 +158,16 @@ Namespace CreditorClaims
 
         ''' <summary>
         ''' Detaches the context menu handler and re-enables navigation, undoing any Backspace
-        ''' block.
+        ''' block. The shared browser is taken out of Panel2 before the view's own controls are
+        ''' released; the next section's view hosts it again.
         ''' </summary>
         Protected Overrides Sub Dispose(disposing As Boolean)
             If _browser.Document IsNot Nothing Then
                 RemoveHandler _browser.Document.ContextMenuShowing, AddressOf AddContextMenuForBrowser
             End If
             _browser.AllowNavigation = True
+            Panel2.Controls.Remove(_browser)
+            MyBase.Dispose(disposing)
         End Sub
 
         Private Sub HidePanelTop()
