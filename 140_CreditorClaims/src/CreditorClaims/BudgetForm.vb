@@ -152,7 +152,9 @@ Public Class BudgetForm
             BudgetBO.Update(mBudgetData)
         End If
 
-        Me.mtbDateModif.Text = mBudgetData.Budget(0).date_composition.ToShortDateString
+        If Not mBudgetData.Budget(0).Isdate_compositionNull() Then
+            Me.mtbDateModif.Text = mBudgetData.Budget(0).date_composition.ToShortDateString
+        End If
         ' Without write rights on budgets, the composition date cannot be edited. Amount and
         ' description cells are locked the same way in SetCellsBehaviour.
         If AccessInspector.Instance.ReadOnlyBudget(State.ManagerProcedureCache.ManagerProcedure(0)) Then
@@ -546,7 +548,7 @@ Public Class BudgetForm
         ' Remaining is plan minus actual, floored at zero. For example, plan 1000 and actual 400
         ' gives 600, while plan 1000 and actual 1200 gives 0, never -200.
         projectedExpense.Value = CDec(targetCell.Value) - CDec(realExpense.Value)
-        projectedExpense.Value = CInt(IIf(CDec(projectedExpense.Value) <= 0, 0, CDec(projectedExpense.Value)))
+        projectedExpense.Value = CDec(IIf(CDec(projectedExpense.Value) <= 0, 0, CDec(projectedExpense.Value)))
     End Sub
 
     Private Sub UpdateParentTotal(ByVal cBudget_Item As Xceed.Grid.DataCell)
