@@ -196,7 +196,7 @@ Public Class AdditionalAgreementForm
     Private Sub cmbRegularity_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbRegularity.SelectionChangeCommitted
         If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
             cmbRegularity.SelectedIndex <> 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
-            cmbRegularity.SelectedIndex = CInt(_allReadyRegularity)
+            cmbRegularity.SelectedIndex = _lastRegularityIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
         Else
             cmbPaymentType_SelectionChangeCommitted()
@@ -206,27 +206,29 @@ Public Class AdditionalAgreementForm
     Private Sub cmbHolidayPay_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbHolidayPay.SelectionChangeCommitted
         If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
             cmbHolidayPay.SelectedIndex <> 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
-            cmbHolidayPay.SelectedIndex = CInt(_allReadyHolidayPay)
+            cmbHolidayPay.SelectedIndex = _lastHolidayPayIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
         End If
     End Sub
 
     Private Sub cmbHolidayPay_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbHolidayPay.SelectedIndexChanged
-        ' True while a choice other than index 0 is selected. Used to restore the selection when
-        ' an edit is refused.
+        ' The flag is True while a choice other than index 0 is selected. The index is the one
+        ' restored when an edit is refused.
         _allReadyHolidayPay = (Not cmbHolidayPay.SelectedIndex = 0)
+        _lastHolidayPayIndex = cmbHolidayPay.SelectedIndex
     End Sub
 
     Private Sub cmbInfoPayment_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbInfoPayment.SelectionChangeCommitted
         If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
             Not cmbInfoPayment.SelectedIndex = 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
-            cmbInfoPayment.SelectedIndex = CInt(_allReadyInfoPayment)
+            cmbInfoPayment.SelectedIndex = _lastInfoPaymentIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
         End If
     End Sub
 
     Private Sub cmbInfoPayment_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbInfoPayment.SelectedIndexChanged
         _allReadyInfoPayment = (Not cmbInfoPayment.SelectedIndex = 0)
+        _lastInfoPaymentIndex = cmbInfoPayment.SelectedIndex
     End Sub
 
 #End Region
@@ -294,15 +296,18 @@ Public Class AdditionalAgreementForm
             End If
         End If
 
-        ' A monthly payment on day 29–31 is refused if any month of the term, moved one month
-        ' forward, is shorter than that day. Building that claim's date would throw. Example: day
-        ' 31 with a term that touches April.
-        If cmbRegularity.SelectedIndex = 1 AndAlso
+        ' A payment on day 29–31 is refused if any month that gets a claim is shorter than that
+        ' day: each month of the term, moved one month forward for monthly pay in the following
+        ' month, and the quarter-end and finish months for quarterly pay. Building that claim's
+        ' date would throw. Example: day 31 with a term that touches April.
+        If (cmbRegularity.SelectedIndex = 1 OrElse cmbRegularity.SelectedIndex = 2) AndAlso
         (cmbDateOnContractPay.SelectedItem = "29" OrElse
         cmbDateOnContractPay.SelectedItem = "30" OrElse
         cmbDateOnContractPay.SelectedItem = "31") Then
-            For Each curentDate In Util.GetMonthsBetweenTwoDate(dateStart.AddMonths(1), dateFinish.AddMonths(1))
-                If Date.DaysInMonth(curentDate.Year, curentDate.Month) < CType(cmbDateOnContractPay.SelectedItem, Integer) Then
+            Dim monthShift As Integer = If(cmbRegularity.SelectedIndex = 1 AndAlso cmbInfoPayment.SelectedIndex = 0, 1, 0)
+            For Each curentDate In Util.GetMonthsBetweenTwoDate(dateStart.AddMonths(monthShift), dateFinish.AddMonths(monthShift))
+                If (cmbRegularity.SelectedIndex = 1 OrElse curentDate.Month Mod 3 = 0 OrElse (curentDate.Year = dateFinish.Year AndAlso curentDate.Month = dateFinish.Month)) AndAlso
+                Date.DaysInMonth(curentDate.Year, curentDate.Month) < CType(cmbDateOnContractPay.SelectedItem, Integer) Then
                     Alert.Info(Me, "Выбранный вариант даты оплаты " & cmbDateOnContractPay.SelectedItem & " число - не может быть применен ко всему сроку действия договора " & dateStart.ToShortDateString & " - " & dateFinish.ToShortDateString)
                     Me.DialogResult = Windows.Forms.DialogResult.None
                     Me.Cursor = Cursors.Default
@@ -481,9 +486,15 @@ Public Class AdditionalAgreementForm
             ' Saved only when at least one claim and a registry row were built.
             If _crDS.CreditorClaim.Count > 0 AndAlso _crDS.CreditorRegistry.Count > 0 Then
                 CreditorClaimBO.Create(_crDS, "", claimInfo.transaction)
+                claimInfo.transaction.Commit()
                 AMABaseController.Instance.DoCommand("Refresh")
+            Else
+                claimInfo.transaction.Rollback()
             End If
         Catch ex As Exception
+            If claimInfo.transaction IsNot Nothing AndAlso claimInfo.transaction.Connection IsNot Nothing Then
+                claimInfo.transaction.Rollback()
+            End If
             _log.Error("Ошибка при создании текущих требований для дополнительного соглашения к договору привлеченного специалиста", ex)
             Alert.Error("Ошибка при создании текущих требований для дополнительного соглашения к договору привлеченного специалиста", ex)
         End Try
@@ -812,7 +823,7 @@ Public Class AdditionalAgreementForm
             lblAmount.Visible = isVisible
             txtSalary.Visible = isVisible
             lblAmountRub.Visible = isVisible
-            cmbRegularity.Visible = isVisible
+            cmbRegularity.Visible = isVisible AndAlso cmbPaymentType.Text.ToLower.Equals("фиксированная сумма")
         End If
     End Sub
 
@@ -900,6 +911,7 @@ Public Class AdditionalAgreementForm
 
     Private Sub cmbRegularity_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbRegularity.SelectedIndexChanged
         _allReadyRegularity = CType(cmbRegularity.SelectedIndex <> 0, Boolean)
+        _lastRegularityIndex = cmbRegularity.SelectedIndex
         If cmbRegularity.SelectedIndex = 0 Then
             cmbDateOnContractPay.Visible = False
             cmbInfoPayment.Visible = False
@@ -948,6 +960,9 @@ Public Class AdditionalAgreementForm
     Private _allReadyRegularity As Boolean = False
     Private _allReadyInfoPayment As Boolean = False
     Private _allReadyHolidayPay As Boolean = False
+    Private _lastRegularityIndex As Integer = -1
+    Private _lastInfoPaymentIndex As Integer = -1
+    Private _lastHolidayPayIndex As Integer = -1
     Private _lastSelectedIndexPaymentType As Integer = -1
 
     ''' <summary>
