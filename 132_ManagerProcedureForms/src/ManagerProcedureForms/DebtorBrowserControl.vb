@@ -32,11 +32,15 @@ Namespace ManagerProcedureForms
         ''' Переходим в index.htm
         ''' </summary>
         Public Sub NavigateToIndex()
+            RemoveHandler _browser.DocumentCompleted, AddressOf Browser_DocumentCompleted
+            AddHandler _browser.DocumentCompleted, AddressOf Browser_DocumentCompleted
             _browser.Navigate(New Uri(PathToIndex, UriKind.Absolute))
+        End Sub
 
+        Private Sub Browser_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs)
             If _browser.Document IsNot Nothing Then
-                ' Removing before adding keeps a single subscription when NavigateToIndex runs
-                ' again while the same document is loaded.
+                ' Removing before adding keeps a single subscription when the same document
+                ' completes again.
                 RemoveHandler _browser.Document.ContextMenuShowing, AddressOf DisableDefaultContextMenu
                 AddHandler _browser.Document.ContextMenuShowing, AddressOf DisableDefaultContextMenu
             End If
