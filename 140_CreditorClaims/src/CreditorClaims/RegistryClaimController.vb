@@ -381,8 +381,7 @@ Namespace CreditorClaims
                                    ByVal listWithOutcomeId As List(Of Guid), ByVal isNeedDeleteActivityData As Boolean)
 
             Dim controllerLogs As LogsController = New LogsController
-            If isNeedDeleteActivityData AndAlso listWithTransactionId.Count > 0 _
-               AndAlso listWithOutcomeId.Count > 0 Then
+            If isNeedDeleteActivityData AndAlso listWithOutcomeId.Count > 0 Then
 
                 Dim wordForAlert As String
                 If isSingleRow Then
@@ -395,8 +394,8 @@ Namespace CreditorClaims
                 DeleteTransaction(listWithOutcomeId, controllerLogs)
             End If
 
-            ' Order: outcomes from repayment first (only when both lists are non-empty), then the
-            ' claims, then their transactions. With isNeedDeleteActivityData False, only the
+            ' Order: outcomes from repayment first (whenever there are any), then the claims, then
+            ' their transactions. With isNeedDeleteActivityData False, only the
             ' claims are deleted.
             BO.CreditorClaimBO.Delete(MyBase.AMAState.SelectedRows, True)
 
