@@ -468,7 +468,7 @@ Namespace CreditorClaims
 
                 Dim ContactType As String = ContactFromJson.ContactType
 
-                If Not String.IsNullOrEmpty(ContactType) AndAlso ContactType <> "person" Then
+                If Not String.IsNullOrEmpty(ContactType) AndAlso ContactType <> "natural" Then
                     Alert.Info(Nothing, "Данные о руководителе (уполномоченном представителе) заполнить не удалось, заполните данные вручную.")
                 End If
             End If
@@ -477,11 +477,13 @@ Namespace CreditorClaims
             If Not String.IsNullOrEmpty(ContactFromJson.Region) Then
                 Dim region = -1
                 Try
-                    ' Region must hold a numeric region code. Other text is logged and leaves
-                    ' region unset, with the same uncaught OverflowException case as the
-                    ' dictionary overload.
-                    region = CInt(ContactFromJson.Region)
-                    ContactFull.region = RegionAddressHelper.RegionByCode(region)
+                    ' Region holds the contact's region1 text: a numeric region code is looked up,
+                    ' other text is taken as the region name.
+                    If Integer.TryParse(ContactFromJson.Region, region) Then
+                        ContactFull.region = RegionAddressHelper.RegionByCode(region)
+                    Else
+                        ContactFull.region = ContactFromJson.Region
+                    End If
                 Catch ex As InvalidCastException
                     Log.ErrorFormat("Ошибка во время приведения код региона к числу, во время сохранения организации, полученной с сервиса companies.example. Код региона: {0}", ContactFromJson.Region)
                 End Try
@@ -624,7 +626,7 @@ Namespace CreditorClaims
             организация.passport_id = GetCategoryKey(кредитор.ТипДокументаФизЛица)
             организация.passport_series = кредитор.Паспорт.Серия
             организация.passport_number = кредитор.Паспорт.Номер
-            организация.passport_given = кредитор.Паспорт.ДатаВыдачи & " " & кредитор.Паспорт.КемВыдан.Текст
+            организация.passport_given = If(String.IsNullOrEmpty(кредитор.Паспорт.ДатаВыдачи), кредитор.Паспорт.КемВыдан.Текст, кредитор.Паспорт.ДатаВыдачи & " " & кредитор.Паспорт.КемВыдан.Текст)
             ' An empty birth date clears the column. Other text must parse with CDate in the
             ' current culture, or it throws.
             If (String.IsNullOrEmpty(кредитор.ДатаРождения)) Then
