@@ -259,7 +259,9 @@ Namespace CreditorClaims
         Private Sub PrintImage(sender As Object, e As PrintPageEventArgs)
             ' The image is drawn at its own size from the top-left corner on a single page, with
             ' no scaling to the page.
-            e.Graphics.DrawImage(Image.FromFile(_AttachedFileForDisplayOnPrint.FullName), New Point(0, 0))
+            Using img = Image.FromFile(_AttachedFileForDisplayOnPrint.FullName)
+                e.Graphics.DrawImage(img, New Point(0, 0))
+            End Using
         End Sub
 
         ''' <summary>
