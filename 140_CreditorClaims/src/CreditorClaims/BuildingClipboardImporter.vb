@@ -41,6 +41,7 @@ Public Class BuildingClipboardImporter
         Dim dialog As New BuildingImportDialog(managerProcInfo)
         If dialog.ShowDialog(AMAState.MainForm) = Windows.Forms.DialogResult.OK Then
             managerProcInfo = dialog.SelectedClaimReason
+            dialog.Dispose()
             AMAState.MainForm.Cursor = Cursors.WaitCursor
             Try
                 Log.Info("Начат импорт РЖП из буфера обмена")
@@ -139,6 +140,8 @@ Public Class BuildingClipboardImporter
                 Log.Error("Ошибка при импорте РЖП из буфера обмена", ex)
                 ShowUserReadableMessage()
             End Try
+        Else
+            dialog.Dispose()
         End If
     End Sub
 
