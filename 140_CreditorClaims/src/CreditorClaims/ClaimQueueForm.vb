@@ -96,6 +96,7 @@ Partial Public Class ClaimQueueForm
                 Me.AMAState.GridContentView.ContentViewGrid.Grid.CurrentRow = row
             End If
         End If
+        d_v.Dispose()
     End Sub
 
     ''' <summary>
