@@ -12,6 +12,7 @@ Namespace CreditorClaims
             Dim isReadOnly = True
             Dim contactForm As New ContactEditForm(contactId, isReadOnly)
             contactForm.ShowDialog(owner)
+            contactForm.Dispose()
 
         End Sub
 
