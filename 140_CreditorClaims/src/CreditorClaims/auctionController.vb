@@ -293,9 +293,12 @@ Public Class AuctionController : Inherits GridViewBase
         Try
             log.DebugFormat("Начинаю запись в файл {0}", fn & ".html")
             sw.Write(procedure_name)
-            sw.Dispose()
         Catch ex As Exception
             log.DebugFormat("Неудалось записать данныe в файл {0} {1}", fn & ".html", ex.Message)
+            Alert.Error("Не удалось сохранить документ", ex)
+            Exit Sub
+        Finally
+            sw.Dispose()
         End Try
 
         'CONVERT DOC
@@ -345,9 +348,8 @@ Public Class AuctionViewState : Inherits AdapterDataView
 
     Public Overrides ReadOnly Property Adapter As BaseAdapter
         Get
-            ' Reading Adapter also overwrites the cache field with GetAuctionSouceCache, so a
-            ' cache set through SetAuctionSource is replaced on every read.
-            _auctionSouceCache = GetAuctionSouceCache()
+            ' An empty cache is filled with the GetAuctionSouceCache result.
+            If _auctionSouceCache Is Nothing Then _auctionSouceCache = GetAuctionSouceCache()
             Return _auctionSouceCache
         End Get
     End Property
