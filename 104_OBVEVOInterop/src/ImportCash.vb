@@ -30,9 +30,9 @@ Public Class ImportCash
     ''' return value.
     ''' </summary>
     Protected Overrides Function ShowDialog(import_settings As Economic.Import.ImportSettings) As System.Windows.Forms.DialogResult
-        Dim form = New Economic.Objects.Import.Massa.WizardForm(import_settings)
-
-        Return form.ShowDialog(Me._owner_form)
+        Using form = New Economic.Objects.Import.Massa.WizardForm(import_settings)
+            Return form.ShowDialog(Me._owner_form)
+        End Using
     End Function
 
 End Class
