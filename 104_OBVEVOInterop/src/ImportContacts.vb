@@ -43,9 +43,10 @@ Public Class ImportContacts
         Return import_settings
     End Function
     Protected Overrides Function ShowDialog(import_settings As ImportSettings) As DialogResult
-        Dim form As New Subjects.Import.WizardFormGARTARO(import_settings)
-        form.m_ConflictResolver = New ConflictResover
-        Return form.ShowDialog(_owner_form)
+        Using form As New Subjects.Import.WizardFormGARTARO(import_settings)
+            form.m_ConflictResolver = New ConflictResover
+            Return form.ShowDialog(_owner_form)
+        End Using
     End Function
     ''' <summary>
     ''' Sets the maximum length of each contact field. The smart wrapper is returned, not the plain
