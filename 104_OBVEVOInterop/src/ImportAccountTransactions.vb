@@ -70,8 +70,9 @@ Public Class ImportAccountTransactions
     End Function
 
     Protected Overrides Function ShowDialog(import_settings As GALRIRIX.Economic.Import.ImportSettings) As DialogResult
-        Dim f As New GALRIRIX.Economic.Objects.Import.AccountTransactions.WizardForm(import_settings)
-        Return f.ShowDialog(_owner_form)
+        Using f As New GALRIRIX.Economic.Objects.Import.AccountTransactions.WizardForm(import_settings)
+            Return f.ShowDialog(_owner_form)
+        End Using
     End Function
 
 End Class
