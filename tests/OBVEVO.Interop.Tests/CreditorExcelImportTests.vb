@@ -40,6 +40,39 @@ Public Class CreditorExcelImportTests
         Assert.Equal("123456", contacts(0).passport_number)
     End Sub
 
+    <Fact>
+    Public Sub ACreditorNotFoundInTheContactsDoesNotStopTheRestOfTheRegister()
+        Dim ds As New ContactDS()
+        Dim contact = BO.ContactBO.NewContactRow(ds)
+        contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person)
+        contact.lastname = "Сидорова"
+        contact.firstname = "Анна"
+        contact.middlename = "Ивановна"
+        ds.Contact.AddContactRow(contact)
+        BO.ContactBO.Create(ds)
+        ExcelSheet.Write(_file,
+            New Object() {"Реестр требований кредиторов"},
+            New Object() {"Таблица 1"},
+            New Object() {"№п/п", "Дата внесения записи о кредиторе", "№ кредитора по реестру", "Ф.И.О. кредитора", "Паспортные данные", "Адрес для направления почтовых уведомлений", "Банковские реквизиты", "Отметка о внесении изменений"},
+            New Object() {1, 2, 3, 4, 5, 6, 7, 8},
+            New Object() {1, "01.02.2020", 1, "Петров Петр Петрович", Nothing, Nothing, Nothing, Nothing},
+            New Object() {2, "01.02.2020", 2, "Сидорова Анна Ивановна", Nothing, Nothing, Nothing, Nothing},
+            New Object() {"Итого"})
+
+        ' The register of queue 1, part 1, in the dry run that only writes the report.
+        Dim import As New ImportCreditor(_file, True, Guid.NewGuid(), 1, 1, False, False)
+        import.Import()
+        Dim deadline = Date.Now.AddSeconds(60)
+        Do Until File.Exists(import.LogReportFile) AndAlso File.ReadAllText(import.LogReportFile, Text.Encoding.Default).Contains("Импорт закончен.")
+            Assert.True(Date.Now < deadline, "the import did not finish")
+            Thread.Sleep(100)
+        Loop
+
+        Dim report = File.ReadAllText(import.LogReportFile, Text.Encoding.Default)
+        Assert.Contains("Кредитор «Петров Петр Петрович» не найден", report)
+        Assert.Contains("Кредитор «Сидорова Анна Ивановна» с номером 2 добавлен в реестр", report)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If File.Exists(_file) Then File.Delete(_file)
         _database.Dispose()
