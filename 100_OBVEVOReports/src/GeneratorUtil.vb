@@ -522,12 +522,13 @@ Public Module GeneratorUtil
 
         Dim text_file_name = SetHtmlExtension(folderName)
         If text_file_name.Length > 244 Then
-            text_file_name = text_file_name.Remove(244, text_file_name.Length - 244)
+            text_file_name = text_file_name.Remove(239, text_file_name.Length - 244)
         End If
         WriteContentToFile2(folderName, text_file_name, content, zipped_data)
         Dim imgArray = New ArrayList
         WriteLogo(manager_id, folderName, imgArray)
-        WriteManagerSignToDisk(manager_id, folderName)
+        Using sign = WriteManagerSignToDisk(manager_id, folderName)
+        End Using
         WriteImageManifest2(imgArray, document_id, folderName, text_file_name)
 
         If Not String.IsNullOrEmpty(text_file_name) Then
