@@ -64,6 +64,25 @@ Public Class RegistryAndEstateTests
     End Sub
 
     <Fact>
+    Public Sub FirstQueueListsEachUngroupedClaimOnItsOwnRow()
+        For Each claim In {"Поставка", "Аренда"}
+            Dim contactId = Guid.NewGuid()
+            Dim registryId = Guid.NewGuid()
+            SchemaDatabase.Execute("INSERT INTO Contact (contact_id, lastname) VALUES (@p0, @p1)", contactId, "ООО " & claim)
+            SchemaDatabase.Execute("INSERT INTO CreditorRegistry (registry_id, manproc_id, contact_id, name, queue, part, creditor_no, date_in) VALUES (@p0, @p1, @p2, @p3, 1, 0, 2, @p4)",
+                    registryId, _manProcId, contactId, "ООО " & claim, _claimDate)
+            SchemaDatabase.Execute("INSERT INTO CreditorClaim (claim_id, registry_id, manproc_id, contact_id, root_id, claim, claim_sum, date_in, claim_date, include, number_line) VALUES (@p0, @p1, @p2, @p3, @p0, @p4, 1000, @p5, @p5, true, 1)",
+                    Guid.NewGuid(), registryId, _manProcId, contactId, claim, _claimDate)
+        Next
+
+        Dim xml = RegistryGenerator.PrepareRegistryNewQueueClaim("REGISTRYNEW.FIRSTQUEUECLAIM", _managerId, _procedureId, _deptorId, New Date(2024, 6, 1))
+
+        Assert.Equal(3, xml.Split({"<row>"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("Поставка", xml)
+        Assert.Contains("Аренда", xml)
+    End Sub
+
+    <Fact>
     Public Sub WordTemplateMakesTheEstateElementByItsKeyAndItListsTheItems()
         SchemaDatabase.Execute("INSERT INTO ItemList (item_id, manproc_id, group_id, name, made_year, item_exclude, item_sold) VALUES (@p0, @p1, @p2, 'Экскаватор ЭО-2621', 2012, false, false)",
                 Guid.NewGuid(), _manProcId, DBCommon.GetGuid(DBCommon.SystemItemGroups.Equipment))
