@@ -220,6 +220,18 @@ Public Class RegistryAndEstateTests
     End Sub
 
     <Fact>
+    Public Sub DocumentSavedUnderALongFolderNameKeepsItsHtmlExtension()
+        Dim parent = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim folder = Path.Combine(parent, New String("a"c, 220))
+
+        Dim html = GeneratorUtil.SaveDataDocumentToFolder(Guid.Empty, Guid.NewGuid(), folder, Encoding.UTF8.GetBytes("<html><body>Опись</body></html>"), False, False)
+
+        ' The name is cut to 244 characters, its ".html" kept once.
+        Assert.Equal(folder.Substring(0, 239) & ".html", html)
+        Assert.True(File.Exists(html))
+    End Sub
+
+    <Fact>
     Public Sub TeamRowEndingBeforeItStartsAddsNothingToTheOutsourceTotal()
         Dim categoryId = Guid.NewGuid()
         SchemaDatabase.Execute("INSERT INTO ManagerProcedureTeam (team_id, manproc_id, category_id, amount, regularity, starting_date, expiration_type, expiration_date) VALUES (@p0, @p1, @p2, 3000, 1, @p3, 0, @p4)",
