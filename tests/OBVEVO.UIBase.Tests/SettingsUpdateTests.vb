@@ -43,4 +43,15 @@ Public Class SettingsUpdateTests
         Assert.Equal({"RegistryClaimBuildings grid.u.a name 0", "RegistryClaimBuildings grid.u.b name 1"}, ColumnsOf(document))
     End Sub
 
+    <Fact>
+    Public Sub TheIncludeStepMovesOnlyTheColumnsOfTheLayoutHoldingInclude()
+        Dim document = SettingsFile({"RegistryClaim grid.u.a", "name", 0}, {"RegistryClaim grid.u.a", "include", 1}, {"RegistryClaim grid.u.a", "sum", 2},
+                                    {"RegistryClaim grid.u.b", "name", 0}, {"RegistryClaim grid.u.b", "include", 1})
+        Dim release As New UpdateUserSetting2410()
+        release.Init(document)
+        release.Update("RegistryClaim grid")
+        Assert.Equal({"RegistryClaim grid.u.a name 0", "RegistryClaim grid.u.a include 2", "RegistryClaim grid.u.a sum 3",
+                      "RegistryClaim grid.u.b name 0", "RegistryClaim grid.u.b include 2"}, ColumnsOf(document))
+    End Sub
+
 End Class
