@@ -200,7 +200,10 @@ Namespace Lookup.StandartLookup
                             Me.Lookup.Close()
                         End If
                         Me.RefreshSearch()
+                    Else
+                        columnNames = Nothing
                     End If
+                    dlg.Dispose()
                 End If
             Else
                 If MyState.FilterCurrent.CreateDialogNewObjectOfAnalytics(LookupController.PrepareInfoForCreateAnalytics(MyState.SelectItem), True, Not MyState.Settings.IsUnderTesting) IsNot Nothing Then
