@@ -203,7 +203,9 @@ Public Class UCListLookup
             If DirectCast(cbItemsList.SelectedItem, ListItemLookup).IsNewObject Then
                 Dim frm = _FilterOfLookup.CreateDialogNewObject
                 If frm IsNot Nothing Then
-                    If frm.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
+                    Dim result As System.Windows.Forms.DialogResult = frm.ShowDialog(Me)
+                    frm.Dispose()
+                    If result = System.Windows.Forms.DialogResult.OK Then
                         _ItemsList = GetList()
                         If _withOutClose Then RefreshData_Deptor() Else RefreshData()
                         SetPreviousValue()
