@@ -36,7 +36,7 @@ Public Class ToolBarHelper
 
             ' Runs after creation, so a toolbar action's own tooltip replaces any title
             ' SetTextSettings put there, even an empty one.
-            If TypeOf action Is ActionToolbar Then
+            If TypeOf action Is ActionToolbar AndAlso Not si Is Nothing Then
                 si.ToolTipText = CType(action, ActionToolbar).ToolTipText
             End If
 
