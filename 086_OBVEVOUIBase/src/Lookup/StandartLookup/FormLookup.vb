@@ -703,10 +703,17 @@ Namespace Lookup.StandartLookup
             ' The same rules as the connect indicator apply: no redraw after closing, under
             ' testing, or when already showing disconnect.
             If Not _isClosed AndAlso Not MyState.Settings.IsUnderTesting AndAlso _connectState <> ConnectState.disconnect Then
+                Dim oldImage As Image = pictureBoxIndicator.Image
                 pictureBoxIndicator.Image = New Bitmap(pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
-                Dim g = Graphics.FromImage(pictureBoxIndicator.Image)
-                g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-                g.FillEllipse(New SolidBrush(Color.Yellow), 0, 0, pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
+                If _connectState = ConnectState.connect AndAlso oldImage IsNot Nothing Then
+                    oldImage.Dispose()
+                End If
+                Using g = Graphics.FromImage(pictureBoxIndicator.Image)
+                    g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+                    Using fillBrush As New SolidBrush(Color.Yellow)
+                        g.FillEllipse(fillBrush, 0, 0, pictureBoxIndicator.ClientSize.Width, pictureBoxIndicator.ClientSize.Height)
+                    End Using
+                End Using
                 _connectState = ConnectState.disconnect
             End If
         End Sub
