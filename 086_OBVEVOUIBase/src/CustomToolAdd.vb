@@ -135,18 +135,20 @@ Public Class CustomToolAddSettings
 
     Private Sub PaintString(ByVal e As SmartItemPaintEventArgs)
         Dim rectangle As Rectangle = GetTextRectangle(e.Bounds)
-        Dim stringFormat As StringFormat = GetStringFormat()
-        e.Graphics.DrawString(_smart.Text, _smart.Font, Brushes.White, rectangle, stringFormat)
+        Using stringFormat As StringFormat = GetStringFormat()
+            e.Graphics.DrawString(_smart.Text, _smart.Font, Brushes.White, rectangle, stringFormat)
+        End Using
     End Sub
 
     Private Sub PaintPlus(ByVal e As SmartItemPaintEventArgs)
-        Dim sf As New StringFormat()
-        sf.LineAlignment = StringAlignment.Center
-        sf.Alignment = StringAlignment.Center
-        ' The glyph is centred in a fixed 26-pixel strip at the left edge.
-        Dim rect As New Rectangle(e.Bounds.X, e.Bounds.Y, 26, e.Bounds.Height)
+        Using sf As New StringFormat()
+            sf.LineAlignment = StringAlignment.Center
+            sf.Alignment = StringAlignment.Center
+            ' The glyph is centred in a fixed 26-pixel strip at the left edge.
+            Dim rect As New Rectangle(e.Bounds.X, e.Bounds.Y, 26, e.Bounds.Height)
 
-        e.Graphics.DrawString("+", fontSimbol, Brushes.White, rect, sf)
+            e.Graphics.DrawString("+", fontSimbol, Brushes.White, rect, sf)
+        End Using
     End Sub
 
     Private Sub PaintClip(ByVal e As SmartItemPaintEventArgs)
