@@ -396,10 +396,12 @@ Namespace Interop
       ''' </summary>
       Public ReadOnly Property LastColumnIndex() As Integer
          Get
-            ' Unlike rows, this is a count: a used range starting at column C is two short of the
-            ' last column index.
-            Dim columns As Excel.Range = Me.UsedRange.Columns
-            Return CInt(columns.GetType().InvokeMember("Count", BindingFlags.[GetProperty], Nothing, columns, Nothing, m_CultureInfo))
+            ' As with rows, the first column of the used range plus its column count, less one;
+            ' for B3:D10 it returns 4.
+            Dim used As Excel.Range = Me.UsedRange
+            Dim columns As Excel.Range = used.Columns
+            Dim firstColumn As Integer = CInt(used.GetType().InvokeMember("Column", BindingFlags.[GetProperty], Nothing, used, Nothing, m_CultureInfo))
+            Return firstColumn + CInt(columns.GetType().InvokeMember("Count", BindingFlags.[GetProperty], Nothing, columns, Nothing, m_CultureInfo)) - 1
          End Get
       End Property
 

@@ -151,7 +151,7 @@ Namespace KmImport.FromExcel.Inventory
          m_StartRange = Nothing
          Dim used As Excel.Range = m_DocReader.UsedRange
          Dim firstColumn As Integer = used.Column
-         Dim lastColumn As Integer = firstColumn + m_DocReader.LastColumnIndex - 1
+         Dim lastColumn As Integer = m_DocReader.LastColumnIndex
          m_LastRow = m_DocReader.LastRowIndex
 
          For row As Integer = used.Row To Math.Min(m_LastRow, used.Row + HeaderRowsSearched - 1)
@@ -285,7 +285,7 @@ Namespace KmImport.FromExcel.Inventory
       ''' <summary>Строка пустая или начинается с итогов ("Итого", "Всего").</summary>
       Private Function IsEndOfTable() As Boolean
          Dim first As String = Nothing
-         For column As Integer = m_DocParser.StartRange.Column To m_DocParser.StartRange.Column + m_DocParser.DocReader.LastColumnIndex - 1
+         For column As Integer = m_DocParser.StartRange.Column To m_DocParser.DocReader.LastColumnIndex
             Dim text As String = m_DocParser.DocReader.ReadCell(m_CurIndex, column)
             If text.Length > 0 Then
                first = text.ToLower(CultureInfo.InvariantCulture)
