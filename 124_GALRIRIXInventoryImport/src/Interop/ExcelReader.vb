@@ -53,6 +53,7 @@ Namespace Interop
 			If fileName.Length = 0 Then
 				Throw New ArgumentException("fileName is empty")
 			End If
+			If _IsOpen Then Throw New InvalidOperationException("Can`t opened: state is open")
 			Me._FileName = fileName
 			Open(1)
 		End Sub
@@ -281,8 +282,9 @@ Namespace Interop
 		Public ReadOnly Property LastColumnIndex() As Integer
 			Get
 				Dim columns As Range = UsedRange.Columns
-				' This counts columns in UsedRange the same way. B1:D5 gives 3.
-				Return CInt(columns.GetType().InvokeMember("Count", Reflection.BindingFlags.GetProperty, Nothing, columns, Nothing, m_CultureInfo))
+				' As with rows, this is the number of the last column in UsedRange. B1:D5 gives 4.
+				Dim firstColumn As Integer = CInt(columns.GetType().InvokeMember("Column", Reflection.BindingFlags.GetProperty, Nothing, columns, Nothing, m_CultureInfo))
+				Return firstColumn + CInt(columns.GetType().InvokeMember("Count", Reflection.BindingFlags.GetProperty, Nothing, columns, Nothing, m_CultureInfo)) - 1
 			End Get
 		End Property
 
