@@ -83,6 +83,23 @@ Public Class InventoryParseTests
     End Sub
 
     <Fact>
+    Public Sub ASheetStartingAtB3IsReadToItsLastRowAndColumn()
+        ExcelSheet.Write(_file,
+            New Object() {},
+            New Object() {},
+            New Object() {Nothing, "Кредитор", "Сумма"},
+            New Object() {Nothing, "ООО Ромашка", 1000},
+            New Object() {Nothing, "ИП Петров", 2500})
+
+        Using reader As New ExcelReader(_file)
+            reader.Open()
+            ' As the creditors' import reads a sheet: rows 1 to LastRowIndex, columns 1 to LastColumnIndex.
+            Assert.Equal({"", "ИП Петров", "2500"}, reader.ReadLine(reader.LastRowIndex, reader.LastColumnIndex).Cast(Of String)())
+            reader.Close()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DebtWithAWrongSumIsAFormatError()
         ExcelSheet.Write(_file,
             New Object() {"Наименование дебитора", "ИНН", "Адрес", "Счет", "Сумма задолженности", "Дата"},
