@@ -28,7 +28,7 @@ Public Class CreditorExcelImportTests
         Dim import As New ImportCreditor(_file, False, Guid.NewGuid(), 1, 1, True, False)
         import.Import()
         Dim deadline = Date.Now.AddSeconds(60)
-        Do Until File.Exists(import.LogReportFile) AndAlso File.ReadAllText(import.LogReportFile, Text.Encoding.Default).Contains("Импорт закончен.")
+        Do Until import.ProcArgs.State = Common.CS.Sys.State.EndProcess
             Assert.True(Date.Now < deadline, "the import did not finish")
             Thread.Sleep(100)
         Loop
@@ -63,7 +63,7 @@ Public Class CreditorExcelImportTests
         Dim import As New ImportCreditor(_file, True, Guid.NewGuid(), 1, 1, False, False)
         import.Import()
         Dim deadline = Date.Now.AddSeconds(60)
-        Do Until File.Exists(import.LogReportFile) AndAlso File.ReadAllText(import.LogReportFile, Text.Encoding.Default).Contains("Импорт закончен.")
+        Do Until import.ProcArgs.State = Common.CS.Sys.State.EndProcess
             Assert.True(Date.Now < deadline, "the import did not finish")
             Thread.Sleep(100)
         Loop
