@@ -58,9 +58,11 @@ Namespace ManagerProcedureForms
                     ' the query.
                     .FilterWhere = System.Text.RegularExpressions.Regex.Replace(.FilterWhere, "Registry.filter_queue = @\w+", "")
                     .FilterWhere = System.Text.RegularExpressions.Regex.Replace(.FilterWhere, "Registry.filter_part = @\w+", "")
-                    ' This removes the doubled "and"/"AND" connective that stripping the queue and
-                    ' part conditions can leave behind.
-                    .FilterWhere = System.Text.RegularExpressions.Regex.Replace(.FilterWhere, "((and|AND)+ +(and|AND)+)+", "")
+                    ' This collapses the run of "and"/"AND" connectives that stripping the queue and
+                    ' part conditions can leave behind into a single AND, and drops it where it
+                    ' follows WHERE directly.
+                    .FilterWhere = System.Text.RegularExpressions.Regex.Replace(.FilterWhere, "(and|AND)( +(and|AND))+", "AND")
+                    .FilterWhere = System.Text.RegularExpressions.Regex.Replace(.FilterWhere, "WHERE +AND ", "WHERE ")
                     ' оставляем только те параметры, которые очистили от фильтров очереди и части.
                     Dim lParams As New ArrayList
                     For Each par As System.Data.IDbDataParameter In .FilterParams
