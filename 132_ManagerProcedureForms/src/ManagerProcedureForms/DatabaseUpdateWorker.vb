@@ -287,6 +287,8 @@ Public Class DatabaseUpdateWorker
 
         connection = g_Connection
 
+        Try
+
         If GetConnectionType(connection) = DBConnectionType.PostgreSQL Then
             ' A PostgreSQL database below 3.120 is refused before any script runs. Access
             ' databases have no lower limit here.
@@ -318,11 +320,10 @@ Public Class DatabaseUpdateWorker
         Next
         ' releases is never empty here. RunUpdate calls UpdateDatabase only when the current
         ' version is below the app version, and GetUpdatePath then either adds at least one
-        ' release or throws. The / operator divides as Double and CInt rounds half to even, so a
-        ' budget of 70 over 4 releases gives 17.5, which becomes 18.
-        stepSize = CInt((progressStep / releases.Count))
+        ' release or throws. The \ operator divides as whole numbers and drops the remainder, so a
+        ' budget of 70 over 4 releases gives 17.
+        stepSize = CInt((progressStep \ releases.Count))
 
-        Try
             Me.UpdateWithoutTransaction(stepSize, oldReleases, connection)
 
             Me.UpdateWithTransaction(stepSize, newReleases, connection)
@@ -447,11 +448,9 @@ Public Class DatabaseUpdateWorker
 
                 Me.UpdateTo31102(release.DBVersion.Version, connection)
 
-                ' stepSize is ByRef and grows by one after every release. The same variable is
-                ' then handed to UpdateWithTransaction, so the growth carries across both passes.
-                ' With a first step of 18 and four releases, progress goes 10, 28, 47, 67, 88.
+                ' stepSize is the same for every release in both passes. With a step of 17 and
+                ' four releases, progress goes 10, 27, 44, 61, 78.
                 _progress += stepSize
-                stepSize += 1
 
             Next
         Catch ex As Exception
@@ -573,10 +572,8 @@ Public Class DatabaseUpdateWorker
                     RunUpdate(release.DBVersion.Version, connection, transaction, AddressOf ReportMessage)
                 DebtorFamily.MoveDependentsHeirsToDebtorFamilyTo6400.RunUpdate(release.DBVersion.Version, connection, transaction)
 
-                ' This is the same growing step as in UpdateWithoutTransaction. It continues from
-                ' the value that pass left in stepSize.
+                ' This is the same step as in UpdateWithoutTransaction.
                 _progress += stepSize
-                stepSize += 1
 
             Next
 
@@ -664,6 +661,8 @@ Public Class DatabaseUpdateWorker
             ' The caught exception is kept as InnerException.
             Throw New Exception(String.Format("Ошибка в обновлении {0} в строке {1}", scriptName, lineNumber),
                                 ex)
+        Finally
+            stringReader.Close()
         End Try
     End Sub
 
@@ -1951,10 +1950,10 @@ Public Class DatabaseUpdateWorker
     ''' <summary>
     ''' Called from the UI thread while the worker runs. _isAskingCancel is raised before the dialog
     ''' so that a worker reaching a checkpoint waits for the answer. Set wakes the waiting worker.
-    ''' An AutoResetEvent keeps a Set that found no waiter, and the next WaitOne then returns at
-    ''' once.
+    ''' A Set that found no waiter is cleared by the Reset at the start of the next request.
     ''' </summary>
     Public Function RequestCancel() As Boolean
+        _cancelWaitHandle.Reset()
         _isAskingCancel = True
         _isCancelled = Alert.YesNo(Nothing, "Вы действительно хотите прервать процесс?")
         _isAskingCancel = False
