@@ -8,8 +8,8 @@ Public Class DateStringComparer2
     Public Function Compare(ByVal a As Object, ByVal b As Object) As Integer Implements IComparer.Compare
         Dim result As Integer
 
-        Dim aType As Type = a.GetType
-        Dim bType As Type = b.GetType
+        Dim aType As Type = If(a Is Nothing, GetType(DBNull), a.GetType)
+        Dim bType As Type = If(b Is Nothing, GetType(DBNull), b.GetType)
 
         If Not aType.IsAssignableFrom(GetType(String)) And Not bType.IsAssignableFrom(GetType(String)) Then
             result = 0
