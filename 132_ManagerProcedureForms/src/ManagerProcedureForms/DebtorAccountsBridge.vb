@@ -57,6 +57,7 @@ Namespace ManagerProcedureForms
                 End If
                 Return True
             Catch ex As Exception
+                log4net.LogManager.GetLogger(GetType(DebtorAccountsBridge)).Error(ex.Message, ex)
                 Return False
             End Try
         End Function
