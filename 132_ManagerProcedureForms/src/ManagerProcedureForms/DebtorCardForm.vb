@@ -174,6 +174,7 @@ Partial Public Class DebtorCardForm
 
             ActionLogController.TrySaveDebtorBankCardInfoInDB(_idProcedure, _idManagerProcedure, ActionType.EditRecord, cardRow, oldCardRow)
         End If
+        SaveData(data)
         ' OK signals the caller that a card was saved. Early returns leave DialogResult unset.
         DialogResult = DialogResult.OK
         Close()
