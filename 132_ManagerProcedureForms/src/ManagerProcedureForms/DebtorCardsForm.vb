@@ -293,7 +293,7 @@ Public Class DebtorCardsForm
             ' the grid row index and the table row order referring to the same card.
             Dim row As DataRow = CType(CardGrid.Grid.DataSource, DataTable).Rows(active_row.Index)
             selectedRows.Add(row)
-            If Not hasStatusMoneyBlockedRow AndAlso row("card_status") = BO.CardStatus.IsBlock Then
+            If Not hasStatusMoneyBlockedRow AndAlso row("card_status") <> BO.CardStatus.IsBlock Then
                 hasStatusMoneyBlockedRow = True
             End If
         Next
@@ -306,7 +306,7 @@ Public Class DebtorCardsForm
             btnDeleteCard.Text = "Удалить карту"
         End If
 
-        ' Blocking is enabled only when at least one selected row has card_status equal to
+        ' Blocking is enabled only when at least one selected row has card_status not equal to
         ' BO.CardStatus.IsBlock. The caption does not affect this.
         btnBlockCard.Enabled = hasStatusMoneyBlockedRow
         btnDeleteCard.Enabled = selectedRows.Count > 0
