@@ -47,6 +47,7 @@ Namespace ManagerProcedureForms
             Catch ex As Exception
                 log.Error($"Произошла ошибка при сохранении списка документов должника (ИД: {debtorId}).",
                           ex)
+                Throw
             End Try
         End Sub
 
