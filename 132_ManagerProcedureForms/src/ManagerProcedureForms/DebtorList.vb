@@ -142,9 +142,9 @@ Public Class DebtorList
                     row.manager_firstname = FIO(1)
                     row.manager_middlename = FIO(2)
                     row.manager_lastname = FIO(0)
-                    ' This replaces the earlier required-field result, so only the name parts
-                    ' decide it in this branch.
-                    isEmptyRequireFields = String.IsNullOrEmpty(FIO(1)) OrElse String.IsNullOrEmpty(FIO(0))
+                    ' This adds to the earlier required-field result, so the name parts
+                    ' and the required fields decide it in this branch.
+                    isEmptyRequireFields = isEmptyRequireFields OrElse String.IsNullOrEmpty(FIO(1)) OrElse String.IsNullOrEmpty(FIO(0))
                 Else
                     row.manager_type = 2
                     row.manager_lastname = contact.fio
