@@ -58,7 +58,7 @@ Namespace ManagerProcedureForms
         End Function
 
         Public Function AskAndCreateDirectory(folderPath As String, owner As IWin32Window) As Boolean Implements IDepositBridge.AskAndCreateDirectory
-            If Alert.OkCancel(owner, String.Format("Папки с названием {0} не существует. Создать и продолжить?", IO.Path.GetDirectoryName(folderPath))) Then
+            If Alert.OkCancel(owner, String.Format("Папки с названием {0} не существует. Создать и продолжить?", folderPath)) Then
                 Try
                     IO.Directory.CreateDirectory(folderPath)
                 Catch ex As Exception
