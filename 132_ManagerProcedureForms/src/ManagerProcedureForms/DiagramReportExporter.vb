@@ -118,11 +118,11 @@ Public Class DiagramReportExporter
 
         Dim i As Integer = 1
         For Each item In Images
-            ' Only this exact placeholder spelling is replaced, and the text is used as a regex
-            ' pattern. The counter follows the order of the Images list, starting at 1.
+            ' Only this exact placeholder spelling is replaced, and the text is matched
+            ' literally. The counter follows the order of the Images list, starting at 1.
             Dim find = String.Format("<img data-src=""{0}"" src=""""/>", String.Format("{0}.png", item.Name))
             Dim replaceStr = _MakcImageTagForHtml(item.Name, item.Width, item.Height, i, FilesFolderName)
-            returnStr = Regex.Replace(returnStr, find, replaceStr)
+            returnStr = returnStr.Replace(find, replaceStr)
             i += 1
         Next
 
@@ -133,7 +133,7 @@ Public Class DiagramReportExporter
         Dim sw As IO.StreamWriter = IO.File.CreateText(IO.Path.Combine(FilesDirectory, "filelist.xml"))
 
         sw.WriteLine("<xml xmlns:o=""urn:schemas-microsoft-com:office:office"">")
-        sw.WriteLine(String.Format("<o:MainFile HRef=""../{0}.html""/>", FilesFolderName))
+        sw.WriteLine(String.Format("<o:MainFile HRef=""../{0}.html""/>", ReportName))
         For Each item In Images
             sw.WriteLine(String.Format("<o:File HRef=""{0}.png""/>", item.Name))
         Next
