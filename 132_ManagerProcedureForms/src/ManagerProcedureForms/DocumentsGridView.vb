@@ -292,7 +292,11 @@ Namespace ManagerProcedureForms
                 Dim displayText As String = cell.Value.ToString()
                 Dim sizeText As SizeF = e.Graphics.MeasureString(displayText, cell.Font)
 
-                PaintString(e, cell, posx, Xceed.Grid.HorizontalAlignment.Left, 0, False, "")
+                If _IsAddNew Then
+                    e.Graphics.DrawString(displayText, cell.Font, brush, posx, (e.ClientRectangle.Height - sizeText.Height) / 2)
+                Else
+                    PaintString(e, cell, posx, Xceed.Grid.HorizontalAlignment.Left, 0, False, "")
+                End If
             End Using
         End Sub
 
