@@ -55,7 +55,7 @@ Namespace ManagerProcedureForms
 
             ' No claims are booked when start and end fall in the same month. That includes the
             ' case where both dates are null.
-            If dataTimeStart.Year <> dataTimeEnd.Year OrElse dataTimeStart.Month <> dataTimeEnd.Month Then
+            If dataTimeStart <> Date.MinValue AndAlso (dataTimeStart.Year <> dataTimeEnd.Year OrElse dataTimeStart.Month <> dataTimeEnd.Month) Then
                 Dim manager As ManagerDS = ManagerBO.GetById(TSpouseFolder.manager_id)
                 ' Apostrophes are doubled so the INN stays inside the quoted filter literal.
                 Dim cd As ContactDS.ContactDataTable = ContactBO.GetAll(String.Format("inn = '{0}'", Replace(manager.Manager(0).inn, "'", "''")), Nothing).Contact
@@ -65,7 +65,14 @@ Namespace ManagerProcedureForms
                 If cd.Rows.Count = 0 Then
                     'создаем как контакт
                     Dim transactionRun As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
-                    Dim contactSpouse As ContactDS = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager.Manager(0), transactionRun), transactionRun, Nothing)
+                    Dim contactSpouse As ContactDS = Nothing
+                    Try
+                        contactSpouse = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager.Manager(0), transactionRun), transactionRun, Nothing)
+                        transactionRun.Commit()
+                    Catch
+                        transactionRun.Rollback()
+                        Throw
+                    End Try
                     contact = contactSpouse.Contact(0)
                     ContactController.AddLogsForDataSet(contactSpouse, "Создана запись ", m_TempRecords.ManProcId, Nothing)
                 Else
@@ -113,6 +120,7 @@ Namespace ManagerProcedureForms
         Private Sub CreateClaimOnBasisDate(cDebtor As ContactDS.ContactRow, cPart As Byte, cQueue As Byte, manproc As ManagerProcedureDS.ManagerProcedureRow, onByConfig As Date, reditorClaim As Double, _byD As DateTime)
 
             Dim contractorTransaction As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
+            Try
 
             Dim creditorClaim As New CreditorRegistryDS
             Dim creditorClaimRow As CreditorRegistryDS.CreditorClaimRow = CreditorClaimBO.NewCreditorClaimRow(creditorClaim)
@@ -183,6 +191,11 @@ Namespace ManagerProcedureForms
 
 
             CreditorClaimBO.Create(creditorClaim, "", contractorTransaction)
+            contractorTransaction.Commit()
+            Catch
+                contractorTransaction.Rollback()
+                Throw
+            End Try
 
         End Sub
 
@@ -194,6 +207,7 @@ Namespace ManagerProcedureForms
 
 
             Dim transaction As IDbTransaction = Nothing
+            Dim committed As Boolean = False
             Try
 
 
@@ -203,6 +217,7 @@ Namespace ManagerProcedureForms
 
                 ActionStatusBO.InsertActionStatuses(transaction, tActionRows, TSpouseFolder.manproc_id)
                 transaction.Commit()
+                committed = True
 
                 If g_IsProPlus Then
                     ' The link is created once per manager and debtor pair, and only when
@@ -215,7 +230,7 @@ Namespace ManagerProcedureForms
                 AppointmentBO.CreateAppointmentsByManProc(TSpouseFolder, tActionRows, WorkspaceState.CurrentUser, Nothing)
 
             Catch ex As Exception
-                transaction.Rollback()
+                If transaction IsNot Nothing AndAlso Not committed Then transaction.Rollback()
             End Try
 
         End Sub
