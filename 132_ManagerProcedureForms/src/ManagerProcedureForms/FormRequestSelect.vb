@@ -121,10 +121,11 @@ Partial Public Class RequestSelectForm
             Dim textLength = itemText.Length
             ' The rectangle height is ItemHeight (15) times the line count, which matches the
             ' 15/30/45 from MeasureItem.
+            Using regularFont As New Font(Me.cmbRecepients.Font, FontStyle.Regular)
             If textLength <= MaxLengthString Then
                 e.Graphics _
                     .DrawString(itemText,
-                        New Font(Me.cmbRecepients.Font, FontStyle.Regular), Brushes.Black,
+                        regularFont, Brushes.Black,
                         New Rectangle(e.Bounds.Left,
                             e.Bounds.Top,
                             e.Bounds.Width,
@@ -133,7 +134,7 @@ Partial Public Class RequestSelectForm
                     textLength <= MaxLengthStrings Then
                 e.Graphics _
                     .DrawString(itemText,
-                        New Font(Me.cmbRecepients.Font, FontStyle.Regular), Brushes.Black,
+                        regularFont, Brushes.Black,
                         New Rectangle(e.Bounds.Left,
                             e.Bounds.Top,
                             e.Bounds.Width,
@@ -141,12 +142,13 @@ Partial Public Class RequestSelectForm
             Else
                 e.Graphics _
                     .DrawString(itemText,
-                        New Font(Me.cmbRecepients.Font, FontStyle.Regular), Brushes.Black,
+                        regularFont, Brushes.Black,
                         New Rectangle(e.Bounds.Left,
                             e.Bounds.Top,
                             e.Bounds.Width,
                             Me.cmbRecepients.ItemHeight * 3))
             End If
+            End Using
         End If
     End Sub
 
@@ -193,8 +195,8 @@ Partial Public Class RequestSelectForm
         Next
         If foundIndex <> -1 Then
             Me.cmbMailOuts.SelectedIndex = foundIndex
-        Else
-            ' Falls back to the first item, so the letter list must not be empty when this runs.
+        ElseIf Me.cmbMailOuts.Items.Count > 0 Then
+            ' Falls back to the first item when the letter list is not empty.
             Me.cmbMailOuts.SelectedIndex = 0
         End If
     End Sub
