@@ -169,7 +169,7 @@ Namespace ManagerProcedureForms
                             Else
                                 ' NoWrap keeps the truncated text on one line; Right maps to Far
                                 ' and Center to Center within the cell bounds.
-                                Dim sf As StringFormat = New StringFormat(StringFormatFlags.NoWrap)
+                                Using sf As StringFormat = New StringFormat(StringFormatFlags.NoWrap)
                                 Select Case Me.DataGridTableStyle.GridColumnStyles(colIndex).Alignment
                                     Case HorizontalAlignment.Right
                                         sf.Alignment = StringAlignment.Far
@@ -177,6 +177,7 @@ Namespace ManagerProcedureForms
                                         sf.Alignment = StringAlignment.Center
                                 End Select
                                 g.DrawString(text.Substring(0, charCount), textFont, foreBrush, bounds, sf)
+                                End Using
                             End If
                         Catch ex As Exception
                             ' A drawing failure is only written to the console; the cell keeps its
