@@ -77,7 +77,7 @@ Namespace ManagerProcedureForms
 
 
     ''' <summary>
-    ''' Paint order is the background brush, then the state image stretched over the clip rectangle,
+    ''' Paint order is the background brush, then the state image stretched over the client rectangle,
     ''' then the action image and text, then the focus frame.
     ''' </summary>
     Protected Overrides Sub OnPaint(ByVal pe As System.Windows.Forms.PaintEventArgs)
@@ -97,32 +97,33 @@ Namespace ManagerProcedureForms
         actionImgBtn = ActionImageHover
       End If
 
-      If ShowImage = True Then pe.Graphics.DrawImage(btnImg, pe.ClipRectangle)
+      If ShowImage = True Then pe.Graphics.DrawImage(btnImg, Me.ClientRectangle)
       Dim tx As SizeF = pe.Graphics.MeasureString(Me.Text, Me.Font)
-      Dim tX_new As Single = (pe.ClipRectangle.Width - tx.Width) / 2
+      Dim tX_new As Single = (Me.ClientRectangle.Width - tx.Width) / 2
       Dim imgb As New SolidBrush(ForeColor)
 
       ' Without an action image the text is centred both horizontally and vertically.
       If actionImgBtn Is Nothing Then
-        pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((pe.ClipRectangle.Height - tx.Height) / 2))
+        pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((Me.ClientRectangle.Height - tx.Height) / 2))
       Else
         ' When the centred text would start left of the action image's width, the image is pinned
-        ' 7 px from the left and the text follows it. Example: clip width 100 and text width 40
+        ' 7 px from the left and the text follows it. Example: client width 100 and text width 40
         ' give tX_new 30. A 32-px image (30 < 32) goes at x 7 with the text at x 39. A 16-px image
         ' keeps the text centred and sits in the gap before it.
         If tX_new < actionImgBtn.Width Then
-          pe.Graphics.DrawImage(actionImgBtn, 7, (pe.ClipRectangle.Height - actionImgBtn.Height) \ 2)
+          pe.Graphics.DrawImage(actionImgBtn, 7, (Me.ClientRectangle.Height - actionImgBtn.Height) \ 2)
           If String.IsNullOrEmpty(Me.Text) = False Then
-            pe.Graphics.DrawString(Me.Text, Me.Font, imgb, actionImgBtn.Width + 7, ((pe.ClipRectangle.Height - tx.Height) / 2))
+            pe.Graphics.DrawString(Me.Text, Me.Font, imgb, actionImgBtn.Width + 7, ((Me.ClientRectangle.Height - tx.Height) / 2))
           End If
         Else
           ' The image x is half the gap left of the centred text, plus twice the difference
           ' between measured text height and Font.Height. With tX_new 30 and a 16-px image the gap
           ' part is 7.
-          pe.Graphics.DrawImage(actionImgBtn, 2 * (tx.Height - Me.Font.Height) + (tX_new - actionImgBtn.Width) / 2, (pe.ClipRectangle.Height - actionImgBtn.Height) \ 2)
-          pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((pe.ClipRectangle.Height - tx.Height) / 2))
+          pe.Graphics.DrawImage(actionImgBtn, 2 * (tx.Height - Me.Font.Height) + (tX_new - actionImgBtn.Width) / 2, (Me.ClientRectangle.Height - actionImgBtn.Height) \ 2)
+          pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((Me.ClientRectangle.Height - tx.Height) / 2))
         End If
       End If
+      imgb.Dispose()
 
       If ContainsFocus Then
         Dim pen1 As New Pen(Color.Gray, 10)
@@ -243,24 +244,25 @@ Namespace ManagerProcedureForms
         actionImgBtn = ActionImageHover
       End If
 
-      If ShowImage = True Then pe.Graphics.DrawImage(btnImg, pe.ClipRectangle)
+      If ShowImage = True Then pe.Graphics.DrawImage(btnImg, Me.ClientRectangle)
       Dim tx As SizeF = pe.Graphics.MeasureString(Me.Text, Me.Font)
-      Dim tX_new As Single = (pe.ClipRectangle.Width - tx.Width) / 2
+      Dim tX_new As Single = (Me.ClientRectangle.Width - tx.Width) / 2
       Dim imgb As New SolidBrush(ForeColor)
 
       If actionImgBtn Is Nothing Then
-        pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((pe.ClipRectangle.Height - tx.Height) / 2))
+        pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((Me.ClientRectangle.Height - tx.Height) / 2))
       Else
         If tX_new < actionImgBtn.Width Then
-          pe.Graphics.DrawImage(actionImgBtn, 7, (pe.ClipRectangle.Height - actionImgBtn.Height) \ 2)
+          pe.Graphics.DrawImage(actionImgBtn, 7, (Me.ClientRectangle.Height - actionImgBtn.Height) \ 2)
           If String.IsNullOrEmpty(Me.Text) = False Then
-            pe.Graphics.DrawString(Me.Text, Me.Font, imgb, actionImgBtn.Width + 7, ((pe.ClipRectangle.Height - tx.Height) / 2))
+            pe.Graphics.DrawString(Me.Text, Me.Font, imgb, actionImgBtn.Width + 7, ((Me.ClientRectangle.Height - tx.Height) / 2))
           End If
         Else
-          pe.Graphics.DrawImage(actionImgBtn, 2 * (tx.Height - Me.Font.Height) + (tX_new - actionImgBtn.Width) / 2, (pe.ClipRectangle.Height - actionImgBtn.Height) \ 2)
-          pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((pe.ClipRectangle.Height - tx.Height) / 2))
+          pe.Graphics.DrawImage(actionImgBtn, 2 * (tx.Height - Me.Font.Height) + (tX_new - actionImgBtn.Width) / 2, (Me.ClientRectangle.Height - actionImgBtn.Height) \ 2)
+          pe.Graphics.DrawString(Me.Text, Me.Font, imgb, tX_new, ((Me.ClientRectangle.Height - tx.Height) / 2))
         End If
       End If
+      imgb.Dispose()
 
       If ContainsFocus Then
         Dim pen1 As New Pen(Color.Gray, 10)
