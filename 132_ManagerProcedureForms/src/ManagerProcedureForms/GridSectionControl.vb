@@ -418,7 +418,7 @@ Namespace ManagerProcedureForms
 
                 If Not _dataRow Is Nothing Then
                     If _dataRow.Visible Then
-                        _dataRow.ParentGroup.Expand()
+                        If Not _dataRow.ParentGroup Is Nothing Then _dataRow.ParentGroup.Expand()
                         ContentViewGrid.Grid.FirstVisibleRow = _dataRow
 
                     End If
@@ -430,7 +430,7 @@ Namespace ManagerProcedureForms
                 _dataRow = GridRowHelper.FindRowById(ContentViewGrid.Grid, ContentViewState.CurrentIndex, ContentViewState.IndexColumnName)
 
                 If Not _dataRow Is Nothing Then
-                    If Not _dataRow.ParentGroup.Collapsed AndAlso _dataRow.Visible Then ContentViewGrid.Grid.CurrentRow = _dataRow
+                    If (_dataRow.ParentGroup Is Nothing OrElse Not _dataRow.ParentGroup.Collapsed) AndAlso _dataRow.Visible Then ContentViewGrid.Grid.CurrentRow = _dataRow
                     ContentViewGrid.Grid.SelectedRows.Clear()
                     ContentViewGrid.Grid.SelectedRows.Add(_dataRow)
                     _dataRow.BringIntoView()
@@ -597,6 +597,7 @@ Namespace ManagerProcedureForms
 
                     Log.Error("Из файла xml удален пользовательский фильтр с именем '" & _filterSettings.Name & "'")
                     UserSettings.Instance.DeleteFilterSettings(_filterSettings.Key)
+                    ContentViewState.CurrentFilter = Nothing
                 Else
                     ContentViewState.CurrentFilter = New CreditorClaims.FilterPair
                     ContentViewState.CurrentFilter.First = New NamedCustomDBFilter(_customDBFilter)
