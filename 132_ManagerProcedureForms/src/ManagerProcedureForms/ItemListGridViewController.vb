@@ -167,10 +167,10 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Sub OnGroupAdded(sender As Object, e As GroupAddedEventArgs)
-            ' The source row is looked up by the grid row's Index. A null g_iscustom counts as not
+            ' The source row is taken from the grid row's bound object. A null g_iscustom counts as not
             ' custom, and the typed accessor would throw on a null value, so the Is...Null check
             ' must come first.
-            Dim itemRow As OBVEVO.Data.ItemListDS.ItemListRow = DirectCast(ContentViewGrid.Grid.DataSource, DataTable).Rows(e.DataRow.Index)
+            Dim itemRow As OBVEVO.Data.ItemListDS.ItemListRow = DirectCast(e.DataRow.SourceObject, System.Data.DataRowView).Row
             If Not itemRow.Isg_iscustomNull AndAlso itemRow.g_iscustom Then
                 ' Only custom groups get the "group properties" link in their header, and its
                 ' click is routed to OnGroupInfoClick.
@@ -186,7 +186,7 @@ Namespace ManagerProcedureForms
             ' The group's properties are read from its first sorted data row, so the group must
             ' contain at least one data row.
             Dim firstRow As DataRow = groupRow.ParentGroup.GetSortedDataRows(True)(0)
-            Dim sourceRow As Object = DirectCast(ContentViewGrid.Grid.DataSource, DataTable).Rows(firstRow.Index)
+            Dim sourceRow As Object = DirectCast(firstRow.SourceObject, System.Data.DataRowView).Row
             ' Only typed ItemListRow instances are handed to the controller; any other row type is
             ' ignored.
             If TypeOf (sourceRow) Is OBVEVO.Data.ItemListDS.ItemListRow Then
@@ -239,7 +239,7 @@ Namespace ManagerProcedureForms
             ' Rows are matched to a group by comparing the cell text in the grouped column with
             ' the group title. For example, a row whose g_name is "Транспорт" lands in the group
             ' titled "Транспорт".
-            Return rows.Where(Function(row As Xceed.Grid.DataRow) (row.Cells(group.GroupBy).Value.ToString() = group.Title)).ToList()
+            Return rows.Where(Function(row As Xceed.Grid.DataRow) (Convert.ToString(row.Cells(group.GroupBy).Value) = group.Title)).ToList()
         End Function
 
         Private Sub SetColumnTotal(rows As IList(Of Xceed.Grid.DataRow), totalRow As Xceed.Grid.ValueRow, columnName As String)
