@@ -35,7 +35,7 @@ Namespace ManagerProcedureForms
         Public Function AddTransactionForObjectKM(ManProcID As Guid, DebtorID As Guid, CreditorID As Guid, bankCardNums As Boolean, passport As String,
         executiveDoc As String, saleContract As String, summa As Double,
         Optional ByVal doNotOpenAccountIOFactForm As Boolean = False) As Boolean Implements ISaleObjectKMBridge.AddTransactionForObjectKM
-            Dim dp As New FormWithInputForDepositField(summa)
+            Using dp As New FormWithInputForDepositField(summa)
             dp.ShowDialog()
 
             ' OK and Ignore both continue. Any other result returns False with nothing created.
@@ -67,7 +67,7 @@ Namespace ManagerProcedureForms
 
                 Dim accountDS As AccountDS = AccountTransactionBO.CreateNewIncomeForSaleObject(ManProcID, DebtorID, amountIncome, payer, CreditorID, bankCardNums, doNotOpenAccountIOFactForm)
                 ' The income form opens on the first created transaction row.
-                Dim trf As New AccountTransactionForm(ManProcID, accountDS.AccountTransaction(0), CType(accountDS.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
+                Using trf As New AccountTransactionForm(ManProcID, accountDS.AccountTransaction(0), CType(accountDS.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
                 trf.ShowDialog()
 
                 ' The deposit transfer is created only when the income form was confirmed and a
@@ -77,13 +77,16 @@ Namespace ManagerProcedureForms
                     ' One created row opens the single-transaction form and several rows open the
                     ' form over the whole dataset. With no rows, no form opens.
                     If accountDS2.AccountTransaction.Count = 1 Then
-                        Dim edittrf As New AccountTransactionForm(ManProcID, accountDS2.AccountTransaction(0), CType(accountDS2.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
+                        Using edittrf As New AccountTransactionForm(ManProcID, accountDS2.AccountTransaction(0), CType(accountDS2.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
                         edittrf.ShowDialog()
+                        End Using
                     ElseIf accountDS2.AccountTransaction.Count > 1 Then
-                        Dim edittrf As New AccountTransactionForm(ManProcID, accountDS2, CType(accountDS2.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
+                        Using edittrf As New AccountTransactionForm(ManProcID, accountDS2, CType(accountDS2.AccountTransaction(0).transaction_type, DBCommon.AccountingTypeEnum), False, False, False, True, Guid.Empty)
                         edittrf.ShowDialog()
+                        End Using
                     End If
                 End If
+                End Using
 
                 ' True means only that the deposit dialog was accepted. The income transaction
                 ' already exists even if its form is then cancelled.
@@ -91,6 +94,7 @@ Namespace ManagerProcedureForms
             Else
                 Return False
             End If
+            End Using
         End Function
 
         ''' <summary>
@@ -421,7 +425,7 @@ Namespace ManagerProcedureForms
         Private Shared Function Execute(startInfo As ProcessStartInfo) As Boolean
             Dim result As Boolean
             Try
-                Dim installerProcess As New Process() With {
+                Using installerProcess As New Process() With {
                             .StartInfo = startInfo
                         }
                 installerProcess.Start()
@@ -430,6 +434,7 @@ Namespace ManagerProcedureForms
                 ' which also yields False.
                 installerProcess.WaitForExit(TIMEOUTMS)
                 result = installerProcess.ExitCode = 0
+                End Using
             Catch
                 result = False
             End Try
