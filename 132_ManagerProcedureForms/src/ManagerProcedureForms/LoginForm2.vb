@@ -37,9 +37,9 @@ Namespace ManagerProcedureForms
             ShowPreloader()
             Dim currentScreen As Screen = Screen.FromHandle(Me.Handle)
             ' Integer division keeps the position whole; e.g. a 463-pixel-wide form on a
-            ' 1920-pixel screen gets Left = 728.
-            Me.Left = (currentScreen.Bounds.Width - Me.Width) \ 2
-            Me.Top = (currentScreen.Bounds.Height - Me.Height) \ 2
+            ' 1920-pixel screen starting at the origin gets Left = 728.
+            Me.Left = currentScreen.Bounds.Left + (currentScreen.Bounds.Width - Me.Width) \ 2
+            Me.Top = currentScreen.Bounds.Top + (currentScreen.Bounds.Height - Me.Height) \ 2
         End Sub
 
     End Class
