@@ -98,7 +98,9 @@ Namespace ManagerProcedureForms
                 pnlBodyBottom.Controls.Add(pnl)
             End If
 
+            Dim oldMarks = _pnlMailMark.Controls.OfType(Of Control)().ToList()
             _pnlMailMark.Controls.Clear()
+            DisposeMarkControls(oldMarks)
 
             Dim marks = MailInController.MailInControllerInstance.MailMarks
             If marks IsNot Nothing AndAlso marks.Any Then
@@ -129,6 +131,22 @@ Namespace ManagerProcedureForms
             Else
                 pnlBodyBottom.Visible = False
             End If
+        End Sub
+
+        Private Sub DisposeMarkControls(ByVal oldMarks As List(Of Control))
+            For Each pnlOld As Control In oldMarks
+                Dim resources As New List(Of IDisposable)
+                For Each child As Control In pnlOld.Controls.OfType(Of Control)().ToList()
+                    Dim pic = TryCast(child, PictureBox)
+                    If pic IsNot Nothing AndAlso pic.Image IsNot Nothing Then resources.Add(pic.Image)
+                    Dim lbl = TryCast(child, Label)
+                    If lbl IsNot Nothing AndAlso lbl.Font IsNot Nothing Then resources.Add(lbl.Font)
+                Next
+                pnlOld.Dispose()
+                For Each res As IDisposable In resources
+                    res.Dispose()
+                Next
+            Next
         End Sub
 
         Private Function CreatePictureMark(ByVal picIm As Drawing.Image) As PictureBox
