@@ -27,9 +27,12 @@ Public Class MainClaimSelectionForm
     End Sub
 
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
-        Me.DialogResult = Global.System.Windows.Forms.DialogResult.OK
+        If _selectedIndex < 0 OrElse _selectedIndex >= _claimList.Count Then
+            Return
+        End If
         ' The row is taken by the index tracked from the list, not by claim id.
         _selectedClaim = _claimList(_selectedIndex)
+        Me.DialogResult = Global.System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
 
