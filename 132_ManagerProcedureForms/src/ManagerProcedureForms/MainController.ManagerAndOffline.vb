@@ -312,10 +312,19 @@ Partial Public Class MainController
         Try
             ' Проверяем наличие данных в ReplicaBase
             Dim replicaBaseCommand As New OleDbCommand("Select replica_id, replicaBase_Count From ReplicaBase", DB.g_Connection)
-            Dim replicBaseReader As OleDbDataReader = replicaBaseCommand.ExecuteReader()
+            Dim hasReplicaRow As Boolean
+            Dim replicaCountValue As Object = Nothing
+            Dim replicaIdValue As Object = Nothing
+            Using replicBaseReader As OleDbDataReader = replicaBaseCommand.ExecuteReader()
+                hasReplicaRow = replicBaseReader.Read()
+                If hasReplicaRow Then
+                    replicaCountValue = replicBaseReader("replicaBase_Count")
+                    replicaIdValue = replicBaseReader("replica_id")
+                End If
+            End Using
 
             ' Если ReplicaBase пустая то вставляем нужные данные
-            If Not replicBaseReader.Read() Then
+            If Not hasReplicaRow Then
                 ' With no ReplicaBase row yet, one is created with a new id and a count of 0, so
                 ' the first return never stores a negative number.
                 Dim ReplicaInsertCommand As New OleDbCommand("INSERT INTO ReplicaBase (replica_id, replicaBase_Count) VALUES(?, ?)", DB.g_Connection)
@@ -329,7 +338,7 @@ Partial Public Class MainController
                 ' an offline database has just been merged back. For example, 3 becomes 2, while
                 ' 1, 0 or a negative value is written as 0. A null count fails CInt and surfaces
                 ' as the BOException below.
-                Dim countLocalDB As Integer = CInt(replicBaseReader("replicaBase_Count")) - 1 'Число автономных баз
+                Dim countLocalDB As Integer = CInt(replicaCountValue) - 1 'Число автономных баз
 
                 'Если число автономных баз не положительное то правим и пишем сразу 0
                 If countLocalDB <= 0 Then
@@ -338,7 +347,7 @@ Partial Public Class MainController
                     ReplicaUpdCommand.Parameters.Add("", OleDbType.Integer).Value = countLocalDB
                 End If
 
-                ReplicaUpdCommand.Parameters.Add("", OleDbType.Guid).Value = CType(replicBaseReader("replica_id"), Guid)
+                ReplicaUpdCommand.Parameters.Add("", OleDbType.Guid).Value = CType(replicaIdValue, Guid)
                 ReplicaUpdCommand.ExecuteNonQuery()
             End If
 
