@@ -109,7 +109,7 @@ Partial Public Class MainController
             Exit Sub
         End If
         ' Button1 is "Отстранение" and passes True. Button2 is "Освобождение" and passes False.
-        Dim fcd As New FormCustomDialog("Сообщение об освобождении/отстранении АУ",
+        Using fcd As New FormCustomDialog("Сообщение об освобождении/отстранении АУ",
                     "Основание для публикации сообщения",
                     "Отстранение",
                     "Освобождение",
@@ -131,12 +131,13 @@ Partial Public Class MainController
 
 				Exit Sub
 		End Select
+        End Using
         DoSendStatisticToDatamart(DMStatisticSections.дм_раздел_ЕФРСБ, Nothing)
     End Sub
 
 
     Public Sub OpenFinalReport()
-        Dim frmProperty As GARTARO.Data.CS.EFRSB.FormFinalReport = _
+        Using frmProperty As GARTARO.Data.CS.EFRSB.FormFinalReport = _
             New GARTARO.Data.CS.EFRSB.FormFinalReport(AMAState.ManProcId, AMAState.DebtorID, _
                         AMAState.ProcedureID)
         frmProperty.ShowDialog()
@@ -144,6 +145,7 @@ Partial Public Class MainController
         If (frmProperty.DialogResult = DialogResult.OK) Then
             frmProperty.OpenHelperAndReportOnEFRSB()
         End If
+        End Using
     End Sub
 
 #End Region
