@@ -99,10 +99,10 @@ Partial Public Class MainController
 
         _logger.Info($"Инициализация модуля ROSA - формирование заявки на открытие спецсчетов в ПАО ""Совкомбанк"". Выбранная процедура: {AMAState.DebtorShortName}, {DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(AMAState.ProcedureID))}")
 
+        ' The lambda captures this flag, so the check below knows whether a progress window
+        ' was opened.
+        Dim progressStarted As Boolean = False
         Try
-            ' The lambda captures this flag, so the check below knows whether a progress window
-            ' was opened.
-            Dim progressStarted As Boolean = False
 
             ' показываем прогресс только если выполняется сбор информации. Если предложили выбрать архив - то прогресс не показываем
             Dim adapter = New AmaModuleBridge(AMAState.MainForm,
@@ -127,6 +127,7 @@ Partial Public Class MainController
             _logger.Info("Модуль ROSA завершил выполнение операций")
         Catch e As Exception
             _logger.Error($"При работе модуля ROSA произошла ошибка: {e.Message}", e)
+            If progressStarted Then Progress.CloseP()
             ' Rethrowing here means the refresh below runs only after a successful run.
             Throw New Exception($"При работе модуля ROSA произошла ошибка: {e.Message}", e)
         End Try
@@ -283,7 +284,7 @@ Partial Public Class MainController
         ' e.Result is read as a Boolean. A missing result converts to False and is treated as no
         ' connection.
         If Not CBool(e.Result) AndAlso Alert.YesNo(AMAState.MainForm, "Используя ваши настройки прокси невозможно подключиться к интернету. Хотите изменить настройки?") Then
-            propertiesForm = New PropertiesForm
+            propertiesForm = Nothing
             isOpen = False
             ' An already open PropertiesForm is reused. If several are open, the last one found
             ' wins.
@@ -294,9 +295,13 @@ Partial Public Class MainController
                 End If
             Next
 
+            If Not isOpen Then propertiesForm = New PropertiesForm
             propertiesForm.SelectTab("tabFileStorage")
             ' An open form only has its tab switched, and a second dialog is not shown.
-            If Not isOpen Then propertiesForm.ShowDialog(AMAState.MainForm)
+            If Not isOpen Then
+                propertiesForm.ShowDialog(AMAState.MainForm)
+                propertiesForm.Dispose()
+            End If
             AMAState.MainForm.RefreshToolbar()
         End If
     End Sub
@@ -326,6 +331,7 @@ Partial Public Class MainController
         Dim managerReportInfo As GARTARO.Data.CS.ManagerProcedure.Report.Информация_для_отчета_АУ
         ' Procedures for natural persons use a different report model. The last argument of
         ' BuildProcedureCode marks this case.
+        Try
         If isPhysical Then
             reportInfo = Await PrepareReportInfoAsync(AMAState.ManProcId)
 
@@ -342,6 +348,13 @@ Partial Public Class MainController
             zip = Await BuildProcedureReportBytesAsync(managerReportInfo)
             defaultFileName = BuildProcedureCode(managerReportInfo.Должник.Наименование_без_предыдущего_ФИО, managerReportInfo.Тип_процедуры, False)
         End If
+        Catch ex As Exception
+            xTimer.Stop()
+            xTimer.Dispose()
+            Progress.CloseP()
+            Alert.Error("Ошибка при подготовке данных для превью и отчета АУ", ex)
+            Return
+        End Try
         ' The timer stops while the save dialog waits for the user.
         xTimer.Stop()
 
@@ -350,6 +363,8 @@ Partial Public Class MainController
         ' On cancel, the progress window is closed and nothing is written.
         If sfd.ShowDialog() <> DialogResult.OK Then
             Progress.CloseP()
+            xTimer.Dispose()
+            sfd.Dispose()
             Return
         End If
 
@@ -357,6 +372,8 @@ Partial Public Class MainController
         Dim fileStream = sfd.OpenFile()
         If fileStream Is Nothing Then
             Progress.CloseP()
+            xTimer.Dispose()
+            sfd.Dispose()
             Return
         End If
 
@@ -366,9 +383,15 @@ Partial Public Class MainController
             xTimer.Start()
             Await fileStream.WriteAsync(zip, 0, zip.Length)
         Catch ex As Exception
-            ' A write failure is only shown to the user. The stream is still closed and the steps
-            ' below still run.
+            ' A write failure is shown to the user. The stream is closed and the method stops
+            ' here.
             Alert.Error("Ошибка при сохранении данных для превью и отчета АУ", ex)
+            fileStream.Close()
+            Progress.CloseP()
+            xTimer.Stop()
+            xTimer.Dispose()
+            sfd.Dispose()
+            Return
         End Try
 
         fileStream.Close()
@@ -378,6 +401,7 @@ Partial Public Class MainController
         Progress.CloseP()
         xTimer.Stop()
         xTimer.Dispose()
+        sfd.Dispose()
     End Sub
 
 #End Region
