@@ -109,6 +109,7 @@ Partial Public Class MainController
                     BO.ManagerProcedureBO.Update(documentSD, Nothing)
                     AMABaseController.Instance.DoCommand("Refresh")
                 End If
+                formED.Dispose()
             End If
         End If
 
@@ -133,7 +134,7 @@ Partial Public Class MainController
             ' Saved before posting, so the stored JSON remains even if posting fails.
             BO.ManagerProcedureBO.Update(documentSD, Nothing)
 
-            OBVEVO.Interop.Elrolor.PostFedresursMessage(Me.AMAState.ManProcId, form.MessageData.Message.EditedText, owner)
+            OBVEVO.Interop.Elrolor.PostFedresursMessage(manProcId, form.MessageData.Message.EditedText, owner)
 
             ' Statistics are recorded only after a confirmed dialog.
             Me.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.PublishElrolorMessage, Nothing)
@@ -142,9 +143,10 @@ Partial Public Class MainController
             ' default settings and owner. It ends when the user closes the form without
             ' confirming, and each repeat adds a nested call.
             If Not String.IsNullOrEmpty(repeatCode) Then
-                PrepareFedresursMessage(repeatCode, Me.AMAState.ProcedureID)
+                PrepareFedresursMessage(repeatCode, manProcId)
             End If
         End If
+        form.Dispose()
 
     End Sub
 
@@ -173,6 +175,7 @@ Partial Public Class MainController
                     ' No refresh follows this save, unlike in PrepareFedresursMessage.
                     BO.ManagerProcedureBO.Update(documentSD, Nothing)
                 End If
+                formED.Dispose()
             End If
         End If
 
