@@ -113,7 +113,7 @@ Public Class MaintenanceBridge
             ' Fragment lets the controller write more than one top-level element.
             writeSettings.ConformanceLevel = ConformanceLevel.Fragment
 
-            Dim fStream = File.OpenWrite(fname)
+            Dim fStream = File.Create(fname)
 
             Dim xmlW = XmlWriter.Create(fStream, writeSettings)
             ' The nested Using disposes the writer, flushing it, before the stream.
