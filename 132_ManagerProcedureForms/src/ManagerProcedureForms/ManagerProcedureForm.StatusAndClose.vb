@@ -263,7 +263,7 @@ Partial Public Class ManagerProcedureForm
             ' The filing date is asked for only when it is empty. Cancelling leaves it empty and
             ' the steps below still run.
             If String.IsNullOrEmpty(declDate) Then
-                Dim form As New DeclarationDateDialog(caseNumber, foundationDate, declDate, True)
+                Using form As New DeclarationDateDialog(caseNumber, foundationDate, declDate, True)
                 If form.ShowDialog(Me) = DialogResult.OK Then
                     Try
                         _generalTab2.DeclarationDate = form.txtDate.Text
@@ -273,13 +273,16 @@ Partial Public Class ManagerProcedureForm
                         ManagerProcedureBO.Update(_procedureDataSet, Nothing)
                         OBVEVO.WebForms.Browsers.BrowserExtension.InvokeVoidScript(wbMainInfo, "window.setContentForTab", JsonConvert.SerializeObject(_generalTab2))
                     Catch ex As Exception
-                        _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве")
+                        _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве: {0}", ex)
+                        Alert.Warning(Me, "Ошибка при установке даты приёма заявления о банкротстве: " & ex.Message)
+                        Return
                     End Try
                 End If
+                End Using
             End If
 
         Catch ex As Exception
-            _log.ErrorFormat("Ошибка при получении данных с вкладки 'Общая информация'")
+            _log.ErrorFormat("Ошибка при получении данных с вкладки 'Общая информация': {0}", ex)
         End Try
 
         ' The procedure is saved only when the form is valid and ShouldRefreshOnLoad is set.
@@ -293,12 +296,13 @@ Partial Public Class ManagerProcedureForm
 
         'если это физическое лицо - то мы должны сразу создать заявление
         If ProcedureForPhysical(_procedureTypeId) Then
-            Dim packetReqForm As PacketRequestForm = New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureTypeId, PartyKind.Debtor, Nothing)
+            Using packetReqForm As PacketRequestForm = New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureTypeId, PartyKind.Debtor, Nothing)
             If packetReqForm.ShowDialog(Me) = DialogResult.OK Then
                 ' CurrentAction is set before Close so that code handling the close can read it.
                 CurrentAction = ProcedureNotice.PacketRequest
                 Me.Close()
             End If
+            End Using
         End If
 
     End Sub
