@@ -306,7 +306,7 @@ Partial Public Class ManagerProcedureForm
         If Not ManagerProcedureRow.Isdeal_jsonNull Then
             rowManagerProcedure.deal_json = ManagerProcedureRow.deal_json
         End If
-        If Not ManagerProcedureRow.Isrestructuring_plan_jsonNull OrElse Not String.IsNullOrEmpty(ManagerProcedureRow.restructuring_plan_json) Then
+        If Not ManagerProcedureRow.Isrestructuring_plan_jsonNull AndAlso Not String.IsNullOrEmpty(ManagerProcedureRow.restructuring_plan_json) Then
             rowManagerProcedure.restructuring_plan_json = String.Empty
         End If
         ' Continue date, its history and the deposit info carry over only when moving from
@@ -432,7 +432,7 @@ Partial Public Class ManagerProcedureForm
 
             wbAdditionalInfo.InvokeVoidScript("window.setContentForTab", JsonConvert.SerializeObject(_additionalTab))
         Catch ex As Exception
-
+            _log.ErrorFormat("Ошибка при заполнении данных на вкладке 'Дополнительные сведения': {0}", ex)
         End Try
 
         btnMove.Visible = False
