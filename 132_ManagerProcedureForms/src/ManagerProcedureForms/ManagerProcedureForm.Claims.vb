@@ -102,8 +102,9 @@ Partial Public Class ManagerProcedureForm
                     End If
 
                 End If
+                Dim _transaction1 As IDbTransaction = Nothing
                 Try
-                    Dim _transaction1 As IDbTransaction = Data.DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
+                    _transaction1 = Data.DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
 
                     If person.regularity = 2 Then
                         'Ежеквартально
@@ -214,6 +215,13 @@ Partial Public Class ManagerProcedureForm
                     ' Errors are shown to the user and not rethrown, so the caller goes on as if
                     ' the claims were created.
                     Common.Alert.Error("Ошибка при создании текущих требований для привлеченного специалиста после продления процедуры", ex, Nothing)
+                    If _transaction1 IsNot Nothing Then
+                        Try
+                            _transaction1.Rollback()
+                        Finally
+                            _transaction1.Dispose()
+                        End Try
+                    End If
                 End Try
 
 
@@ -238,7 +246,7 @@ Partial Public Class ManagerProcedureForm
             ' Последний день месяца
             day = Date.DaysInMonth(needDate.Year, needDate.Month)
         Else
-            day = person.payment_day + 1
+            day = Math.Min(person.payment_day + 1, Date.DaysInMonth(needDate.Year, needDate.Month))
         End If
         ' The year has no work calendar, so the payment day is used with no holiday shift.
         If indYear = -1 Then
@@ -252,7 +260,7 @@ Partial Public Class ManagerProcedureForm
                 dd = Date.DaysInMonth(needDate.Year, needDate.Month)
                 tdate = New Date(needDate.Year, needDate.Month, dd)
             Else
-                dd = person.payment_day + 1
+                dd = Math.Min(person.payment_day + 1, Date.DaysInMonth(needDate.Year, needDate.Month))
                 tdate = New Date(needDate.Year, needDate.Month, dd)
             End If
             ' payment_on_day_off 1 moves the date earlier and 2 moves it later, one day at a time,
