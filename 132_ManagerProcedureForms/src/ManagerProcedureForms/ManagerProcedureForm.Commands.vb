@@ -410,6 +410,7 @@ Namespace ManagerProcedureForms
             Dim manprocRow = manprocDS.ManagerProcedure(0)
             Dim curDate As String = Util.GetDate(BO.ManagerProcedureBO.GetRegistryDateClosed(manprocRow))
             Dim res = ifrm.ShowDialog(Me)
+            ifrm.Dispose()
             If res = Windows.Forms.DialogResult.OK Then
                 Dim isBuilderAfter As Boolean = BO.DeptorBO.IsBuilder(_deptorId)
                 If Not _procedureTypeId = DBCommon.GetGuid(CType(5, DBCommon.ManagerProcedureType)) AndAlso
@@ -474,7 +475,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                 ' A missing date is asked for, saved, and pushed back to the page so the page and
                 ' the database agree.
                 If String.IsNullOrEmpty(declarationDate) Then
-                    Dim dateForm As New DeclarationDateDialog(caseNumber, beginFoundationDate, declarationDate, True)
+                    Using dateForm As New DeclarationDateDialog(caseNumber, beginFoundationDate, declarationDate, True)
                     If dateForm.ShowDialog(Me) = DialogResult.OK Then
                         Try
 
@@ -487,13 +488,16 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                             BrowserExtension.InvokeVoidScript(wbMainInfo, "window.setContentForTab",
                                 JsonConvert.SerializeObject(_generalTab2))
                         Catch ex As Exception
-                            _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве")
+                            _log.ErrorFormat("Ошибка при установке даты приёма заявления о банкротстве: {0}", ex)
+                            Alert.Warning(Me, "Ошибка при установке даты приёма заявления о банкротстве: " & ex.Message)
+                            Return
                         End Try
                     End If
+                    End Using
                 End If
 
             Catch ex As Exception
-                _log.ErrorFormat("Ошибка при получении данных с вкладки 'Общая информация'")
+                _log.ErrorFormat("Ошибка при получении данных с вкладки 'Общая информация': {0}", ex)
             End Try
 
             Dim isValid As Boolean = IsFormValid()
@@ -525,7 +529,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                 If IsExtendedStatistics Then
                     action.DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.LetterOfGuaranteesBankruptcyFoundation, Nothing)
                 End If
-                Dim ifrm As New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureTypeId, PartyKind.Debtor, Nothing)
+                Using ifrm As New PacketRequestForm(_manProcId, _managerId, _deptorId, _procedureTypeId, PartyKind.Debtor, Nothing)
 
                 ' OK from the old form closes the card. The union form closes it only through the
                 ' validity check below.
@@ -533,6 +537,7 @@ Label:          CurrentAction = ProcedureNotice.DeptorChanged
                     CurrentAction = ProcedureNotice.PacketRequest
                     Me.Close()
                 End If
+                End Using
             End If
 
             ' An invalid form is closed after the request, whichever form was used.
