@@ -200,15 +200,22 @@ Partial Public Class ManagerProcedureForm
         Dim textBrush As System.Drawing.Brush = New System.Drawing.SolidBrush(System.Drawing.Color.Black)
         ' The selected tab gets a white background and the others the system control colour.
         If e.State = System.Windows.Forms.DrawItemState.Selected Then
-            g.FillRectangle(New System.Drawing.SolidBrush(System.Drawing.Color.White), e.Bounds)
+            Using backBrush As New System.Drawing.SolidBrush(System.Drawing.Color.White)
+                g.FillRectangle(backBrush, e.Bounds)
+            End Using
         Else
-            e.Graphics.FillRectangle(New System.Drawing.SolidBrush(System.Drawing.SystemColors.Control), e.Bounds)
+            Using backBrush As New System.Drawing.SolidBrush(System.Drawing.SystemColors.Control)
+                e.Graphics.FillRectangle(backBrush, e.Bounds)
+            End Using
         End If
         Dim tabFont As System.Drawing.Font = New System.Drawing.Font("Segoe UI", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point)
         Dim textFormat As New System.Drawing.StringFormat
         textFormat.Alignment = System.Drawing.StringAlignment.Near
         textFormat.LineAlignment = System.Drawing.StringAlignment.Center
         g.DrawString(tabText, tabFont, textBrush, New System.Drawing.Point(e.Bounds.X + 4, e.Bounds.Y + offsetY))
+        textBrush.Dispose()
+        tabFont.Dispose()
+        textFormat.Dispose()
 
 
     End Sub
