@@ -423,10 +423,10 @@ End Class
             ' closing "ms" tag where the current node is no longer an "mp".
             While True
                 Try
-                    ' A record that deserializes to Nothing fails OnValidate with
-                    ' ArgumentException. That is not an XmlException, so it reaches the outer
-                    ' handler, and the whole call returns an empty collection.
-                    Registrars.Add(ManagerRecord.Deserialize(xmlReader.ReadElementString("mp")))
+                    ' A record that deserializes to Nothing is skipped, so the remaining
+                    ' records are still loaded.
+                    Dim record As ManagerRecord = ManagerRecord.Deserialize(xmlReader.ReadElementString("mp"))
+                    If Not record Is Nothing Then Registrars.Add(record)
                 Catch xmlEx As XmlException
                     Exit While
                 End Try
