@@ -169,11 +169,22 @@ Namespace ManagerProcedureForms
 
                 ' The replacement gets the same settings as in the constructor, so it also exposes
                 ' this control to script.
+                Dim oldBrowser As System.Windows.Forms.WebBrowser = Me.wbTasksList
+                Dim host As System.Windows.Forms.Control = oldBrowser.Parent
+                Dim childIndex As Integer = host.Controls.GetChildIndex(oldBrowser)
                 Me.wbTasksList = New System.Windows.Forms.WebBrowser
+                Me.wbTasksList.Bounds = oldBrowser.Bounds
+                Me.wbTasksList.Anchor = oldBrowser.Anchor
+                Me.wbTasksList.Dock = oldBrowser.Dock
                 Me.wbTasksList.ObjectForScripting = Me
                 Me.wbTasksList.AllowWebBrowserDrop = False
                 Me.wbTasksList.ScriptErrorsSuppressed = False
                 Me.wbTasksList.IsWebBrowserContextMenuEnabled = False
+                host.Controls.Remove(oldBrowser)
+                host.Controls.Add(Me.wbTasksList)
+                host.Controls.SetChildIndex(Me.wbTasksList, childIndex)
+                ' The old browser is still running the calling script, so it is disposed afterwards.
+                Me.BeginInvoke(New System.Windows.Forms.MethodInvoker(AddressOf oldBrowser.Dispose))
             Catch ex As Exception
                 ' Errors are reported here and not thrown back into the calling page script.
                 _log.ErrorFormat("Ошибка при закрытии списка задач: {0}", ex)
