@@ -72,6 +72,7 @@ Namespace ManagerProcedureForms
             For Each item In lst
                 Dim sro = CType(item, IDictionary(Of String, Object))
                 Dim x = Replace(CStr(sro("stitle")), "Некоммерческое Партнёрство", "НП")
+                sro("stitle") = x
             Next
             Dim json As New System.Web.Script.Serialization.JavaScriptSerializer()
             Return json.Serialize(lst)
@@ -95,6 +96,9 @@ Namespace ManagerProcedureForms
                         temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text.Substring(0, text.IndexOf("«")), padezhValue)
                         temp &= text.Substring(text.IndexOf("«"))
 
+                    Else
+                        temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text.Substring(0, text.IndexOf("»")), padezhValue)
+                        temp &= text.Substring(text.IndexOf("»"))
                     End If
                 Else
                     temp = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(text, padezhValue)
@@ -219,7 +223,7 @@ Namespace ManagerProcedureForms
 
                     Array.Resize(arrays, arrays.Length + 1)
 
-                    arrays(arrays.Length - 1) = CStr(elem("номерИсходящего"))
+                    arrays(arrays.Length - 1) = mailOutNumber
 
                     AddBankRequestRow(bankName, senderName, address, "Запрос в банк", DateTime.Now, mailOutNumber, manProcId)
                 Next
@@ -434,7 +438,7 @@ Namespace ManagerProcedureForms
 
                     Array.Resize(arrays, arrays.Length + 1)
 
-                    arrays(arrays.Length - 1) = CStr(elem("mailOutNumber"))
+                    arrays(arrays.Length - 1) = mailOutNumber
 
                     AddToMailOut(senderName, address, documentName, DateTime.Now, mailOutNumber, manProcId)
                 Next
@@ -693,7 +697,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Sub worker_DoWork(sender As Object, e As DoWorkEventArgs)
             Try
-                Me.Enabled = False
+                Me.Invoke(New MethodInvoker(Sub() Me.Enabled = False))
                 Dim docName = "Пакет_запросов_для_" & PathHelper2.ReplaceInvalidChars(_deptorName, "_"c) & "_" & DateTime.UtcNow.Ticks.ToString
                 Dim FilePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), String.Format("{0}.html", docName))
                 Progress.ShowMessage(String.Format("В файле" & vbCrLf & """{0}""", FilePath))
@@ -972,7 +976,7 @@ Namespace ManagerProcedureForms
                     End If
                     manager.a_index = address.PostIndex
 
-                    Dim araka As String() = {address.Street.Text, address.House, address.Building, address.Housing}
+                    Dim araka As String() = {If(address.Street IsNot Nothing, address.Street.Text, Nothing), address.House, address.Building, address.Housing}
 
                     If araka.Any(Function(x) (Not String.IsNullOrWhiteSpace(x))) Then
                         manager.a_address = String.Join(", ", araka.Where(Function(x) (Not String.IsNullOrWhiteSpace(x))))
@@ -1056,7 +1060,7 @@ Namespace ManagerProcedureForms
                         Dim assembly = AssemblyBO.GetCurrentAssemblyDS(mpid, CType(IIf(DeptorBO.IsBuilder(manProc.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                         Global.GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage(New Global.GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manProc.manager_id, manProc.procedure_id, manProc.deptor_id, Nothing, outMessage)
                     Case Else
-                        If MessageBox.Show("Открыть личный кабинет на ЕФРСБ", "Автоматическая отправка сообщения " & taskDescription.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", MessageBoxButtons.YesNo) = DialogResult.Yes Then
+                        If MessageBox.Show("Автоматическая отправка сообщения " & taskDescription.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", "Открыть личный кабинет на ЕФРСБ", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                             OBVEVO.Interop.Elrolor.ElrolorAuth(manProc.manager_id)
                         End If
 
@@ -1426,6 +1430,10 @@ Namespace ManagerProcedureForms
         Public Sub OnWordBuildCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
             Progress.CloseP()
             Me.Enabled = True
+            If e.Error IsNot Nothing Then
+                _logger.Error("Ошибка при формировании пакета запросов", e.Error)
+                Alert.Error("Ошибка при формировании пакета запросов", e.Error, Nothing)
+            End If
         End Sub
 
         Private Function GetDebtorInfo() As OBVEVO.Domain.Debtor.DebtorData.DebtorFullInfo
