@@ -172,7 +172,7 @@ Friend NotInheritable Class MenuDialogHelpers
         Dim contextMenuHost As New System.Windows.Forms.Label()
         contextMenuHost.Size = New Size(0, 0)
         control.Controls.Add(contextMenuHost)
-        contextMenuHost.Location = New Point(control.Left + control.Width - contextMenuHost.Width, 0)
+        contextMenuHost.Location = New Point(control.Width - contextMenuHost.Width, 0)
         contextMenu.Show(contextMenuHost, New Point(0, 0))
         control.Controls.Remove(contextMenuHost)
     End Sub
