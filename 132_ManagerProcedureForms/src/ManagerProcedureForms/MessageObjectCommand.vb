@@ -180,8 +180,9 @@ Namespace ManagerProcedureForms
             Dim messageId As Guid = temp
             Dim assemblyId As Guid = Guid.Empty
             Dim newForm As Form = Nothing
-            Dim actionForm As New ActionEditForm(deptor, manager, manager_procedure, messageId, assemblyId, newForm, True, Guid.Empty)
-            actionForm.ShowDialog(_mainForm)
+            Using actionForm As New ActionEditForm(deptor, manager, manager_procedure, messageId, assemblyId, newForm, True, Guid.Empty)
+                actionForm.ShowDialog(_mainForm)
+            End Using
 
         End Sub
 
