@@ -37,9 +37,10 @@ Public Class NamedFilterParams
    Public Shared Function ConfirmFilterTemplate(tmpFilter As NamedCustomDBFilter, tmpParams As WorkspaceState) As Boolean
       If tmpFilter.FieldFilters.Count > 0 Then
          Dim nFilterDialogArg As New FilterTemplateDialogArguments(tmpFilter, New AMADataMap)
-         Dim FilterDialog As Form = New FilterTemplateDialog(nFilterDialogArg)
+         Using FilterDialog As Form = New FilterTemplateDialog(nFilterDialogArg)
          FilterDialog.Icon = tmpParams.MainForm.Icon
          If FilterDialog.ShowDialog(tmpParams.MainForm) = DialogResult.Cancel Then Return False
+         End Using
       End If
 
       Return True
