@@ -79,7 +79,7 @@ Public Class NavigationToolWindow
     End Sub
 
     Public Sub CollapseAll()
-        If Not panel Is Nothing Then panel.ExpandAllGroups()
+        If Not panel Is Nothing Then panel.CollapseAllGroups()
     End Sub
 
     Public Sub RefreshLayout()
