@@ -78,7 +78,7 @@ Public Class OfflineModeForm
 	Private Sub UpdateCountReplicaBase()
 		Try
 			Dim m_Command As New OleDbCommand("Select replica_id, replicaBase_Count From ReplicaBase", g_Connection)
-			Dim m_Reader As OleDbDataReader = m_Command.ExecuteReader()
+			Using m_Reader As OleDbDataReader = m_Command.ExecuteReader()
 			' Only the first row is used. An empty table gets a new row with count 1; otherwise,
 			' for example, a count of 4 becomes 5.
 			If Not m_Reader.Read() Then
@@ -92,6 +92,7 @@ Public Class OfflineModeForm
 				mc.Parameters.Add("", OleDbType.Guid).Value = CType(m_Reader("replica_id"), Guid)
 				mc.ExecuteNonQuery()
 			End If
+			End Using
 		Catch ex As Exception
 			Throw New BOException("Ошибка при обновлении числа автономных баз", ex)
 		End Try
