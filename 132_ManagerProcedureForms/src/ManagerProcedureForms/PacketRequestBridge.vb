@@ -839,7 +839,7 @@ Public Class PacketRequestBridge
             End If
             GALRIRIX.PrintEnvelopeAPI.PrintEnvelope.ShowPrintPreview(_owner, envelopes.ToArray())
         Catch ex As Exception
-            Throw New Exception("Ошибка при печати конвертов")
+            Throw New Exception("Ошибка при печати конвертов", ex)
         End Try
     End Sub
 
@@ -1049,7 +1049,7 @@ Public Class PacketRequestBridge
                     lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             End Select
 
-            Dim lookup As New FormLookup(lookupSettings)
+            Using lookup As New FormLookup(lookupSettings)
             If lookup.ShowDialog(_owner) = DialogResult.OK Then
                 Dim row = lookup.MyState.SelectRows(True).Cast(Of OBVEVO.Data.ContactDS.ContactRow)().FirstOrDefault()
                 If row IsNot Nothing Then
@@ -1076,6 +1076,7 @@ Public Class PacketRequestBridge
                                                         }
                 End If
             End If
+            End Using
         Catch ex As Exception
             Throw New Exception("Ошибка при выборе организации")
         End Try
@@ -1162,8 +1163,8 @@ Public Class PacketRequestBridge
         Dim bankOrganization = New BankOrganizationInfo() With {
             .Title = contactRow.ContactFullName,
             .ShortTitle = If(contactRow.IsshortnameNull() OrElse String.IsNullOrEmpty(contactRow.shortname), contactRow.ContactFullName, contactRow.shortname),
-            .Address = StringUtils.Address(contactRow.post_index, contactRow.region1, contactRow.city, contactRow.a_address, StringUtils.AddressForm.OneString),
-            .INN = contactRow.inn,
+            .Address = StringUtils.Address(If(contactRow.Ispost_indexNull, String.Empty, contactRow.post_index), If(contactRow.Isregion1Null, String.Empty, contactRow.region1), If(contactRow.IscityNull, String.Empty, contactRow.city), If(contactRow.Isa_addressNull, String.Empty, contactRow.a_address), StringUtils.AddressForm.OneString),
+            .INN = If(contactRow.IsinnNull, String.Empty, contactRow.inn),
             .OGRN = contactRow.ogrn,
             .BIK = contactRow.firstname,
             .UID = contactRow.contact_id.ToString()}
