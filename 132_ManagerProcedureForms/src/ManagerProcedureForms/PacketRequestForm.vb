@@ -493,10 +493,10 @@ Partial Public Class PacketRequestForm
     End Sub
 
     Private Sub PrintRequestWork(sender As Object, e As DoWorkEventArgs)
-        Cursor = Cursors.WaitCursor
+        Invoke(Sub() Cursor = Cursors.WaitCursor)
         Dim imageSize As Size
         Try
-            Me.Enabled = False
+            Invoke(Sub() Me.Enabled = False)
             ' UTC ticks make each print file name unique, so repeated prints never collide in the
             ' temp folder.
             Dim tmpFileName As String = "Пакет_запросов_для_" & PathHelper2.ReplaceInvalidChars(_deptorShortName, "_"c) & "_" & DateTime.UtcNow.Ticks.ToString()
@@ -546,7 +546,7 @@ Partial Public Class PacketRequestForm
         Catch ex As Exception
             Progress.ShowError(Me, ex.Message, ex)
         Finally
-            Cursor = Cursors.Default
+            Invoke(Sub() Cursor = Cursors.Default)
         End Try
     End Sub
 
@@ -644,6 +644,10 @@ Partial Public Class PacketRequestForm
 
     Public Sub OnOpenWordCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
         Progress.CloseP()
+        If e.Error IsNot Nothing Then
+            _log.Error("Ошибка при формировании пакета запросов на редактирование", e.Error)
+            Alert.Warning(Me, e.Error.Message)
+        End If
         Dim baseController = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
             Case PartyKind.Debtor
@@ -679,7 +683,7 @@ Partial Public Class PacketRequestForm
             ' Paths of 255 characters or more are replaced by a short random .html name.
             ' GetTempFileName also leaves an empty .tmp file in the temp folder.
             If docHtmlPath.Length >= 255 Then
-                docHtmlPath = $"{Path.GetFileNameWithoutExtension(Path.GetTempFileName())}.html"
+                docHtmlPath = IO.Path.Combine(IO.Path.GetTempPath(), $"{Path.GetFileNameWithoutExtension(Path.GetTempFileName())}.html")
             End If
             Dim foderWithFiles As String = IO.Path.Combine(IO.Path.GetTempPath(), String.Format("{0}_files", wordPath))
             If Not Directory.Exists(foderWithFiles) Then
@@ -722,7 +726,8 @@ Partial Public Class PacketRequestForm
             ' Paths over 254 characters loop until the user supplies a shorter one or gives up.
             ' Giving up or cancelling the dialog opens the converted temp document unsaved.
             While wordPath2.Length > 254
-                Dim messageResult = Alert.YesNo(Me, "Путь до файла при сохранении слишком длинный. Вы можете указать путь вручную или создать временный файл без сохранения. Указать путь вручную?")
+                Dim messageResult As Boolean = False
+                Invoke(Sub() messageResult = Alert.YesNo(Me, "Путь до файла при сохранении слишком длинный. Вы можете указать путь вручную или создать временный файл без сохранения. Указать путь вручную?"))
                 If messageResult Then
                     Using dlg As New SaveFileDialog
                         dlg.FileName = wordPath
@@ -730,7 +735,9 @@ Partial Public Class PacketRequestForm
                         dlg.Filter = "Документ .doc |*.doc"
                         dlg.InitialDirectory = fileFolder
 
-                        If dlg.ShowDialog(Me) = DialogResult.OK Then
+                        Dim dlgResult As DialogResult = DialogResult.Cancel
+                        Invoke(Sub() dlgResult = dlg.ShowDialog(Me))
+                        If dlgResult = DialogResult.OK Then
                             wordPath2 = dlg.FileName
                         Else
                             ComBO.OpenWordDocument(docWord, True, False, False, False, False, "")
@@ -808,6 +815,7 @@ Partial Public Class PacketRequestForm
         Try
             For Each number As String In ListRequestFiles
                 Dim pic As Image = Nothing
+                Dim signStream As MemoryStream = Nothing
                 Dim tagForExplorer As String = $"<img data-src='{number}'(.*?) />"
                 Dim rgTagsEx As New Regex(tagForExplorer)
                 ' An image is only written if the HTML has an img tag whose data-src equals that
@@ -833,7 +841,8 @@ Partial Public Class PacketRequestForm
                         Case "manager_sign.png"
                             Dim manInfo = ManagerBO.GetById(_managerId).Manager(0)
                             If Not manInfo.Issign_imageNull() Then
-                                pic = Image.FromStream(New MemoryStream(manInfo.sign_image))
+                                signStream = New MemoryStream(manInfo.sign_image)
+                                pic = Image.FromStream(signStream)
                             End If
                     End Select
                     If Not IsNothing(pic) Then
@@ -846,6 +855,10 @@ Partial Public Class PacketRequestForm
                             imageSize = GeneratorUtil.ProportionalScaleImage(pic, ImageWidth, ImageHeight, 0)
                         End If
                         pic.Save(saveFilePath, System.Drawing.Imaging.ImageFormat.Png)
+                    End If
+                    If signStream IsNot Nothing Then
+                        pic?.Dispose()
+                        signStream.Dispose()
                     End If
                 End If
             Next
@@ -942,7 +955,7 @@ Partial Public Class PacketRequestForm
                 Case Else
                     lookupSettings = New LookupSettings("Выбор контрагента", New LookupFilter() {LSuiteFilters.ContactsAndChildren}, TypeLookup.Lookup)
             End Select
-            Dim lookupForm As New FormLookup(lookupSettings)
+            Using lookupForm As New FormLookup(lookupSettings)
             If lookupForm.ShowDialog() = DialogResult.OK Then
                 Dim rows = lookupForm.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)()
                 ' Only the first selected row is used. OK with no row surfaces as the generic
@@ -952,6 +965,7 @@ Partial Public Class PacketRequestForm
                 ' "{}" tells the page the lookup was cancelled.
                 str = "{}"
             End If
+            End Using
         Catch ex As Exception
             Throw New Exception("Ошибка при выборе организации")
         End Try
@@ -1091,7 +1105,7 @@ Partial Public Class PacketRequestForm
         Catch ex As Exception
             Cursor = Cursors.Default
             ' Any failure reaches the page as a fixed message, and the cursor is reset first.
-            Throw New Exception("Ошибка при печати конвертов")
+            Throw New Exception("Ошибка при печати конвертов", ex)
         End Try
     End Sub
 
@@ -1193,10 +1207,9 @@ Partial Public Class PacketRequestForm
                     managerRow.a_city = address.City.Text
                 End If
                 managerRow.a_index = address.PostIndex
-                ' Street itself must be present, because its Text is read unconditionally. Without
-                ' it the save fails with an error result.
-                If {address.Street.Text, address.House, address.Building, address.Housing}.Any(Function(x) Not String.IsNullOrWhiteSpace(x)) Then
-                    managerRow.a_address = String.Join(", ", {address.Street.Text, address.House, address.Building, address.Housing}.Where(Function(x) Not String.IsNullOrWhiteSpace(x)))
+                ' A missing street counts as blank text.
+                If {address.Street?.Text, address.House, address.Building, address.Housing}.Any(Function(x) Not String.IsNullOrWhiteSpace(x)) Then
+                    managerRow.a_address = String.Join(", ", {address.Street?.Text, address.House, address.Building, address.Housing}.Where(Function(x) Not String.IsNullOrWhiteSpace(x)))
                 End If
             End If
 
@@ -1415,7 +1428,7 @@ Partial Public Class PacketRequestForm
                 WebBrowser.InvokeScript("window.externalObj.success", data.CallbackId, data.Data)
             End If
         Catch ex As Exception
-            _log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: ", ex)
+            _log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: {0}", ex)
         End Try
         RemoveHandler _bwFormDialogManager.DoWork, AddressOf BwFormDialogManagerDoWork
         RemoveHandler _bwFormDialogManager.RunWorkerCompleted, AddressOf BwFormDialogManagerRWC
