@@ -166,6 +166,7 @@ Public Class PersonalItemController
             If (Not mForm Is Nothing) Then
                 RemoveHandler DirectCast(mForm, ActionEditForm).btnOpen.Click, AddressOf PrepareDocBtnOpenClick1
                 RemoveHandler DirectCast(mForm, ActionEditForm).btnOpen.Click, AddressOf PrepareDocBtnOpenClick2
+                mForm.Dispose()
             End If
 
         End Try
@@ -187,6 +188,14 @@ Public Class PersonalItemController
         _optimizationLog.InfoFormat("Начали конвертицию файла в Excel {0}", fileName)
 
         url = ComBO.HtmlToExcel(fileName, 56)
+
+        If Not String.Equals(url, fileName, StringComparison.OrdinalIgnoreCase) Then
+            Try
+                IO.File.Delete(fileName)
+            Catch ex As Exception
+                _log.Warn(String.Format("Не удалось удалить временный файл {0}", fileName), ex)
+            End Try
+        End If
 
         _optimizationLog.InfoFormat("Завершили конвертицию файла в Excel {0}", fileName)
 
