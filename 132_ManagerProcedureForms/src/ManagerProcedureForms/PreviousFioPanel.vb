@@ -66,6 +66,7 @@ Public Class PreviousFioPanel
         Me.PLastName = String.Empty
         Me.PName = String.Empty
         Me.PMiddleName = String.Empty
+        RaiseEvent DeleteButtonClicked(Me, EventArgs.Empty)
     End Sub
 
     Private Sub btnPastePrevPreviousFIO_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnkPastePreviousFIO.Click
