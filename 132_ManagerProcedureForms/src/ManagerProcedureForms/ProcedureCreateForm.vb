@@ -125,8 +125,10 @@ Namespace ManagerProcedureForms
                     _courtProcedure.DateResolution = String.Empty
                 End If
             Catch ex As Exception
+                _log.Error("Ошибка при инициализации формы создания процедуры", ex)
                 Text = "Регистрация процедуры на основе документа суда"
                 _hasDataExchangeAccess = False
+                _courtProcedure = courtProcedure
             End Try
         End Sub
 
@@ -447,7 +449,7 @@ Namespace ManagerProcedureForms
 
         Public Function SelectCourt() As String Implements IExternalCreateProcedure.SelectCourt
             Dim StandartLookupSettings As New LookupSettings("Выбор суда", {LFilters.ContactsJudg}, 0)
-            Dim formLookup As New FormLookup(StandartLookupSettings)
+            Using formLookup As New FormLookup(StandartLookupSettings)
 
             ' Returns Nothing on cancel; the page reads the keys courtID and courtName.
             If formLookup.ShowDialog = DialogResult.OK And formLookup.MyState.IsSelected Then
@@ -461,12 +463,13 @@ Namespace ManagerProcedureForms
             Else
                 Return Nothing
             End If
+            End Using
 
         End Function
 
         Public Function SelectJudgeName() As String Implements IExternalCreateProcedure.SelectJudgeName
             Dim StandartLookupSettings As New LookupSettings("Выбор судьи", {LFilters.ContactsPerson}, 0)
-            Dim formLookup As New FormLookup(StandartLookupSettings)
+            Using formLookup As New FormLookup(StandartLookupSettings)
 
             If formLookup.ShowDialog = DialogResult.OK And formLookup.MyState.IsSelected Then
                 Dim judgeInfo As New Dictionary(Of String, String)
@@ -479,6 +482,7 @@ Namespace ManagerProcedureForms
             Else
                 Return Nothing
             End If
+            End Using
         End Function
 
         Public Function SelectDebtor(ProcedureId As String) As String Implements IExternalCreateProcedure.SelectDebtor
@@ -501,7 +505,7 @@ Namespace ManagerProcedureForms
 
             StandartLookupSettings.IsBtnCreateVisible = False
 
-            Dim formLookup As FormLookup = New FormLookup(StandartLookupSettings)
+            Using formLookup As FormLookup = New FormLookup(StandartLookupSettings)
 
             If formLookup.ShowDialog = DialogResult.OK And formLookup.MyState.IsSelected Then
                 Dim rowResult = formLookup.MyState.SelectItem
@@ -526,13 +530,14 @@ Namespace ManagerProcedureForms
                 ' Nothing.
                 Return ""
             End If
+            End Using
         End Function
 
         Public Function SelectManager() As String Implements IExternalCreateProcedure.SelectManager
             Dim StandartLookupSettings As New LookupSettings("Выбор АУ", {LFilters.Managers}, 0)
             StandartLookupSettings.IsBtnCreateVisible = False
 
-            Dim formLookup As New FormLookup(StandartLookupSettings)
+            Using formLookup As New FormLookup(StandartLookupSettings)
 
             If formLookup.ShowDialog = DialogResult.OK And formLookup.MyState.IsSelected Then
                 Dim managerInfo As New Dictionary(Of String, String)
@@ -544,6 +549,7 @@ Namespace ManagerProcedureForms
             Else
                 Return Nothing
             End If
+            End Using
 
         End Function
 
@@ -631,9 +637,9 @@ Namespace ManagerProcedureForms
         End Function
 
         Private Function FindDebtorByNameAndInn(inn As String, debtorName As String) As CourtDebtorInfo
-            Dim ds As DeptorDS = DeptorBO.GetByNameAndInn(debtorName, inn)
+            Dim ds As DeptorDS = DeptorBO.GetByNameByInnByManager(_managerId, inn, debtorName, Guid.Empty)
             ' Takes the first matching row and returns Nothing when none exists. The search is by
-            ' name and INN with no manager filter.
+            ' name and INN for the form's manager.
             If ds.Deptor.Count > 0 Then
                 Me.FormatDebtorAddress(ds.Deptor(0))
 
@@ -1027,7 +1033,7 @@ Namespace ManagerProcedureForms
                 ' If the form already holds a stored debtor and the page sends the same one (same
                 ' INN and name string), its Id is kept. A new procedure (empty ManProcId) is
                 ' refused if that debtor already has any procedure.
-                If Not _courtProcedure.Debtor Is Nothing AndAlso Not _courtProcedure.Debtor.Id = Guid.Empty AndAlso Me.IsSameDebtor(_courtProcedure.Debtor, courtProc.Debtor) Then
+                If Not CourtProcInfo.Debtor Is Nothing AndAlso Not _courtProcedure.Debtor.Id = Guid.Empty AndAlso Me.IsSameDebtor(_courtProcedure.Debtor, courtProc.Debtor) Then
                     courtProc.Debtor.Id = _courtProcedure.Debtor.Id
                     If _courtProcedure.ManProcId = Guid.Empty Then
                         Dim dsProceduresDebtor As ManagerProcedureDS = ManagerProcedureBO.GetByDeptorId(courtProc.Debtor.Id, Nothing, Nothing)
