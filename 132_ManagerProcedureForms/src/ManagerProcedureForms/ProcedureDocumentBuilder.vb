@@ -140,9 +140,9 @@ Public Class ProcedureDocumentBuilder
         End If
         Dim contactname As String = prosecution.ControlPersons(0).Contact.FullName 'ФИО КДЛ
         Dim controlprs As GARTARO.Subsidiary.Data.ControlPerson = prosecution.ControlPersons(0) 'Все контрольные лица
-        Dim contactname_rp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Genitive) 'ФИО КДЛ в Родительном падеже
-        Dim contactname_vp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Accusative) 'ФИО КДЛ в Винительном падеже(кого?)
-        Dim contactname_tp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Ablative) 'ФИО КДЛ в Творительном падеже(кем?)
+        Dim contactname_rp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Genitive)) 'ФИО КДЛ в Родительном падеже
+        Dim contactname_vp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Accusative)) 'ФИО КДЛ в Винительном падеже(кого?)
+        Dim contactname_tp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactname, Padezh.Ablative)) 'ФИО КДЛ в Творительном падеже(кем?)
 
         content.Append("<contactname_rp>").Append(contactname_rp).AppendLine("</contactname_rp>") 'ФИО КДЛ в Родительном падеже
         content.Append("<contactname_vp>").Append(contactname_vp).AppendLine("</contactname_vp>") 'ФИО КДЛ в Винительном падеже
@@ -193,9 +193,9 @@ Public Class ProcedureDocumentBuilder
             content.Append("<violation>").Append(item.TypeId).AppendLine("</violation>") 'Тип
             content.Append("<numberItem>").Append(item.NumberLine).AppendLine("</numberItem>") 'Значение пункта
             content.Append("<isShowText>").Append(isShowText).AppendLine("</isShowText>") 'Текст для сообщения
-            content.Append("<contactname>").Append(contactname).AppendLine("</contactname>") 'ФИО КДЛ
-            content.Append("<judgename>").Append(judgeName).AppendLine("</judgename>") 'Фамилия Судьи Арбитражного суда
-            content.Append("<deptorname>").Append(debtorName).AppendLine("</deptorname>") 'Наименование должника
+            content.Append("<contactname>").Append(System.Security.SecurityElement.Escape(contactname)).AppendLine("</contactname>") 'ФИО КДЛ
+            content.Append("<judgename>").Append(System.Security.SecurityElement.Escape(judgeName)).AppendLine("</judgename>") 'Фамилия Судьи Арбитражного суда
+            content.Append("<deptorname>").Append(System.Security.SecurityElement.Escape(debtorName)).AppendLine("</deptorname>") 'Наименование должника
             content.Append("<contactname_rp>").Append(contactname_rp).AppendLine("</contactname_rp>") 'ФИО КДЛ в Родительном падеже
             content.Append("<contactname_vp>").Append(contactname_vp).AppendLine("</contactname_vp>") 'ФИО КДЛ в Винительном падеже
             content.Append("<contactname_tp>").Append(contactname_tp).AppendLine("</contactname_tp>") 'ФИО КДЛ в Творительном падеже
