@@ -35,6 +35,18 @@ Public Class ProcedureRegistryView
         If Me.pnlBodyBottom.Visible Then
             ' Cleared first because BuildView can run again, and each rebuild would otherwise add
             ' another set of legend icons.
+            Dim oldControls(Me.pnlBodyBottom.Controls.Count - 1) As Control
+            Me.pnlBodyBottom.Controls.CopyTo(oldControls, 0)
+            For Each oldControl As Control In oldControls
+                Dim oldFont As Drawing.Font = Nothing
+                If TypeOf oldControl Is Label AndAlso oldControl.Font IsNot Me.pnlBodyBottom.Font Then
+                    oldFont = oldControl.Font
+                End If
+                oldControl.Dispose()
+                If oldFont IsNot Nothing Then
+                    oldFont.Dispose()
+                End If
+            Next
             Me.pnlBodyBottom.Controls.Clear()
             AddLegendIcons()
         End If
@@ -99,7 +111,7 @@ Public Class ProcedureRegistryView
         ''' </summary>
         Private Function ParseNumber(ByVal value As String) As Long
             Dim index As Integer = 1
-            While index <> value.Length AndAlso Char.IsDigit(value(index))
+            While index < value.Length AndAlso Char.IsDigit(value(index))
                 index += 1
             End While
             Try
