@@ -383,8 +383,10 @@ Partial Public Class ProcedureSelectForm
         Dim callbackId As Guid = Guid.NewGuid()
 
         ' One load per source at a time; a second call while one runs throws to the page.
-        If f_datamart_load_thread Is Nothing Then
-            ThreadPool.QueueUserWorkItem(AddressOf DoDatamartLoadToStoreWork, New BwArgs(callbackId, String.Empty))
+        Dim loadThread As New Thread(AddressOf DoDatamartLoadToStoreWork)
+        loadThread.IsBackground = True
+        If Interlocked.CompareExchange(f_datamart_load_thread, loadThread, Nothing) Is Nothing Then
+            loadThread.Start(New BwArgs(callbackId, String.Empty))
         Else
             Throw New Exception("Загрузка процедур с витрины ещё не завершена")
         End If
@@ -693,8 +695,8 @@ Partial Public Class ProcedureSelectForm
             If Not String.IsNullOrEmpty(request.Inn) OrElse Not String.IsNullOrEmpty(request.CaseNumber) Then
                 newf_datamart_procedure_list = (From proc As Procedure In newf_datamart_procedure_list
                                                 Where
-                                                    (Not String.IsNullOrEmpty(request.CaseNumber) AndAlso proc.CaseNumber.Contains(request.CaseNumber)) OrElse
-                                                    (Not String.IsNullOrEmpty(request.Inn) AndAlso proc.Inn.Contains(request.Inn))).ToList()
+                                                    (Not String.IsNullOrEmpty(request.CaseNumber) AndAlso proc.CaseNumber IsNot Nothing AndAlso proc.CaseNumber.Contains(request.CaseNumber)) OrElse
+                                                    (Not String.IsNullOrEmpty(request.Inn) AndAlso proc.Inn IsNot Nothing AndAlso proc.Inn.Contains(request.Inn))).ToList()
             End If
 
             ' Grouped by manager; within a manager new cases (InAma False) come before registered
