@@ -24,6 +24,8 @@ Public Class PropertiesForm
     Private dsUnitThousandPhysical As BindingSource = Nothing
     Private _doWorkHandler As System.ComponentModel.DoWorkEventHandler
     Private _completedHandler As System.ComponentModel.RunWorkerCompletedEventHandler
+    Private _indicatorBitmap As Bitmap
+    Private _restoreReportPreviewFont As Action
 
     Public Sub New()
         MyBase.New()
@@ -205,18 +207,24 @@ Public Class PropertiesForm
         RemoveHandler Me._verificationWorker.RunWorkerCompleted, Me._completedHandler
         Me._verificationWorker.Dispose()
         Me._verificationWorker = New System.ComponentModel.BackgroundWorker()
+        ' While a manual proxy is being checked, OK stays off until the
+        ' result arrives.
+        If Me.rbManualProxy.Checked = True AndAlso Not skipCheckProxySettingsReachability Then
+            Me.btnOk.Enabled = False
+        End If
+        Me.ShowCheckingConnection()
+        Dim tUseProxy As Boolean = Me.rbManualProxy.Checked
+        Dim tProxyServer As String = Me.tbProxyServer.Text.Trim
+        Dim tProxyPort As String = Me.tbProxyPort.Text.Trim
+        Dim tProxyLogin As String = Me.tbProxyLogin.Text.Trim
+        Dim tProxyPassword As String = Me.mtbProxyPassword.Text
         Me._doWorkHandler = Sub(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
-                                ' While a manual proxy is being checked, OK stays off until the
-                                ' result arrives.
-                                If Me.rbManualProxy.Checked = True AndAlso Not skipCheckProxySettingsReachability Then
-                                    Me.btnOk.Enabled = False
-                                End If
-                                Me.ShowCheckingConnection()
-                                Me._isInternetAvailable = Common.Settings.VerifyingAccessLink(Me.rbManualProxy.Checked, Me.tbProxyServer.Text.Trim, Me.tbProxyPort.Text.Trim, Me.tbProxyLogin.Text.Trim, Me.mtbProxyPassword.Text, "")
+                                e.Result = Common.Settings.VerifyingAccessLink(tUseProxy, tProxyServer, tProxyPort, tProxyLogin, tProxyPassword, "")
                             End Sub
         AddHandler Me._verificationWorker.DoWork, Me._doWorkHandler
 
         Me._completedHandler = Sub(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+                                   Me._isInternetAvailable = e.Error Is Nothing AndAlso CBool(e.Result)
                                    If Not Me._isInternetAvailable Then
                                        Me.ShowNoConnection()
                                        ' An unreachable manual proxy keeps OK disabled even when
@@ -263,9 +271,9 @@ Public Class PropertiesForm
     Private Sub __ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
         Handles txtMarginParagraph.TextChanged, txtMarginRight.TextChanged, txtMarginLeft.TextChanged, txtMarginBottom.TextChanged, txtMarginTop.TextChanged
 
-        ' The margin fields set OK from this synchronous result. The connection check still runs
-        ' but leaves OK alone.
-        Me.btnOk.Enabled = ValidateForm(False)
+        ' The margin fields set OK from this synchronous result, except that a manual proxy keeps
+        ' OK off until the connection check's completion sets it.
+        Me.btnOk.Enabled = ValidateForm(True) AndAlso Not Me.rbManualProxy.Checked
     End Sub
 
     Private Sub TextBoxProxy_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) _
@@ -435,6 +443,7 @@ Public Class PropertiesForm
             End If
             Me.txtGarnitura.Text = Me._fontFamily & ", " & Me._fontSize
         End If
+        tFont.Dispose()
     End Sub
 
     ''' <summary>
@@ -470,12 +479,14 @@ Public Class PropertiesForm
     ''' A new bitmap sized to the picture box is drawn on each call, a red dot for no connection.
     ''' </summary>
     Private Sub ShowNoConnection()
-        Me.pictureBoxInternetIndicator.Image = New Bitmap(Me.pictureBoxInternetIndicator.ClientSize.Width,
-                                           Me.pictureBoxInternetIndicator.ClientSize.Height)
-        Dim graphics As Graphics = Graphics.FromImage(Me.pictureBoxInternetIndicator.Image)
-        graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        graphics.FillEllipse(New SolidBrush(Color.Red), 0, 0, Me.pictureBoxInternetIndicator.ClientSize.Width,
-                             Me.pictureBoxInternetIndicator.ClientSize.Height)
+        Me.SetIndicatorBitmap()
+        Using graphics As Graphics = Graphics.FromImage(Me.pictureBoxInternetIndicator.Image)
+            graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            Using tBrush As New SolidBrush(Color.Red)
+                graphics.FillEllipse(tBrush, 0, 0, Me.pictureBoxInternetIndicator.ClientSize.Width,
+                                     Me.pictureBoxInternetIndicator.ClientSize.Height)
+            End Using
+        End Using
         Me.labelInternetIndicator.Text = "Нет соединения с интернетом"
     End Sub
 
@@ -483,13 +494,25 @@ Public Class PropertiesForm
     ''' Same as ShowNoConnection, with a green dot.
     ''' </summary>
     Private Sub ShowConnection()
-        Me.pictureBoxInternetIndicator.Image = New Bitmap(Me.pictureBoxInternetIndicator.ClientSize.Width,
-                                           Me.pictureBoxInternetIndicator.ClientSize.Height)
-        Dim graphics As Graphics = Graphics.FromImage(Me.pictureBoxInternetIndicator.Image)
-        graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        graphics.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, Me.pictureBoxInternetIndicator.ClientSize.Width,
-                             Me.pictureBoxInternetIndicator.ClientSize.Height)
+        Me.SetIndicatorBitmap()
+        Using graphics As Graphics = Graphics.FromImage(Me.pictureBoxInternetIndicator.Image)
+            graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            Using tBrush As New SolidBrush(Color.LimeGreen)
+                graphics.FillEllipse(tBrush, 0, 0, Me.pictureBoxInternetIndicator.ClientSize.Width,
+                                     Me.pictureBoxInternetIndicator.ClientSize.Height)
+            End Using
+        End Using
         Me.labelInternetIndicator.Text = "Есть соединение с интернетом"
+    End Sub
+
+    Private Sub SetIndicatorBitmap()
+        Dim tOldBitmap As Bitmap = Me._indicatorBitmap
+        Me._indicatorBitmap = New Bitmap(Me.pictureBoxInternetIndicator.ClientSize.Width,
+                                         Me.pictureBoxInternetIndicator.ClientSize.Height)
+        Me.pictureBoxInternetIndicator.Image = Me._indicatorBitmap
+        If tOldBitmap IsNot Nothing Then
+            tOldBitmap.Dispose()
+        End If
     End Sub
 
     Private Sub ShowCheckingConnection()
@@ -608,11 +631,15 @@ Public Class PropertiesForm
     End Sub
 
     Private Sub lnkReportPreviewFont_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkReportPreviewFont.LinkClicked
-        ' The chosen preview font goes to Settings.Instance immediately, before OK. Cancel does
-        ' not undo the in-memory change, and only OK's Save writes it.
+        ' The chosen preview font goes to Settings.Instance immediately, before OK. Closing without
+        ' OK puts the earlier font back, and only OK's Save writes it.
         Using f As New GARTARO.Data.CS.CustomForms.Forms.FormFontCustom(Common.Settings.Instance.ReportPreviewFont)
             If Not f.ShowDialog = DialogResult.OK Then
                 Exit Sub
+            End If
+            If Me._restoreReportPreviewFont Is Nothing Then
+                Dim tOldFont = Common.Settings.Instance.ReportPreviewFont
+                Me._restoreReportPreviewFont = Sub() Common.Settings.Instance.ReportPreviewFont = tOldFont
             End If
             Common.Settings.Instance.ReportPreviewFont = f.FontInfo
             Me.SetLinkAboutFont()
@@ -623,6 +650,14 @@ Public Class PropertiesForm
                 App.Analytics.CardIndex.DataMartStatisticSender.SendStatisticBySection(CStr(471))
             End If
         End Using
+    End Sub
+
+    Private Sub PropertiesForm_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' Without OK, the preview font chosen in this dialog is put back.
+        If Me.DialogResult <> DialogResult.OK AndAlso Me._restoreReportPreviewFont IsNot Nothing Then
+            Me._restoreReportPreviewFont()
+        End If
+        Me._restoreReportPreviewFont = Nothing
     End Sub
 End Class
 End Namespace
