@@ -12,6 +12,7 @@ Public Class ProxySettingsForm
     Private statusVerifyingAccessLink As Boolean
     Private doWorkHandler As DoWorkEventHandler
     Private runWorkerCompletedHandler As RunWorkerCompletedEventHandler
+    Private statusDot As Bitmap
 
     Public Sub New()
         ' Этот вызов является обязательным для конструктора форм Windows.
@@ -89,36 +90,45 @@ Public Class ProxySettingsForm
         RemoveHandler worker.DoWork, doWorkHandler
         RemoveHandler worker.RunWorkerCompleted, runWorkerCompletedHandler
 
+        worker.CancelAsync()
         worker.Dispose()
 
         worker = New System.ComponentModel.BackgroundWorker()
 
-        doWorkHandler = Sub(sender As Object, e As DoWorkEventArgs)
-                            If rbManualProxy.Checked = True Then
-                                buttonOk.Enabled = False
-                            End If
+        If rbManualProxy.Checked = True Then
+            buttonOk.Enabled = False
+        End If
 
-                            serverVerificationStarted()
-                            ' This field is the only channel from DoWork to the completion
-                            ' handler. The password is not trimmed, so its spaces are kept.
-                            statusVerifyingAccessLink = Settings.VerifyingAccessLink(rbManualProxy.Checked,
-                                                                                     textBoxProxyServer.Text.Trim(),
-                                                                                     textBoxProxyPort.Text.Trim(),
-                                                                                     textBoxProxyLogin.Text.Trim(),
-                                                                                     textBoxProxyPassword.Text,
-                                                                                     "")
+        serverVerificationStarted()
+        ' The password is not trimmed, so its spaces are kept.
+        Dim useProxy As Boolean = rbManualProxy.Checked
+        Dim proxyServer As String = textBoxProxyServer.Text.Trim()
+        Dim proxyPort As String = textBoxProxyPort.Text.Trim()
+        Dim proxyLogin As String = textBoxProxyLogin.Text.Trim()
+        Dim proxyPassword As String = textBoxProxyPassword.Text
+
+        doWorkHandler = Sub(sender As Object, e As DoWorkEventArgs)
+                            ' The result is the only channel from DoWork to the completion
+                            ' handler.
+                            e.Result = Settings.VerifyingAccessLink(useProxy,
+                                                                    proxyServer,
+                                                                    proxyPort,
+                                                                    proxyLogin,
+                                                                    proxyPassword,
+                                                                    "")
                         End Sub
         AddHandler worker.DoWork, doWorkHandler
 
         ' A failed check always disables OK; a passed one enables it only when the captured
-        ' argument is True.
+        ' argument is True and the port is valid.
         runWorkerCompletedHandler = Sub(sender As Object, e As RunWorkerCompletedEventArgs)
+                                        statusVerifyingAccessLink = e.Error Is Nothing AndAlso CBool(e.Result)
                                         If statusVerifyingAccessLink = False Then
                                             VerificationFailed()
                                             buttonOk.Enabled = False
                                         Else
                                             verificationPassed()
-                                            buttonOk.Enabled = _enableOkOnSuccess
+                                            buttonOk.Enabled = _enableOkOnSuccess AndAlso IsValid(False)
                                         End If
                                     End Sub
         AddHandler worker.RunWorkerCompleted, runWorkerCompletedHandler
@@ -157,19 +167,27 @@ Public Class ProxySettingsForm
     Private Sub VerificationFailed()
         ' A fresh bitmap the size of the box (10 x 10 from the designer) is filled with one circle
         ' as the status dot.
-        pictureBoxLoad.Image = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
-        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pictureBoxLoad.Image)
-        g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        g.FillEllipse(New SolidBrush(Color.Red), 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        Dim previousDot As Bitmap = statusDot
+        statusDot = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        pictureBoxLoad.Image = statusDot
+        If previousDot IsNot Nothing Then previousDot.Dispose()
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pictureBoxLoad.Image), brush As New SolidBrush(Color.Red)
+            g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            g.FillEllipse(brush, 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        End Using
         labelLoad.Text = "Нет соединения с интернетом"
     End Sub
 
     Private Sub verificationPassed()
 
-        pictureBoxLoad.Image = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
-        Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pictureBoxLoad.Image)
-        g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        g.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        Dim previousDot As Bitmap = statusDot
+        statusDot = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        pictureBoxLoad.Image = statusDot
+        If previousDot IsNot Nothing Then previousDot.Dispose()
+        Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pictureBoxLoad.Image), brush As New SolidBrush(Color.LimeGreen)
+            g.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            g.FillEllipse(brush, 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        End Using
         labelLoad.Text = "Есть соединение с интернетом"
     End Sub
 
