@@ -100,7 +100,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Public Function FormatRecipients(recipients As IEnumerable) As String
             Try
-                Dim result As String = getRecipientsText(recipients)
+                Dim result As String = getRecipientsText(recipients.Cast(Of RecipientsModel)().ToArray())
                 If Not _isExtendXSLT Then
                     result = result.Replace(minTabs, vbCrLf)
                 End If
