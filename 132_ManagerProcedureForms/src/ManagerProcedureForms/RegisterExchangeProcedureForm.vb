@@ -32,11 +32,10 @@ Partial Public Class RegisterExchangeProcedureForm
         _caseNumber = caseNumber
 
         Me.Text = "Сбор данных по процедуре"
-        ' Screens shorter than 720 px get the form clipped to the working-area height and 20 px
-        ' wider; InitializeComponent applies the same adjustment.
+        ' Screens shorter than 720 px get the form clipped to the working-area height; the 20 px
+        ' widening is applied once, in InitializeComponent.
         If Screen.FromControl(Me).WorkingArea.Height < 720 Then
             Me.Height = Screen.FromControl(Me).WorkingArea.Height
-            Me.Width += 20
         End If
 
         AddHandler Me.Load, AddressOf OnFormLoad
@@ -125,7 +124,7 @@ Partial Public Class RegisterExchangeProcedureForm
         Return _caseNumber
     End Function
 
-    Private Sub RegisterExchangeProcedureForm_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs)
+    Private Sub RegisterExchangeProcedureForm_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles Me.PreviewKeyDown
         ' Escape is the only exit with Cancel; ExchangeResult keeps its prior value.
         If e.KeyValue = Keys.Escape Then
             Me.DialogResult = DialogResult.Cancel
