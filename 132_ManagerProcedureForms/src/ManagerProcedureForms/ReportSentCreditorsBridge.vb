@@ -37,11 +37,15 @@ Namespace ManagerProcedureForms
             ' takes the same name with a .pdf extension.
             Dim TempCreditorFile As String = Path.GetTempFileName()
             Dim TempCreditorFilePdf As String = Path.ChangeExtension(TempCreditorFile, "pdf")
-            ' An empty string tells the caller that conversion failed; no exception is thrown.
-            If Not ComBO.TryConvertDocToPdf(sourcePath, TempCreditorFilePdf, wordApplication) Then
-                Return String.Empty
-            End If
-            Return TempCreditorFilePdf
+            Try
+                ' An empty string tells the caller that conversion failed; no exception is thrown.
+                If Not ComBO.TryConvertDocToPdf(sourcePath, TempCreditorFilePdf, wordApplication) Then
+                    Return String.Empty
+                End If
+                Return TempCreditorFilePdf
+            Finally
+                File.Delete(TempCreditorFile)
+            End Try
 
         End Function
 
