@@ -67,7 +67,14 @@ Public Class RequestPackageGenerator
         ' This must run before any HTML is written. It rewrites options.Content or
         ' options.ContentList in place and saves the signature image into the temp folder that the
         ' HTML links to.
-        InsertManagerSign(options)
+        Try
+            InsertManagerSign(options)
+        Catch
+            ReleaseWord(_wordDocument, _wordApplication)
+            _wordDocument = Nothing
+            Progress.CloseP()
+            Throw
+        End Try
         Dim tempFolder As String = Path.Combine(Path.GetTempPath, GetFolderPrefix() & "_files")
         ' VB array bounds are upper indices, so this array has DocNames.Count + 2 slots. Slots
         ' below Count take the temporary HTML paths and slot Count takes the image folder. Slots
@@ -87,6 +94,7 @@ Public Class RequestPackageGenerator
         End If
 
         ReleaseWord(_wordDocument, _wordApplication)
+        _wordDocument = Nothing
         ' This runs after Word has quit, so the HTML files and the image Word opened are no longer
         ' held by it.
         DeleteTempFiles(tempFiles)
@@ -264,6 +272,15 @@ Public Class RequestPackageGenerator
     ''' the caller's Catch skips this document.
     ''' </summary>
     Private Sub OpenTempHtml(ByVal htmlPath As String)
+        If _wordDocument IsNot Nothing Then
+            Try
+                _wordDocument.Close()
+            Catch ex As Exception
+                _log.Error("Не удалось закрыть документ word после сохранения запросов в pdf", ex)
+            End Try
+            System.Runtime.InteropServices.Marshal.ReleaseComObject(_wordDocument)
+            _wordDocument = Nothing
+        End If
         Try
             'Не проверяем существование файла AKA TOO SLOW
             _wordDocument = _wordApplication.Documents.Open(FileName:=htmlPath, ConfirmConversions:=False, ReadOnly:=True, AddToRecentFiles:=False, Revert:=True, Visible:=False, OpenAndRepair:=False, NoEncodingdialog:=True, DocumentDirection:=Word.WdDocumentViewDirection.wdDocumentViewLtr, Format:=Word.WdOpenFormat.wdOpenFormatWebPages)
@@ -291,6 +308,8 @@ Public Class RequestPackageGenerator
                     If File.Exists(savePath) Then
                         If Alert.OkCancel(_owner, "Пакет документов сохранялся ранее, предыдущие документы будут заменены новыми") Then
                             _wordDocument.SaveAs(savePath, 17)
+                        Else
+                            Exit Sub
                         End If
                     Else
                         _wordDocument.SaveAs(savePath, 17)
@@ -478,7 +497,7 @@ Public Class RequestPackageGenerator
     End Sub
 
     Private Function ReplaceSignPlaceholders(ByVal maxWidth As Integer, ByVal maxHeight As Integer, ByVal html As String) As String
-        Dim containerRegex As New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", CInt(RegexOptions.IgnoreCase & RegexOptions.Multiline))
+        Dim containerRegex As New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
         Dim imgPattern As String = "<img data-src='manager_sign.png'(.*?) />"
         Dim imgRegex As New Regex(imgPattern)
         ' Without a placeholder the HTML is returned untouched, and nothing is read from the
@@ -497,7 +516,7 @@ Public Class RequestPackageGenerator
             Return html
         End If
         Using signStream As New MemoryStream(manager.sign_image)
-            Dim _bitmapImgGen As Drawing.Image = Drawing.Image.FromStream(signStream)
+            Using _bitmapImgGen As Drawing.Image = Drawing.Image.FromStream(signStream)
             Dim size = OBVEVO.Reports.GeneratorUtil.ProportionalScaleImage(CType(_bitmapImgGen, Drawing.Image), maxWidth, maxHeight, 0)
             shapeTag = OBVEVO.Reports.GeneratorUtil.CreateShapeTagById("manager_sign.png", size.Width, size.Height, CStr(ID), filesFolderAbsolute)
             Dim titlePattern = "o:title=""(.*?)"""
@@ -509,6 +528,7 @@ Public Class RequestPackageGenerator
             ' The image is rewritten for every document in the list. The shape in the HTML points
             ' at this file, so it has to exist until Word has opened the HTML.
             _bitmapImgGen.Save(signPath, System.Drawing.Imaging.ImageFormat.Png)
+            End Using
         End Using
         For Each itertor As Match In containerRegex.Matches(html)
             ' Each whole container, through the first closing div, is replaced by the shape.
