@@ -143,6 +143,8 @@ Public Class RestoreDataWizard
                         m_Restore._restoreThread.Start()
                 End Select
             Catch ex As Exception
+                m_Restore = Nothing
+                Me.GoToStep(Idx - 1)
 				Alert.Warning(Me, ex.Message)
                 log.Error(String.Format("Произошла ошибка при восстановлении из резервной копии по пути {0}, причина ошибки: {1}", TextBoxPathZip.Text, ex.Message), ex)
                 Return
@@ -212,8 +214,9 @@ Public Class RestoreDataWizard
                 ProgressBar.Visible = False
 
                 If m_Restore._hasError Then
-                    Dim frm As New FormViewLog("Восстановление из резервной копии", m_Restore._errorLogPath, False)
-                    frm.ShowDialog()
+                    Using frm As New FormViewLog("Восстановление из резервной копии", m_Restore._errorLogPath, False)
+                        frm.ShowDialog()
+                    End Using
                 End If
 
                 ' m_Restore is cleared and Cancel enabled before Close, so Closing does not turn
@@ -236,8 +239,9 @@ Public Class RestoreDataWizard
                 m_Exception = m_Restore.LastException
 
                 If m_Restore._hasError Then
-                    Dim frm As New FormViewLog("Восстановление из резервной копии", m_Restore._errorLogPath, False)
-                    frm.ShowDialog()
+                    Using frm As New FormViewLog("Восстановление из резервной копии", m_Restore._errorLogPath, False)
+                        frm.ShowDialog()
+                    End Using
                 End If
 
         End Select
