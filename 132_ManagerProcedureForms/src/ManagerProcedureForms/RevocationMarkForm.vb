@@ -65,9 +65,9 @@ Public Class RevocationMarkForm
 
         ' Both an empty string and "  .  ." (the mask with no digits typed) count as no date.
         ' ValidateData applies the same test, so the two must change together.
-        If Not String.IsNullOrEmpty(Me.mtbDateSent.Text) AndAlso Me.mtbDateSent.Text <> "  .  ." Then
-            ' ValidateData has already passed by now. The box keeps its text while disabled, so a
-            ' date entered before "not sent" was chosen is still saved.
+        If Not Me.rbWereNotSent.Checked AndAlso Not String.IsNullOrEmpty(Me.mtbDateSent.Text) AndAlso Me.mtbDateSent.Text <> "  .  ." Then
+            ' ValidateData has already passed by now. The box keeps its text while disabled, but a
+            ' date entered before "not sent" was chosen is not saved.
             r.DateReviewSent = CDate(Me.mtbDateSent.Text)
         Else
             r.DateReviewSent = Nothing
