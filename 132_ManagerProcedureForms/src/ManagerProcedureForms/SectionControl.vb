@@ -67,10 +67,12 @@ Public Class SectionControl
         Dim lineStyle As ButtonBorderStyle = ButtonBorderStyle.Solid
 
         If _item.IsCurrent Then
-            DrawTab(e.Graphics, New Pen(ColorScheme.Instance.BorderColor), pnlHead.Bounds, ColorScheme.Instance.ActiveFill)
+            Using tabPen As New Pen(ColorScheme.Instance.BorderColor)
+                DrawTab(e.Graphics, tabPen, pnlHead.Bounds, ColorScheme.Instance.ActiveFill)
+            End Using
         Else
             ' Only the bottom edge gets a width; left, top and right are drawn with width 0.
-            ControlPaint.DrawBorder(e.Graphics, pnlHead.Bounds, borderColor, 0, lineStyle, borderColor, 0, lineStyle, borderColor, borderWidth, lineStyle, borderColor, 0, lineStyle)
+            ControlPaint.DrawBorder(e.Graphics, pnlHead.Bounds, borderColor, 0, lineStyle, borderColor, 0, lineStyle, borderColor, 0, lineStyle, borderColor, borderWidth, lineStyle)
         End If
 
         ' Refreshed on every paint because nothing signals a change of current section. SetState
@@ -133,7 +135,7 @@ Public Class SectionControl
 
         Dim radius As Single = 4
 
-        Dim path As New GraphicsPath
+        Using path As New GraphicsPath
 
         path.AddLine(x + tabWidth, y + tabHeight, x + radius, y + tabHeight)
         ' Sweeps 90 to 180 degrees, the lower-left corner, ending where the left edge begins.
@@ -142,10 +144,12 @@ Public Class SectionControl
         path.AddArc(x, y, radius * 2, radius * 2, 180, 90)
         path.AddLine(x + radius, y, x + tabWidth, y)
 
-        g.FillPath(New SolidBrush(fillColor), path)
+        Using fillBrush As New SolidBrush(fillColor)
+            g.FillPath(fillBrush, path)
+        End Using
         g.DrawPath(pen, path)
 
-        path.Dispose()
+        End Using
     End Sub
 End Class
 End Namespace
