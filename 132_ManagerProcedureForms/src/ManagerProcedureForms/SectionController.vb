@@ -82,7 +82,12 @@ Namespace ManagerProcedureForms
 
         Private Sub ShowContent(contentView As BaseContentView)
             ' Removes the previous section's view so that only one content view is ever docked.
+            Dim oldControls(AMAState.FormActionTemplate.pnlRightBottom.Controls.Count - 1) As Control
+            AMAState.FormActionTemplate.pnlRightBottom.Controls.CopyTo(oldControls, 0)
             AMAState.FormActionTemplate.pnlRightBottom.Controls.Clear()
+            For Each oldControl As Control In oldControls
+                oldControl.Dispose()
+            Next
             AMAState.FormActionTemplate.pnlRightBottom.Controls.Add(DirectCast(contentView, Control))
             contentView.Dock = DockStyle.Fill
             contentView.LoadData()
