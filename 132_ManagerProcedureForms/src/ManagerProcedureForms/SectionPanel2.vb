@@ -57,7 +57,7 @@ Namespace ManagerProcedureForms
             Dim lineWidth As Integer = ColorScheme.Instance.BorderWidth
             Dim Style As ButtonBorderStyle = ButtonBorderStyle.Solid
             ' Widths are left, top, right, bottom: only the right edge is drawn, BorderWidth wide.
-            ControlPaint.DrawBorder(e.Graphics, e.ClipRectangle, lineColor, 0, Style, lineColor, 0, Style, lineColor, lineWidth, Style, lineColor, 0, Style)
+            ControlPaint.DrawBorder(e.Graphics, Me.ClientRectangle, lineColor, 0, Style, lineColor, 0, Style, lineColor, lineWidth, Style, lineColor, 0, Style)
         End Sub
 
     End Class
