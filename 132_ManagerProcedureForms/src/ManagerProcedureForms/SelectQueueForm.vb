@@ -73,9 +73,9 @@ Public Class SelectQueueForm
 
         Me.AutoScaleDimensions = New System.Drawing.SizeF(336.0!, 336.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-        ' 336 / 96 gives a scale of 3.5. CInt rounds halves to even, so 295 x 3.5 = 1032.5 becomes
-        ' 1032, and 425 x 3.5 = 1487.5 becomes 1488.
-        _scale = Me.AutoScaleDimensions.Height / 96
+        ' The scale is the current display DPI divided by 96. CInt rounds halves to even when the
+        ' scaled size falls on a half.
+        _scale = Me.CurrentAutoScaleDimensions.Height / 96
         Dim width As Integer = 295
         Dim height As Integer = CInt(IIf(_extendedMode, 425, 292))
         Me.ClientSize = New System.Drawing.Size(CInt(width * _scale), CInt(height * _scale))
