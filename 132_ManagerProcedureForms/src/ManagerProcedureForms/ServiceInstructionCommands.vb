@@ -66,7 +66,7 @@ Namespace ManagerProcedureForms
             Try
                 Select Case commandName
                     Case Else
-                        MyBase.DoCommand(commandName)
+                        MyBase.DoCommand(commandName, param)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex, Nothing)
