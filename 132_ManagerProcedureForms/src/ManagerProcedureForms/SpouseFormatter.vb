@@ -202,10 +202,10 @@ Public Class SpouseFormatter
     Public Shared Function FormatPassportDescription(spouse As OBVEVO.Domain.DebtorFamily.Spouse.Spouse) As String
         Return String.Format(
            "Паспорт РФ, серия {0}, номер {1}, выдан {2}, код подразделения: {3}",
-           IIf(String.IsNullOrEmpty(spouse.Passport.Series), TempString, spouse.Passport.Series),
-           IIf(String.IsNullOrEmpty(spouse.Passport.Number), TempString, spouse.Passport.Number),
-           IIf(String.IsNullOrEmpty(spouse.Passport.Given), TempString, spouse.Passport.Given),
-           IIf(String.IsNullOrEmpty(spouse.Passport.Code), TempString, spouse.Passport.Code)
+           If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Series), TempString, spouse.Passport.Series),
+           If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Number), TempString, spouse.Passport.Number),
+           If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Given), TempString, spouse.Passport.Given),
+           If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Code), TempString, spouse.Passport.Code)
            )
     End Function
 
