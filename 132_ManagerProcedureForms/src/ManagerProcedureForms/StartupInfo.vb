@@ -91,6 +91,7 @@ Namespace ManagerProcedureForms
       Try
         If files.Count > 0 Then
           For Each sessionFile As FileInfo In files
+            Try
 
             Dim session As New session_access_db()
             Dim reader As StreamReader = sessionFile.OpenText()
@@ -102,6 +103,9 @@ Namespace ManagerProcedureForms
             session = GARTARO.ServerLicense.Models.JsonFunctions.ReadFromString(Of session_access_db)(Encoding.UTF8.GetString(decryptor.Decrypt(Convert.FromBase64String(text), Encoding.UTF8.GetBytes(Key))))
 
             lst.Add(session)
+            Catch ex As Exception
+              _logger.ErrorFormat("Ошибка при чтении файлов сессии бд: {0}", ex.Message)
+            End Try
           Next
         End If
       Catch ex As Exception
