@@ -143,7 +143,7 @@ Public Class TaskFrontService
         Catch oEx As Exception
             Alert.Error($"Ошибка при указании отметки о выполнении задачи: {taskGuid}", oEx, Nothing)
             _log.Error("Ошибка при решении задачи " & oEx.Message)
-            Return True
+            Return False
         End Try
     End Function
 
