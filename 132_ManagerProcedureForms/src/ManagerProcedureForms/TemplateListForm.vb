@@ -161,6 +161,7 @@ Public Class TemplateListForm
         _searchLabel = New LabelTool
         _searchControl = New OBVEVO.UIBase.SearchControl
         SmartToolBar1.Items.Add(_searchLabel)
+        SmartToolBar1.Items.Add(_searchControl)
         _searchControl.AddItem("Наименование", "documentname")
 
         ShowSearchTextBox()
@@ -288,8 +289,8 @@ Public Class TemplateListForm
             ' template have nothing to work on.
             _state.CurrentTemplate = Nothing
         Else
-            ' The grid row index is used as the row's position in the DataTable.
-            Dim row As DocumentGroupValuesDS.DocumentGroupValuesRow = CType(_documentGroupValues.DocumentGroupValues.Rows(dataRow.Index), DocumentGroupValuesDS.DocumentGroupValuesRow)
+            ' The grid row's source object gives the underlying DataTable row.
+            Dim row As DocumentGroupValuesDS.DocumentGroupValuesRow = CType(CType(dataRow.SourceObject, System.Data.DataRowView).Row, DocumentGroupValuesDS.DocumentGroupValuesRow)
             _state.CurrentTemplate = row
         End If
     End Sub
