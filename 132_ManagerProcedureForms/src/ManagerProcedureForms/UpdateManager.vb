@@ -73,7 +73,7 @@ Public Class UpdateManager
         Dim Ordered = GetVersionsNewestFirst()
         Dim versionItemTrue = Ordered.Where(Function(x) (Date.Parse(x.date).Date <= maxSupportDate.Date) And (x.version.Split(".").Count = 3)).FirstOrDefault
         If versionItemTrue IsNot Nothing Then
-            Dim versionItemWithUnder = Ordered.Where(Function(x) (x.version.Split(".").Count = 4) And x.version.Contains(versionItemTrue.version)).FirstOrDefault
+            Dim versionItemWithUnder = Ordered.Where(Function(x) (x.version.Split(".").Count = 4) And x.version.StartsWith(versionItemTrue.version & ".")).FirstOrDefault
             If versionItemWithUnder Is Nothing Then
                 Return versionItemTrue.version
             Else
