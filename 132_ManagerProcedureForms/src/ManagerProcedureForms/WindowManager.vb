@@ -309,6 +309,8 @@ Public Class TemplateStatusViewer
     Public Function GetFittedHeight(ByVal cell As Xceed.Grid.Cell, ByVal mode As Xceed.Grid.AutoHeightMode) As Integer Implements Xceed.Grid.ICellViewer.GetFittedHeight
         ' Hover handlers are attached here, so a cell only gets a tooltip after the grid has asked
         ' for its fitted height.
+        RemoveHandler cell.MouseEnter, AddressOf Me.ShowStatusToolTip
+        RemoveHandler cell.MouseLeave, AddressOf Me.HideStatusToolTip
         AddHandler cell.MouseEnter, AddressOf Me.ShowStatusToolTip
         AddHandler cell.MouseLeave, AddressOf Me.HideStatusToolTip
         Return _okImage.Height
@@ -335,6 +337,7 @@ Public Class TemplateStatusViewer
     Private Sub ShowStatusToolTip(ByVal sender As Object, ByVal e As EventArgs)
         ' For a value other than the four known statuses, the tooltip stays inactive, because
         ' leaving the previous cell already switched it off.
+        If CType(sender, Xceed.Grid.Cell).Value Is Nothing Then Exit Sub
         If (CType(sender, Xceed.Grid.Cell).Value.ToString = "ok") Then
             _toolTip.SetToolTip(CType(sender, Xceed.Grid.Cell).GridControl, "Шаблон найден")
             _toolTip.Active = True
