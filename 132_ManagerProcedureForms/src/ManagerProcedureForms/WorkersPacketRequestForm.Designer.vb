@@ -15,6 +15,7 @@ Partial Class WorkersPacketRequestForm
         End If
 
         If Screen.FromControl(Me).WorkingArea.Height <= 768 Then
+            Me.MinimumSize = New System.Drawing.Size(Me.MinimumSize.Width, Screen.FromControl(Me).WorkingArea.Height - 20)
             Me.Height = Screen.FromControl(Me).WorkingArea.Height - 20
         End If
 
