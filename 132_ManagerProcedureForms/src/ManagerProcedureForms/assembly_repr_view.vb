@@ -146,9 +146,8 @@ Public Class RepresentativesController
 
     Public ReadOnly Property CurrentItem() As AssemblyRepresentativeDS.AssemblyRepresentativeRow
         Get
-            ' Assumes grid row index equals the index in the data source list, which holds while
-            ' header sorting stays off.
-            Return (CType(RepresentativeItems(ObjectListState.CurrentRow.Index), RepresentativeItem)).Row
+            ' Takes the item bound to the current grid row, so the grid's sort order does not matter.
+            Return (CType(CType(ObjectListState.CurrentRow, Xceed.Grid.DataRow).SourceObject, RepresentativeItem)).Row
         End Get
     End Property
 
