@@ -251,8 +251,8 @@ Public Class Auction2ContentView
                         auctionCtrl.DoSendStatisticToDatamart(DMStatisticSections.SaveLotInfoRETP, Nothing)
                         wasActionInProcess = True
                     End If
-                ' This branch never sets wasActionInProcess, so after the link is opened the
-                ' request is also answered through DoGetUnknownFunctionResultAsync.
+                ' A GET with a url parameter counts as handled, so it is not answered through
+                ' DoGetUnknownFunctionResultAsync.
                 Case "trade-etp.open"
                     Dim url As String = Nothing
 
@@ -268,6 +268,7 @@ Public Class Auction2ContentView
                         Catch ex As Exception
                             Auction2Controller.LogAjaxError(action, requestUrl, "Раздел торгов RETP - Ошибка при открытии ссылки ЭТП.", ex)
                         End Try
+                        wasActionInProcess = True
                     End If
 
                 ' These actions share one handler. The action name is passed on so the controller
