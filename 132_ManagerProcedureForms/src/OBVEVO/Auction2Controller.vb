@@ -118,7 +118,7 @@ Namespace OBVEVO
                     Case "LClick"
                         Dim cell As Xceed.Grid.DataCell = CType(param, Xceed.Grid.DataCell)
                     Case Else
-                        MyBase.DoCommand(id)
+                        MyBase.DoCommand(id, param)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex, Nothing)
