@@ -233,7 +233,7 @@ Namespace OBVEVO
             End If
             AddCreditorClaimItems(comboBox, managerProcId, 3, 1, CStr(IIf(isBank, "4", "3")) & "-я очередь. Требования, обеспеченные залогом", activeOnly)
             AddCreditorClaimItems(comboBox, managerProcId, 43, 1, "За реестром. 3-я очередь. Требования, обеспеченные залогом", activeOnly)
-            AddCreditorClaimItems(comboBox, managerProcId, 44, 1, "За реестром, 4-я очередь. Требования, не обеспеченные залогом", activeOnly)
+            AddCreditorClaimItems(comboBox, managerProcId, 44, 1, "За реестром, 4-я очередь. Требования, обеспеченные залогом", activeOnly)
             AddCreditorClaimItems(comboBox, managerProcId, 50, 1, "Перед ликвид. квотой 3-я очередь. Требования, обеспеченные залогом", activeOnly)
         End Sub
 
