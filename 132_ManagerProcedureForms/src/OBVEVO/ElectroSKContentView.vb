@@ -194,11 +194,11 @@ Public Class ElectroSKContentView
     End Function
 
     Public Sub ReconnectToRetp()
-        ' The flag is set only when the queued delegate runs, and navigation happens on the thread
+        ' The flag is set before the delegate is queued, and navigation happens on the thread
         ' that owns the top-level control.
         If Not reconnectingToRetp Then
+            reconnectingToRetp = True
             browser.TopLevelControl.BeginInvoke(Sub()
-                                                    reconnectingToRetp = True
                                                     NavigateToPageByConditions()
                                                 End Sub)
         End If
@@ -301,7 +301,7 @@ Public Class ElectroSKContentView
         If Not g_IsProPlus Then
             Return True
         End If
-        Dim operation As String = AppCommands.CommonEmployer.Create
+        Dim operation As String = operationName
         Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, operation)
     End Function
 End Class
