@@ -75,7 +75,7 @@ Namespace OBVEVO.ServiceAdmin
         ''' Shown only until UsersCount is first set; from then on the UsersCount setter rewrites
         ''' it.
         ''' </summary>
-        Dim _usersCountString As String = "0 пользователей &#9662;"
+        Dim _usersCountString As String = "0 пользователей " & ChrW(9662)
         Dim _usersCount As Int32
         Dim _dbSize As Int32
         Dim _backUpPath As String
