@@ -34,14 +34,14 @@ Public Class FormSelectCurClaimQueueUI
 
     ''' <summary>
     ''' True shows four groups for individuals and hides the fifth row; False shows all five for
-    ''' companies. SelectedQueue is not set here, so Enter before any choice sends 3.
+    ''' companies. SelectedQueue is set here from the bolded row, so Enter before any choice sends that row's code.
     ''' </summary>
     Public Sub New(ByVal onByConfig As Boolean)
         MyClass.New()
         Me.IsPhysical = onByConfig
         If Me.IsPhysical = True Then
             Me.SetVisibleFifthQ(Visibility.Collapsed)
-            Me.LastSelectedRadioButton = RbFifthQueue
+            Me.LastSelectedRadioButton = RbFourthQueue
             Me.LinkFirstQueue.ToolTip = "Алименты; судебные расходы; вознаграждение АУ; иные обязательные расходы на процедуру"
             Me.LinkSecondQueue.ToolTip = "Заработная плата"
             Me.LinkThirdQueue.ToolTip = "Плата за жилое помещение и коммунальные услуги"
@@ -55,8 +55,9 @@ Public Class FormSelectCurClaimQueueUI
             Me.LinkFourthQueue.ToolTip = "Эксплуатационные платежи"
             Me.LinkFifthQueue.ToolTip = "Иные платежи"
         End If
-        ' Both branches bold the fifth row's label, yet no radio button is checked at this point.
+        ' Each branch bolds its last visible row's label, yet no radio button is checked at this point.
         Me.SetBoldOrNormalWeight(LastSelectedRadioButton.Tag.ToString, FontWeights.Bold)
+        Me.SetQueue(LastSelectedRadioButton.Tag.ToString)
     End Sub
 
     Private Sub MeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
