@@ -132,7 +132,7 @@ Public Class AMASection
 
     Public ReadOnly Property ExistFirstFilters As Boolean
         Get
-            Return Not IsNothing(AMAState.ContentView) AndAlso AMAState.ContentView.ContentViewState.IsFirstFilterVisible AndAlso Filters IsNot Nothing AndAlso Filters.Length > 0
+            Return Not IsNothing(AMAState.ContentView) AndAlso AMAState.ContentView.ContentViewState IsNot Nothing AndAlso AMAState.ContentView.ContentViewState.IsFirstFilterVisible AndAlso Filters IsNot Nothing AndAlso Filters.Length > 0
         End Get
     End Property
 
