@@ -105,6 +105,8 @@ Namespace OBVEVO.UI
                     ' type "Конкурсное производство" give "ООО Альфа, Конкурсное производство".
                     If Not String.IsNullOrEmpty(_shortDebtorName) Then
                         _title = String.Format("{0}, {1}", ShortDebtorName, ProcedureTpl)
+                    ElseIf String.IsNullOrEmpty(ProcedureTpl) Then
+                        _title = DebtorName
                     Else
                         _title = String.Format("{0}, {1}", DebtorName, ProcedureTpl)
                     End If
