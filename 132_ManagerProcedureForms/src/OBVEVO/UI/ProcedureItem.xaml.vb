@@ -75,7 +75,9 @@ Namespace OBVEVO.UI
                 Dim CurMPId = controller.AMAState.ManProcId
 
                 If manProcId <> Guid.Empty Then
-                    With Data.BO.ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure.Item(0)
+                    Dim ItemsDataTable = Data.BO.ManagerProcedureBO.GetByManProcId(manProcId)
+                    If ItemsDataTable.ManagerProcedure.Count > 0 Then
+                    With ItemsDataTable.ManagerProcedure.Item(0)
                         Dim F = New ManagerProcedureForm(.manager_id, .procedure_id, .deptor_id)
 
                         ' A debtor change or a deletion counts as a change even when the dialog is
@@ -98,6 +100,7 @@ Namespace OBVEVO.UI
                             End If
                         End If
                     End With
+                    End If
                 End If
 
                 ' ReSharper restore PossiblyMistakenUseOfParamsMethod
