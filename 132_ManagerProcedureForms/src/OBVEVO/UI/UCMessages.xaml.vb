@@ -92,6 +92,7 @@ Public Class UCNotificationState
     ''' the worker. The collection is therefore created outside DoWork.
     ''' </summary>
     Private WithEvents _worker As System.ComponentModel.BackgroundWorker = Nothing
+    Private ReadOnly _log As log4net.ILog = log4net.LogManager.GetLogger(GetType(UCNotificationState))
 
     Public Sub New()
         _worker = New System.ComponentModel.BackgroundWorker
@@ -192,6 +193,12 @@ Public Class UCNotificationState
             _messages = New ObservableCollection(Of MessageObject)(messageObjectList)
             OnPropertyChanged("Messages")
             OnPropertyChanged("TopMessage")
+        End If
+    End Sub
+
+    Private Sub RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles _worker.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            _log.Error("Ошибка при загрузке сообщений", e.Error)
         End If
     End Sub
 
