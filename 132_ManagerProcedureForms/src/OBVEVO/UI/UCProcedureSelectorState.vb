@@ -209,11 +209,11 @@ Public Class UCProcedureSelectorState
             _procedures.Add(item)
         Next
 
-        ' An empty display list gets one placeholder row. With 3 closed and 0 loaded, 3 >= 0 gives
-        ' AllProceduresIsClosedItem. With 0 closed, 5 loaded and no search match, 0 < 5 gives
+        ' An empty display list gets one placeholder row. With 3 closed and 0 loaded it gives
+        ' AllProceduresIsClosedItem. With 0 closed, 5 loaded and no search match it gives
         ' SearchEmptyProcedureItem.
         If _procedures.Count = 0 Then
-            If _countOfClosedProcs >= _allProcedures.Count Then
+            If (_allProcedures.Count = 0) AndAlso (_countOfClosedProcs > 0) Then
                 _procedures.Add(New AllProceduresIsClosedItem())
             Else
                 _procedures.Add(New SearchEmptyProcedureItem())
@@ -265,6 +265,8 @@ Public Class UCProcedureSelectorState
                     ' when it is not in the list.
                     _currentProcedure = _allProcedures.FirstOrDefault(Function(m) m.Id = AMAState.ManProcId)
                 End If
+            Else
+                _currentProcedure = Nothing
             End If
 
             ' Nothing here means no match or an empty list, so the "select procedure" placeholder
