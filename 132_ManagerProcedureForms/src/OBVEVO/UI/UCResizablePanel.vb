@@ -14,6 +14,7 @@ Namespace OBVEVO.UI
         ''' </summary>
         Protected Overrides Function MeasureOverride(ByVal availableSize As System.Windows.Size) As System.Windows.Size
             Dim usedWidth As Double = 0
+            Dim usedHeight As Double = 0
 
             For i = Me.Children.Count - 1 To 0 Step -1
                 Dim oneChild As UIElement = Me.Children(i)
@@ -22,9 +23,10 @@ Namespace OBVEVO.UI
                         availableSize.Height))
 
                 usedWidth += oneChild.DesiredSize.Width
+                usedHeight = System.Math.Max(usedHeight, oneChild.DesiredSize.Height)
             Next i
 
-            Return New System.Windows.Size(usedWidth, availableSize.Height)
+            Return New System.Windows.Size(usedWidth, If(Double.IsInfinity(availableSize.Height), usedHeight, availableSize.Height))
         End Function
 
         ''' <summary>
