@@ -19,8 +19,9 @@ Class updateDataFromGalteNor
     ''' </summary>
     Sub btnUpdateDataFromGalteNor_Click(sender As Object, e As RoutedEventArgs)
         If Not CurrentState.ManProcId.Equals(Guid.Empty) Then
-            Dim formUpdateDataFromGalteNor = New DataExchangeForm(CurrentState.ManProcId)
-            formUpdateDataFromGalteNor.ShowDialog(CurrentState.MainForm)
+            Using formUpdateDataFromGalteNor = New DataExchangeForm(CurrentState.ManProcId)
+                formUpdateDataFromGalteNor.ShowDialog(CurrentState.MainForm)
+            End Using
         End If
     End Sub
 End Class
