@@ -18,7 +18,7 @@ Public Class MailOutState
 
     Public Overrides ReadOnly Property DataSource() As DataTable
         Get
-            Return DS_MailOut.MailOut
+            Return _ds_mailout.MailOut
         End Get
     End Property
     ''' <summary>
