@@ -124,7 +124,7 @@ Namespace App.Balance
             FillPeriods()
             ' Selecting index 0 raises SelectedIndexChanged, which loads the first period into the
             ' grid.
-            If (Me.comboPeriod.SelectedIndex = -1) Then comboPeriod.SelectedIndex = 0
+            If (Me.comboPeriod.SelectedIndex = -1 AndAlso comboPeriod.Items.Count > 0) Then comboPeriod.SelectedIndex = 0
             EnableToolBarCtrl()
             ctlGrid.Select()
         End Sub
@@ -921,11 +921,12 @@ Namespace App.Balance
         ''' The first call, made when the first period is loaded, only arms _hasPendingSave. Every
         ''' later call writes the grid back into the period that was shown. It must run before
         ''' fillDataSet, which clears the grid table. index is the position of the shown period's
-        ''' first date in _periodDates, which equals its combo index.
+        ''' first date in _periodDates, which equals its combo index. With no period shown there is
+        ''' nothing to write back.
         ''' </summary>
         Private Sub SaveAllChanges()
             Dim index As Integer = 0
-            If Me._hasPendingSave Then
+            If Me._hasPendingSave AndAlso comboPeriod.SelectedIndex <> -1 Then
                 For Each dateOfChange As DateTime In _periodDates
                     If Date.Compare(dateOfChange, Me._selectedPeriodDate) = 0 Then
                         Exit For
@@ -1097,6 +1098,7 @@ Namespace App.Balance
                 Exit Sub
             End If
 
+            SaveAllChanges()
             Dim finanaliz As FinanalizDS = FinanalizBO.GetById(_finanalizId)
             Dim rowPeriod As FInanalizDataNbDS.FinanalizDataNbRow = CType(Me._finanalizDataSet.FinanalizDataNb(comboPeriod.SelectedIndex), FInanalizDataNbDS.FinanalizDataNbRow)
             Dim rowPrevPeriod As FInanalizDataNbDS.FinanalizDataNbRow = CType(Me._finanalizDataSet.FinanalizDataNb(comboPeriod.SelectedIndex + 1), FInanalizDataNbDS.FinanalizDataNbRow)
