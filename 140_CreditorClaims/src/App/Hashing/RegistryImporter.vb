@@ -295,11 +295,11 @@ Public Class RegistryImporter
     Private Shared Function EscapeRegex(text As String) As String
         Dim builder As New Text.StringBuilder
         builder.Append(text)
-        builder.Replace(Chr(171), "\" & Chr(171))
-        builder.Replace(Chr(187), "\" & Chr(187))
         ' Backslashes are doubled before the remaining replacements, so the backslashes those
         ' replacements add are not doubled again.
         builder.Replace("\", "\\")
+        builder.Replace(Chr(171), "\" & Chr(171))
+        builder.Replace(Chr(187), "\" & Chr(187))
         builder.Replace("/", "\/")
         builder.Replace("(", "\(")
         builder.Replace(")", "\)")
@@ -551,10 +551,10 @@ Public Class RegistryImporter
                 Dim existingData As CreditorRegistryDS = New CreditorRegistryDS
 
                 ' Сначала проверяем, возможно кредитор уже имеется в реестре
-                CreditorRegistryBO.GetByCreditor(_manProcId, queue, part, info.ContactId, existingData, True, Nothing)
+                existingData = CreditorRegistryBO.GetRegistryByBuildingAndContactId(_manProcId, info.BuildingId, info.ContactId, queue, part)
 
-                ' The lookup arguments carry no building, so an existing entry of this contact in
-                ' the same queue and part is reused even when it was made for another building.
+                ' The lookup is by building, so an existing entry of this contact in the same
+                ' queue and part is reused only for the same building.
                 If existingData.CreditorRegistry.Count > 0 Then
                     ' Кредитор уже имеется
                     info.CreditorId = existingData.CreditorRegistry(0).registry_id
