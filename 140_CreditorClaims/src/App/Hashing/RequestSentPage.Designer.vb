@@ -10,6 +10,7 @@ Partial Class RequestSentPage
                 RemoveHandler _closeElement.Click, AddressOf PauDialog_Click
             End If
         End If
+        MyBase.Dispose(disposing)
     End Sub
 
 End Class
