@@ -52,8 +52,8 @@ Public Class CorrespondenceFolders
       Dim directory As DirectoryInfo = New DirectoryInfo(rootFolder)
 
       ' The search pattern is the case id itself, and the exact name check keeps only a folder
-      ' named exactly that. GetDirectories throws if the mail type folder does not exist yet.
-      Dim findedFolder = directory.GetDirectories(caseId.ToString()).FirstOrDefault(Function(folder) folder.Name = caseId.ToString())
+      ' named exactly that. A mail type folder that does not exist yet holds no case folder.
+      Dim findedFolder As DirectoryInfo = If(directory.Exists, directory.GetDirectories(caseId.ToString()).FirstOrDefault(Function(folder) folder.Name = caseId.ToString()), Nothing)
 
       Dim subfolder As String
 
