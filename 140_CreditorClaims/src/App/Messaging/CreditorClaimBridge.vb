@@ -38,7 +38,12 @@ Public Class CreditorClaimBridge
     Private Shared Sub FillPostMessage(postMessage As Global.Approvals.EfrsbMessagePoster, eEfrsbSetting As TabItemInfo)
         ' The claim is reloaded for every claim and overwrites the previous one on the shared post
         ' message service.
-        postMessage.BridgeCreditorRegistryDS = CreditorClaimBO.GetById(GetConnection(), eEfrsbSetting.Claim.ClaimId)
+        Dim connection = GetConnection()
+        Try
+            postMessage.BridgeCreditorRegistryDS = CreditorClaimBO.GetById(connection, eEfrsbSetting.Claim.ClaimId)
+        Finally
+            ReleaseConnection(connection)
+        End Try
         postMessage.ManProcId = eEfrsbSetting.ManagerProcedure.ManProcId
     End Sub
 
@@ -53,9 +58,13 @@ Public Class CreditorClaimBridge
             ' Set once any dialog is confirmed. Later cancellations never reset it.
             cal_group_title = True
             Dim dataInfo = form.GetDataInfo
-            ' Form data is read before the form is disposed. Saving runs on the thread pool and
-            ' changes eEfrsbSetting after this method returns.
-            AddTaskToDb(Task.Run(Sub() SaveDataEfrsb(eEfrsbSetting, dataInfo, isCreditorClaimDemand)))
+            ' Form data is read before the form is disposed. With PG configured, saving runs on the
+            ' thread pool and changes eEfrsbSetting after this method returns; otherwise it runs here.
+            If DbConnectionUtils.GetConnectionTypeByConfig = "PG" Then
+                AddTaskToDb(Task.Run(Sub() SaveDataEfrsb(eEfrsbSetting, dataInfo, isCreditorClaimDemand)))
+            Else
+                SaveDataEfrsb(eEfrsbSetting, dataInfo, isCreditorClaimDemand)
+            End If
             ' Only the Next choice lets the walk continue to the following claim.
             Return form.IsGoToNext
         End Using
@@ -78,7 +87,12 @@ Public Class CreditorClaimBridge
         End If
 
         DataAboutMessageEfrsbController.SetDataInRowFromDataEfrsbModel(demandRow, dataInfo)
-        EfrsbDemandController.UpdateAll(ds, GetConnection(), Nothing)
+        Dim connection = GetConnection()
+        Try
+            EfrsbDemandController.UpdateAll(ds, connection, Nothing)
+        Finally
+            ReleaseConnection(connection)
+        End Try
         ' Writes the saved id back to the shared tab item, so a later pass over the same claim
         ' updates the record instead of inserting another.
         SetEfrsbSetting(eEfrsbSetting, demandRow, isCreditorClaimDemand)
@@ -149,9 +163,22 @@ Public Class CreditorClaimBridge
         Return connection
     End Function
 
+    Private Shared Sub ReleaseConnection(connection As IDbConnection)
+        If connection IsNot OBVEVO.Data.DB.g_Connection Then connection.Dispose()
+    End Sub
+
+    Private Shared Sub WaitForSaves()
+        Try
+            Task.WaitAll(TasksDB.ToArray)
+        Finally
+            TasksDB.Clear()
+        End Try
+    End Sub
+
     Private Shared Sub AddTaskToDb(newTask As Task)
-        ' At most 10 saves are tracked. Finished ones are pruned first; if all 10 are still
-        ' running, the calling thread blocks until one ends.
+        ' At most 10 saves are tracked. Successfully finished ones are pruned first; failed ones
+        ' stay so their errors surface later. If all 10 are still running, the calling thread
+        ' blocks until one ends.
         If TasksDB.Count >= 10 Then
             RemoveFinishedTasks()
             If TasksDB.Count >= 10 Then
@@ -163,7 +190,7 @@ Public Class CreditorClaimBridge
     End Sub
 
     Private Shared Sub RemoveFinishedTasks()
-        TasksDB.RemoveAll(Function(t) t.IsCompleted OrElse t.IsFaulted OrElse t.IsCanceled)
+        TasksDB.RemoveAll(Function(t) t.Status = TaskStatus.RanToCompletion)
     End Sub
 
     Private Shared Function CanSetEfrsb(eEfrsbSetting As TabItemInfo) As Boolean
@@ -178,8 +205,7 @@ Public Class CreditorClaimBridge
         ' Every background save must finish before the caller continues. WaitAll rethrows any
         ' save's exception as an AggregateException.
         If TasksDB.Any() Then
-            Task.WaitAll(TasksDB.ToArray)
-            TasksDB.Clear()
+            WaitForSaves()
         End If
 
         Return result
@@ -247,8 +273,10 @@ Public Class CreditorClaimBridge
         ' It stops when a dialog is cancelled, when Next is not chosen, or when a claim cannot be
         ' loaded. The result is True once any dialog was confirmed, even if a later one was
         ' cancelled.
-        Do
-        Loop While QueryForEfrsb(creditorClaimQuery, tabItems, postMessage, trollerSetting, isCreditorClaimDemand, wasAdded, parent)
+        Do While QueryForEfrsb(creditorClaimQuery, tabItems, postMessage, trollerSetting, isCreditorClaimDemand, wasAdded, parent)
+            ' Saves from the previous pass finish before the walk repeats.
+            WaitForSaves()
+        Loop
 
         Return wasAdded
 
@@ -281,12 +309,23 @@ Public Class CreditorClaimBridge
     Private Function OpenRevocationMark(claimId As Guid, Optional parent As IWin32Window = Nothing) As OBVEVO.Domain.CreditorClaim.ClaimReviewSent? Implements IBridgeCreditorClaimTab.OpenRevocationMark
         ' Returns Nothing when the claim is not found or the dialog is cancelled; otherwise it
         ' returns the stored review-sent mark.
-        Dim dataSet As CreditorRegistryDS = CreditorClaimBO.GetById(DbConnectionUtils.GetAndOpenConnectionByConfig(), claimId)
+        Dim connection As IDbConnection = DbConnectionUtils.GetAndOpenConnectionByConfig()
+        Dim dataSet As CreditorRegistryDS
+        Try
+            dataSet = CreditorClaimBO.GetById(connection, claimId)
+        Finally
+            ReleaseConnection(connection)
+        End Try
         Dim claimRow As CreditorRegistryDS.CreditorClaimRow = dataSet.CreditorClaim.FirstOrDefault
         If claimRow Is Nothing Then Return Nothing
         Using form = New Global.CreditorClaims.StatedClaimForm(claimRow)
             If form.ShowDialog(parent) <> DialogResult.OK Then Return Nothing
-            CreditorClaimBO.UpdateAll(dataSet, Nothing, DbConnectionUtils.GetAndOpenConnectionByConfig)
+            connection = DbConnectionUtils.GetAndOpenConnectionByConfig
+            Try
+                CreditorClaimBO.UpdateAll(dataSet, Nothing, connection)
+            Finally
+                ReleaseConnection(connection)
+            End Try
         End Using
 
         Return CType(claimRow.review_sent, OBVEVO.Domain.CreditorClaim.ClaimReviewSent)
