@@ -325,6 +325,10 @@ Namespace App.Payments
             Try
                 Dim result = _googleCalendarSync.DoSync(False)
                 e.Result = New SyncRequest(taskId, result)
+            Catch ex As Exception
+                ' The page still gets the id, with an empty summary, so it stops waiting.
+                _log.ErrorFormat("Ошибка при синхронизации с Google календарём: {0}", ex)
+                e.Result = New SyncRequest(taskId, String.Empty)
             Finally
                 RemoveHandler _googleCalendarSync.DownloadEnded, AddressOf SyncWithGoogleCalendarDownloadEnded
                 RemoveHandler _googleCalendarSync.SendingStarted, AddressOf SyncWithGoogleCalendarSendingStarted
@@ -349,18 +353,24 @@ Namespace App.Payments
         Private Sub SyncWithGoogleCalendarComplete(sender As Object, e As RunWorkerCompletedEventArgs)
             Progress.ShowMessage("..закончили отправку событий в Google календарь")
             Progress.CloseP()
-            Dim state As SyncRequest = CType(e.Result, SyncRequest)
-            Dim taskId = state.RequestId
-            BrowserExtension.InvokeScript(_browser, "window.externalObj.success", taskId, state.Summary)
-
-            RemoveHandler _bw.DoWork, AddressOf SyncWithGoogleCalendar
-            RemoveHandler _bw.RunWorkerCompleted, AddressOf SyncWithGoogleCalendarComplete
-            RemoveHandler _bw.ProgressChanged, AddressOf SyncWithGoogleCalendarComplete
-            RemoveHandler _browser.PreviewKeyDown, AddressOf Browser_PreviewKeyDown
-            ' Clearing both fields means a later CancelAllBackgroundTasks does not cancel or
-            ' unhook a sync that has already finished.
-            _bw = Nothing
-            _googleCalendarSync = Nothing
+            Try
+                If e.Error IsNot Nothing Then
+                    _log.ErrorFormat("Ошибка при синхронизации с Google календарём: {0}", e.Error)
+                Else
+                    Dim state As SyncRequest = CType(e.Result, SyncRequest)
+                    Dim taskId = state.RequestId
+                    BrowserExtension.InvokeScript(_browser, "window.externalObj.success", taskId, state.Summary)
+                End If
+            Finally
+                RemoveHandler _bw.DoWork, AddressOf SyncWithGoogleCalendar
+                RemoveHandler _bw.RunWorkerCompleted, AddressOf SyncWithGoogleCalendarComplete
+                RemoveHandler _bw.ProgressChanged, AddressOf SyncWithGoogleCalendarComplete
+                RemoveHandler _browser.PreviewKeyDown, AddressOf Browser_PreviewKeyDown
+                ' Clearing both fields means a later CancelAllBackgroundTasks does not cancel or
+                ' unhook a sync that has already finished.
+                _bw = Nothing
+                _googleCalendarSync = Nothing
+            End Try
         End Sub
 
         Private Sub SyncWithGoogleCalendarDownloadEnded()
@@ -573,8 +583,8 @@ Namespace App.Payments
                 ' The row is read before it is deleted so that the event log entry and the Google
                 ' event id are still available once the database row is gone.
                 Dim appDs As AppointmentDS = AppointmentBO.GetAppointmentByID(id, Nothing)
-                ' A failed delete throws into the Catch below, which only logs it, so the page
-                ' gets no error from DeleteTask.
+                ' A failed delete throws into the Catch below, which logs it and passes it on to
+                ' the page.
                 If Not AppointmentBO.DeleteByID(id, Nothing) Then Throw New Exception("Ошибка при удалении")
 
                 ' When no row was found, the delete is still attempted, but no log entry is
@@ -608,10 +618,11 @@ Namespace App.Payments
                 End If
 
             Catch ex As Exception
-                ' Any failure here is only logged. The id is still Guid.Empty if parsing failed,
-                ' and the local row may already be deleted when the Google step fails.
-                _log.ErrorFormat("Ошибка при удалении - {0}", id)
-                Return
+                ' Any failure here is logged and passed on to the page. The id is still Guid.Empty
+                ' if parsing failed, and the local row may already be deleted when the Google step
+                ' fails.
+                _log.ErrorFormat("Ошибка при удалении - {0}: {1}", id, ex)
+                Throw New BOException("Ошибка при удалении мероприятия", ex)
             End Try
         End Sub
 
