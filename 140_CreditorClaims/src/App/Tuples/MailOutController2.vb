@@ -509,7 +509,7 @@ Public Class MailOutController2
                         Select Case ResultToQuestionIsExistindCommentAboutMailOut
                             Case MailOutCommentStatus.Rewrite
                                 ' Each row is saved separately. A failure on one row is logged and
-                                ' the loop continues with the rest.
+                                ' shown, and the loop continues with the rest.
                                 ReplaceCommentInMailOut(row.mail_id, newComment)
                             Case MailOutCommentStatus.Append
                                 ' Appending puts the new text on its own line after the old one.
@@ -558,8 +558,9 @@ Public Class MailOutController2
 
             MailOutBO.Update(mailDataSet, Nothing, Nothing)
         Catch ex As Exception
-            ' Errors are only logged, so the user is not told that a comment was not saved.
+            ' Errors are logged and shown to the user, so an unsaved comment is not missed.
             log.ErrorFormat("Ошибка при добавлении комментария для исходящего: {0}", ex)
+            Alert.ShowErrorBox(ex)
         End Try
     End Sub
 
