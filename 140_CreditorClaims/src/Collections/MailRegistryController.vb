@@ -375,6 +375,7 @@ Public Class MailRegistryController
             Next
 
             Dim lTransaction As IDbTransaction = Nothing
+            Dim lCommitted As Boolean = False
             Try
 
                 lTransaction = OBVEVO.Data.DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
@@ -392,12 +393,13 @@ Public Class MailRegistryController
                 MailRegistryBO.UpdateAll(registryDs, lTransaction)
 
                 lTransaction.Commit()
+                lCommitted = True
                 'Удаляем партию в АПИ Почты России
                 If _isSpecialMailRussianPost AndAlso batchIds.Any Then
                     RussianPostBatchService.DeleteShipments(batchIds)
                 End If
             Catch ex As Exception
-                If lTransaction IsNot Nothing Then lTransaction.Rollback()
+                If lTransaction IsNot Nothing AndAlso Not lCommitted Then lTransaction.Rollback()
                 Logger.Error(ex)
                 Alert.Error(ex.Message, ex)
             End Try
