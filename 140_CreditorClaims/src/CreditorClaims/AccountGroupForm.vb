@@ -61,7 +61,7 @@ Public Class AccountGroupForm
     Public Function CreateDebtorBankAccount() As String Implements IAccountGroupProps.CreateDebtorBankAccount
         Dim bridge = New DebtorAccountBridge()
         Dim manProcId = DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId
-        Dim form = New FormDebtorAccount(_reportDate, _balanceDate, bridge, _accountDataSet, manProcId, _contextId, WorkspaceState.CurrentUser.Id, False, False, False)
+        Using form = New FormDebtorAccount(_reportDate, _balanceDate, bridge, _accountDataSet, manProcId, _contextId, WorkspaceState.CurrentUser.Id, False, False, False)
         ' NewRow only creates a detached row, so the data set gains no row here.
         Dim debtorAccount As DeptorAccountDS.DeptorAccountRow = CType(_accountDataSet.DeptorAccount.NewRow(), DeptorAccountDS.DeptorAccountRow)
         debtorAccount.account_type = 3L
@@ -83,6 +83,7 @@ Public Class AccountGroupForm
             End If
 
         End If
+        End Using
 
         Return String.Empty
     End Function
