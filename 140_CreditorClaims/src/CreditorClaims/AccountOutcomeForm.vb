@@ -232,6 +232,9 @@ Public Class AccountOutcomeForm
         ' "не добавлять" is the page's option for recording no creditor claim. The same exact text
         ' is compared in three places.
         If Not claimQueue("name").Equals("не добавлять") Then
+            If _claimId.Equals(Guid.Empty) AndAlso Not transactionRow.Iscur_claim_idNull Then
+                _claimId = transactionRow.cur_claim_id
+            End If
             If _claimId.Equals(Guid.Empty) Then
                 claimId = Guid.NewGuid()
                 DBCommon.SetDbValue(transactionRow, "cur_claim_id", claimId.ToString(), DBCommon.DBTypeEnum.Guid)
@@ -378,6 +381,7 @@ Public Class AccountOutcomeForm
         If recipientContact.Contact.Count > 0 Then
             _contact_id = recipientContact.Contact(0).contact_id
         Else
+            _contact_id = Guid.Empty
             If Not accountGroup("name").Equals("Собственные средства АУ") AndAlso Not claimQueue("name").Equals("не добавлять") Then
                 Alert.Info(Me, "Для сохранения расхода с отражением его в текущих требованиях, необходимо выбрать получателя из списков контрагентов")
             End If
@@ -402,7 +406,9 @@ Public Class AccountOutcomeForm
             ' The queue code is passed as text in the Sum parameter. claimId is the same value
             ' written to cur_claim_id above, so the saved transaction points to the claim created
             ' there.
-            LoadStepsCreateClaimCur(CStr(que), claimId, transactionRow.transaction_id, outcome)
+            If _claimId.Equals(Guid.Empty) Then
+                LoadStepsCreateClaimCur(CStr(que), claimId, transactionRow.transaction_id, outcome)
+            End If
         End If
         Return True
     End Function
@@ -707,8 +713,9 @@ Public Class AccountOutcomeForm
     Public Function NewBankAccount() As Boolean Implements IAccountTransactionOutcome.NewBankAccount
 
 
-        Dim acpm As New DeptorAccountForm(AMAState.DebtorID, DeptorAccountBO.GetByDeptorId(AMAState.DebtorID), Nothing, True, False, Guid.Empty, _manProcId)
-        Return acpm.ShowDialog(Me)
+        Using acpm As New DeptorAccountForm(AMAState.DebtorID, DeptorAccountBO.GetByDeptorId(AMAState.DebtorID), Nothing, True, False, Guid.Empty, _manProcId)
+            Return acpm.ShowDialog(Me)
+        End Using
 
     End Function
 
