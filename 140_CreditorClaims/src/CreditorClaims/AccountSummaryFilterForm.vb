@@ -66,6 +66,7 @@ Public Class AccountSummaryFilterForm
     cbShowOutcomes.Checked = currentSettings.ShowOutcomes
     cbShowUnacceptedOutcomes.Checked = currentSettings.ShowUnacceptedOutcomes
     cbShowFirst50Rows.Checked = currentSettings.ShowFirst50Rows
+    showFirst50RowsState = Nothing
 
     If currentSettings.UseShowAllSettings Then
       radShowAll.Checked = True
@@ -86,7 +87,7 @@ Public Class AccountSummaryFilterForm
   Private Function DateFilterIsValid() As Boolean
     Dim result As Boolean = True
 
-    If Not cbShowForAllTime.Checked Then
+    If Not cbShowForAllTime.Checked AndAlso Not radShowAll.Checked Then
 
       Dim beginDateIsvalid As Boolean = OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbDateBegin, False)
       Dim endDateIsValid As Boolean = OBVEVO.Common.Validation.ValidationContext.DateIsValid(mtbDateEnd, False)
@@ -182,7 +183,7 @@ Public Class AccountSummaryFilterForm
   Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles btnOk.Click
     If DateFilterIsValid() Then
 
-      ' showFirst50RowsState is set only by the checkbox's CheckedChanged event. Analytics is
+      ' showFirst50RowsState gets a value only when the user toggles the checkbox. Analytics is
       ' therefore sent only after that event has fired, and only in custom settings mode.
       If showFirst50RowsState.HasValue AndAlso Not radShowAll.Checked Then
         SendGoogleAnalyticEvent()
