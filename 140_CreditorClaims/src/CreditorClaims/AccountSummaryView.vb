@@ -317,11 +317,11 @@ Partial Public Class AccountSummaryView
     End Sub
 
     ''' <summary>
-    ''' At 96 DPI or below this returns _height_filters unchanged. Above that it is multiplied by
-    ''' DpiX/96.
+    ''' At 96 DPI or below this returns the unscaled 20, the same as _height_filters. Above that the
+    ''' unscaled 20 is multiplied by DpiX/96.
     ''' </summary>
     Private Function GetDpiScaledInfoHeight() As Integer
-        Dim infoHeight As Integer = _height_filters
+        Dim infoHeight As Integer = 20
 
         Using g = CreateGraphics()
             Dim dpiX As Integer = CInt(g.DpiX)
@@ -788,6 +788,9 @@ Partial Public Class AccountSummaryView
     ''' </summary>
     Private Sub InitializeFilters()
         If _prevViewDossierId <> AMAState.DebtorID Then ' Сведения о должнике изменились
+            _inn = String.Empty
+            _ogrn = String.Empty
+            _snils = String.Empty
             Dim prevdeptroDS = DeptorBO.GetById(AMAState.DebtorID)
             If prevdeptroDS.Deptor.Count > 0 Then
                 Dim prevDeptorRow = prevdeptroDS.Deptor(0)
