@@ -90,7 +90,7 @@ Partial Public Class AccountTransactionForm
                     SetDbValue(transRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
                     SetDbValue(transRow, "amount", "-" + Double.Parse(tbAmount.Text.Trim, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                     SetDbValue(transactionRow2nd, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
-                    SetDbValue(transactionRow2nd, "amount", tbAmount.Text, DBTypeEnum.Double)
+                    SetDbValue(transactionRow2nd, "amount", Double.Parse(tbAmount.Text.Trim, NumberStyles.Currency).ToString, DBTypeEnum.Double)
 
                     SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                     SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
@@ -114,7 +114,7 @@ Partial Public Class AccountTransactionForm
                     SetDbValue(transRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
                     SetDbValue(transRow, "amount", Double.Parse(tbAmount.Text, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                     SetDbValue(transactionRow2nd, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, NameIdComboItem).ID), DBTypeEnum.Guid)
-                    SetDbValue(transactionRow2nd, "amount", "-" + tbAmount.Text.Trim, DBTypeEnum.Double)
+                    SetDbValue(transactionRow2nd, "amount", "-" + Double.Parse(tbAmount.Text.Trim, NumberStyles.Currency).ToString, DBTypeEnum.Double)
                     SetDbValue(transRow, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                     SetDbValue(transactionRow2nd, "outcome_is_confirmed", cbIsConfirmed.Checked, DBTypeEnum.Boolean)
                     SetDbValue(transRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
@@ -293,9 +293,8 @@ Partial Public Class AccountTransactionForm
 
         Dim newSum As Decimal = Decimal.Parse(tbAmount.Text.Trim, NumberStyles.Currency)
         Dim currentSumPaid = ClaimHistoryHelper.GetTotalPaid(GetCreditorRegistryDS)
-        ' Count covers every row of the table, including rows marked deleted, unlike the filtered
-        ' lookup above.
-        Dim currentSumPaidCount = GetCreditorRegistryDS.CreditorClaimHistory.Count
+        ' Rows marked deleted are not counted, like in the lookup above.
+        Dim currentSumPaidCount = GetCreditorRegistryDS.CreditorClaimHistory.Where(Function(ch) ch.RowState <> DataRowState.Deleted).Count()
 
         ' A repayment is an outcome other than the one that created the claim, and it must have a
         ' matching history row. Without that row the outcome is treated as the one that created
