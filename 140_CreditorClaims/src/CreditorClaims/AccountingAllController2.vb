@@ -447,7 +447,7 @@ Public Class AccountingAllController2
 
         ' Needs a current row. A missing one throws, and DoCommand shows the error box.
         Dim transactionId As Guid = Me.AMAState.CurrentRow("transaction_id")
-        Me.CloneTransaction(transactionId, False)
+        Me.CloneTransaction(transactionId, CType(Me.AMAState.CurrentRow("transaction_type"), OBVEVO.Data.DBCommon.AccountingTypeEnum))
     End Sub
 
     Private Sub CloneTransaction(ByVal transactionId As Guid, ByVal transactionType As OBVEVO.Data.DBCommon.AccountingTypeEnum)
@@ -541,7 +541,7 @@ Public Class AccountingAllController2
 
         If noteColumn IsNot Nothing Then
             '30 - чтобы влезала на полосу прокрутки
-            Dim freeWidth As Integer = (gridWidth + left + right) - 30 - visibleColumnsWidth
+            Dim freeWidth As Integer = (gridWidth - left - right) - 30 - visibleColumnsWidth
             ' A negative result is clamped to 0.
             noteColumn.Width = IIf(freeWidth >= 0, freeWidth, 0)
 
