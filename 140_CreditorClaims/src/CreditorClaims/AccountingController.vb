@@ -340,7 +340,7 @@ Public Class AccountingController
         ' The loop starts at Retry so the body runs once. A new form opens again for any result
         ' other than Cancel, OK or None.
         While (res <> Windows.Forms.DialogResult.Cancel) AndAlso Not res = Windows.Forms.DialogResult.OK AndAlso Not res = Windows.Forms.DialogResult.None
-            Dim frm As New AccountTransactionForm(Me.AMAState.ManProcId, dificationId, AccountingViewState.AccountingAccount, cal_group_title, False, False, True, False, Nothing, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
+            Using frm As New AccountTransactionForm(Me.AMAState.ManProcId, dificationId, AccountingViewState.AccountingAccount, cal_group_title, False, False, True, False, Nothing, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
             res = frm.ShowDialog(Me.AMAState.MainForm)
             If res = Windows.Forms.DialogResult.OK Then
                 DoCommand("Refresh")
@@ -364,6 +364,7 @@ Public Class AccountingController
                     SelectedClaim.ShowDialog()
                 End If
             End If
+            End Using
         End While
     End Sub
 
@@ -720,6 +721,7 @@ Public Class AccountingController
         Dim IsStartSaldoDeleted As Boolean = False
         Dim tmpStartSaldoFileName As String = System.IO.Path.GetTempFileName()
         Dim tmpStartSaldoWriter As New System.IO.StreamWriter(tmpStartSaldoFileName)
+        Try
         Dim Logs As New LogsDS
         Dim LogsCon As New LogsController(Logs)
         Dim iCountStartSaldo As Integer = 0
@@ -959,6 +961,10 @@ Public Class AccountingController
                 Delete_AccountTransiction(PledgeCreit, ListDeletedTransactions, deletedCreditClaims, deletedRepayments, LogsCon, False, False, DeptorDebtDs, CloneCorrectionDic)
             End If
         End If
+        Finally
+            tmpStartSaldoWriter.Dispose()
+            System.IO.File.Delete(tmpStartSaldoFileName)
+        End Try
     End Sub
 
 
