@@ -218,7 +218,7 @@ Namespace CreditorClaims
             Dim currentRow As OBVEVO.Data.ViewDocumentsDS.ViewDocumentsRow = ActionViewState.CurrentRow2
 
             Dim frmr As New DocumentTemplateForm.TemplateRequest(Nothing, DocumentTemplateForm.TemplateMode.NewTemplate, "")
-            Dim frmTemplate As New DocumentTemplateForm(frmr)
+            Using frmTemplate As New DocumentTemplateForm(frmr)
 
             ' Nothing is linked or opened unless the dialog returns OK.
             If (frmTemplate.ShowDialog() = DialogResult.OK) Then
@@ -238,6 +238,7 @@ Namespace CreditorClaims
                     End If
                 End If
             End If
+            End Using
         End Sub
 
         Private Sub DoShowDocument()
@@ -307,7 +308,7 @@ Namespace CreditorClaims
             ' Expects the lookup by manager, procedure and debtor to return at least one row. An
             ' empty result makes the indexer throw.
             Dim manProcid As Guid = managerProcedureDS.ManagerProcedure(0).manproc_id
-            Dim frm As New ActionDocumentForm(manProcid,
+            Using frm As New ActionDocumentForm(manProcid,
                                            selectedRow.action_id,
                                            Guid.Empty,
                                            AMAState.MainForm,
@@ -318,6 +319,7 @@ Namespace CreditorClaims
             If frm.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                 DoCommand("Refresh")
             End If
+            End Using
         End Sub
 
         Private Sub DoNewAction()
@@ -336,7 +338,7 @@ Namespace CreditorClaims
 
             ' Guid.Empty for the action ID means a new action is created for the current manager,
             ' procedure and debtor.
-            Dim frmAllFields As ActionTemplateForm2 = New ActionTemplateForm2(
+            Using frmAllFields As ActionTemplateForm2 = New ActionTemplateForm2(
                 WorkspaceState.CurrentManagerId,
                 AMAState.ProcedureID,
                 AMAState.DebtorID,
@@ -345,6 +347,7 @@ Namespace CreditorClaims
             If frmAllFields.ShowDialog(AMAState.MainForm) = DialogResult.OK Then
                 DoCommand("Refresh")
             End If
+            End Using
         End Sub
 
         Protected Overrides Sub DoPrint()
