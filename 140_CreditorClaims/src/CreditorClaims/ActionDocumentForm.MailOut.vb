@@ -161,7 +161,7 @@ Namespace CreditorClaims
         ' creation log is written. The dialog path writes no log.
         If Not Settings.Instance.ASomeContactInPackage OrElse (Settings.Instance.ASomeContactInPackage AndAlso allowMailOutForm) Then
             If RecepientDeliveryID = 1 AndAlso ma <> Guid.Empty Then
-                Dim M As New MailRegistryForms.MailOutForm(_managerProcedureId, ma, Guid.Empty, Guid.Empty, False, True, Nothing, 0)
+                Using M As New MailRegistryForms.MailOutForm(_managerProcedureId, ma, Guid.Empty, Guid.Empty, False, True, Nothing, 0)
                 ' Cancelling removes the record just created and returns Guid.Empty as the id,
                 ' which means nothing was registered.
                 If M.ShowDialog(Me) = DialogResult.OK Then
@@ -170,6 +170,7 @@ Namespace CreditorClaims
                     MailOutBO.Delete(ma)
                     res = New MailOutResult(Guid.Empty, "________________")
                 End If
+                End Using
             End If
         Else
             res = New MailOutResult(dr.mail_id, MailNumber)
@@ -285,7 +286,7 @@ Namespace CreditorClaims
 
         Dim m2 As Guid = MailOtherBO.Create(ds, Nothing)
         If RecepientDeliveryID = 1 AndAlso m2 <> Guid.Empty Then
-          Dim M As New MailRegistryForms.MailPropertiesForm(_managerProcedureId, m2, DBCommon.MailOtherType.Correspondence, Guid.Empty, False)
+          Using M As New MailRegistryForms.MailPropertiesForm(_managerProcedureId, m2, DBCommon.MailOtherType.Correspondence, Guid.Empty, False)
           ' As in the outgoing registry, cancelling deletes the new record and returns Guid.Empty
           ' as the id.
           If M.ShowDialog(Me) = DialogResult.OK Then
@@ -294,6 +295,7 @@ Namespace CreditorClaims
             MailOtherBO.Delete(m2)
             res = New MailOutResult(Guid.Empty, "________________")
           End If
+          End Using
         End If
       End If
 
