@@ -75,7 +75,7 @@ Partial Public Class ActionDocumentForm
         Dim availableMailOutId As Guid = MailOutBO.Create(availableMailOutTable)
 
         If showMailOutForm Then
-            Dim availableMailOutForm As New MailRegistryForms.MailOutForm(_managerProcedureId, availableMailOutId, Guid.Empty, Nothing, False, True, Nothing, 0)
+            Using availableMailOutForm As New MailRegistryForms.MailOutForm(_managerProcedureId, availableMailOutId, Guid.Empty, Nothing, False, True, Nothing, 0)
             If availableMailOutForm.ShowDialog(Me) = DialogResult.OK Then
                 ' The number comes from the form's text box, so an edit made in the dialog wins
                 ' over the generated number.
@@ -84,6 +84,7 @@ Partial Public Class ActionDocumentForm
                 MailOutBO.Delete(availableMailOutId)
                 CreateMailOutRecord = Nothing
             End If
+            End Using
         Else
             WriteCreationLog(availableMailOutRow)
             CreateMailOutRecord = New MailOutResult(availableMailOutRow.mail_id, mailNumber)
