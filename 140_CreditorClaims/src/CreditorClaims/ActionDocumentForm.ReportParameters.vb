@@ -374,11 +374,9 @@ Partial Public Class ActionDocumentForm
                 Dim debtorDebtsId As Guid = CType(dId, Guid)
                 dtDoc = Date.Now.AddSeconds(_generationContext.arDIds.IndexOf(debtorDebtsId))
                 Dim dsd As DeptorsDebtDS = DeptorDebtsBO.GetByID(debtorDebtsId, Nothing)
-                ' Unlike the creditor branch, this works on the shared parameter cache itself
-                ' rather than a copy. Each debt overwrites the shared rows, the copy at the end of
-                ' the pass captures that debt's values, and the cache keeps the last debt's values
-                ' afterwards.
-                Dim ic As InternalDS = _generationContext.paramCache
+                ' Like the creditor branch, each debt works on its own copy of the parameter
+                ' cache, so values set for one debt never reach the next or the shared cache.
+                Dim ic As InternalDS = CType(_generationContext.paramCache.Copy, InternalDS)
                 Dim debitorName As String = String.Empty
                 For Each row As DataRow In ic.Props.Rows
                     Dim dataName As String = CType(row(2), String).ToLower()
@@ -676,7 +674,7 @@ Partial Public Class ActionDocumentForm
                         Else
                             If _generationContext.arAIIds.Count > 0 Then
                                 Dim al As New ArrayList
-                                al.Add(recipient)
+                                al.Add(ContactSearchId)
                                 GenerateAgendaPackage(al, itemId, dtDoc)
                             Else
                                 GenerationBO.SetParamsForAgendaAndRepr(_managerProcedureId, ContactSearchId, _generationContext.paramCache.Props, Nothing, itemId)
@@ -799,9 +797,9 @@ Partial Public Class ActionDocumentForm
 
                         'total_penny Копейки на самую мелкую единицу (например, рубли)
                         Dim totalPennyNode = doc.CreateElement("total_penny")
-                        ' Kopecks are the fractional part times 100, truncated and padded to two
-                        ' digits. Example: 10.25 gives "25".
-                        totalPennyNode.InnerText = String.Format("{0:00}", Math.Truncate((totalSum - Math.Truncate(totalSum)) * 100))
+                        ' Kopecks are the total in kopecks, rounded, taken modulo 100 and padded to
+                        ' two digits. Example: 10.25 gives "25".
+                        totalPennyNode.InnerText = String.Format("{0:00}", Math.Round(totalSum * 100) Mod 100)
                         groupNode.AppendChild(totalPennyNode)
 
                         ' emptyTable is added when no group has a live item. multiTable is added
@@ -862,9 +860,9 @@ Partial Public Class ActionDocumentForm
                                     Dim jss As New JavaScriptSerializer
                                     Dim deal As Сделки = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Сделки)(DealJson)
 
-                                    nsb.AppendFormat("<name>" & deal.Контрагент.Наименование & "</name>\r\n")
-                                    nsb.AppendFormat("<inn>" & deal.Контрагент.Инн & "</inn>\r\n")
-                                    nsb.AppendFormat("<address>" & deal.Контрагент.Адрес & "</address>\r\n")
+                                    nsb.Append("<name>" & System.Security.SecurityElement.Escape(deal.Контрагент.Наименование) & "</name>\r\n")
+                                    nsb.Append("<inn>" & System.Security.SecurityElement.Escape(deal.Контрагент.Инн) & "</inn>\r\n")
+                                    nsb.Append("<address>" & System.Security.SecurityElement.Escape(deal.Контрагент.Адрес) & "</address>\r\n")
 
                                     Dim m As New Склонятель
                                     Dim creditorName = deal.Контрагент.Наименование
@@ -881,26 +879,26 @@ Partial Public Class ActionDocumentForm
                                     ' Only names recognised as personal names are declined.
                                     ' Organisation names appear unchanged in all three cases.
                                     creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Ablative, isFemaleFNO), deal.Контрагент.Наименование)
-                                    nsb.AppendFormat("<name_tp>" & creditorName & "</name_tp>\r\n")
+                                    nsb.Append("<name_tp>" & System.Security.SecurityElement.Escape(creditorName) & "</name_tp>\r\n")
                                     creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Genitive, isFemaleFNO), deal.Контрагент.Наименование)
-                                    nsb.AppendFormat("<name_rp>" & creditorName & "</name_rp>\r\n")
+                                    nsb.Append("<name_rp>" & System.Security.SecurityElement.Escape(creditorName) & "</name_rp>\r\n")
                                     creditorName = IIf(isPersonFNO, ExclusionWordsName.GetFIOToPadezh(deal.Контрагент.Наименование, Padezh.Dative, isFemaleFNO), deal.Контрагент.Наименование)
-                                    nsb.AppendFormat("<name_dp>" & creditorName & "</name_dp>\r\n")
+                                    nsb.Append("<name_dp>" & System.Security.SecurityElement.Escape(creditorName) & "</name_dp>\r\n")
 
                                     If (Not String.IsNullOrEmpty(deal.Договор.Название)) Then
-                                        nsb.AppendFormat("<name_dogovor>" & deal.Договор.Название & "</name_dogovor>\r\n")
+                                        nsb.Append("<name_dogovor>" & System.Security.SecurityElement.Escape(deal.Договор.Название) & "</name_dogovor>\r\n")
                                     Else
                                         nsb.AppendFormat("<name_dogovor>________________________</name_dogovor>\r\n")
                                     End If
 
                                     If (Not String.IsNullOrEmpty(deal.Договор.Номер)) Then
-                                        nsb.AppendFormat("<number_dogovor>" & deal.Договор.Номер & "</number_dogovor>\r\n")
+                                        nsb.Append("<number_dogovor>" & System.Security.SecurityElement.Escape(deal.Договор.Номер) & "</number_dogovor>\r\n")
                                     Else
                                         nsb.AppendFormat("<number_dogovor>____________</number_dogovor>\r\n")
                                     End If
 
                                     If (Not String.IsNullOrEmpty(deal.Договор.Дата)) Then
-                                        nsb.AppendFormat("<date_dogovor>" & deal.Договор.Дата & " г.</date_dogovor>\r\n")
+                                        nsb.Append("<date_dogovor>" & System.Security.SecurityElement.Escape(deal.Договор.Дата) & " г.</date_dogovor>\r\n")
                                     Else
                                         nsb.AppendFormat("<date_dogovor>__.__.____ г.</date_dogovor>\r\n")
                                     End If
@@ -928,7 +926,7 @@ Partial Public Class ActionDocumentForm
                                             strDealSumText = BuildTransferDescription(deal, True)
                                         End If
 
-                                        nsb.AppendFormat("<transfer_info>" & strDealSumText & "</transfer_info>\r\n")
+                                        nsb.Append("<transfer_info>" & strDealSumText & "</transfer_info>\r\n")
                                     End If
                                 Else
                                     nsb.AppendFormat("<name>________________</name>\r\n")
