@@ -54,7 +54,7 @@ Public Class ActionDocumentListItem
 
     Private Sub linkDelete_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkDelete.LinkClicked
         ' The row is read before Delete so the log records the link as it was.
-        Dim result = ActionDocumentBO.GetByDocumentId(Me.documentID, Nothing).ActionDocument.FirstOrDefault()
+        Dim result = ActionDocumentBO.GetByDocumentId(Me.documentID, Nothing).ActionDocument.FirstOrDefault(Function(r) r.action_id = Me.actionID AndAlso r.procedure_id = Me.procedureID)
         ActionDocumentBO.Delete(Me.procedureID, Me.actionID, Me.documentID)
         ActionDocumentLogger.LogDocumentAction(result, ActionType.DeleteRecord)
         ' The owning list rebuilds itself on this event.
