@@ -287,6 +287,8 @@ Public Class TemplateStatusCellViewer
 
 
     Public Function GetFittedHeight(ByVal cell As Xceed.Grid.Cell, ByVal mode As Xceed.Grid.AutoHeightMode) As Integer Implements Xceed.Grid.ICellViewer.GetFittedHeight
+        RemoveHandler CType(cell, Xceed.Grid.VisualGridElement).MouseEnter, AddressOf Cell_MouseEnter
+        RemoveHandler CType(cell, Xceed.Grid.VisualGridElement).MouseLeave, AddressOf Cell_MouseLeave
         AddHandler CType(cell, Xceed.Grid.VisualGridElement).MouseEnter, AddressOf Cell_MouseEnter
         AddHandler CType(cell, Xceed.Grid.VisualGridElement).MouseLeave, AddressOf Cell_MouseLeave
         Return check.Height
