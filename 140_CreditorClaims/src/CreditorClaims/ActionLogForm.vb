@@ -373,8 +373,9 @@ Public Class ActionLogForm
         ' Indexing _bindingSource by the grid row index relies on the grid showing rows in the
         ' binding source's order. Sorting is done by the query, not in the grid.
         Dim logRow As LogRowView = CType(_bindingSource.Item(CurRow), LogRowView)
-        Dim ActionFrm As New ActionLogInfoForm(logRow)
-        ActionFrm.ShowDialog(Me)
+        Using ActionFrm As New ActionLogInfoForm(logRow)
+            ActionFrm.ShowDialog(Me)
+        End Using
     End Sub
 #End Region
 
@@ -387,6 +388,9 @@ Public Class ActionLogForm
         cmbTypeAction.SelectedIndex = -1
         ' A new filter also drops SortBy and IsSortAscending.
         _filter = New UserActionLogFilter
+        If _sortColumnIndex > -1 Then DataGridView1.Columns(_sortColumnIndex).HeaderCell.SortGlyphDirection = SortOrder.None
+        _sortColumnIndex = -1
+        _sortOrder = SortOrder.None
 
         FillGridAction()
     End Sub
