@@ -130,10 +130,11 @@ Public Class ActionTemplateController
         Dim actionRow As ActionDS.ActionRow = AMAState.CurrentRow
         Dim action_id As Guid = Guid.Empty
         If Not custom Then action_id = actionRow.action_id
-        Dim form As New ActionTemplateForm2(Guid.Empty, AMAState.ProcedureID, Guid.Empty, action_id, False)
-        If form.ShowDialog(CType(AMAState, TemplateState2).FormActionTemplate) = DialogResult.OK Then
-            DoCommand("Refresh")
-        End If
+        Using form As New ActionTemplateForm2(Guid.Empty, AMAState.ProcedureID, Guid.Empty, action_id, False)
+            If form.ShowDialog(CType(AMAState, TemplateState2).FormActionTemplate) = DialogResult.OK Then
+                DoCommand("Refresh")
+            End If
+        End Using
     End Sub
 
     Private Sub NewProcess()
@@ -341,10 +342,11 @@ Public Class ActionTemplateController
         If state.ActivityItems.Count < 11 Then
             UiCommandHelper.ShowContextMenuAt(GetSelectProcMenu(), state.FormActionTemplate.toolbarMain, Control.MousePosition)
         Else
-            Dim form As New ProcedureListLookupForm(state.FormActionTemplate.toolbarMain)
-            If form.ShowDialog(state.FormActionTemplate) = DialogResult.OK Then
-                SetProcedure(form.ProcedureID)
-            End If
+            Using form As New ProcedureListLookupForm(state.FormActionTemplate.toolbarMain)
+                If form.ShowDialog(state.FormActionTemplate) = DialogResult.OK Then
+                    SetProcedure(form.ProcedureID)
+                End If
+            End Using
         End If
 
     End Sub
