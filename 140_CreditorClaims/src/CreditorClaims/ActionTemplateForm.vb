@@ -48,15 +48,15 @@ Namespace CreditorClaims
 		End Property
 
 		''' <summary>
-		''' Default property, so Me(x, y) reads it. True only if the point lies strictly inside the
-		''' screen showing this form. With bounds X=0, Width=1920, x must be 1..1919, so a point on
-		''' the left or top edge counts as off-screen.
+		''' Default property, so Me(x, y) reads it. True only if the point lies inside the
+		''' screen showing this form. With bounds X=0, Width=1920, x must be 0..1919, so a point on
+		''' the left or top edge counts as on-screen.
 		''' </summary>
 		Default Public ReadOnly Property IsInScreen(ByVal x As Integer, ByVal y As Integer) As Boolean
 			Get
 				Dim screen__1 As Screen = Screen.FromHandle(Me.Handle)
 
-				If x <= screen__1.Bounds.X OrElse x >= screen__1.Bounds.X + screen__1.Bounds.Width OrElse y <= screen__1.Bounds.Y OrElse y >= screen__1.Bounds.Y + screen__1.Bounds.Height Then
+				If x < screen__1.Bounds.X OrElse x >= screen__1.Bounds.X + screen__1.Bounds.Width OrElse y < screen__1.Bounds.Y OrElse y >= screen__1.Bounds.Y + screen__1.Bounds.Height Then
 					Return False
 				End If
 
