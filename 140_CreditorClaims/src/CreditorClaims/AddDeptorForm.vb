@@ -50,11 +50,11 @@ Namespace CreditorClaims
         End Sub
 
         ''' <summary>
-        ''' On the last step any close reports OK, Cancel included, because this runs after the
-        ''' Cancel button has set its own result.
+        ''' On the last step a close reports OK only once the record has been created, because
+        ''' this runs after the Cancel button has set its own result.
         ''' </summary>
         Private Sub FormAddDeptor_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-            If Me._currentStep = _stepPanels.Count - 1 Then
+            If Me._currentStep = _stepPanels.Count - 1 AndAlso Me._createdDeptorId <> Guid.Empty Then
                 Me.DialogResult = DialogResult.OK
             End If
         End Sub
