@@ -22,7 +22,7 @@ Public Class AddinInstaller
 
     Private Shared Function ExecuteInstall(startInfo As System.Diagnostics.ProcessStartInfo) As Boolean
         Try
-            Dim addinInstallProcess As New Process With {
+            Using addinInstallProcess As New Process With {
                 .StartInfo = startInfo
             }
             addinInstallProcess.Start()
@@ -31,6 +31,7 @@ Public Class AddinInstaller
             addinInstallProcess.WaitForExit(ExecuteTimeout)
 
             Return addinInstallProcess.ExitCode = 0
+            End Using
         Catch
             Return False
         End Try
