@@ -166,12 +166,12 @@ Public Class RequestSelectForm
         End If
 
         ' Смотрим длину строки, перерисовываем ее на несколько строк, если нужно
-
+        Using regularFont As New System.Drawing.Font(Me.cmbRecepients.Font, System.Drawing.FontStyle.Regular)
         If recipient.Length <= OneLineMaxLength Then
             ' 1-я строка
             e.Graphics.DrawString(
                 recipient,
-                New System.Drawing.Font(Me.cmbRecepients.Font, System.Drawing.FontStyle.Regular),
+                regularFont,
                 Brushes.Black,
                 New Rectangle(
                     e.Bounds.Left,
@@ -183,7 +183,7 @@ Public Class RequestSelectForm
             ' 2 строки
             e.Graphics.DrawString(
                 recipient,
-                New System.Drawing.Font(Me.cmbRecepients.Font, System.Drawing.FontStyle.Regular),
+                regularFont,
                 Brushes.Black,
                 New Rectangle(
                     e.Bounds.Left,
@@ -195,7 +195,7 @@ Public Class RequestSelectForm
             ' 3 строки
             e.Graphics.DrawString(
                 recipient,
-                New System.Drawing.Font(Me.cmbRecepients.Font, System.Drawing.FontStyle.Regular),
+                regularFont,
                 Brushes.Black,
                 New Rectangle(
                     e.Bounds.Left,
@@ -203,6 +203,7 @@ Public Class RequestSelectForm
                     e.Bounds.Width,
                     (Me.cmbRecepients.ItemHeight * 3)))
         End If
+        End Using
 
     End Sub
 
@@ -265,7 +266,7 @@ Public Class RequestSelectForm
 
         If foundIndex <> -1 Then
             cmbMailOuts.SelectedIndex = foundIndex
-        Else
+        ElseIf cmbMailOuts.Items.Count > 0 Then
             ' If no item has matching text, the first letter of the list is selected instead.
             cmbMailOuts.SelectedIndex = 0
         End If
