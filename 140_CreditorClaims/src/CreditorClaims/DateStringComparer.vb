@@ -5,9 +5,9 @@ Public Class DateStringComparer
         Implements IComparer.Compare
         Dim dt1 As DateTime = Nothing
         ' Unparsable text leaves MinValue, so such values sort before every real date.
-        DateTime.TryParse(x.ToString, dt1)
+        DateTime.TryParse(Convert.ToString(x), dt1)
         Dim dt2 As DateTime = Nothing
-        DateTime.TryParse(y.ToString, dt2)
+        DateTime.TryParse(Convert.ToString(y), dt2)
         Return dt1.CompareTo(dt2)
     End Function
 End Class
