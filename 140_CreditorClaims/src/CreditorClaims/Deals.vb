@@ -656,8 +656,8 @@ Namespace CreditorClaims
                 End If
                 BO.DeptorBO.SavePersonalDocumentsJSON(scanListStr, debitorId, Nothing, Nothing)
             Catch ex As Exception
-                ' Save errors are logged only. The caller is not told the save failed.
                 m_log.Error($"Произошла ошибка при сохранении списка документов должника (ИД: {debitorId}).", ex)
+                Throw
             End Try
         End Sub
 
