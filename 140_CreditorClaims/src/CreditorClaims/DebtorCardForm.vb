@@ -208,6 +208,7 @@ Public Class DebtorCardForm
             ' The edited row is passed first and the pre-edit copy second.
             ActionLogController.TrySaveDebtorBankCardInfoInDB(_processId, _managerId, ActionType.EditRecord, debtorBankCardOldRow, debtorBankCardOldCopyRow)
         End If
+        UpdateContactStateByCard(deserializedResult)
         ' Only a completed save returns OK. Closing through CloseDebtorCardExternal returns
         ' without OK.
         DialogResult = DialogResult.OK
