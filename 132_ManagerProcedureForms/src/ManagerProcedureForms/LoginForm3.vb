@@ -96,8 +96,8 @@ Namespace ManagerProcedureForms
 			Me.Cursor = Cursors.WaitCursor
 			Me.CreateLoginUI()
 			Dim oScreen As Screen = Screen.FromHandle(Me.Handle)
-			Me.Left = ((oScreen.Bounds.Width) - (Me.Width)) \ 2
-			Me.Top = ((oScreen.Bounds.Height) - (Me.Height)) \ 2
+			Me.Left = oScreen.Bounds.Left + ((oScreen.Bounds.Width) - (Me.Width)) \ 2
+			Me.Top = oScreen.Bounds.Top + ((oScreen.Bounds.Height) - (Me.Height)) \ 2
 			_startupAction = PrepareStartup()
 			' Auto-login runs only when startup resolved to Open. The stored login and hash are
 			' validated first, and an invalid hash is cleared so the next start asks for a
