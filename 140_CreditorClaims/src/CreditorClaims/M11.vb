@@ -99,9 +99,10 @@ Namespace CreditorClaims
                 ' removed from the WHERE text before it is passed on.
                 filterParams.FilterWhere = Regex.Replace(filterParams.FilterWhere, "Registry.filter_queue = @\w+", "")
                 filterParams.FilterWhere = Regex.Replace(filterParams.FilterWhere, "Registry.filter_part = @\w+", "")
-                ' Removing a predicate leaves two conjunctions side by side; this collapses each
-                ' run of repeated AND/and.
-                filterParams.FilterWhere = Regex.Replace(filterParams.FilterWhere, "((and|AND)+ +(and|AND)+)+", "")
+                ' Removing a predicate leaves conjunctions side by side; this collapses each run
+                ' of repeated AND/and into a single AND, and drops it where it follows WHERE.
+                filterParams.FilterWhere = Regex.Replace(filterParams.FilterWhere, "(and|AND)( +(and|AND))+", "AND")
+                filterParams.FilterWhere = Regex.Replace(filterParams.FilterWhere, "WHERE +AND ", "WHERE ")
 
                 Dim otherParams As New ArrayList()
                 For Each p As IDbDataParameter In filterParams.FilterParams
