@@ -384,7 +384,7 @@ Public Class ExtGridControl
         If Not Me.gohl Is Nothing Then
             row = Me.gohl.FindRow(Me.ContentViewGrid.Grid)
             If Not row Is Nothing AndAlso row.Visible Then
-                row.ParentGroup.Expand()
+                If Not row.ParentGroup Is Nothing Then row.ParentGroup.Expand()
                 Me.ContentViewGrid.Grid.FirstVisibleRow = row
             End If
         End If
@@ -395,7 +395,7 @@ Public Class ExtGridControl
         If Me.ContentViewState.CurrentIndex <> Guid.Empty Then
             row = GridRowHelper.FindRowById(Me.ContentViewGrid.Grid, Me.ContentViewState.CurrentIndex, Me.ContentViewState.IndexColumnName)
             If Not row Is Nothing Then
-                If Not row.ParentGroup.Collapsed AndAlso row.Visible Then
+                If (row.ParentGroup Is Nothing OrElse Not row.ParentGroup.Collapsed) AndAlso row.Visible Then
                     Me.ContentViewGrid.Grid.CurrentRow = row
                 End If
                 Me.ContentViewGrid.Grid.SelectedRows.Clear()
@@ -538,8 +538,8 @@ Public Class ExtGridControl
             If namedCFilter Is Nothing Then
                 ' Filters whose names contain these phrases are cleared without a warning, and
                 ' their saved settings are kept. Any other missing name triggers a warning, logs
-                ' the filters found in the database and deletes the saved entry, while
-                ' CurrentFilter keeps the value it already had.
+                ' the filters found in the database, deletes the saved entry and clears
+                ' CurrentFilter.
                 If filterSettings.Name.Contains("Четвертая очередь. ") OrElse
                         filterSettings.Name.Contains("Третья очередь. ") OrElse
                         filterSettings.Name.Contains("Собрания кредиторов") OrElse
@@ -560,6 +560,7 @@ Public Class ExtGridControl
                 End If
                 _log.Error("Из файла xml удален пользовательский фильтр с именем '" + filterSettings.Name + "'")
                 UserSettings.Instance.DeleteFilterSettings(filterSettings.Key)
+                Me.ContentViewState.CurrentFilter = Nothing
 
             Else
                 Me.ContentViewState.CurrentFilter = New FilterPair()
