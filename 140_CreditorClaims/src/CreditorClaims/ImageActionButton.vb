@@ -88,28 +88,29 @@ Public Class ImageActionButton
         End If
 
         If ShowBackground Then
-            e.Graphics.DrawImage(curImage, e.ClipRectangle)
+            e.Graphics.DrawImage(curImage, Me.ClientRectangle)
         End If
 
         Dim textSize = e.Graphics.MeasureString(Text, Me.Font)
         ' Centres the text: in a 120 px area, 60 px of text starts at 30.
-        Dim leftTextPosition = (e.ClipRectangle.Width - textSize.Width) / 2.0F
+        Dim leftTextPosition = (Me.ClientRectangle.Width - textSize.Width) / 2.0F
         Dim textBrush As Brush = New SolidBrush(ForeColor)
 
         If curImageAction Is Nothing Then
-            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
         ElseIf leftTextPosition < curImageAction.Width Then
-            e.Graphics.DrawImage(curImageAction, 7, (e.ClipRectangle.Height - curImageAction.Height) \ 2)
+            e.Graphics.DrawImage(curImageAction, 7, (Me.ClientRectangle.Height - curImageAction.Height) \ 2)
             If (Not String.IsNullOrEmpty(Text)) Then
-                e.Graphics.DrawString(Text, Font, textBrush, curImageAction.Width + 7, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+                e.Graphics.DrawString(Text, Font, textBrush, curImageAction.Width + 7, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
             End If
         Else
             ' Otherwise the icon sits midway in the space left of the text. Text at 40 with a 16
             ' px icon gives (40 - 16) / 2 = 12, plus twice the gap between measured text height
             ' and font height.
-            e.Graphics.DrawImage(curImageAction, 2.0F * (textSize.Height - Font.Height) + (leftTextPosition - curImageAction.Width) / 2.0F, (e.ClipRectangle.Height - curImageAction.Height) \ 2)
-            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+            e.Graphics.DrawImage(curImageAction, 2.0F * (textSize.Height - Font.Height) + (leftTextPosition - curImageAction.Width) / 2.0F, (Me.ClientRectangle.Height - curImageAction.Height) \ 2)
+            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
         End If
+        textBrush.Dispose()
 
         If ContainsFocus Then
             Dim dottedPen = New Drawing.Pen(Drawing.Color.Gray, 10)
