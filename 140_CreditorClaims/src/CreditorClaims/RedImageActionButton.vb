@@ -88,27 +88,28 @@ Public Class RedImageActionButton
         End If
 
         If ShowBackground Then
-            e.Graphics.DrawImage(curImage, e.ClipRectangle)
+            e.Graphics.DrawImage(curImage, Me.ClientRectangle)
         End If
 
         Dim textSize = e.Graphics.MeasureString(Me.Text, Me.Font)
         ' Centred start of the text: a 120 px area and 60 px of text give 30.
-        Dim leftTextPosition As Single = (e.ClipRectangle.Width - textSize.Width) / 2.0F
+        Dim leftTextPosition As Single = (Me.ClientRectangle.Width - textSize.Width) / 2.0F
         Dim textBrush As Brush = New SolidBrush(Me.ForeColor)
 
         If curImageAction Is Nothing Then
-            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
         ElseIf leftTextPosition < curImageAction.Width Then
-            e.Graphics.DrawImage(curImageAction, 7, (e.ClipRectangle.Height - curImageAction.Height) \ 2)
+            e.Graphics.DrawImage(curImageAction, 7, (Me.ClientRectangle.Height - curImageAction.Height) \ 2)
             If (Not String.IsNullOrEmpty(Text)) Then
-                e.Graphics.DrawString(Me.Text, Me.Font, textBrush, curImageAction.Width + 7, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+                e.Graphics.DrawString(Me.Text, Me.Font, textBrush, curImageAction.Width + 7, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
             End If
         Else
             ' Otherwise the icon is centred in the gap before the text, e.g. (40 - 16) / 2 = 12,
             ' shifted by twice the difference between measured text height and font height.
-            e.Graphics.DrawImage(curImageAction, 2.0F * (textSize.Height - Me.Font.Height) + (leftTextPosition - curImageAction.Width) / 2.0F, (e.ClipRectangle.Height - curImageAction.Height) \ 2)
-            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (e.ClipRectangle.Height - textSize.Height) / 2.0F)
+            e.Graphics.DrawImage(curImageAction, 2.0F * (textSize.Height - Me.Font.Height) + (leftTextPosition - curImageAction.Width) / 2.0F, (Me.ClientRectangle.Height - curImageAction.Height) \ 2)
+            e.Graphics.DrawString(Me.Text, Me.Font, textBrush, leftTextPosition, (Me.ClientRectangle.Height - textSize.Height) / 2.0F)
         End If
+        textBrush.Dispose()
 
         If ContainsFocus Then
             Dim dottedPen = New Drawing.Pen(Drawing.Color.Gray, 10)
