@@ -188,15 +188,14 @@ Namespace CreditorClaims
             Dim index As Integer = 1
             ' во всех img вставляем новые теги 
             For Each diagramImage As OBVEVO.Domain.FA.PhysBanruptcyDoc.DiagramImage In Images
-                ' Only the exact form <img data-src="Name.png" src=""/> is replaced. Name goes
-                ' into a regular expression unescaped, so "." matches any character and characters
-                ' such as "(" or "[" can make Regex.Replace throw.
+                ' Only the exact form <img data-src="Name.png" src=""/> is replaced, matched
+                ' literally.
                 Dim replacePattern As String = String.Format("<img data-src=""{0}"" src=""""/>", String.Format("{0}.png", diagramImage.Name))
                 Dim newImgTag As String = ConvertImageTag(diagramImage.Name, diagramImage.Width, diagramImage.Height, index, FilesFolderName)
 
                 ' Every matching placeholder is replaced, so a repeated placeholder gets the same
                 ' shape id each time.
-                resultContent = Text.RegularExpressions.Regex.Replace(resultContent, replacePattern, newImgTag)
+                resultContent = resultContent.Replace(replacePattern, newImgTag)
                 index += 1
             Next
 
@@ -211,9 +210,9 @@ Namespace CreditorClaims
             ' File.CreateText overwrites any filelist.xml left by an earlier export.
             Dim sw As IO.StreamWriter = IO.File.CreateText(IO.Path.Combine(FilesDirectory, "filelist.xml"))
             sw.WriteLine("<xml xmlns:o=""urn:schemas-microsoft-com:office:office"">")
-            ' The HRef is relative to the files folder; with FilesFolderName "Report1_files" it
-            ' reads "../Report1_files.html".
-            sw.WriteLine(String.Format("<o:MainFile HRef=""../{0}.html""/>", FilesFolderName))
+            ' The HRef is relative to the files folder; with ReportName "Report1" it reads
+            ' "../Report1.html".
+            sw.WriteLine(String.Format("<o:MainFile HRef=""../{0}.html""/>", ReportName))
             For Each item As OBVEVO.Domain.FA.PhysBanruptcyDoc.DiagramImage In Images
                 ' Every image is listed, including those SaveImages failed to write.
                 sw.WriteLine(String.Format("<o:File HRef=""{0}.png""/>", item.Name))
