@@ -509,7 +509,7 @@ Namespace CreditorClaims
 
                             Else
 
-                                Dim sFormat As New StringFormat(StringFormatFlags.NoWrap)
+                                Using sFormat As New StringFormat(StringFormatFlags.NoWrap)
 
                                 Select Case Me.DataGridTableStyle.GridColumnStyles.Item(column).Alignment
                                     Case HorizontalAlignment.Center
@@ -519,6 +519,7 @@ Namespace CreditorClaims
                                 End Select
 
                                 g.DrawString(strval.Substring(0, j), textfont, foreBrush, bounds, sFormat)
+                                End Using
                             End If
                         Catch ex As Exception
                             Console.WriteLine(ex.Message.ToString)
