@@ -198,9 +198,8 @@ Namespace CreditorClaims
         End Sub
 
         Private Sub OnGroupAdded(ByVal sender As Object, ByVal e As GroupAddedEventArgs)
-            ' The grid row's Index is used as a position in the bound DataTable, so this assumes
-            ' grid rows and table rows share the same order.
-            Dim itemListRow As ItemListDS.ItemListRow = CType(CType(Me.ContentViewGrid.Grid.DataSource, DataTable).Rows(e.DataRow.Index), ItemListDS.ItemListRow)
+            ' The source row is taken from the grid row's bound object.
+            Dim itemListRow As ItemListDS.ItemListRow = CType(CType(e.DataRow.SourceObject, DataRowView).Row, ItemListDS.ItemListRow)
 
             ' Group has been added
             If Not itemListRow.Isg_iscustomNull() AndAlso itemListRow.g_iscustom Then
@@ -215,7 +214,7 @@ Namespace CreditorClaims
         Private Sub OnGroupInfoClick(ByVal groupRow As CustomGroupManagerRow)
             ' На строке уточнения показа получаем значение строки текущей группы 
             Dim dataRow As Xceed.Grid.DataRow = groupRow.ParentGroup.GetSortedDataRows(True)(0)
-            Dim row As Object = CType(Me.ContentViewGrid.Grid.DataSource, DataTable).Rows(dataRow.Index)
+            Dim row As Object = CType(dataRow.SourceObject, DataRowView).Row
             ' If the table row is not an ItemListRow, the click does nothing.
             If TypeOf row Is ItemListDS.ItemListRow Then
                 CurrentController.EditRow(CType(row, ItemListDS.ItemListRow))
@@ -269,7 +268,7 @@ Namespace CreditorClaims
             ' A row belongs to the group when the text of its grouped-by field equals the group
             ' title.
             Return rows.Where(Function(row)
-                                  Return CType(row, Xceed.Grid.DataRow).Cells.Item(groupByField).Value.ToString() = groupTitle
+                                  Return Convert.ToString(CType(row, Xceed.Grid.DataRow).Cells.Item(groupByField).Value) = groupTitle
                               End Function).ToList()
         End Function
 
