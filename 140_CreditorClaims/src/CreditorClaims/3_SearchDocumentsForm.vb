@@ -325,7 +325,11 @@ Public Class AddNewRow
             Dim str As String = cell.Value.ToString
             Dim size As SizeF = e.Graphics.MeasureString(str, cell.Font)
 
-            PaintString(e, cell, x, Xceed.Grid.HorizontalAlignment.Left)
+            If bAddNew Then
+                e.Graphics.DrawString(str, cell.Font, brush, x, (e.ClientRectangle.Height - size.Height) / 2)
+            Else
+                PaintString(e, cell, x, Xceed.Grid.HorizontalAlignment.Left)
+            End If
         End Using
     End Sub
 
