@@ -15,7 +15,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
     ''' editors after it. Returns False only when that dialog is dismissed.
     ''' </summary>
     Public Function AddTransactionForObjectKM(manProcId As Guid, accountID As Guid, productId As Guid, doAfterSave As Boolean, infoText As String, id As String, Sum As String, deposit As Double, Optional isPosted As Boolean = False) As Boolean Implements ISaleObjectKMBridge.AddTransactionForObjectKM
-        Dim depositForm As New FormWithInputForDepositField(deposit)
+        Using depositForm As New FormWithInputForDepositField(deposit)
         depositForm.ShowDialog()
 
         ' Ignore is accepted as well as OK, so both buttons go on to book the income.
@@ -44,7 +44,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
 
             ' Инсертим в таблицу транзакций
             Dim accDS As AccountDS = AccountTransactionBO.CreateNewIncomeForSaleObject(manProcId, accountID, incomeSumm, Details, productId, doAfterSave, isPosted)
-            Dim accountTransactionEditor As New AccountTransactionForm(manProcId, accDS.AccountTransaction(0), accDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
+            Using accountTransactionEditor As New AccountTransactionForm(manProcId, accDS.AccountTransaction(0), accDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
 
             accountTransactionEditor.ShowDialog()
             If accountTransactionEditor.DialogResult = DialogResult.OK Then
@@ -55,18 +55,22 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
                     ' A single transfer row opens in the row editor. Several rows open in the
                     ' dataset editor. With no rows, no editor opens.
                     If accTransferDS.AccountTransaction.Count = 1 Then
-                        Dim AccTrEditor As New AccountTransactionForm(manProcId, accTransferDS.AccountTransaction(0), accTransferDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
+                        Using AccTrEditor As New AccountTransactionForm(manProcId, accTransferDS.AccountTransaction(0), accTransferDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
                         AccTrEditor.ShowDialog()
+                        End Using
                     ElseIf accTransferDS.AccountTransaction.Count > 1 Then
-                        Dim AccTrEditor2 As New AccountTransactionForm(manProcId, accTransferDS, accTransferDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
+                        Using AccTrEditor2 As New AccountTransactionForm(manProcId, accTransferDS, accTransferDS.AccountTransaction(0).transaction_type, False, False, False, True, Nothing)
                         AccTrEditor2.ShowDialog()
+                        End Using
                     End If
                 End If
             End If
+            End Using
             Return True
         Else
             Return False
         End If
+        End Using
     End Function
 
     Public Sub OpenAccountTransactionForm(formID As Guid, transactionRow As AccountDS.AccountTransactionRow) Implements ISaleObjectKMBridge.OpenAccountTransactionForm
