@@ -115,8 +115,17 @@ Public Class MailInView
 
         End If
 
-        ' Removes the previous entries so repeated refreshes do not duplicate the legend.
+        ' Removes the previous entries so repeated refreshes do not duplicate the legend. The
+        ' removed entries are disposed together with their circle images and fonts.
+        Dim oldEntries = Me.m_flwMails.Controls.OfType(Of Control)().ToList()
         Me.m_flwMails.Controls.Clear()
+        For Each oldEntry As Control In oldEntries
+            Dim resources As New List(Of IDisposable)
+            resources.AddRange(oldEntry.Controls.OfType(Of PictureBox)().Select(Function(pic) pic.Image))
+            resources.AddRange(oldEntry.Controls.OfType(Of Label)().Select(Function(lbl) lbl.Font))
+            oldEntry.Dispose()
+            resources.ForEach(Sub(res) res.Dispose())
+        Next
 
         Dim mailMarks = MailInController.MailInControllerInstance.MailMarks
         ' A missing or empty mark list hides the whole bottom panel.
