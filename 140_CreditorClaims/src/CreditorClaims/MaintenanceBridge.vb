@@ -111,7 +111,7 @@ Public Class MaintenanceBridge
             ' well-formed document.
             xmlSettings.ConformanceLevel = System.Xml.ConformanceLevel.Fragment
 
-            Using eEfrsbSettingFileStream As System.IO.FileStream = System.IO.File.OpenWrite(eEfrsbSetting), _
+            Using eEfrsbSettingFileStream As System.IO.FileStream = System.IO.File.Create(eEfrsbSetting), _
             xmlWriter As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(eEfrsbSettingFileStream, xmlSettings)
                 Controllers.ExportProcedureController.SetDataInFile(xmlWriter, ExportSetting, ManProcId, DeptorId, ProcType, IsBuildDeptor, DbVersion, progress)
 
