@@ -32,6 +32,14 @@ Public Class MaintenanceExportTests
         Assert.DoesNotContain("xxxx", text)
     End Sub
 
+    <Fact>
+    Public Sub TheServiceAdminExportReplacesTheOlderFileWhole()
+        Assert.True(New CreditorClaims.MaintenanceBridge().ExportProcedure(_manProcId, _file, _progress))
+        Dim text = File.ReadAllText(_file)
+        Assert.Contains(_manProcId.ToString(), text)
+        Assert.DoesNotContain("xxxx", text)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If File.Exists(_file) Then File.Delete(_file)
         _database.Dispose()
