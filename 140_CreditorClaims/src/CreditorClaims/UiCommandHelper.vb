@@ -125,7 +125,7 @@ Namespace CreditorClaims
             Dim hiddenButton As New Label
             hiddenButton.Size = New Size(0, 0)
             ctrl.Controls.Add(hiddenButton)
-            hiddenButton.Location = New Point(ctrl.Left + ctrl.Width - hiddenButton.Width, 0)
+            hiddenButton.Location = New Point(ctrl.Width - hiddenButton.Width, 0)
             menu.Show(hiddenButton, New Point(0, 0))
             ctrl.Controls.Remove(hiddenButton)
         End Sub
