@@ -177,6 +177,7 @@ Namespace CreditorClaims
                 If docForm IsNot Nothing Then
                     RemoveHandler docForm.btnOpen.Click, AddressOf AfterOpen
                     RemoveHandler docForm.btnOpen.Click, AddressOf AfterRR
+                    docForm.Dispose()
                 End If
             End Try
 
@@ -197,6 +198,13 @@ Namespace CreditorClaims
             casLog.InfoFormat("Начали конвертицию файла в Excel {0}", tempHtmlPath)
             Dim excelPath As String
             excelPath = OBVEVO.Reports.BO.ComBO.HtmlToExcel(tempHtmlPath, 56)
+            If Not String.Equals(excelPath, tempHtmlPath, StringComparison.OrdinalIgnoreCase) Then
+                Try
+                    IO.File.Delete(tempHtmlPath)
+                Catch ex As Exception
+                    log.Warn(String.Format("Не удалось удалить временный файл {0}", tempHtmlPath), ex)
+                End Try
+            End If
             casLog.InfoFormat("Завершили конвертицию файла в Excel {0}", tempHtmlPath)
             casLog.InfoFormat("Начали открытие файла в Excel {0}", excelPath)
             ' explorer.exe opens the path with whatever application is associated with its
