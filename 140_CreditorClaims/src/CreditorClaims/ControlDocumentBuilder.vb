@@ -135,9 +135,9 @@ Public Class ControlDocumentBuilder
 
 
         ' Declined once and reused in the header and in every item.
-        Dim contactName_Rp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Genitive)
-        Dim contactName_Vp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Accusative)
-        Dim contactName_Tp As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Ablative)
+        Dim contactName_Rp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Genitive))
+        Dim contactName_Vp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Accusative))
+        Dim contactName_Tp As String = System.Security.SecurityElement.Escape(GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(contactFullName, OBVEVO.Domain.Declension.Padezh.Ablative))
 
 
         sb.Append("<contactname_rp>").Append(contactName_Rp).AppendLine("</contactname_rp>")
@@ -189,9 +189,9 @@ Public Class ControlDocumentBuilder
             sb.Append("<violation>").Append(vio.TypeId).AppendLine("</violation>")
             sb.Append("<numberItem>").Append(vio.NumberLine).AppendLine("</numberItem>")
             sb.Append("<isShowText>").Append(isShowText).AppendLine("</isShowText>")
-            sb.Append("<contactname>").Append(contactFullName).AppendLine("</contactname>")
-            sb.Append("<judgename>").Append(judgeName).AppendLine("</judgename>")
-            sb.Append("<deptorname>").Append(deptor).AppendLine("</deptorname>")
+            sb.Append("<contactname>").Append(System.Security.SecurityElement.Escape(contactFullName)).AppendLine("</contactname>")
+            sb.Append("<judgename>").Append(System.Security.SecurityElement.Escape(judgeName)).AppendLine("</judgename>")
+            sb.Append("<deptorname>").Append(System.Security.SecurityElement.Escape(deptor)).AppendLine("</deptorname>")
 
 
             sb.Append("<contactname_rp>").Append(contactName_Rp).AppendLine("</contactname_rp>")
