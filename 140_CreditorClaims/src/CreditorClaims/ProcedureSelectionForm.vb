@@ -221,8 +221,10 @@ Namespace CreditorClaims
             ' The id is returned at once; the page matches the later success or fail call to its
             ' request by this id.
             Dim callbackId = Guid.NewGuid()
-            If _datamartLoadingThread Is Nothing Then
-                ThreadPool.QueueUserWorkItem(AddressOf DoLoadDatamartCallback, New BwArgs(callbackId, String.Empty))
+            Dim loadingThread As New Thread(AddressOf DoLoadDatamartCallback)
+            loadingThread.IsBackground = True
+            If Interlocked.CompareExchange(_datamartLoadingThread, loadingThread, Nothing) Is Nothing Then
+                loadingThread.Start(New BwArgs(callbackId, String.Empty))
             Else
                 Throw New Exception("Загрузка процедур с витрины ещё не завершена")
             End If
