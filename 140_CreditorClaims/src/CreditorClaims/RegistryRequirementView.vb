@@ -34,7 +34,13 @@ Public Class RegistryRequirementView
 
         ' The panel is visible only when the control was built with eEfrsbSetting.
         If pnlBodyBottom.Visible = True Then
-            ' Clearing first stops repeated loads from adding the legend twice.
+            ' Clearing first stops repeated loads from adding the legend twice. The removed
+            ' icons, labels and label fonts are disposed.
+            For Each oldControl As Control In pnlBodyBottom.Controls.Cast(Of Control)().ToArray()
+                Dim oldFont As Font = If(TypeOf oldControl Is Label AndAlso oldControl.Font IsNot pnlBodyBottom.Font, oldControl.Font, Nothing)
+                oldControl.Dispose()
+                oldFont?.Dispose()
+            Next
             pnlBodyBottom.Controls.Clear()
             InitInfoTypes()
         End If
