@@ -36,11 +36,10 @@ Partial Public Class ProcedureExchangeForm
         _caseNumber = Sum
         Text = "Сбор данных по процедуре"
 
-        ' On working areas under 720 pixels, the height is clamped to the screen and the width
-        ' grows by 20.
+        ' On working areas under 720 pixels, the height is clamped to the screen; the width
+        ' grows by 20 once, in InitializeComponent.
         If Screen.FromControl(Me).WorkingArea.Height < 720 Then
             Height = Screen.FromControl(Me).WorkingArea.Height
-            Width += 20
         End If
         AddHandler Load, AddressOf HandleFormLoad
     End Sub
@@ -134,7 +133,7 @@ Partial Public Class ProcedureExchangeForm
         Return _caseNumber
     End Function
 #Region "Обработка нажатия Esc"
-    Private Sub RegisterExchangeProcedureForm_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs)
+    Private Sub RegisterExchangeProcedureForm_PreviewKeyDown(sender As Object, e As PreviewKeyDownEventArgs) Handles Me.PreviewKeyDown
         If e.KeyValue = Keys.Escape Then
             ' Escape closes with Cancel, unlike the page actions, which all close with OK.
             DialogResult = DialogResult.Cancel
