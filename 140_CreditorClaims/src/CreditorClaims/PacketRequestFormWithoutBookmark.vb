@@ -510,10 +510,10 @@ Partial Public Class PacketRequestForm
     ''' then print.
     ''' </summary>
     Private Sub _backgroundWorker_DoWork(sender As Object, e As ComponentModel.DoWorkEventArgs)
-        Cursor = Cursors.WaitCursor
+        Invoke(Sub() Cursor = Cursors.WaitCursor)
         Dim signImageSize As Size
         Try
-            Enabled = False
+            Invoke(Sub() Enabled = False)
 
             ' The UTC tick count makes each print's file name unique, so repeated prints do not
             ' collide in %TEMP%.
@@ -574,7 +574,7 @@ Partial Public Class PacketRequestForm
             ' not removed here.
             Progress.ShowError(Me, ex.Message, ex)
         Finally
-            Cursor = Cursors.Default
+            Invoke(Sub() Cursor = Cursors.Default)
         End Try
     End Sub
 
@@ -714,6 +714,7 @@ Partial Public Class PacketRequestForm
                                    Optional ByRef signImageSize As Size = Nothing)
         Try
             Dim sourceImage As Image = Nothing
+            Dim signStream As MemoryStream = Nothing
             For Each imageName As String In _staticImagesList
                 Dim imgExpr As String = "<img data-src='" & imageName & "'(.*?) />"
                 Dim imgRegex As New Regex(imgExpr)
@@ -740,9 +741,10 @@ Partial Public Class PacketRequestForm
                             Dim manager As ManagerDS.ManagerRow = OBVEVO.Data.BO.ManagerBO.GetById(_manager_id).Manager(0)
                             If Not manager.Issign_imageNull Then
                                 ' GDI+ needs the source stream to stay open for the lifetime of an
-                                ' Image created with FromStream. The MemoryStream is therefore
-                                ' left undisposed here.
-                                sourceImage = Image.FromStream(New MemoryStream(manager.sign_image))
+                                ' Image created with FromStream, so both are disposed after the
+                                ' image is saved.
+                                signStream = New MemoryStream(manager.sign_image)
+                                sourceImage = Image.FromStream(signStream)
                             End If
                     End Select
 
@@ -752,6 +754,12 @@ Partial Public Class PacketRequestForm
                             signImageSize = GeneratorUtil.ProportionalScaleImage(sourceImage, cropWidth, cropHeight, 0)
                         End If
                         sourceImage.Save(fileName, System.Drawing.Imaging.ImageFormat.Png)
+                    End If
+                    If signStream IsNot Nothing Then
+                        sourceImage?.Dispose()
+                        signStream.Dispose()
+                        sourceImage = Nothing
+                        signStream = Nothing
                     End If
                 End If
             Next
@@ -1092,9 +1100,9 @@ Partial Public Class PacketRequestForm
 
         Catch ex As Exception
 
-            ' The cursor is restored before the fixed-message exception replaces the original one.
+            ' The cursor is restored before the fixed-message exception, which wraps the original one.
             Me.Cursor = Cursors.Default
-            Throw New Exception("Ошибка при печати конвертов")
+            Throw New Exception("Ошибка при печати конвертов", ex)
         End Try
     End Sub
 
@@ -1197,9 +1205,9 @@ Partial Public Class PacketRequestForm
                 If juridicalAddress.City IsNot Nothing Then manager.a_city = juridicalAddress.City.Text
                 manager.a_index = juridicalAddress.PostIndex
 
-                If {juridicalAddress.Street.Text, juridicalAddress.House, juridicalAddress.Building,
+                If {juridicalAddress.Street?.Text, juridicalAddress.House, juridicalAddress.Building,
                     juridicalAddress.Housing}.Any(Function(s As String) Not String.IsNullOrWhiteSpace(s)) Then manager.a_address =
-                    String.Join(", ", {juridicalAddress.Street.Text, juridicalAddress.House, juridicalAddress.Building,
+                    String.Join(", ", {juridicalAddress.Street?.Text, juridicalAddress.House, juridicalAddress.Building,
                                        juridicalAddress.Housing}.Where(
                         Function(s As String) Not String.IsNullOrWhiteSpace(s)))
             End If
@@ -1443,7 +1451,7 @@ Partial Public Class PacketRequestForm
                                     New Object() {result.CallbackId, result.Data})
             End If
         Catch ex As Exception
-            _log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: ", ex)
+            _log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: {0}", ex)
         End Try
 
         ' Handlers are removed and the field is cleared so the finished worker holds no references
@@ -1741,6 +1749,10 @@ Partial Public Class PacketRequestForm
 
     Public Sub OnEditRequestCompleted(sender As Object, e As ComponentModel.RunWorkerCompletedEventArgs)
         Progress.CloseP()
+        If e.Error IsNot Nothing Then
+            _log.Error("Ошибка при формировании пакета запросов на редактирование", e.Error)
+            Alert.Warning(Me, e.Error.Message)
+        End If
 
         Dim curViewModel = CType(AMABaseController.Instance, MainController)
         Select Case _requestGroup
@@ -1784,9 +1796,9 @@ Partial Public Class PacketRequestForm
             Dim filePath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), String.Format("{0}.html", saveFolderName))
 
             ' Path.GetTempFileName creates an empty .tmp file; only its base name is reused here,
-            ' with ".html" appended.
+            ' with ".html" appended, in the temp folder beside the _files folder.
             If filePath.Length >= 255 Then
-                filePath = String.Concat(Path.GetFileNameWithoutExtension(Path.GetTempFileName()), ".html")
+                filePath = Path.Combine(Path.GetTempPath(), String.Concat(Path.GetFileNameWithoutExtension(Path.GetTempFileName()), ".html"))
             End If
 
             Dim folderName As String = Path.Combine(Path.GetTempPath(), String.Format("{0}_files", saveFolderName))
@@ -1844,14 +1856,18 @@ Partial Public Class PacketRequestForm
             ' entry is written.
             While saveFileName.Length > 254
 
-                If Alert.YesNo(Me, "Путь до файла при сохранении слишком длинный. Вы можете указать путь вручную или создать временный файл без сохранения. Указать путь вручную?") Then
+                Dim askPath As Boolean = False
+                Invoke(Sub() askPath = Alert.YesNo(Me, "Путь до файла при сохранении слишком длинный. Вы можете указать путь вручную или создать временный файл без сохранения. Указать путь вручную?"))
+                If askPath Then
                     Using sfd = New SaveFileDialog
                         sfd.FileName = saveFolderName
                         sfd.CheckPathExists = False
                         sfd.Filter = "Документ .doc |*.doc"
                         sfd.InitialDirectory = defaultDirectory
 
-                        If sfd.ShowDialog(Me) = DialogResult.OK Then
+                        Dim sfdResult As DialogResult = DialogResult.Cancel
+                        Invoke(Sub() sfdResult = sfd.ShowDialog(Me))
+                        If sfdResult = DialogResult.OK Then
                             saveFileName = sfd.FileName
                         Else
                             ComBO.OpenWordDocument(сompletePath, True, False, False, False, False, "")
