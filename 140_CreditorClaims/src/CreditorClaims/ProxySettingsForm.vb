@@ -24,6 +24,7 @@ Public Class ProxySettingsForm
     Private m_runWorkerCompleted As RunWorkerCompletedEventHandler
 
     Private CheckOk As Boolean
+    Private statusDot As Bitmap
 
     Sub New()
         InitializeComponent()
@@ -102,6 +103,7 @@ Public Class ProxySettingsForm
         ' longer update the indicator or the OK button.
         RemoveHandler worker.DoWork, m_doWork
         RemoveHandler worker.RunWorkerCompleted, m_runWorkerCompleted
+        worker.CancelAsync()
         worker.Dispose()
         ' A fresh worker is needed because RunWorkerAsync throws InvalidOperationException while
         ' the same worker is still busy.
@@ -116,20 +118,25 @@ Public Class ProxySettingsForm
 
         'добавление обработчика завершения потока
         m_runWorkerCompleted = Sub(sender As Object, e As RunWorkerCompletedEventArgs)
-                                   ' CheckOk is set in WorkMethod, and RunWorkerCompleted fires
-                                   ' only after DoWork has returned. A failed check always
-                                   ' disables OK; a successful one enables it only when VPN was
-                                   ' True.
+                                   ' CheckOk comes from WorkMethod's result. A failed check
+                                   ' always disables OK; a successful one enables it only when
+                                   ' VPN was True and the port is valid.
+                                   CheckOk = e.Error Is Nothing AndAlso CBool(e.Result)
                                    If CheckOk = False Then
                                        Me.NoConnection()
                                        Me.buttonOk.Enabled = False
                                    Else
                                        Me.Access()
-                                       Me.buttonOk.Enabled = OkEnabledOnSuccess
+                                       Me.buttonOk.Enabled = OkEnabledOnSuccess AndAlso ValidateInput(False)
                                    End If
                                End Sub
         AddHandler worker.RunWorkerCompleted, m_runWorkerCompleted
-        worker.RunWorkerAsync()
+        If (rbManualProxy.Checked) Then
+            buttonOk.Enabled = False
+        End If
+        Me.Thread()
+        ' The password is passed untrimmed because leading or trailing spaces may be part of it.
+        worker.RunWorkerAsync(Tuple.Create(rbManualProxy.Checked, textBoxProxyServer.Text.Trim(), textBoxProxyPort.Text.Trim(), textBoxProxyLogin.Text.Trim(), textBoxProxyPassword.Text))
     End Sub
 
     ''' <summary>
@@ -157,10 +164,14 @@ Public Class ProxySettingsForm
     Private Sub NoConnection()
         ' A new bitmap the size of the 10x10 box is drawn on each time, so the ellipse fills the
         ' whole indicator.
-        pictureBoxLoad.Image = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
-        Dim canvas As Graphics = Graphics.FromImage(pictureBoxLoad.Image)
-        canvas.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        canvas.FillEllipse(New SolidBrush(Color.Red), 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        Dim previousDot As Bitmap = statusDot
+        statusDot = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        pictureBoxLoad.Image = statusDot
+        If previousDot IsNot Nothing Then previousDot.Dispose()
+        Using canvas As Graphics = Graphics.FromImage(pictureBoxLoad.Image), brush As New SolidBrush(Color.Red)
+            canvas.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            canvas.FillEllipse(brush, 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        End Using
         labelLoad.Text = "Нет соединения с интернетом"
     End Sub
 
@@ -169,10 +180,14 @@ Public Class ProxySettingsForm
     ''' </summary>
     ''' <remarks>Цвет, текст и прочее</remarks>
     Private Sub Access()
-        pictureBoxLoad.Image = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
-        Dim canvas As Graphics = Graphics.FromImage(pictureBoxLoad.Image)
-        canvas.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-        canvas.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        Dim previousDot As Bitmap = statusDot
+        statusDot = New Bitmap(pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        pictureBoxLoad.Image = statusDot
+        If previousDot IsNot Nothing Then previousDot.Dispose()
+        Using canvas As Graphics = Graphics.FromImage(pictureBoxLoad.Image), brush As New SolidBrush(Color.LimeGreen)
+            canvas.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+            canvas.FillEllipse(brush, 0, 0, pictureBoxLoad.ClientSize.Width, pictureBoxLoad.ClientSize.Height)
+        End Using
         labelLoad.Text = "Есть соединение с интернетом"
     End Sub
 
@@ -276,12 +291,8 @@ Public Class ProxySettingsForm
     ''' <param name="e"></param>
     ''' <remarks></remarks>
     Private Sub WorkMethod(sender As Object, e As DoWorkEventArgs)
-        If (rbManualProxy.Checked) Then
-            buttonOk.Enabled = False
-        End If
-        Me.Thread()
-        ' The password is passed untrimmed because leading or trailing spaces may be part of it.
-        CheckOk = Settings.VerifyingAccessLink(rbManualProxy.Checked, textBoxProxyServer.Text.Trim(), textBoxProxyPort.Text.Trim(), textBoxProxyLogin.Text.Trim(), textBoxProxyPassword.Text, "")
+        Dim proxy = DirectCast(e.Argument, Tuple(Of Boolean, String, String, String, String))
+        e.Result = Settings.VerifyingAccessLink(proxy.Item1, proxy.Item2, proxy.Item3, proxy.Item4, proxy.Item5, "")
     End Sub
 
 End Class
