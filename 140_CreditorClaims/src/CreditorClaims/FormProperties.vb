@@ -14,6 +14,8 @@ Partial Public Class FormProperties
     Private bsCashMeasureUnitPhysical As BindingSource = Nothing
     Private verifyingAccessLinkHandler As DoWorkEventHandler
     Private verifyingAccessLinkCompletedHandler As RunWorkerCompletedEventHandler
+    Private indicatorBitmap As Bitmap
+    Private restoreReportPreviewFont As Action
 
     Public Sub New()
         ' This call is required by the Windows Form Designer.
@@ -201,12 +203,17 @@ Partial Public Class FormProperties
 
         ' The lambdas capture okEnabled and keepOkDisabled from this call, so each check applies
         ' the validation result that was current when it started.
+        If Me.rbManualProxy.Checked AndAlso Not keepOkDisabled Then
+            Me.btnOk.Enabled = False
+        End If
+        Me.ShowChangeInInternetSettings()
+        Dim useProxy As Boolean = Me.rbManualProxy.Checked
+        Dim proxyServer As String = Me.tbProxyServer.Text.Trim
+        Dim proxyPort As String = Me.tbProxyPort.Text.Trim
+        Dim proxyLogin As String = Me.tbProxyLogin.Text.Trim
+        Dim proxyPassword As String = Me.mtbProxyPassword.Text
         Me.verifyingAccessLinkHandler = Sub(sender As Object, e As DoWorkEventArgs)
-                                            If Me.rbManualProxy.Checked AndAlso Not keepOkDisabled Then
-                                                Me.btnOk.Enabled = False
-                                            End If
-                                            Me.ShowChangeInInternetSettings()
-                                            Me.isInternetExists = Settings.VerifyingAccessLink(Me.rbManualProxy.Checked, Me.tbProxyServer.Text.Trim, Me.tbProxyPort.Text.Trim, Me.tbProxyLogin.Text.Trim, Me.mtbProxyPassword.Text, "")
+                                            e.Result = Settings.VerifyingAccessLink(useProxy, proxyServer, proxyPort, proxyLogin, proxyPassword, "")
                                         End Sub
         AddHandler Me.workerVerifyingAccessLink.DoWork, Me.verifyingAccessLinkHandler
 
@@ -214,6 +221,7 @@ Partial Public Class FormProperties
         ' leaves it alone. Otherwise, no connection through a manual proxy disables OK. In every
         ' other case OK follows the validation result.
         Me.verifyingAccessLinkCompletedHandler = Sub(sender As Object, e As RunWorkerCompletedEventArgs)
+                                                     Me.isInternetExists = e.Error Is Nothing AndAlso CBool(e.Result)
                                                      If Not Me.isInternetExists Then
                                                          Me.ShowNonNetSettingsMessage()
                                                          If Me.rbManualProxy.Checked AndAlso Not keepOkDisabled Then
@@ -248,15 +256,16 @@ Partial Public Class FormProperties
         ' integer. MaxLength 6 limits the length.
         valCntx.ValidateInteger(Me.tbProxyPort, Integer.MinValue, Integer.MaxValue)
 
-        ' This passes Not fromConstructor as keepOkDisabled. The margin handlers call with False
-        ' and assign btnOk themselves, so the completed handler must not overwrite their result.
+        ' This passes Not fromConstructor as keepOkDisabled, so with True the completed handler
+        ' decides btnOk from the connection result.
         Me.VerifyingAccessLinkByToggleNetSetting(valCntx.Validated, Not fromConstructor)
 
         Return valCntx.Validated
     End Function
 
     Private Sub ctl_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMarginParagraph.TextChanged, txtMarginRight.TextChanged, txtMarginLeft.TextChanged, txtMarginBottom.TextChanged, txtMarginTop.TextChanged
-        Me.btnOk.Enabled = Me.ValidateControls(False)
+        ' A manual proxy keeps OK off until the connection check's completion sets it.
+        Me.btnOk.Enabled = Me.ValidateControls(True) AndAlso Not Me.rbManualProxy.Checked
     End Sub
 
     ''' <summary>
@@ -424,6 +433,7 @@ Partial Public Class FormProperties
             Me.txtGarnitura.Text = Me.fontFamily & ", " & Me.fontSize
 
         End If
+        fnt.Dispose()
 
     End Sub
 
@@ -457,19 +467,27 @@ Partial Public Class FormProperties
 
     Private Sub ShowNonNetSettingsMessage()
         ' Draws a new bitmap sized to the picture box each time: a red circle for no connection.
-        Me.pictureBoxInternetIndicator.Image = New Bitmap(pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
-        Dim graphic = Graphics.FromImage(pictureBoxInternetIndicator.Image)
-        graphic.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
-        graphic.FillEllipse(New SolidBrush(Color.Red), 0, 0, pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        Dim oldBitmap As Bitmap = Me.indicatorBitmap
+        Me.indicatorBitmap = New Bitmap(pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        Me.pictureBoxInternetIndicator.Image = Me.indicatorBitmap
+        If oldBitmap IsNot Nothing Then oldBitmap.Dispose()
+        Using graphic = Graphics.FromImage(pictureBoxInternetIndicator.Image), brush As New SolidBrush(Color.Red)
+            graphic.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
+            graphic.FillEllipse(brush, 0, 0, pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        End Using
         Me.labelInternetIndicator.Text = "Нет соединения с интернетом"
     End Sub
 
     Private Sub ShowYesNetSettingsMessage()
         ' The same as above with a green circle.
-        Me.pictureBoxInternetIndicator.Image = New Bitmap(pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
-        Dim graphic = Graphics.FromImage(pictureBoxInternetIndicator.Image)
-        graphic.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
-        graphic.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        Dim oldBitmap As Bitmap = Me.indicatorBitmap
+        Me.indicatorBitmap = New Bitmap(pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        Me.pictureBoxInternetIndicator.Image = Me.indicatorBitmap
+        If oldBitmap IsNot Nothing Then oldBitmap.Dispose()
+        Using graphic = Graphics.FromImage(pictureBoxInternetIndicator.Image), brush As New SolidBrush(Color.LimeGreen)
+            graphic.PixelOffsetMode = System.Drawing.Drawing2D.PixelOffsetMode.HighQuality
+            graphic.FillEllipse(brush, 0, 0, pictureBoxInternetIndicator.ClientSize.Width, pictureBoxInternetIndicator.ClientSize.Height)
+        End Using
         Me.labelInternetIndicator.Text = "Есть соединение с интернетом"
     End Sub
 
@@ -547,12 +565,16 @@ Partial Public Class FormProperties
     End Sub
 
     ''' <summary>
-    ''' The preview font goes into Settings.Instance immediately, not on OK. Cancel does not revert
-    ''' it in memory, and it reaches disk only with a later Save.
+    ''' The preview font goes into Settings.Instance immediately, not on OK. Closing without OK
+    ''' puts the earlier font back, and it reaches disk only with a later Save.
     ''' </summary>
     Private Sub linkReportRtkFont_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkReportPreviewFont.LinkClicked
         Using form = New GARTARO.Data.CS.CustomForms.Forms.FormFontCustom(Settings.Instance.ReportPreviewFont)
             If form.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
+            If Me.restoreReportPreviewFont Is Nothing Then
+                Dim oldFont = Settings.Instance.ReportPreviewFont
+                Me.restoreReportPreviewFont = Sub() Settings.Instance.ReportPreviewFont = oldFont
+            End If
             Settings.Instance.ReportPreviewFont = form.FontInfo
 
             Me.InitializeRtk()
@@ -564,6 +586,13 @@ Partial Public Class FormProperties
         End Using
     End Sub
 
+    Private Sub FormProperties_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
+        ' Without OK, the preview font chosen in this dialog is put back.
+        If Me.DialogResult <> System.Windows.Forms.DialogResult.OK AndAlso Me.restoreReportPreviewFont IsNot Nothing Then
+            Me.restoreReportPreviewFont()
+        End If
+        Me.restoreReportPreviewFont = Nothing
+    End Sub
 #End Region
 
 End Class
