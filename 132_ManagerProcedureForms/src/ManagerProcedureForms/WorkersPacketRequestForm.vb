@@ -586,7 +586,7 @@ Partial Public Class WorkersPacketRequestForm
             Me.Cursor = Cursors.Default
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            Throw New Exception("Ошибка при печати конвертов")
+            Throw New Exception("Ошибка при печати конвертов", ex)
         End Try
     End Sub
 
