@@ -575,7 +575,7 @@ Partial Public Class CreditorsNotificationForm
         Catch ex As Exception
             Cursor = Cursors.[Default]
             ' Every failure surfaces as this one message, after the cursor has been reset.
-            Throw New Exception("Ошибка при печати конвертов")
+            Throw New Exception("Ошибка при печати конвертов", ex)
         End Try
     End Sub
 
