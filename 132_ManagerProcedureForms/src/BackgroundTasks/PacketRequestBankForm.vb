@@ -555,7 +555,7 @@ Namespace BackgroundTasks
                 Cursor = Cursors.Default
             Catch ex As Exception
                 Cursor = Cursors.Default
-                Throw New Exception("Ошибка при печати конвертов")
+                Throw New Exception("Ошибка при печати конвертов", ex)
             End Try
         End Sub
 
