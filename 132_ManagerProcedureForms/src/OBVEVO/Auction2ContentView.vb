@@ -454,14 +454,14 @@ Public Class Auction2ContentView
     Private reconnectingToRetp As Boolean = False
 
     ''' <summary>
-    ''' A reconnect is ignored while one is pending. The flag is set only when the queued delegate
-    ''' runs on the UI thread. BrowserTopLevelControl must be non-null, so the browser has to be
+    ''' A reconnect is ignored while one is pending. The flag is set before the delegate is queued
+    ''' to the UI thread. BrowserTopLevelControl must be non-null, so the browser has to be
     ''' inside a form.
     ''' </summary>
     Public Sub ReconnectToRetp() Implements IAuctionRETPExternal.ReconnectToRetp
         If Not reconnectingToRetp Then
+            reconnectingToRetp = True
             CType(browser.TopLevelControl, Control).BeginInvoke(Sub()
-                                                                    reconnectingToRetp = True
                                                                     NavigateToPageByConditions()
                                                                 End Sub)
         End If
@@ -569,13 +569,13 @@ Public Class Auction2ContentView
     End Sub
 
     Public Function IsOperationAvailable(operationName As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
-        ' Outside ProPlus every operation is allowed. Otherwise operationName is not consulted,
-        ' and every operation is checked against AppCommands.CommonEmployer.Create.
+        ' Outside ProPlus every operation is allowed. Otherwise the requested operation is
+        ' checked.
         If Not Common.Common.g_IsProPlus Then
             Return True
         End If
 
-        Return PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, AppCommands.CommonEmployer.Create)
+        Return PermissionChecker.IsOperationAvailable(CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, operationName)
     End Function
 
 #End Region ' Methods
