@@ -90,7 +90,12 @@ Public Class TemplateSectionController
   Private Sub RefreshContentView(aContentView As BaseContentView)
 
     ' Clearing first keeps a single content view in the panel; LoadData runs after docking.
+    Dim oldControls(AMAState.FormActionTemplate.pnlRightBottom.Controls.Count - 1) As Control
+    AMAState.FormActionTemplate.pnlRightBottom.Controls.CopyTo(oldControls, 0)
     AMAState.FormActionTemplate.pnlRightBottom.Controls.Clear()
+    For Each oldControl As Control In oldControls
+      oldControl.Dispose()
+    Next
     AMAState.FormActionTemplate.pnlRightBottom.Controls.Add(aContentView)
     aContentView.Dock = DockStyle.Fill
 
