@@ -61,9 +61,9 @@ Namespace CreditorClaims
             End If
             Me.AutoScaleDimensions = New System.Drawing.SizeF(336.0!, 336.0!)
             Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-            ' 336 / 96 gives a scale of 3.5, so the 295 x 292 client area becomes 1032 x 1022
-            ' (CInt rounds halves to even: 1032.5 becomes 1032).
-            _scale = Me.AutoScaleDimensions.Height / 96.0F
+            ' The scale is the current display DPI divided by 96, so at 144 DPI the 295 x 292
+            ' client area becomes 442 x 438 (CInt rounds halves to even: 442.5 becomes 442).
+            _scale = Me.CurrentAutoScaleDimensions.Height / 96.0F
 
             Dim clientWidth As Integer = 295
             Dim clientHeight As Integer = CInt(IIf(Me._isNewProcedure, 425, 292))
