@@ -174,15 +174,14 @@ Namespace CreditorClaims
         End Function
 
         ''' <summary>
-        ''' Unlike the accessors, this reads spouse.Passport directly, so Passport must be set.
-        ''' Missing fields print EmptyValue, and present values are not trimmed.
+        ''' A missing Passport or field prints EmptyValue, and present values are not trimmed.
         ''' </summary>
         Public Shared Function PassportDescription(ByVal spouse As Spouse) As String
             Return String.Format("Паспорт РФ, серия {0}, номер {1}, выдан {2}, код подразделения: {3}",
-                                 IIf(String.IsNullOrEmpty(spouse.Passport.Series), EmptyValue, spouse.Passport.Series),
-                                 IIf(String.IsNullOrEmpty(spouse.Passport.Number), EmptyValue, spouse.Passport.Number),
-                                 IIf(String.IsNullOrEmpty(spouse.Passport.Given), EmptyValue, spouse.Passport.Given),
-                                 IIf(String.IsNullOrEmpty(spouse.Passport.Code), EmptyValue, spouse.Passport.Code))
+                                 If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Series), EmptyValue, spouse.Passport.Series),
+                                 If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Number), EmptyValue, spouse.Passport.Number),
+                                 If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Given), EmptyValue, spouse.Passport.Given),
+                                 If(spouse.Passport Is Nothing OrElse String.IsNullOrEmpty(spouse.Passport.Code), EmptyValue, spouse.Passport.Code))
         End Function
 
         Public Shared Function MarriageDate(ByVal spouse As Spouse) As String
