@@ -89,7 +89,7 @@ Partial Public Class FormSelectQueueUI
             OnClose()
         End If
         If e.Key = Key.Return AndAlso BtnRegister.IsEnabled Then
-            OnRegisterClaim()
+            RegisterClaim_OnBtnClick(sender, e)
         End If
     End Sub
 
