@@ -94,9 +94,7 @@ Namespace OBVEVO.UI
 		End Property
 		Public ReadOnly Property ExistFirstFilters() As Boolean
 			Get
-				' Only ContentView is tested here; ContentViewState is dereferenced without its
-				' own check.
-				If Not IsNothing(AMAState.ContentView) Then
+				If Not IsNothing(AMAState.ContentView) AndAlso Not IsNothing(AMAState.ContentView.ContentViewState) Then
 					Return (AMAState.ContentView.ContentViewState.IsFirstFilterVisible) AndAlso Not Filters Is Nothing AndAlso Filters.Length > 0
 				End If
 				Return False
