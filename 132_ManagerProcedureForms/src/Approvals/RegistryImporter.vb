@@ -558,12 +558,10 @@ Public Class RegistryImporter
                 CreditorRegistryBO.GetById(creditorIds(claimUniqueKey), tDataSet, Nothing)
                 item.CreditorId = creditorIds(claimUniqueKey)
             Else
-                'ищем кредитора в реестре по контакту, очереди и части
-                Dim creditorDs = New CreditorRegistryDS()
-                ' Unlike the other overload, this lookup searches by contact, queue and part only,
-                ' not by building.
-                CreditorRegistryBO.GetByCreditor(_manProcId, queue, part,
-                                                 item.ContactId, creditorDs, True, Nothing)
+                'ищем кредитора в реестре по объекту, контакту, очереди и части
+                Dim creditorDs =
+                    CreditorRegistryBO.GetRegistryByBuildingAndContactId(_manProcId, item.BuildingId, item.ContactId,
+                                                                         queue, part)
                 If (creditorDs.CreditorRegistry.Count > 0) Then
                     item.CreditorId = creditorDs.CreditorRegistry(0).registry_id
                     creditorIds.Add(claimUniqueKey, item.CreditorId)
