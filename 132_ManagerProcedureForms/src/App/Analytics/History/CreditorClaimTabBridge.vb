@@ -57,8 +57,9 @@ Namespace App.Analytics.History
 
         End Sub
         Private Shared Sub ClearListTaskDb()
-            ' IsCompleted is already true for faulted and canceled tasks.
-            TasksDB.RemoveAll(Function(runningTask) runningTask.IsCompleted OrElse runningTask.IsFaulted OrElse runningTask.IsCanceled)
+            ' Only saves that ran to completion are removed; failed ones stay so that WaitAll in
+            ' OpenOperationForm rethrows their errors.
+            TasksDB.RemoveAll(Function(runningTask) runningTask.Status = TaskStatus.RanToCompletion)
         End Sub
 
         Private Shared Function IsCheckColumnCorrect(tabItem As TabItemInfo) As Boolean
