@@ -505,6 +505,7 @@ Public Class MailOutController
             MailOutBO.Update(ds)
         Catch ex As Exception
             log.ErrorFormat("Ошибка при добавлении комментария для исходящего: {0}", ex)
+            Alert.ShowErrorBox(ex)
         End Try
     End Sub
 
