@@ -54,7 +54,7 @@ Namespace ManagerProcedureForms
                         SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
                         SetDbValue(mainRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Currency)
                         SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
-                        SetDbValue(pairRow, "amount", tbAmount.Text, DBTypeEnum.Currency)
+                        SetDbValue(pairRow, "amount", Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Currency)
                         SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                         SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                         SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
@@ -74,7 +74,7 @@ Namespace ManagerProcedureForms
                         SetDbValue(mainRow, "account_id", Util.FormatGuid(CType(cmbAccountTarget.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
                         SetDbValue(mainRow, "amount", Double.Parse(tbAmount.Text, System.Globalization.NumberStyles.Currency).ToString, DBTypeEnum.Currency)
                         SetDbValue(pairRow, "account_id", Util.FormatGuid(CType(cmbAccountSource.SelectedItem, DataUtils.NameIdComboItem).ID), DBTypeEnum.Guid)
-                        SetDbValue(pairRow, "amount", "-" & tbAmount.Text.Trim(), DBTypeEnum.Currency)
+                        SetDbValue(pairRow, "amount", "-" & Double.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency).ToString(), DBTypeEnum.Currency)
                         SetDbValue(mainRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                         SetDbValue(pairRow, "outcome_is_confirmed", CStr(cbIsConfirmed.Checked), DBTypeEnum.Boolean)
                         SetDbValue(mainRow, "subcategory", listDebit.ComboBox.Text, DBTypeEnum.String)
@@ -219,7 +219,7 @@ Namespace ManagerProcedureForms
             Dim _findCreditorClaimHistoryRow As CreditorRegistryDS.CreditorClaimHistoryRow = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).FirstOrDefault(AddressOf HasLinkedOutcome)
             Dim _parsedAmount As Decimal = Decimal.Parse(tbAmount.Text.Trim(), System.Globalization.NumberStyles.Currency)
             Dim _sumPaid As Decimal = ClaimHistoryHelper.SumPaidAmounts(GetCreditorRegistryDS)
-            Dim _countLinked As Integer = GetCreditorRegistryDS.CreditorClaimHistory.Count
+            Dim _countLinked As Integer = GetCreditorRegistryDS.CreditorClaimHistory.Where(AddressOf Global.CreditorClaims.AccountTransactionForm.CallbackCache.Instance.IsClaimActive).Count()
             isRepayment = _firstCreditorClaimRow.Istransaction_idNull OrElse _firstCreditorClaimRow.transaction_id <> GetTransactionIdForLinkedClaim
             If isRepayment AndAlso _findCreditorClaimHistoryRow Is Nothing Then isRepayment = False
             If (_isOptionK OrElse _isOptionJ OrElse _categoryChanged) Then
