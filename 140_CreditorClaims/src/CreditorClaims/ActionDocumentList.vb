@@ -148,9 +148,8 @@ Public Class ActionDocumentList
         Dim createDocumentForm As DocumentLookupForm = New DocumentLookupForm(_procedureID, Me.linkNewDocument, TemplateListControl.DocumentMode.DocumentAdd)
         If createDocumentForm.ShowDialog(Me.ParentForm) = DialogResult.OK Then
             AddDocumentToActionDefinition(_defid, createDocumentForm.DocumentID)
-            ' The add is logged with the first row found by document id alone, looked up after the
-            ' add.
-            Dim result = ActionDocumentBO.GetByDocumentId(createDocumentForm.DocumentID, Nothing).ActionDocument.FirstOrDefault()
+            ' The add is logged with this action's row of the document, looked up after the add.
+            Dim result = ActionDocumentBO.GetByDocumentId(createDocumentForm.DocumentID, Nothing).ActionDocument.FirstOrDefault(Function(r) r.action_id = _defid AndAlso r.procedure_id = _procedureID)
             ActionDocumentLogger.LogDocumentAction(result, ActionType.CreateRecord)
         End If
     End Sub
