@@ -366,7 +366,7 @@ Partial Public Class ActionEditForm
             ' Only a single-document transfer asks for the number. With several rows each record
             ' keeps its generated number silently.
             If count = 1 AndAlso newId <> Guid.Empty Then
-                Dim form As New MailOutProps.MailOutPropsForm(_procedureId, newId, Guid.Empty, Guid.Empty, False, True, Nothing, 0)
+                Using form As New MailOutProps.MailOutPropsForm(_procedureId, newId, Guid.Empty, Guid.Empty, False, True, Nothing, 0)
                 If form.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                     result = New MailOutResult(nmRow.mail_id, form.txtMailNumber.Text)
                 Else
@@ -375,6 +375,7 @@ Partial Public Class ActionEditForm
                     MailOutBO.Delete(newId)
                     result = New MailOutResult(Guid.Empty, "________________")
                 End If
+                End Using
             End If
 
         Else
@@ -537,13 +538,14 @@ Partial Public Class ActionEditForm
         ' Same as the orders register: single-document transfers ask for the number, and
         ' cancelling removes the new record.
         If count = 1 AndAlso newId <> Guid.Empty Then
-            Dim form As New MailRegistryForms.MailPropertiesForm(_procedureId, newId, CType(TypeDocument.mail_other, Int32), Guid.Empty, False)
+            Using form As New MailRegistryForms.MailPropertiesForm(_procedureId, newId, CType(TypeDocument.mail_other, Int32), Guid.Empty, False)
             If form.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                 result = New MailOutResult(nmRow.mail_id, form.txtMailNumber.Text)
             Else
                 MailOtherBO.Delete(newId)
                 result = New MailOutResult(Guid.Empty, "________________")
             End If
+            End Using
         End If
 
         Return result
