@@ -439,10 +439,9 @@ Partial Public Class ActionEditForm
                 dateReport = DateTime.Now.AddSeconds(_generationContext.arDIds.IndexOf(docId))
                 Dim cs1 As DeptorsDebtDS = DeptorDebtsBO.GetByID(docId)
 
-                ' This works on the shared cache itself, not on a copy. The DataSet.Copy after the
-                ' loop is what gives each debtor its own snapshot, and the values written here
-                ' stay in the cache afterwards.
-                Dim paramC As InternalDS = _generationContext.paramCache
+                ' Like the creditor branch, each debt works on its own copy of the cache, so values
+                ' set for one debt never reach the next or the shared cache.
+                Dim paramC As InternalDS = CType(_generationContext.paramCache, InternalDS).Copy
                 Dim docName As String = String.Empty
 
                 For Each row As DataRow In paramC.Props.Rows
@@ -781,7 +780,7 @@ Partial Public Class ActionEditForm
                     Else
                         If _generationContext.arAIIds.Count > 0 Then
                             Dim list As New ArrayList
-                            list.Add(__name)
+                            list.Add(docId)
                             GenerateAgendaPackage(list, [each], dateReport)
                         Else
                             GenerationBO.SetParamsForAgendaAndRepr(_procedureId, docId, _generationContext.paramCache.Props, Nothing, [each])
@@ -895,9 +894,9 @@ Partial Public Class ActionEditForm
             root.AppendChild(doc)
 
             doc = xansw.CreateElement("total_penny")
-            ' Kopecks are the truncated fractional part times 100, padded to two digits; 1234.5
-            ' gives "50".
-            doc.InnerText = String.Format("{0:00}", System.Math.Truncate((sum_permanent - System.Math.Truncate(sum_permanent)) * 100))
+            ' Kopecks are the total in kopecks, rounded, taken modulo 100 and padded to two
+            ' digits; 1234.5 gives "50".
+            doc.InnerText = String.Format("{0:00}", System.Math.Round(sum_permanent * 100) Mod 100)
             root.AppendChild(doc)
 
             ' emptyTable marks that no group has a remaining item. multiTable is added only when
@@ -958,9 +957,9 @@ Partial Public Class ActionEditForm
             If Not String.IsNullOrEmpty(_contextName) Then
                 Dim currentDeal As Сделки = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Сделки)(_contextName)
 
-                entryPurchaseAgreement.AppendFormat("<name>" & currentDeal.Контрагент.Наименование & "</name>\r\n")
-                entryPurchaseAgreement.AppendFormat("<inn>" & currentDeal.Контрагент.Инн & "</inn>\r\n")
-                entryPurchaseAgreement.AppendFormat("<address>" & currentDeal.Контрагент.Адрес & "</address>\r\n")
+                entryPurchaseAgreement.Append("<name>" & System.Security.SecurityElement.Escape(currentDeal.Контрагент.Наименование) & "</name>\r\n")
+                entryPurchaseAgreement.Append("<inn>" & System.Security.SecurityElement.Escape(currentDeal.Контрагент.Инн) & "</inn>\r\n")
+                entryPurchaseAgreement.Append("<address>" & System.Security.SecurityElement.Escape(currentDeal.Контрагент.Адрес) & "</address>\r\n")
 
                 Dim р As New Slepov.Russian.Morpher.Склонятель()
                 Dim fio As String = currentDeal.Контрагент.Наименование
@@ -977,28 +976,28 @@ Partial Public Class ActionEditForm
                 ' counterparty is not a person. Only person names end up declined; others are used
                 ' as written.
                 fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Ablative, female), currentDeal.Контрагент.Наименование)
-                entryPurchaseAgreement.AppendFormat("<name_tp>" & fio & "</name_tp>\r\n")
+                entryPurchaseAgreement.Append("<name_tp>" & System.Security.SecurityElement.Escape(fio) & "</name_tp>\r\n")
 
                 fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Genitive, female), currentDeal.Контрагент.Наименование)
-                entryPurchaseAgreement.AppendFormat("<name_rp>" & fio & "</name_rp>\r\n")
+                entryPurchaseAgreement.Append("<name_rp>" & System.Security.SecurityElement.Escape(fio) & "</name_rp>\r\n")
 
                 fio = IIf(isFio, ExclusionWordsName.GetFIOToPadezh(currentDeal.Контрагент.Наименование, OBVEVO.Domain.Declension.Padezh.Dative, female), currentDeal.Контрагент.Наименование)
-                entryPurchaseAgreement.AppendFormat("<name_dp>" & fio & "</name_dp>\r\n")
+                entryPurchaseAgreement.Append("<name_dp>" & System.Security.SecurityElement.Escape(fio) & "</name_dp>\r\n")
 
                 If Not String.IsNullOrEmpty(currentDeal.Договор.Название) Then
-                    entryPurchaseAgreement.AppendFormat("<name_dogovor>" & currentDeal.Договор.Название & "</name_dogovor>\r\n")
+                    entryPurchaseAgreement.Append("<name_dogovor>" & System.Security.SecurityElement.Escape(currentDeal.Договор.Название) & "</name_dogovor>\r\n")
                 Else
                     entryPurchaseAgreement.AppendFormat("<name_dogovor>________________________</name_dogovor>\r\n")
                 End If
 
                 If Not String.IsNullOrEmpty(currentDeal.Договор.Номер) Then
-                    entryPurchaseAgreement.AppendFormat("<number_dogovor>" & currentDeal.Договор.Номер & "</number_dogovor>\r\n")
+                    entryPurchaseAgreement.Append("<number_dogovor>" & System.Security.SecurityElement.Escape(currentDeal.Договор.Номер) & "</number_dogovor>\r\n")
                 Else
                     entryPurchaseAgreement.AppendFormat("<number_dogovor>____________</number_dogovor>\r\n")
                 End If
 
                 If Not String.IsNullOrEmpty(currentDeal.Договор.Дата) Then
-                    entryPurchaseAgreement.AppendFormat("<date_dogovor>" & currentDeal.Договор.Дата & " г.</date_dogovor>\r\n")
+                    entryPurchaseAgreement.Append("<date_dogovor>" & System.Security.SecurityElement.Escape(currentDeal.Договор.Дата) & " г.</date_dogovor>\r\n")
                 Else
                     entryPurchaseAgreement.AppendFormat("<date_dogovor>__.__.____ г.</date_dogovor>\r\n")
                 End If
@@ -1031,7 +1030,7 @@ Partial Public Class ActionEditForm
                         transferInfo = BuildDealDescription(currentDeal, True)
                     End If
 
-                    entryPurchaseAgreement.AppendFormat("<transfer_info>" & transferInfo & "</transfer_info>\r\n")
+                    entryPurchaseAgreement.Append("<transfer_info>" & transferInfo & "</transfer_info>\r\n")
 
                 End If
 
