@@ -401,6 +401,7 @@ Public Class FinanalizPropertiesForm
                 End If
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)
+                Me.DialogResult = DialogResult.None
                 Exit Sub
             End Try
 
