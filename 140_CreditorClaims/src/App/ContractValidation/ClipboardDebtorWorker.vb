@@ -59,7 +59,6 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
 ''' Правило проверки даты
 ''' </summary>
    Private ReadOnly DateRul As New DateRule With {.CanBeEmpty = True, .MinDate = Date.Parse("01.01.1970").Date}
-   Private DateParseFailed As Boolean
 #End Region
 #Region "Public Properties"
    Public Property ID As Guid
@@ -170,8 +169,8 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
          'Работник считается уволенным при наличии даты приказа об увольнении
          IsFired = (OrderDate <> Date.MinValue)
          IsAssemblyMember = True
-         ' PerformCheck starts from an unparsable date's flag alone, so its result replaces any
-         ' other flag raised by the format helpers above.
+         ' PerformCheck keeps any flag raised by the format helpers above and then applies
+         ' the validation rules.
          PerformCheck()
       Else
          HasError = True
@@ -183,7 +182,7 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
 ''' </summary>
 ''' <returns>Строка с ФИО</returns>
    Public Overrides Function ToString() As String
-      Return $"{LastName}, {FirstName}, {MiddleName}".Trim()
+      Return $"{LastName}, {FirstName}, {MiddleName}".Trim().TrimEnd(","c)
    End Function
 
    ''' <summary>
@@ -241,11 +240,11 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
    Private Function FormatString(line As String) As String
       line = line.Replace(ControlChars.CrLf, String.Empty).Trim()
       ' Digits, runs of two or more hyphens, and any character other than a letter, underscore,
-      ' whitespace or hyphen all set HasError. HasError is assigned here, not accumulated, so each
-      ' call overwrites the previous result. For example, "Петров--2" is flagged and becomes
+      ' whitespace or hyphen all set HasError. HasError is only raised here, never cleared, so a
+      ' flag from an earlier call is kept. For example, "Петров--2" is flagged and becomes
       ' "Петров-".
       Dim isMatch As Match = Regex.Match(line, "([^\D]+)|([^\w\s\-]+)|(\-{2,})")
-      HasError = isMatch.Success
+      If isMatch.Success Then HasError = True
       line = Regex.Replace(line, "([^\D]+)|([^\w\s\-]+)", String.Empty) 'Удаление цифр и символов, которые не являются буквами, пробелами и дефисами
       line = Regex.Replace(line, "([\-]+)", "-")
       line = Regex.Replace(line, " +", " ") 'Замена последовательностей пробелов на пробел
@@ -269,7 +268,6 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
          Return parsedDate
       Else
          HasError = True
-         DateParseFailed = True
          Return Date.MinValue
       End If
    End Function
@@ -327,7 +325,6 @@ Inherits OBVEVO.Domain.Debtor.Worker.DebtorWorker
       ' Checks run in order: names, then INN and SNILS, then dates, then the document, returning
       ' at the first failure. MiddleName has no RequireRule, so it may be empty.
       Dim noError As Boolean = True
-      HasError = DateParseFailed
       If HasError Then Return
       noError = IsValid(LastName, RequireRule) AndAlso IsValid(LastName, NotDigitRule) AndAlso _
                 IsValid(LastName, SymbolsRule)
