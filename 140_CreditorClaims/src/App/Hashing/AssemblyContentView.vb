@@ -1011,6 +1011,7 @@ Namespace App.Hashing
                 Dim uri As String = rsp.ResponseUri.ToString()
                 Dim code As HttpStatusCode = rsp.StatusCode
                 _log.ErrorFormat("{0}, Адрес: {1}, Код ответа: {2} {3}", message, uri, CInt(code), code)
+                rsp.Close()
             Else
                 Dim msg As StringBuilder = New StringBuilder()
                 msg.Append(message)
