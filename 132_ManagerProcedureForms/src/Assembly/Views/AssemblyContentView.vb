@@ -962,6 +962,7 @@ Namespace Assembly.Views
                 Dim uristring = w.ResponseUri.ToString
                 Dim statusCode = w.StatusCode
                 Logger.ErrorFormat("{0}, Адрес: {1}, Код ответа: {2} {3}", Message, uristring, CInt(statusCode), statusCode)
+                w.Close()
             Else
                 Dim err = New StringBuilder
                 err.Append(Message)
