@@ -220,6 +220,7 @@ Partial Public Class AccountTransactionForm
                 If debtorAccountForm.ShowDialog = Windows.Forms.DialogResult.OK Then
                     selectedAccount = _debtorAccountData.DeptorAccount.FirstOrDefault(Function(r) r Is selectedAccount)
                 End If
+                debtorAccountForm.Dispose()
 
                 ' The new account is kept only when it ended up in the table with a real id.
                 ' Setting SelectedItem to Tag raises this handler again with an ordinary item,
