@@ -97,6 +97,7 @@ Partial Public Class AccountTransactionForm
                     ' found, the result is Nothing and the combo reverts.
                     selectedAccountRow = _debtorAccountDataSet.DeptorAccount.FirstOrDefault(Function(lExp) lExp.deptor_account_id = selectedAccountRow.deptor_account_id)
                 End If
+                ownerForm.Dispose()
                 If selectedAccountRow Is Nothing OrElse selectedAccountRow.Isdeptor_account_idNull() OrElse
                     selectedAccountRow.deptor_account_id = Guid.Empty Then
                     comboBox.SelectedItem = comboBox.Tag
