@@ -269,6 +269,7 @@ Namespace CreditorClaims
                     cal_address = Nothing
                 End If
             End If
+            addresseeForm.Dispose()
             Return Result
         End Function
 
