@@ -305,6 +305,7 @@ Partial Public Class ActionEditForm
             End If
 
         End If
+        paramManager.Dispose()
 
         ' True only when a full name and address pair came from the document or the cache.
         ' Creditor and debtor entries never set it.
