@@ -587,7 +587,6 @@ Partial Public Class FormProperties
     End Sub
 
     Private Sub FormProperties_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles MyBase.FormClosed
-        ' Without OK, the preview font chosen in this dialog is put back.
         If Me.DialogResult <> System.Windows.Forms.DialogResult.OK AndAlso Me.restoreReportPreviewFont IsNot Nothing Then
             Me.restoreReportPreviewFont()
         End If

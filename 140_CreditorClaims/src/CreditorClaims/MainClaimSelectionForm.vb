@@ -22,7 +22,6 @@ Public Class MainClaimSelectionForm
     End Sub
 
     Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
-        ' With no claim in the list there is nothing to return, so OK does nothing.
         If (selectedIndex < 0 OrElse selectedIndex >= claims.Count) Then Exit Sub
         ' Set before Close so ShowDialog returns OK to the caller.
         DialogResult = System.Windows.Forms.DialogResult.OK
