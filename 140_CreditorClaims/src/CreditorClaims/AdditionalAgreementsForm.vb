@@ -52,7 +52,7 @@ Public Class AdditionalAgreementsForm
         If agreementsJson Is Nothing Or String.IsNullOrEmpty(agreementsJson) Then
             Me._agreements = New List(Of AdditionalContractInfo)
         Else
-            Me._agreements = JsonConvert.DeserializeObject(Of List(Of AdditionalContractInfo))(agreementsJson)
+            Me._agreements = If(JsonConvert.DeserializeObject(Of List(Of AdditionalContractInfo))(agreementsJson), New List(Of AdditionalContractInfo))
         End If
         Me._createCurrentClaims = createCurrentClaims
         Me._procedureId = procedureId
@@ -79,13 +79,14 @@ Public Class AdditionalAgreementsForm
         ' The index is taken before the dialog because the edited copy replaces the item at the
         ' same position, which keeps the order.
         Dim index = Me._bindingSource.IndexOf(contractInfo)
-        Dim form = New AdditionalAgreementForm(contractInfo, Me._createCurrentClaims, Me._procedureId, Me._teamMemberId, Me._specialistName, Me._teamData, Me._claimPriority, Me._claimPriorityName, False)
+        Using form = New AdditionalAgreementForm(contractInfo, Me._createCurrentClaims, Me._procedureId, Me._teamMemberId, Me._specialistName, Me._teamData, Me._claimPriority, Me._claimPriorityName, False)
         Dim result = form.ShowDialog(Me)
         If result = Windows.Forms.DialogResult.OK Then
             Me._bindingSource(index) = form._editedContractInfo
             Me.SyncAgreements()
             Me.RenumberAndSave()
         End If
+        End Using
     End Sub
 
     Private Sub SyncAgreements()
@@ -156,7 +157,7 @@ Public Class AdditionalAgreementsForm
     End Sub
 
     Private Sub btnAddAgreement_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddAgreement.Click
-        Dim form As AdditionalAgreementForm = New AdditionalAgreementForm(Me._contractInfo, Me._createCurrentClaims, Me._procedureId, Me._teamMemberId, Me._specialistName, Me._teamData, Me._claimPriority, Me._claimPriorityName, True)
+        Using form As AdditionalAgreementForm = New AdditionalAgreementForm(Me._contractInfo, Me._createCurrentClaims, Me._procedureId, Me._teamMemberId, Me._specialistName, Me._teamData, Me._claimPriority, Me._claimPriorityName, True)
         form.ShowDialog(Me)
         If form.DialogResult = Windows.Forms.DialogResult.OK Then
             ' This number is provisional, because RenumberAndSave overwrites it with the final
@@ -169,6 +170,7 @@ Public Class AdditionalAgreementsForm
             Me._agreements.ForEach(AddressOf Me._bindingSource.Add)
             Me.RenumberAndSave()
         End If
+        End Using
     End Sub
 
     ''' <summary>
