@@ -69,6 +69,7 @@ Namespace CreditorClaims
             ' values.
             If Me.lbAddressee.SelectedIndex = -1 Then
                 Alert.Warning(Me, "Выберите одно из значений.")
+                Me.DialogResult = System.Windows.Forms.DialogResult.None
                 Return
             End If
 
