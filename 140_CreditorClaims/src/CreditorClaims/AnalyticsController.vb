@@ -203,6 +203,7 @@ Public Class AnalyticsController
         ' again. The panel must already hold at least one control.
         AMAState.MainForm.pnlRightBottom.Controls(0).Hide()
         AMAState.MainForm.pnlRightBottom.Controls.Add(uc)
+        AMAState.MainForm.pnlRightBottom.Controls.SetChildIndex(uc, 1)
     End Sub
 
     Private Function CreateAnalyticsView(urlAnalytics As String) As RequestBrowser
@@ -358,6 +359,7 @@ Public Class AnalyticsController
                     htmlPath = htmlPath.Replace(".html", "_1.html")
                 End If
             End While
+            Dim openReqHtml As String = openReqElement.InnerHtml
             Dim backgroundWork As New System.ComponentModel.BackgroundWorker()
 
             AddHandler backgroundWork.DoWork,
@@ -366,12 +368,20 @@ Public Class AnalyticsController
                     ' wrapped in html tags and written as UTF-8.
                     Using writer As New IO.StreamWriter(htmlPath, False, Encoding.UTF8)
                         writer.Write("<html>")
-                        writer.Write(openReqElement.InnerHtml)
+                        writer.Write(openReqHtml)
                         writer.Write("</html>")
                     End Using
                     Dim wordFile As String = ComBO.HtmlToWord(htmlPath, False, False)
-                    view.SetProgressVisible(False)
                     ComBO.OpenWordDocument(wordFile, False, False, False, False, False, "")
+                End Sub
+
+            AddHandler backgroundWork.RunWorkerCompleted,
+                Sub(doneSender As Object, doneArgs As RunWorkerCompletedEventArgs)
+                    view.SetProgressVisible(False)
+                    If doneArgs.Error IsNot Nothing Then
+                        Alert.Warning(Nothing, "Не удалось открыть документ")
+                        _logger.Error(doneArgs.Error)
+                    End If
                 End Sub
 
             backgroundWork.RunWorkerAsync()
@@ -557,9 +567,8 @@ Public Class AnalyticsController
             Dim middlename As String = If(managerRow.IsmiddlenameNull, String.Empty, managerRow.middlename)
 
             ' Each name part is passed through GetInHtmlSpecial and followed by a space, so the
-            ' name ends with a trailing space, as in "A B C ". Email and phone are inserted
-            ' unchanged.
-            Dim Url As String = APIStorageLinks.ServerAddressPlusCustomPath(String.Format("/user/registration/?USER_NAME={0}&USER_EMAIL={1}&USER_PHONE={2}", Browser.GetInHtmlSpecial(lastname) & " " & Browser.GetInHtmlSpecial(firstname) & " " & Browser.GetInHtmlSpecial(middlename) & " ", emailUser, Phone))
+            ' name ends with a trailing space, as in "A B C ". Email and phone are URL-encoded.
+            Dim Url As String = APIStorageLinks.ServerAddressPlusCustomPath(String.Format("/user/registration/?USER_NAME={0}&USER_EMAIL={1}&USER_PHONE={2}", Browser.GetInHtmlSpecial(lastname) & " " & Browser.GetInHtmlSpecial(firstname) & " " & Browser.GetInHtmlSpecial(middlename) & " ", Uri.EscapeDataString(emailUser), Uri.EscapeDataString(Phone)))
             ' The click handler is detached before navigating, so a later SetDataAnalytics does
             ' not add it a second time to the same element.
             If RemEvent IsNot Nothing Then
