@@ -121,7 +121,7 @@ Namespace ManagerProcedureForms
             Next
 
             If selmeeting IsNot Nothing Then
-                For Each item As NotifyMember In meet.NotifyMembers.AnyMembers
+                For Each item As NotifyMember In selmeeting.NotifyMembers.AnyMembers
                     item.IsChecked = False
                 Next
             End If
