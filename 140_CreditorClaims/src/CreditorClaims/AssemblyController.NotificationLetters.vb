@@ -28,6 +28,7 @@ Namespace ManagerProcedureForms
             Dim listOfFileNames As List(Of String) = JsonConvert.DeserializeObject(Of List(Of String))(fileNamesJson)
             Dim listOfDocuments As List(Of String) = JsonConvert.DeserializeObject(Of List(Of String))(documentsJson)
             Dim iIndex As Integer = 0
+            Dim iDocNumber As Integer = 0
             Dim docPath As String
             Dim docFileName As String
             Dim dictionaryOfDeliveryDetails As New Dictionary(Of String, DeliveryDetails)
@@ -56,11 +57,12 @@ Namespace ManagerProcedureForms
 
             For Each item In listOfDocuments
 
+                iDocNumber += 1
                 docFileName = String.Empty
                 docFileName = (listOfFileNames(iIndex).Replace("""", ""))
 
                 'Проставляем номер конверта Письма, так как он должен совпадать с имененм документа
-                If notificationSettings.сохранитьКакАрхив Then lstOfModels(iIndex).данныеКонтактаДляПочтовогоОтправления.LETTER_REG_NUMBER = iIndex + 1
+                If notificationSettings.сохранитьКакАрхив Then lstOfModels(iIndex).данныеКонтактаДляПочтовогоОтправления.LETTER_REG_NUMBER = iDocNumber
 
                 Dim listOfModels As New List(Of ModelMeetingParticipantForMeetingNotification)
                 listOfModels.Add(lstOfModels(iIndex))
@@ -69,9 +71,9 @@ Namespace ManagerProcedureForms
                     ' "очно" is a substring of "заочно", so only the check for "заочно" can tell
                     ' the two apart; testing for "очно" instead would match both.
                     If docFileName.Contains("заочно") Then
-                        docFileName = $"Уведомление_о_СК_заочно_{iIndex + 1}"
+                        docFileName = $"Уведомление_о_СК_заочно_{iDocNumber}"
                     Else
-                        docFileName = $"Уведомление_о_СК_очно_{iIndex + 1}"
+                        docFileName = $"Уведомление_о_СК_очно_{iDocNumber}"
                     End If
                 End If
 
@@ -94,6 +96,7 @@ Namespace ManagerProcedureForms
                         'Удаляем дубликаты
                         listOfModels.Remove(lstOfModels(iIndex))
                         lstOfModels.Remove(lstOfModels(iIndex))
+                        listOfFileNames.RemoveAt(iIndex)
                         ' Removing the model shifts later models down by one place; this decrement
                         ' cancels the increment below, so the next document is paired with the
                         ' model that moved into this slot.
@@ -407,7 +410,7 @@ Namespace ManagerProcedureForms
             Const ManagerSignSourse = "<div class=""manager-sign-img-container"""
             Const ManagerSignPattern = "(" & ManagerSignSourse & ")(.*?)(</div>)"
 
-            Dim regSignTemplate As New Regex(ManagerSignPattern, RegexOptions.IgnoreCase & RegexOptions.Multiline)
+            Dim regSignTemplate As New Regex(ManagerSignPattern, RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
             Const ManagerSignImagePattern = "<img data-src='manager_sign.png'(.*?) />"
             Dim regSignImageTemplate As New Regex(ManagerSignImagePattern)
@@ -427,7 +430,7 @@ Namespace ManagerProcedureForms
 
             If Not mngr.Manager(0).Issign_imageNull Then
                 Using ms As New System.IO.MemoryStream(mngr.Manager(0).sign_image)
-                    Dim origImage As Image = Image.FromStream(ms)
+                    Using origImage As Image = Image.FromStream(ms)
 
                     Dim proportionalSize As Size = OBVEVO.Reports.GeneratorUtil.ProportionalScaleImage(origImage,
                                                                                                          width,
@@ -449,6 +452,7 @@ Namespace ManagerProcedureForms
                     System.IO.Directory.CreateDirectory(customTemplatesTmpPath)
 
                     origImage.Save(pathToFile, System.Drawing.Imaging.ImageFormat.Png)
+                    End Using
                 End Using
             Else
                 ' Without a stored signature image the placeholders are left in the template
