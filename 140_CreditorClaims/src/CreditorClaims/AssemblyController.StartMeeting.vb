@@ -198,7 +198,7 @@ Namespace ManagerProcedureForms
 
                     ' The callback passes printMembersJson unchanged into SortParticipantGroups.
                     ' It is called with the form that is being created.
-                    Dim LargerForm As New ActionDocumentForm(AMAState.ManProcId,
+                    Using LargerForm As New ActionDocumentForm(AMAState.ManProcId,
                         dg.action_id, dg.document_id, View, True, Nothing,
                         Sub(form) SortParticipantGroups(form, printMembersJson), "")
                     ' Only a True argument changes the setting. False leaves the user's saved
@@ -208,6 +208,7 @@ Namespace ManagerProcedureForms
                         Settings.Instance.ASomeContactInPackage = eEfrsbSetting
                     End If
                     LargerForm.ShowDialog(View)
+                    End Using
                 End If
             Catch ex As Exception
                 Alert.Error("Не найден шаблон документа", ex)
