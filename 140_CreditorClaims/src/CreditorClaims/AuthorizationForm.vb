@@ -49,6 +49,11 @@ Public Class AuthorizationForm
   ''' </summary>
   Private m_RunWorkerCompletedHandler As System.ComponentModel.RunWorkerCompletedEventHandler
 
+  ''' <summary>
+  ''' Изображение индикатора результата проверки связи
+  ''' </summary>
+  Private m_indicatorBitmap As Bitmap
+
 #End Region
 
 #Region "Constructor"
@@ -142,9 +147,9 @@ Public Class AuthorizationForm
       VerifyingLink(result)
     End If
     validationContext.ValidateInteger(Me.textBoxProxyPort, Integer.MinValue, Integer.MaxValue)
-    ' The returned value is set here from the port validation alone; the empty-field check above
-    ' reaches only VerifyingLink as its link flag.
-    result = validationContext.Validated
+    ' The returned value combines the empty-field check above with the port validation; only the
+    ' empty-field check reaches VerifyingLink as its link flag.
+    result = result AndAlso validationContext.Validated
 
 
     Return result
@@ -166,6 +171,7 @@ Public Class AuthorizationForm
     ' flag is True.
     m_RunWorkerCompletedHandler = Sub(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
                                     ' Фоновый Процесс результат проверки
+                                    m_isAccessLink = e.Error Is Nothing AndAlso CBool(e.Result)
                                     If (m_isAccessLink = False) Then
                                       PictureNotComplete()
                                       Me.buttonOk.Enabled = False
@@ -175,14 +181,26 @@ Public Class AuthorizationForm
                                     End If
                                   End Sub
     AddHandler m_BackgroundWorker.RunWorkerCompleted, m_RunWorkerCompletedHandler
-    m_BackgroundWorker.RunWorkerAsync()
+
+    If (Me.checkBoxEnableProxy.Checked) Then
+      ' With a proxy, OK stays disabled until the completed handler decides.
+      Me.buttonOk.Enabled = False
+    End If
+
+    PictureLoad()
+    ' The proxy password is passed untrimmed, so surrounding spaces remain part of it.
+    m_BackgroundWorker.RunWorkerAsync(Tuple.Create(Me.checkBoxEnableProxy.Checked,
+                                                   Me.textBoxProxyServer.Text.Trim(),
+                                                   Me.textBoxProxyPort.Text.Trim(),
+                                                   Me.textBoxProxyLogin.Text.Trim(),
+                                                   Me.textBoxProxyPassword.Text))
 
   End Sub
 
   Private Sub UserControlEnableProxy_CheckedChanged(sender As Object, e As System.EventArgs) Handles checkBoxEnableProxy.CheckedChanged, textBoxProxyServer.TextChanged, textBoxProxyLogin.TextChanged,
                                                                                                      textBoxProxyPort.TextChanged, textBoxProxyPassword.TextChanged
     ' Proxy edits start a new connection check; login edits in the handler below do not.
-    buttonOk.Enabled = Validated(True)
+    buttonOk.Enabled = Validated(True) AndAlso Not checkBoxEnableProxy.Checked
     EnableProxyUserControl(checkBoxEnableProxy.Checked)
 
   End Sub
@@ -274,19 +292,31 @@ Public Class AuthorizationForm
 
   Private Sub PictureNotComplete()
     ' The bitmap is sized to the 10x10 box, and the ellipse fills it completely.
-    Me.pictureBoxLoad.Image = New Bitmap(Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
-    Dim graphics = Drawing.Graphics.FromImage(Me.pictureBoxLoad.Image)
-    graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-    graphics.FillEllipse(New SolidBrush(Color.Red), 0, 0, Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+    Dim previous = m_indicatorBitmap
+    m_indicatorBitmap = New Bitmap(Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+    Me.pictureBoxLoad.Image = m_indicatorBitmap
+    If previous IsNot Nothing Then previous.Dispose()
+    Using graphics = Drawing.Graphics.FromImage(Me.pictureBoxLoad.Image)
+      graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+      Using brush As New SolidBrush(Color.Red)
+        graphics.FillEllipse(brush, 0, 0, Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+      End Using
+    End Using
     Me.labelLoad.Text = "Нет соединения с интернетом"
 
   End Sub
 
   Private Sub PictureComplete()
-    Me.pictureBoxLoad.Image = New Bitmap(Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
-    Dim graphics = Drawing.Graphics.FromImage(Me.pictureBoxLoad.Image)
-    graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
-    graphics.FillEllipse(New SolidBrush(Color.LimeGreen), 0, 0, Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+    Dim previous = m_indicatorBitmap
+    m_indicatorBitmap = New Bitmap(Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+    Me.pictureBoxLoad.Image = m_indicatorBitmap
+    If previous IsNot Nothing Then previous.Dispose()
+    Using graphics = Drawing.Graphics.FromImage(Me.pictureBoxLoad.Image)
+      graphics.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
+      Using brush As New SolidBrush(Color.LimeGreen)
+        graphics.FillEllipse(brush, 0, 0, Me.pictureBoxLoad.ClientSize.Width, Me.pictureBoxLoad.ClientSize.Height)
+      End Using
+    End Using
     Me.labelLoad.Text = "Есть соединение с интернетом"
 
 
@@ -318,19 +348,13 @@ Public Class AuthorizationForm
   ''' <remarks></remarks>
   Private Sub MyBackgroundProcess(sender As Object, e As System.ComponentModel.DoWorkEventArgs)
 
-    If (Me.checkBoxEnableProxy.Checked) Then
-      ' With a proxy, OK stays disabled until the completed handler decides.
-      Me.buttonOk.Enabled = False
-    End If
-
-    PictureLoad()
-    ' The proxy password is passed untrimmed, so surrounding spaces remain part of it.
-    m_isAccessLink = Settings.VerifyingAccessLink(Me.checkBoxEnableProxy.Checked,
-                                                Me.textBoxProxyServer.Text.Trim(),
-                                                Me.textBoxProxyPort.Text.Trim(),
-                                                Me.textBoxProxyLogin.Text.Trim(),
-                                                Me.textBoxProxyPassword.Text,
-                                                "")
+    Dim args = DirectCast(e.Argument, Tuple(Of Boolean, String, String, String, String))
+    e.Result = Settings.VerifyingAccessLink(args.Item1,
+                                            args.Item2,
+                                            args.Item3,
+                                            args.Item4,
+                                            args.Item5,
+                                            "")
   End Sub
 
 #End Region
