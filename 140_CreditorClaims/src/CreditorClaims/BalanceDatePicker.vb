@@ -247,6 +247,7 @@ Public Class BalanceDatePicker
     Public Sub New()
         InitializeComponent()
         linkCurrentDate.PrefixText = "на "
+        linkCurrentDate.DateTimeVal = _currentDate
         ' This handler is attached by hand rather than with Handles, and Dispose detaches it.
         AddHandler linkCurrentDate.TextChanged, AddressOf linkCurrentDate_TextChanged
     End Sub
