@@ -20,10 +20,11 @@ Namespace CreditorClaims
         ''' Returns Guid.Empty when the lookup is cancelled or closed with OK but nothing selected.
         ''' </summary>
         Public Function OpenContactForm() As System.Guid Implements IBankStatementBridge.OpenContactForm
-            Dim frm As New FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Выбор контрагента", {OBVEVO.UIBase.Lookup.LSuiteFilters.ContactsAndChildren}))
-            If frm.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso (Not frm.MyState.SelectItem Is Nothing) Then
-                Return frm.MyState.SelectItem("contact_id")
-            End If
+            Using frm As New FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Выбор контрагента", {OBVEVO.UIBase.Lookup.LSuiteFilters.ContactsAndChildren}))
+                If frm.ShowDialog() = Windows.Forms.DialogResult.OK AndAlso (Not frm.MyState.SelectItem Is Nothing) Then
+                    Return frm.MyState.SelectItem("contact_id")
+                End If
+            End Using
             Return Guid.Empty
         End Function
 
