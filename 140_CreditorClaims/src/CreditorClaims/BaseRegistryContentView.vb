@@ -169,6 +169,7 @@ Public MustInherit Class BaseRegistryContentView
                     debtorAccountForm.DebtorBankAccount = GARTARO.Data.CS.Debtor.Model.DebtorAccountHelper.GetDebtorBankAccount(dsDeptorAccountRow)
                     ' Modal. The dialog result is not checked here, and the grid is not reloaded.
                     Call debtorAccountForm.ShowDialog()
+                    debtorAccountForm.Dispose()
                 End If
             End If
         End If
