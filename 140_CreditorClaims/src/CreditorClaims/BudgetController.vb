@@ -193,6 +193,7 @@ Public Class BudgetController
         If subform.ShowDialog = Windows.Forms.DialogResult.OK Then
             DoCommand("Refresh")
         End If
+        subform.Dispose()
     End Sub
 
     Private Sub DeleteItem()
@@ -386,11 +387,14 @@ Public Class BudgetController
     End Sub
 
     ''' <summary>
-    ''' This handler only restores the grid and clears IsCalc. It does not read e.Error or e.Result.
+    ''' This handler restores the grid, clears IsCalc and shows any error from the work. It does not read e.Result.
     ''' </summary>
     Private Sub CalcThread_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         ParentControl.BudgetGrid.Visible = True
         IsCalc = False
+        If e.Error IsNot Nothing Then
+            Alert.ShowErrorBox(e.Error)
+        End If
     End Sub
 End Class
 End Namespace
