@@ -135,6 +135,9 @@ Public Class BuildingClipboardImporter
                     Log.Info("Грид обновлён")
                 End If
                 AMAState.MainForm.Cursor = Cursors.Default
+                If parentsWithErrorsCount > 0 Then
+                    Alert.Warning(AMAState.MainForm, "Строк, импортированных с ошибками: " & parentsWithErrorsCount)
+                End If
             Catch ex As Exception
                 AMAState.MainForm.Cursor = Cursors.Default
                 Log.Error("Ошибка при импорте РЖП из буфера обмена", ex)
