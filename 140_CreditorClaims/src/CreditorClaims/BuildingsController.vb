@@ -36,9 +36,9 @@ Public Class BuildingsController
     End Sub
 
     Public Overrides Function EnabledCommand(ByVal CommandName As String) As Boolean
-        ' Every command handled here needs IsBuilderDeptor; the Case Else branch leaves the
-        ' decision to the base.
-        Dim lRes As Boolean = Me.AMAState.IsBuilderDeptor
+        ' Every command handled here needs IsBuilderDeptor and procedure access; the Case Else
+        ' branch leaves the decision to the base.
+        Dim lRes As Boolean = Me.AMAState.IsBuilderDeptor AndAlso m_canCRUD
         Select Case CommandName
             Case "ShowRegistryBuildingProps", "BEnter"
                 lRes = lRes AndAlso Me.AMAState.IsSingle
@@ -157,6 +157,7 @@ Public Class BuildingsController
 
             Dim lpath As String = IO.Path.GetTempFileName
             Dim lsw_ras As New IO.StreamWriter(lpath)
+            Try
 
             Dim m_assembly As AssemblyDS = BO.AssemblyBO.GetByManProcIDByType(AMAState.ManProcID, AssemblyType.Builders)
             Dim lguidList As List(Of Guid) = New List(Of Guid)
@@ -226,6 +227,10 @@ Public Class BuildingsController
                     sr.Close()
                 End If
             End If
+            Finally
+                lsw_ras.Close()
+                IO.File.Delete(lpath)
+            End Try
         End If
     End Sub
 
