@@ -261,7 +261,7 @@ Partial Public Class ClaimEditForm
         'изменения, сделанные в истории бухгалтерских записей
         For Each histRow As CreditorRegistryDS.CreditorClaimHistoryRow In
           GetCreditorRegDS.CreditorClaimHistory.
-          Where(Function(X) X.Isoutcome_idNull AndAlso (X.sum_paid < 0))
+          Where(Function(X) X.RowState <> DataRowState.Deleted)
             creditDS.CreditorClaimHistory.ImportRow(histRow)
         Next
 
@@ -394,7 +394,7 @@ Partial Public Class ClaimEditForm
         If Not String.IsNullOrEmpty(changes) Then
             sb.Append("Будут внесены изменения в связанный расход")
         End If
-        If Not GetClaimRow.Istransaction_idNull() AndAlso GetClaimRow.transaction_id = histRow.outcome_id Then
+        If Not String.IsNullOrEmpty(changes) AndAlso Not GetClaimRow.Istransaction_idNull() AndAlso GetClaimRow.transaction_id = histRow.outcome_id Then
             sb.Append(" и текущее требование")
         End If
         If Not String.IsNullOrEmpty(changes) Then
