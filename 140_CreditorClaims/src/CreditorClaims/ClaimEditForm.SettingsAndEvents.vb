@@ -127,6 +127,7 @@ Partial Public Class ClaimEditForm
     End Sub
 
     Private Sub OnHistoryCellClick(ByVal grid As DataGridView, ByVal e As DataGridViewCellEventArgs) Handles dgvHist.CellClick
+        If e.ColumnIndex < 0 Then Return
         ' Row index -1 is the header row, so a header click sorts the grid and never opens a
         ' transaction.
         If e.RowIndex = -1 Then
@@ -281,6 +282,7 @@ Partial Public Class ClaimEditForm
                     ' Setting None keeps the dialog open after a failed save, so the user does not
                     ' lose the entered data.
                     DialogResult = DialogResult.None
+                    Return
                 End If
             End If
             If GetClaimRow IsNot Nothing AndAlso GetClaimRow.is_mortgaged_property Then
@@ -421,8 +423,16 @@ Partial Public Class ClaimEditForm
             ' When no contact matches the manager, a new one is created and read back inside a
             ' single transaction, then logged.
             Dim tran As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
-            Dim contactData As ContactDS = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager, tran), tran)
-            tran.Commit()
+            Dim contactData As ContactDS
+            Try
+                contactData = ContactBO.GetById(ContactBO.CreateContactOnBasisManager(manager, tran), tran)
+                tran.Commit()
+            Catch
+                tran.Rollback()
+                Throw
+            Finally
+                tran.Dispose()
+            End Try
             contact = contactData.Contact(0)
             ContactController.AddLogsForDataSet(contactData, "Создана запись ", _creditorId, Nothing)
         Else
