@@ -80,7 +80,7 @@ Namespace CreditorClaims
                     anotherSection.Filter.FilterParams.Clear()
                     Dim i As Integer = 0
                     For Each fsParam As FilterParamSettings In section.Filter.FilterParams
-                        If (i >= 2) Then Exit Sub
+                        If (i >= 2) Then Exit For
                         ' Parameter ids are reused unchanged, so an id is taken to mean the same
                         ' field in both grids.
                         Dim newFsParam = anotherSection.Filter.AddFilterParamSettings(fsParam.Id)
