@@ -209,12 +209,14 @@ ByVal dificationId As String) As Boolean
 
             ' Создание временного файла ( логов)
             Dim logFileName As String = Path.GetTempFileName()
+            Try
 
             ' Установка признаков
             Dim flag1 As Boolean = False
             ' The log goes to a new temp file on every delete run.
             Dim sw1 As New StreamWriter(logFileName)
             Dim cnt1 As Integer = 0
+            Try
             ' Цикл по всем выделенным шаблонам
             For Each r As ProcedureDS.ProcedureRow In Me.AMAState.SelectedRows
                 ' Проверка шаблона
@@ -241,7 +243,9 @@ ByVal dificationId As String) As Boolean
                 End If
             Next
             ' The writer must be closed before the log is read back or shown.
-            sw1.Close()
+            Finally
+                sw1.Close()
+            End Try
 
            
             ' The list is refreshed only if at least one template was actually deleted.
@@ -260,6 +264,9 @@ ByVal dificationId As String) As Boolean
                     sr1.Close()
                 End If
             End If
+            Finally
+                File.Delete(logFileName)
+            End Try
         End If
 
     End Sub
