@@ -525,7 +525,7 @@ Namespace CreditorClaims
 
 		Public Shared Sub AddLogsForRow(row As ContactDS.ContactRow, message As String, procedureId As Guid, Optional transaction As IDbTransaction = Nothing)
 			Dim logsController As New LogsController()
-			logsController.AddLogsToRow(row, message, ContactController.DescribeContact(row, Nothing), WorkspaceState.CurrentUser.Id, procedureId)
+			logsController.AddLogsToRow(row, message, ContactController.DescribeContact(row, transaction), WorkspaceState.CurrentUser.Id, procedureId)
 			logsController.SaveLogsToDB(transaction)
 		End Sub
 
