@@ -272,6 +272,8 @@ Partial Public Class ContactEditForm
         tbCountry2.BackColor = SystemColors.Control
         cbRegion2.Enabled = False
         cbRegion2.BackColor = SystemColors.Control
+        tbCity2.ReadOnly = True
+        tbCity2.BackColor = SystemColors.Control
         tbAddress2.ReadOnly = True
         tbAddress2.BackColor = SystemColors.Control
         tbPhoneCode.ReadOnly = True
@@ -483,7 +485,7 @@ Partial Public Class ContactEditForm
         End If
         ' New, non-cloned contacts default to structured bank details. Otherwise only the fields
         ' belonging to the stored mode are loaded, and the others stay empty.
-        If IsNew AndAlso Not CloneBindings Then
+        If IsNew AndAlso Not CloneBindings AndAlso Not IsExistingContact Then
             Me.rbBankStructured.Checked = True
         Else
             Me.rbBankStructured.Checked = DBCommon.BoolDBValue(contactFilter._contact, "bank_is_structured")
@@ -521,7 +523,9 @@ Partial Public Class ContactEditForm
         ' Shrinks the dialog by 70 logical pixels scaled to the screen DPI. At 96 DPI that is 70
         ' px, and at 144 DPI it is 144 / 96 * 70 = 105 px. The height is reduced again every time
         ' this method runs.
-        Me.Height = Me.Height - CInt(Me.CreateGraphics().DpiX / 96.0F * 70.0F)
+        Using g As Graphics = Me.CreateGraphics()
+            Me.Height = Me.Height - CInt(g.DpiX / 96.0F * 70.0F)
+        End Using
         _hasAccess = True
         ' Persons get no analytics request or register extract buttons.
         If typeId = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
