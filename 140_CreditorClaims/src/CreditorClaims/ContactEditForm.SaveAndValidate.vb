@@ -93,12 +93,12 @@ Namespace CreditorClaims
 				validation.ValidateRegEx(tbBankBIK, "^\d{9}$", "Некорректный БИК")
 				validation.ValidateRegEx(tbBankKorrschet, "^\d{20}$", "Некорректный счет")
 				validation.ValidateRegEx(tbBankSchet, "^\d{20}$", "Некорректный счет")
-				If ct.IsPerson = ct.IsPerson Then
+				If ct.IsPerson Then
 					validation.ValidateLicschet(tbBankLicschet)
 				End If
 				' Both fields are flagged at once, so the user sees the conflict whichever one
 				' they edit.
-				Dim accountsOverlap As Boolean = (tbBankSchet.Text.Length > 0) AndAlso (tbBankSchet.Text = tbBankLicschet.Text) AndAlso (ct.IsPerson = ct.IsPerson)
+				Dim accountsOverlap As Boolean = (tbBankSchet.Text.Length > 0) AndAlso (tbBankSchet.Text = tbBankLicschet.Text) AndAlso ct.IsPerson
 				validation.ValidateIf(tbBankSchet, accountsOverlap, "Расчетный счет не должен совпадать с лицевым счетом")
 				validation.ValidateIf(tbBankLicschet, accountsOverlap, "Лицевой счет не должен совпадать с расчетным счетом")
 			Else
