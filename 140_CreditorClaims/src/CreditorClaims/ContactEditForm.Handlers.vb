@@ -329,6 +329,9 @@ Partial Public Class ContactEditForm
                     AddHandler cmDeptors.MenuItems.Add(DeptorRow.name).Click, AddressOf OnDeptorMenuItemClick
                 Next
             Catch ex As Exception
+                _debtorDataSet = Nothing
+                cmDeptors.MenuItems.Clear()
+                Alert.ShowErrorBox(ex)
             End Try
         End If
     End Sub
@@ -382,8 +385,9 @@ Partial Public Class ContactEditForm
     ''' </summary>
     Private Sub OpenContactDialog(sender As Object, e As EventArgs) Handles lnkBank.Click
         If LinkSearchBank.txtText.Tag IsNot Nothing AndAlso TypeOf LinkSearchBank.txtText.Tag Is Guid Then
-            Dim ceditor As New ContactEditForm(CType(LinkSearchBank.txtText.Tag, Guid), Guid.Empty, False, False)
-            ceditor.ShowDialog(Me)
+            Using ceditor As New ContactEditForm(CType(LinkSearchBank.txtText.Tag, Guid), Guid.Empty, False, False)
+                ceditor.ShowDialog(Me)
+            End Using
         End If
     End Sub
 
