@@ -19,6 +19,7 @@ Partial Public Class ContactEditForm
                 Case "DClick"
 
                     Dim DR As Xceed.Grid.DataRow = TryCast(_listControl.Grid.CurrentRow, Xceed.Grid.DataRow)
+                    If DR Is Nothing Then Exit Sub
                     Dim analytics_query_id = DR.Cells("analytics_query_id").Value
                     Dim row = OBVEVO.Data.AnalyticsQueryBO.GetById(analytics_query_id).AnalyticsQuery(0)
                     ' If VerifyingAccessLink("") is False, the query can only open from its local
