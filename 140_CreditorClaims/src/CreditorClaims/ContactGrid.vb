@@ -71,13 +71,13 @@ Public Class ContactGrid
                 mainContConRow.deptorfullname = String.Empty
                 Dim counter As Integer = 1
                 For Each pRow As DeptorContactsDS.DeptorContactsRow In dReglAmCont
-                    ' The last debtor gets no separator, so three linked debtors give "A; B; C".
-                    Dim separator As String = IIf(counter < dReglAmCont.Count, "; ", String.Empty)
+                    ' Separators go only between names, so three linked debtors give "A; B; C".
+                    Dim separator As String = "; "
                     If Not pRow.Isd_nameNull Then
-                        mainContConRow.deptorname = mainContConRow.deptorname + pRow.d_name + separator
+                        mainContConRow.deptorname = IIf(mainContConRow.deptorname = String.Empty, pRow.d_name, mainContConRow.deptorname + separator + pRow.d_name)
                     End If
                     If Not pRow.Isd_fullnameNull Then
-                        mainContConRow.deptorfullname = mainContConRow.deptorfullname + pRow.d_fullname + separator
+                        mainContConRow.deptorfullname = IIf(mainContConRow.deptorfullname = String.Empty, pRow.d_fullname, mainContConRow.deptorfullname + separator + pRow.d_fullname)
                     End If
                     counter += 1
                 Next
