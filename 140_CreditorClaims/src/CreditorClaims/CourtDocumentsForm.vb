@@ -50,6 +50,7 @@ Namespace CreditorClaims
 		Public Function GetProcedureInfo(ByVal manProcId$) As String Implements IExternalCourtDocuments.GetProcedureInfo
 			If Not String.IsNullOrEmpty(manProcId) Then
 				_manProcId = New Guid(manProcId)
+				_procedureFolder = Nothing
 				_manProcRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
 			End If
 			Dim manProcInfo = New With {.manProcId = _manProcId, .verdictDefId = _manProcRow.verdict_def_id, .contactName = OBVEVO.Data.BO.ContactBO.GetById(_manProcRow.contact_id, Nothing).Contact(0).ContactFullName}
@@ -326,7 +327,7 @@ Namespace CreditorClaims
 				If _procedureFolder Is Nothing Then
 					_procedureFolder = OBVEVO.Data.BO.FileStorageBO.GetFolderByManProcId(_manProcId, Nothing)
 				End If
-				normalizedPath = Path.Combine(_procedureFolder, Path.GetFileName(filePath))
+				normalizedPath = Path.Combine("Определения суда", Path.GetFileName(filePath))
 			Else
 				normalizedPath = filePath
 			End If
