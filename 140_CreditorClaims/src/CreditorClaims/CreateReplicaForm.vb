@@ -93,6 +93,7 @@ Public Class CreateReplicaForm
             ' Only the first row of ReplicaBase is used. An empty table gets one row with a new
             ' Guid and a count of 1.
             If Not drSelectReplicaBase.Read() Then 'если автономных баз нет, то создадим одну 
+                drSelectReplicaBase.Close()
                 Dim cmdInsertReplicaBase As New OleDbCommand("INSERT INTO ReplicaBase (replica_id, replicaBase_Count) " _
                                       & "VALUES(?, ?)", DB.g_Connection)
                 cmdInsertReplicaBase.Parameters.Add("", OleDbType.Guid).Value = Guid.NewGuid()
@@ -104,6 +105,7 @@ Public Class CreateReplicaForm
                 ' For example, a stored count of 4 is written back as 5.
                 cmdUpdateReplicaBase.Parameters.Add("", OleDbType.Integer).Value = CInt(drSelectReplicaBase("replicaBase_Count")) + 1
                 cmdUpdateReplicaBase.Parameters.Add("", OleDbType.Guid).Value = CType(drSelectReplicaBase("replica_id"), Guid)
+                drSelectReplicaBase.Close()
                 cmdUpdateReplicaBase.ExecuteNonQuery()
             End If
         Catch ex As Exception
@@ -157,7 +159,7 @@ Public Class CreateReplicaForm
             End Try
 
             ' переходим между страницами
-            Dim formDownload As New OfflineAgreementForm
+            Using formDownload As New OfflineAgreementForm
             ' If the agreement is declined, the page does not change and nothing is started.
             If formDownload.ShowDialog(Owner) = DialogResult.OK Then
                 DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.OfflineDatabase)
@@ -178,6 +180,7 @@ Public Class CreateReplicaForm
                     Exit Sub
                 End Try
             End If
+            End Using
         Finally
             Me.Cursor = Cursors.Default
         End Try
