@@ -422,7 +422,7 @@ Partial Public Class CreditorClaimForm
                 isNewContact = MergeDuplicateContact(innMatches, contact)
                 existContactFound = True
             Else
-                Dim contactDsExists As ContactDS = ContactBO.ExistsByOgrn(contact.OGRN.ToString, Guid.Empty)
+                Dim contactDsExists As ContactDS = ContactBO.ExistsByOgrn(contact.OGRN, Guid.Empty)
                 If contactDsExists.Contact.Count > 0 Then
                     isNewContact = MergeDuplicateContact(contactDsExists, contact)
                     existContactFound = True
