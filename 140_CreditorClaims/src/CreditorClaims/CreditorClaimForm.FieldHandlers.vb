@@ -130,6 +130,7 @@ Partial Public Class CreditorClaimForm
         MainController.AMAState.MainForm.Activate()
 
         frm2.ShowDialog(MainController.AMAState.MainForm)
+        frm2.Dispose()
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
@@ -289,6 +290,7 @@ Partial Public Class CreditorClaimForm
         Dim frm2 As New CreditorClaimForm(ClaimId2, FormMode, 4, GetSelectedContactId(), BuildDocumentText(), cbInclude.Checked, BuildReasonText(), mtbDateIn.Text, mtbClaimDate.Text, mtbReceiptDate.Text)
 
         frm2.ShowDialog(MainController.AMAState.MainForm)
+        frm2.Dispose()
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
@@ -392,7 +394,7 @@ Partial Public Class CreditorClaimForm
     End Sub
 
     Private Sub CopySumToClipboard()
-        Clipboard.SetText(txtClaimSumRub.GetValue & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & FormatKopecks(txtClaimSumKop.Text))
+        Clipboard.SetText(txtClaimSumRub.GetValue & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & FormatKopecks(txtClaimSumKop.Text.Trim.PadLeft(2, "0"c)))
     End Sub
 
     Private Sub SplitSumText()
@@ -400,7 +402,7 @@ Partial Public Class CreditorClaimForm
             ' Removes the integer part, written with optional space-separated groups, plus one
             ' separator. What remains is the fraction: "1 234,5" leaves "5", so the kopecks become
             ' "50".
-            Dim regex As Regex = New Regex("^(\d{1,2}\s)?(\d{1,3}\s){0,3}\d{1,3}[\.\,]?")
+            Dim regex As Regex = New Regex("^(\d{1,2}\s)?(\d{1,3}\s){0,3}\d+[\.\,]?")
             Dim stringFromRub As String = regex.Replace(DirectCast(txtClaimSumRub, TextBox).Text, String.Empty)
             If (stringFromRub.Length > 0) Then
                 txtClaimSumKop.Text = FormatKopecks(stringFromRub)
@@ -421,7 +423,9 @@ Partial Public Class CreditorClaimForm
 
         If e.Index >= 0 Then
             Dim strDraw As String = CStr(cmbClaimDocumentType.Items(e.Index))
-            e.Graphics.DrawString(strDraw, cmbClaimDocumentType.Font, New SolidBrush(e.ForeColor), e.Bounds)
+            Using brush As New SolidBrush(e.ForeColor)
+                e.Graphics.DrawString(strDraw, cmbClaimDocumentType.Font, brush, e.Bounds)
+            End Using
             If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
                 ' Width is estimated as characters × font size in points. A tooltip appears only
                 ' for the selected item whose estimate exceeds the combo width.
