@@ -111,6 +111,9 @@ Partial Public Class CreditorClaimForm
         For Each row As ItemListDS.ItemListRow In _itemListData.ItemList
             ' A null JSON result or one without a "mortgagee" key means the item is not pledged,
             ' so it is skipped.
+            If row.IsjsonNull Then
+                Continue For
+            End If
             Dim rowJson As Dictionary(Of String, Object) = ser.Deserialize(Of Dictionary(Of String, Object))(row.json)
             If rowJson Is Nothing OrElse Not rowJson.ContainsKey("mortgagee") Then
                 Continue For
@@ -348,7 +351,7 @@ Partial Public Class CreditorClaimForm
     ''' <param name="sender">Объект с подсказкой</param>
     ''' <param name="e"></param>
     Private Sub HideHelpTooltip(sender As Object, e As EventArgs) Handles pbClaimDateHelp.MouseLeave
-        ttHelp.Hide(Me)
+        ttHelp.Hide(pbClaimDateHelp)
     End Sub
 
     ''' <summary>
