@@ -650,7 +650,7 @@ Partial Class CreditorClaimForm
         Me.lblNumberLineNext.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lblNumberLineNext.FlatStyle = System.Windows.Forms.FlatStyle.System
         Me.lblNumberLineNext.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
-        Me.lblNumberLineNext.Location = New System.Drawing.Point(753, 59)
+        Me.lblNumberLineNext.Location = New System.Drawing.Point(315, 59)
         Me.lblNumberLineNext.Name = "lblNumberLineNext"
         Me.lblNumberLineNext.Size = New System.Drawing.Size(208, 13)
         Me.lblNumberLineNext.TabIndex = 9
@@ -769,7 +769,7 @@ Partial Class CreditorClaimForm
         Me.lblPercPeriod.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lblPercPeriod.AutoSize = True
         Me.lblPercPeriod.FlatStyle = System.Windows.Forms.FlatStyle.System
-        Me.lblPercPeriod.Location = New System.Drawing.Point(691, 131)
+        Me.lblPercPeriod.Location = New System.Drawing.Point(251, 131)
         Me.lblPercPeriod.Name = "lblPercPeriod"
         Me.lblPercPeriod.Size = New System.Drawing.Size(168, 13)
         Me.lblPercPeriod.TabIndex = 19
