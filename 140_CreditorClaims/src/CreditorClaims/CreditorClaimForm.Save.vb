@@ -128,9 +128,9 @@ Namespace CreditorClaims
                     claimIdForNewItem = SaveClaimRecord(True)
 
                     ' The queue table opens only for such a claim that the user has now marked as
-                    ' included.
-                    If _isYearsTableTypeClaim AndAlso cbInclude.Checked Then
-                        Dim openYearsTable = New SelectQueueForm2(GetClaimRow._queue, GetClaimRow._part, IsFourthPriority, True)
+                    ' included, and only when the save was not declined.
+                    If claimIdForNewItem <> Guid.Empty AndAlso _isYearsTableTypeClaim AndAlso cbInclude.Checked Then
+                        Using openYearsTable = New SelectQueueForm2(GetClaimRow._queue, GetClaimRow._part, IsFourthPriority, True)
                         If openYearsTable.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
                             Dim queueByTable As Byte = openYearsTable.ResultQueue
                             Dim partByTable As Byte = openYearsTable.ResultKind
@@ -155,6 +155,7 @@ Namespace CreditorClaims
                                                                       Guid.Empty)
                             End If
                         End If
+                        End Using
                     End If
                 End If
 
