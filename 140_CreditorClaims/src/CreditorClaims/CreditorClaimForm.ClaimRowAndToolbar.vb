@@ -306,9 +306,9 @@ Namespace CreditorClaims
 
             End If
 
-            If Not claimRow.exclude_reason.Equals(_exclusion.ОснованиеИсключения) Then
+            If Not If(claimRow.Isexclude_reasonNull, String.Empty, claimRow.exclude_reason).Equals(_exclusion.ОснованиеИсключения) Then
 
-                description &= ", изменили основание исключения: " & claimRow.exclude_reason & " на " & _exclusion.ОснованиеИсключения
+                description &= ", изменили основание исключения: " & If(claimRow.Isexclude_reasonNull, String.Empty, claimRow.exclude_reason) & " на " & _exclusion.ОснованиеИсключения
 
                 _hasChanges = True
             End If
