@@ -345,7 +345,7 @@ Partial Public Class CreditorClaimForm
 			' CoOwnerIds and lstCoOwners are parallel lists kept in step by index. A row must be
 			' selected, because index -1 is not valid for CoOwnerIds.
 			CoOwnerIds.Remove(CoOwnerIds.Item(lstCoOwners.SelectedIndex))
-			lstCoOwners.Items.Remove(lstCoOwners.SelectedItem)
+			lstCoOwners.Items.RemoveAt(lstCoOwners.SelectedIndex)
 		End If
 	End Sub
 
