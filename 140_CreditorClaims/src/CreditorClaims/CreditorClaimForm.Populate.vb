@@ -225,11 +225,11 @@ Namespace CreditorClaims
                 End If
             ElseIf Not (CurrentQueue = ProcessingQueue.Queue3_1 Or CurrentQueue = ProcessingQueue.Queue10_1 Or CurrentQueue = ProcessingQueue.Queue43_1 Or CurrentQueue = ProcessingQueue.Queue44_1 Or CurrentQueue = ProcessingQueue.Queue50_1) Then
                 tabMain.TabPages.Remove(tbpPawn)
-                If (IsCoOwnerEdit OrElse (Not claimRow.IsstatusNull And claimRow.status = 1)) Then
+                If (IsCoOwnerEdit OrElse (Not claimRow.IsstatusNull AndAlso claimRow.status = 1)) Then
                     tabMain.TabPages.Remove(tbpCoOwners)
                 End If
             Else
-                If (Not claimRow.IsstatusNull And claimRow.status = 1) Then
+                If (Not claimRow.IsstatusNull AndAlso claimRow.status = 1) Then
                     tabMain.TabPages.Remove(tbpCoOwners)
                 End If
             End If
