@@ -17,7 +17,8 @@ Partial Public Class CreditorClaimForm
         End If
 
         If cmbCreditorPercent.Visible Then
-            pvCreditor.ControlValidate(px.ValidateRequired(cmbCreditorPercent, -1, False))
+            Dim percentRequiredOk As Boolean = px.ValidateRequired(cmbCreditorPercent, -1, False)
+            pvCreditor.ControlValidate(percentRequiredOk)
             Dim percentClaimMissing As Boolean = False
             'если выставлен тип "Основное+проценты", но требования процентов нет
             If CurrentQueue = ProcessingQueue.Queue3_3 OrElse CurrentQueue = ProcessingQueue.Queue10_3 OrElse
@@ -31,7 +32,7 @@ Partial Public Class CreditorClaimForm
                 End If
             End If
             ' Clears a mark left by an earlier run once a claim is chosen.
-            If Not percentClaimMissing Then
+            If Not percentClaimMissing AndAlso percentRequiredOk Then
                 px.MarkValid(cmbCreditorPercent)
             End If
         End If
