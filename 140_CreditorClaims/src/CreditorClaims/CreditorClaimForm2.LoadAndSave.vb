@@ -268,7 +268,7 @@ Partial Public Class CreditorClaimForm2
             ' The note is regenerated only while it is empty or still has the generated form: "№",
             ' digits, " от " and a date with a two- or four-digit year, then a word and two
             ' initials, each followed by a dot. Any other text typed by the user is left alone.
-            Dim notePattern As String = "№\d+\s*от\s*\d{2}\.\d{2}\.(\d{2}|\d{4});\s*\w*\s*\w\.\w\.$"
+            Dim notePattern As String = "^№\d+\s*от\s*\d{2}\.\d{2}\.(\d{2}|\d{4});\s*\w*\s*\w\.\w\.$"
             If txtNote.Text.Trim().Length = 0 OrElse Regex.IsMatch(txtNote.Text, notePattern) Then
                 Dim lineNumber As Long
                 ' If the number or the entry date cannot be parsed, the generated note is cleared
@@ -397,6 +397,8 @@ Partial Public Class CreditorClaimForm2
         claimFilter.Claim = _registryData.CreditorClaim(0)
         Dim hasGroup As Boolean
         Dim coOwnersUpdated As Boolean = False
+        Dim pendingCoOwnerData As New List(Of CreditorRegistryDS)()
+        Dim pendingCoOwnerOriginals As New List(Of CreditorRegistryDS)()
         Dim creditorId As Guid
         Dim claimsData As New CreditorRegistryDS()
         ' AndAlso binds tighter than OrElse, so building totals are applied for every new claim,
@@ -452,7 +454,8 @@ Partial Public Class CreditorClaimForm2
                         coOwnerClaim.claim_group_id = newGroupId
                         coOwnerClaim.prev_group_id = claimFilter.Claim.claim_group_id
                     End If
-                    CreditorClaimBO.UpdateForCoOwners(coOwnerClaim, originalCoOwnerData.CreditorClaim(0), chkCreateArch.Checked, coOwnerData, Nothing, True)
+                    pendingCoOwnerData.Add(coOwnerData)
+                    pendingCoOwnerOriginals.Add(originalCoOwnerData)
                 End If
             Next
         ElseIf claimFilter.Claim.root_id <> claimFilter.Claim.claim_id AndAlso txtClaimNo.Text <> String.Empty Then
@@ -488,6 +491,9 @@ Partial Public Class CreditorClaimForm2
                 Return
             End If
         End If
+        For i As Integer = 0 To pendingCoOwnerData.Count - 1
+            CreditorClaimBO.UpdateForCoOwners(pendingCoOwnerData(i).CreditorClaim(0), pendingCoOwnerOriginals(i).CreditorClaim(0), chkCreateArch.Checked, pendingCoOwnerData(i), Nothing, True)
+        Next
         ' The claim row is filled only after every confirmation above has passed. A cancel returns
         ' before this point.
         EnsureCreditorRegistry(claimFilter.Claim, creditorId, buildingId, _registryData)
