@@ -183,7 +183,7 @@ Partial Public Class CreditorClaimForm2
         Else
             Dim bm As BuildingDS.BuildingRow
             bm = BuildingBO.GetByRegistry(crr.registry_id)
-            Me.Text = "Требование по: " + bm.name
+            If bm IsNot Nothing Then Me.Text = "Требование по: " + bm.name
         End If
 
 
@@ -394,7 +394,7 @@ Partial Public Class CreditorClaimForm2
 
         End With
 
-        cbInclude.Enabled = True
+        cbInclude.Enabled = IsNew OrElse (crRow.claim_id = crRow.root_id AndAlso Not crRow.is_archive)
 
         linkCreditor.Visible = _isReasonChanged
 
