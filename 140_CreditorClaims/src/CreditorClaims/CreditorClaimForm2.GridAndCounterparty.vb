@@ -202,7 +202,7 @@ Partial Public Class CreditorClaimForm2 : Inherits System.Windows.Forms.Form
                 End If
             End If
         Catch ex As Exception
-
+            _logger.Error("Error", ex)
             Return Nothing
         End Try
     End Function
