@@ -62,11 +62,11 @@ Public Class ClaimStatusRow
     ''' the earliest icon.
     ''' </summary>
     Protected Overrides Function LoadImage(ByVal cell As Xceed.Grid.Cell) As Image
-        ' The grid row's index is used as the position in the DataTable, so the two orders must
-        ' match. The data source must be a DataTable of CreditorClaimRow, or the casts throw.
+        ' The claim is taken from the grid row's own source object, so sorting or grouping does
+        ' not matter. The data source must be a DataTable of CreditorClaimRow, or the casts throw.
         Dim row As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
         Dim claim As CreditorRegistryDS.CreditorClaimRow = _
-            CType(CType(cell.GridControl.DataSource, System.Data.DataTable).Rows(row.Index), CreditorRegistryDS.CreditorClaimRow)
+            CType(CType(row.SourceObject, System.Data.DataRowView).Row, CreditorRegistryDS.CreditorClaimRow)
         ' A claim whose root_id differs from its own claim_id counts as archived even when
         ' is_archive is false.
         If Not claim.root_id = claim.claim_id OrElse claim.is_archive Then
