@@ -310,10 +310,11 @@ Public Class CreditorRecordForm
 #Region "ClaimProp"
 
     Private Sub ClaimProp()
-        Dim cfci As New CreditorClaimForm2(SelGridClaims(ctlClaimGrid)(0), m_DS.CreditorRegistry(0).manproc_id, False, True, False)
-        If cfci.ShowDialog() = DialogResult.OK Then
-            FillFormClaim()
-        End If
+        Using cfci As New CreditorClaimForm2(SelGridClaims(ctlClaimGrid)(0), m_DS.CreditorRegistry(0).manproc_id, False, True, False)
+            If cfci.ShowDialog() = DialogResult.OK Then
+                FillFormClaim()
+            End If
+        End Using
     End Sub
 
 #End Region
@@ -413,7 +414,7 @@ Public Class CreditorRecordForm
 
         txtBuilding.Text = dr._building_name
 
-        If chkCreateArch.Visible Then
+        If Not m_ExistedArchive Then
             ' Attached only for root records and only after the initial fill, so loading the form
             ' does not rewrite the stored note.
             AddHandler txtDateIn.TextChanged, AddressOf txtDateIn_TextChanged
