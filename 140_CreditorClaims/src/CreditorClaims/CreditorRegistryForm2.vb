@@ -49,7 +49,7 @@ Public Class CreditorRegistryForm2
         _queue = queue
         _part = part
         _number_line_text = numberLine
-        txtNumberLine.ReadOnly = True
+        txtNumberLine.ReadOnly = Not String.IsNullOrEmpty(numberLine)
     End Sub
 
     ''' <summary>
@@ -81,7 +81,7 @@ Public Class CreditorRegistryForm2
 #Region " Area: Bindings and Controls "
 
     ''' <summary>
-    ''' ReadOnlyChanged also fires from the constructor, before any data is loaded.
+    ''' ReadOnlyChanged may also fire from the constructor, before any data is loaded.
     ''' </summary>
     Private Sub Validate_Change(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNumberLine.TextChanged, txtNumberLine.ReadOnlyChanged
         Try
