@@ -276,7 +276,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             ' With troller set to False the dialog is never shown, even when the name is missing,
             ' and the row is returned as saved.
             If troller AndAlso eEfrsb Then
-                Dim dialog As New ContactEditForm(
+                Using dialog As New ContactEditForm(
                     True, row.contact_id, Me.ManProcId, False, False)
 
                 If dialog.ShowDialog() <> DialogResult.OK Then
@@ -286,6 +286,7 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
                     ContactController.AddLogsForDataSet(ds, "Удалена запись ", Me.ManProcId, Nothing)
                     Return Nothing
                 End If
+                End Using
             End If
             Return row
         Else
