@@ -765,6 +765,13 @@ Partial Public Class CreditorsNotificationForm
                         End If
                         Dim userId As Guid? = WorkspaceState.CurrentUser?.Id
                         LogsController.AddInfoToLogAboutGenerationDocument(AMAState.ManProcId, userId.Value, fileName, pdfPath, Nothing, ActionType.Generate, SectionType.PacketRequest, "Document")
+                    Else
+                        Try
+                            Directory.Delete(Path.GetDirectoryName(reportPath), True)
+                        Catch ex As Exception
+                            Log.ErrorFormat("Ошибка при удалении директории с временными файлами: {0}", ex.Message)
+                        End Try
+                        Throw New Exception("Не удалось сохранить уведомление в PDF")
                     End If
                 Catch ex As Exception
                     isSuccess = False
@@ -811,31 +818,40 @@ Partial Public Class CreditorsNotificationForm
                         Return
                     End If
                     Dim creditorPairs As CreditorContentPairPdf() = JsonConvert.DeserializeObject(Of CreditorContentPairPdf())(creditorPairsJson)
+                    ' Creditors with the same name get "_1", "_2" and so on added to the file name.
+                    Dim pairFileNames As New Dictionary(Of CreditorContentPairPdf, String)
+                    Dim usedFileNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+                    For Each namePair As CreditorContentPairPdf In creditorPairs
+                        Dim baseCreditorName As String = namePair.CreditorInfo.ShortTitle
+                        If String.IsNullOrEmpty(baseCreditorName) Then
+                            baseCreditorName = namePair.CreditorInfo.Title
+                        End If
+                        Dim baseFileName As String = GetFileName(baseCreditorName)
+                        Dim uniqueFileName As String = baseFileName
+                        Dim copyNumber As Integer = 0
+                        While Not usedFileNames.Add(uniqueFileName)
+                            copyNumber += 1
+                            uniqueFileName = String.Format("{0}_{1}", baseFileName, copyNumber)
+                        End While
+                        pairFileNames(namePair) = uniqueFileName
+                    Next
                     ' Keys are the paths of the temporary HTML reports, which are written while
                     ' the dictionary is built. Values are the target PDF paths. Once cancellation
-                    ' is set, the remaining pairs get the short title as key and Nothing as value,
+                    ' is set, the remaining pairs get their file name as key and Nothing as value,
                     ' so no more files are written.
                     Dim filesMap As IDictionary(Of String, String) = creditorPairs.ToDictionary(
                         Function(pair As CreditorContentPairPdf) As String
                             If _backgroundWorker.CancellationPending Then
-                                Return pair.CreditorInfo.ShortTitle
+                                Return pairFileNames(pair)
                             Else
-                                Dim creditorName As String = pair.CreditorInfo.ShortTitle
-                                If String.IsNullOrEmpty(creditorName) Then
-                                    creditorName = pair.CreditorInfo.Title
-                                End If
-                                Return CreateAndSaveReportForWord(pair.Content, includeImages, GetFileName(creditorName))
+                                Return CreateAndSaveReportForWord(pair.Content, includeImages, pairFileNames(pair))
                             End If
                         End Function,
                         Function(pair As CreditorContentPairPdf) As String
                             If _backgroundWorker.CancellationPending Then
                                 Return Nothing
                             Else
-                                Dim creditorName As String = pair.CreditorInfo.ShortTitle
-                                If String.IsNullOrEmpty(creditorName) Then
-                                    creditorName = pair.CreditorInfo.Title
-                                End If
-                                Dim fileName As String = GetFileName(creditorName)
+                                Dim fileName As String = pairFileNames(pair)
                                 Dim pdfPath As String = Path.ChangeExtension(Path.Combine(outputFolder, fileName), ".pdf")
                                 Return GetUniqueFileName(pdfPath)
                             End If
@@ -1081,7 +1097,7 @@ Partial Public Class CreditorsNotificationForm
             ' after the form has closed.
             If WebBrowser.IsHandleCreated Then BrowserExtension.InvokeScript(WebBrowser, "window.externalObj.success", bwFormArgs.CallbackId, bwFormArgs.Data)
         Catch ex As Exception
-            Log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: ", ex)
+            Log.ErrorFormat("Во время завершения фоновой операции произошла ошибка: {0}", ex)
         End Try
     End Sub
 
