@@ -253,7 +253,7 @@ Partial Class CurrentClaimsRegistryForm
         '
         'FormRegistryCurrentParam
         '
-        Me.AcceptButton = Me.btnCancel
+        Me.AcceptButton = Me.btnOk
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 14)
         Me.ClientSize = New System.Drawing.Size(422, 351)
         Me.Controls.Add(Me.gbCreditor)
