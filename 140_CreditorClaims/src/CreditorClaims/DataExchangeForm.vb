@@ -489,6 +489,7 @@ Public Class DataExchangeForm
 			Return JsonConvert.SerializeObject(result)
 		End If
 
+		_galtenorRegisterResult = Nothing
 		_bgWorker = New BackgroundWorker()
 		_bgWorker.WorkerReportsProgress = True
 		_bgWorker.WorkerSupportsCancellation = False
@@ -543,6 +544,11 @@ Public Class DataExchangeForm
 			AddHandler accountRegister.AccountConfirmed, AddressOf AccountConfirmed
 			AddHandler accountRegister.AccountRegisterStatusChecked, AddressOf AccountRegisterStatusChecked
 			_galtenorRegisterResult = accountRegister.Register(args)
+		Catch ex As Exception
+			_log.ErrorFormat("Ошибка при регистрации учётной записи в системе Bankro.TECH: {0}", ex)
+			_galtenorRegisterResult = New RegisterResult()
+			_galtenorRegisterResult.IsSuccessful = False
+			_galtenorRegisterResult.Error = ex.Message
 		Finally
 			RemoveHandler accountRegister.AccountCreated, AddressOf AccountCreated
 			RemoveHandler accountRegister.AccountConfirmed, AddressOf AccountConfirmed
