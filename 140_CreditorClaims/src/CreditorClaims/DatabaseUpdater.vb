@@ -277,8 +277,8 @@ Public Class DatabaseUpdater
         ' even: 70 / 3 = 23.33 gives 23, and 70 / 4 = 17.5 gives 18.
         Dim numSteps = CInt(numStepsForUpdate / stepsForVersion.Count)
         Try
-            ' numSteps is passed ByRef and grows by one after each release, so the second loop
-            ' carries on from the value the first loop left. The releases are ordered, so every
+            ' numSteps is passed ByRef and stays the same for every release, so both loops advance
+            ' progress by the same amount. The releases are ordered, so every
             ' release in the first list comes before every release in the second.
             UpdateReleasesBeforeCounterReset(numSteps, stepsListBeforeResetSQLCounter, updateDb)
             UpdateReleasesAfterCounterReset(numSteps, stepsListAfterResetSQLCounter, updateDb)
@@ -380,7 +380,6 @@ Public Class DatabaseUpdater
                 UpdateTo31102(rel.DBVersion.Version, connection)
 
                 _progress += numSteps
-                numSteps += 1
             Next
         Catch ex As Exception
             Throw ex
@@ -480,7 +479,6 @@ Public Class DatabaseUpdater
 
 
                 _progress += numSteps
-                numSteps += 1
             Next
             If (DB.GetConnectionType(connection) = DB.DBConnectionType.PostgreSQL) Then
                 Dim dbUserName = Common.Settings.Instance.PGDBUser
@@ -528,7 +526,7 @@ Public Class DatabaseUpdater
         Dim sql As String = ""
 
         ' Scripts are decoded as Windows-1251, so they must be stored in that code page.
-        Dim ms As New IO.StreamReader(GetUpdateScriptStream(updateFileName), Encoding.GetEncoding(1251))
+        Using ms As New IO.StreamReader(GetUpdateScriptStream(updateFileName), Encoding.GetEncoding(1251))
 
         Dim iacuc As New AccountCategoryUpdate.AccountCategoryIdUpdate
         Try
@@ -589,6 +587,7 @@ Public Class DatabaseUpdater
             ' The original failure stays available as the inner exception.
             Throw New Exception(String.Format("Ошибка в обновлении {0} в строке {1}", updateFileName, row_number), ex)
         End Try
+        End Using
 
     End Sub
 
@@ -1551,10 +1550,11 @@ Public Class DatabaseUpdater
 
     ''' <summary>
     ''' _isWaitingConfirm is raised before the dialog is shown, so a check made during the dialog
-    ''' waits for the result. The event is auto-reset, so a Set with no waiter stays signalled and
-    ''' releases the next WaitOne at once.
+    ''' waits for the result. The event is auto-reset, and a signal left by an earlier Set with no
+    ''' waiter is cleared before the dialog opens.
     ''' </summary>
     Public Function ConfirmCancel() As Boolean
+        _waitHandle.Reset()
         _isWaitingConfirm = True
         _isCancelled = Common.Alert.YesNo(Nothing, "Вы действительно хотите прервать процесс?")
         _isWaitingConfirm = False
