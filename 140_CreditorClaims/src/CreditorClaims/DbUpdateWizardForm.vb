@@ -115,7 +115,8 @@ Public Class DbUpdateWizardForm
                         Me.Close()
                         Exit Sub
                 End Select
-            Catch
+            Catch ex As Exception
+                _log.Error("Форма обновления базы данных: Произошла ошибка при проверке свободного места.", ex)
             End Try
 
             ' After this call _currentStep already holds the new step, so the Select below acts on
