@@ -176,7 +176,7 @@ Public Class DebtForm
             debitorContactId = debtRow.debitor_contact_id
         End If
 
-        If Not debtRow.Isanalyse_dataNull And Not String.IsNullOrEmpty(debtRow.analyse_data) Then
+        If Not debtRow.Isanalyse_dataNull AndAlso Not String.IsNullOrEmpty(debtRow.analyse_data) Then
             analyseData = JsonConvert.DeserializeObject(Of DebtHelpInfo)(debtRow.analyse_data)
             ShowAnalysisResult(wbMimelioAnalyticData, txtMimelioPrice, lnkMimelioExtended, analyseData)
         End If
@@ -289,6 +289,7 @@ Public Class DebtForm
                 txtEstimateSumm.TextChanged, _
                 txtExactSumm.TextChanged, _
                 txtDebitorInn.TextChanged, _
+                txtDebitorOgrn.TextChanged, _
                 txtWriteOffDate.TextChanged, _
                 txtWriteOffBase.TextChanged, _
                 txtExactDate.TextChanged, _
@@ -415,6 +416,7 @@ Public Class DebtForm
 
                 If Not allowed Then
                     Alert.Warning(Me, NotEnoughEmplAccessLevel())
+                    Me.DialogResult = DialogResult.None
 
                     Return
                 End If
@@ -751,7 +753,7 @@ Public Class DebtForm
             wbMimelioAnalyticData.Navigate("about:blank")
 
             wbMimelioAnalyticData.Document.Write(String.Format("<html><meta charset=""utf-8"" /><body><style>{0}</style><div>{1}</div></body></html>",
-                                                               AnalyticStyle, "<p>Отправили запрос об анализе дебиторской задолженности на <a href=\""https:\\mimelio.ru\"">mimelio.ru</a></p>"))
+                                                               AnalyticStyle, "<p>Отправили запрос об анализе дебиторской задолженности на <a href=""https://mimelio.ru"">mimelio.ru</a></p>"))
             bw.RunWorkerAsync(reqstr)
         End If
     End Sub
