@@ -8,7 +8,7 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function OpenBankContactProps(dificationId As Guid) As OBVEVO.Domain.Bank.BankInfo Implements GARTARO.Data.CS.Debtor.Model.IDebtorAccountBridge.OpenBankContactProps
 
-            Dim frmEditClientBank As New ContactEditForm(dificationId)
+            Using frmEditClientBank As New ContactEditForm(dificationId)
 
             If frmEditClientBank.ShowDialog() = DialogResult.OK Then
 
@@ -18,6 +18,7 @@ Namespace CreditorClaims
                     Return GARTARO.Data.CS.Debtor.Model.DebtorAccountHelper.ConstructBankModel(contact)
                 End If
             End If
+            End Using
             Return Nothing
         End Function
 
