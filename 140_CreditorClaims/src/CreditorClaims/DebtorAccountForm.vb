@@ -245,6 +245,8 @@ Public Class DebtorAccountForm
             End If
         Next
 
+        Dim anyFilled As Boolean = False
+        Dim allValid As Boolean = True
         For i As Integer = 0 To linkBankArr.Length - 1
             Dim objPicker = linkBankArr(i)
             Dim textBox = txtAccountArr(i)
@@ -256,11 +258,16 @@ Public Class DebtorAccountForm
                 textBox.BackColor = Color.White
                 btnDeleteArr(i).Visible = False
             Else
-                btnOk.Enabled = IsValidate(objPicker.txtText, textBox, txtCloseDateArr(i))
+                anyFilled = True
+                allValid = IsValidate(objPicker.txtText, textBox, txtCloseDateArr(i)) AndAlso allValid
                 btnDeleteArr(i).Visible = True
             End If
 
         Next
+
+        If anyFilled Then
+            btnOk.Enabled = allValid
+        End If
     End Sub
     ''' <summary>
     ''' Проверка какую именно ссылку выбрали
