@@ -36,8 +36,8 @@ Namespace CreditorClaims
 
         ''' <summary>
         ''' Outside enterprise mode every operation is allowed. In enterprise mode access is refused
-        ''' without a current procedure or without the permission. Only the permission case shows a
-        ''' warning.
+        ''' without a current procedure or without the permission. Only the permission case and a
+        ''' failed check show a warning.
         ''' </summary>
         Private Function CheckUserAccess(ByVal operation As String, owner As IWin32Window) As Boolean
             Try
@@ -59,6 +59,7 @@ Namespace CreditorClaims
                 End If
                 Return True
             Catch exp As Exception
+                OBVEVO.Common.Alert.Warning(owner, exp.Message)
                 Return False
             End Try
         End Function
