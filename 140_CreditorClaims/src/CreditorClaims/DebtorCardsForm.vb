@@ -299,9 +299,9 @@ Public Class DebtorCardsForm
             Exit Sub
         End If
 
-        ' This expects the grid row's Index to equal the row's position in m_DS.DebtorBankCard. If
-        ' the grid order and the table order differ, the wrong card becomes current.
-        Dim debtorRow As OBVEVO.Data.DebtorBankCardDS.DebtorBankCardRow = CType(m_DS.DebtorBankCard.Rows(gridRow.Index), OBVEVO.Data.DebtorBankCardDS.DebtorBankCardRow)
+        ' The row in m_DS.DebtorBankCard is the one the grid row is bound to, so the grid order and
+        ' the table order may differ.
+        Dim debtorRow As OBVEVO.Data.DebtorBankCardDS.DebtorBankCardRow = CType(CType(gridRow.SourceObject, System.Data.DataRowView).Row, OBVEVO.Data.DebtorBankCardDS.DebtorBankCardRow)
         CType(State, CardListState).CurrentCard = debtorRow
 
     End Sub
@@ -315,9 +315,8 @@ Public Class DebtorCardsForm
             Dim row As Xceed.Grid.DataRow
             For Each row In CardGrid.Grid.SelectedRows
                 Dim dt As DataTable = CardGrid.Grid.DataSource
-                ' The position is looked up in the bound DataTable, so it relies on the same
-                ' Index-to-table-row match as CurrentRowChanged.
-                Dim tableRow As System.Data.DataRow = dt.Rows.Item(row.Index)
+                ' The table row is the one the grid row is bound to, as in CurrentRowChanged.
+                Dim tableRow As System.Data.DataRow = CType(row.SourceObject, System.Data.DataRowView).Row
                 selRows.Add(tableRow)
                 If Enabled = False Then
                     ' Blocking is enabled if at least one selected card is Active. After one is
