@@ -390,7 +390,7 @@ Partial Public Class DebtorForm
                 If newList(Q).Lastname = curFio.Lastname Then
                     newList.RemoveAt(Q)
                 End If
-            ElseIf newList.ToString() = curFio.ToString() Then
+            ElseIf newList(Q).Lastname = curFio.Lastname AndAlso newList(Q).Firstname = curFio.Firstname AndAlso newList(Q).Middlename = curFio.Middlename Then
                 newList.RemoveAt(Q)
             End If
         Next
@@ -408,7 +408,7 @@ Partial Public Class DebtorForm
         newPassport.PassportCode = lnkPreviousPassport.Passport.GivenCode
         newPassport.IssuedBy = lnkPreviousPassport.Passport.GivenBy
         ' A missing issue date is stored as an empty string rather than a date.
-        newPassport.PassportDate = If(lnkPreviousPassport.Passport.GivenDate.HasValue, lnkPreviousPassport.Passport.GivenDate.GetValueOrDefault().ToShortDateString(), String.Empty)
+        newPassport.PassportDate = If(lnkPreviousPassport.Passport.GivenDate.HasValue, lnkPreviousPassport.Passport.GivenDate.GetValueOrDefault().ToString("dd.MM.yyyy", Globalization.CultureInfo.InvariantCulture), String.Empty)
         newPassport.BirthDate = mtbBirthDate1.Text
         newPassport.BirthPlace = tbBirthPlace.Text
         newList.Add(newPassport)
