@@ -292,8 +292,10 @@ Partial Public Class DebtorForm
         If _flagFirst AndAlso Not mtbPhysicalDateBirth.ValidateText Is Nothing Then
             ' DateDiff with DateInterval.Year counts calendar year boundaries, not full years. For
             ' a birth date of 31.12.1960, on 01.01.2025 it gives 65 although the person is still
-            ' 64.
-            Dim iYears As Long = DateDiff(DateInterval.Year, CDate(mtbPhysicalDateBirth.Text), Date.Today)
+            ' 64, so one year is taken off while this year's birthday has not yet come.
+            Dim dBirth As Date = CDate(mtbPhysicalDateBirth.Text)
+            Dim iYears As Long = DateDiff(DateInterval.Year, dBirth, Date.Today)
+            If dBirth.AddYears(CInt(iYears)) > Date.Today Then iYears -= 1
             ' The thresholds are 65 years for a man and 63 for a woman.
             If (rbPhysicalMan.Checked AndAlso iYears >= 65) _
                     OrElse (rbPhysicalWoman.Checked AndAlso iYears >= 63) Then
