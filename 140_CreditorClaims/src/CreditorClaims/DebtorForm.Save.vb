@@ -30,7 +30,7 @@ Partial Public Class DebtorForm
             ' A new record is checked against all debtors in the case. In edit mode the check runs
             ' only when the name changed, and the record's own id is passed to exclude it.
             ' Declining exits before any field is written.
-            If _flagFirst Then
+            If _debtorId = Guid.Empty Then
                 Dim old As DeptorDS = DeptorBO.GetByNameByInnByManager(_caseId, debtorName, txtINN.Text.Trim, Nothing)
                 If old.Deptor.Count > 0 Then
                     Dim msg As String = DeptorBO.PrepareMessage(old, debtorName)
@@ -308,12 +308,13 @@ Partial Public Class DebtorForm
                     End If
                 End If
 
-                If _flagFirst Then
+                If _debtorId = Guid.Empty Then
                     r.manager_id = WorkspaceState.CurrentManagerId
 
                     ' Create returns the new debtor id. It is stamped on every non-deleted account
                     ' row in the accounts tab so they point at the new record.
                     Dim deptorId As Guid = DeptorBO.Create(_debtorDataSet, Nothing)
+                    _debtorId = deptorId
                     For Each accountRow As DeptorAccountDS.DeptorAccountRow In UcDebtorAccountsTab1.DebtorAccountDS.DeptorAccount.Rows
                         If accountRow.RowState <> DataRowState.Deleted Then
                             accountRow.deptor_id = deptorId
