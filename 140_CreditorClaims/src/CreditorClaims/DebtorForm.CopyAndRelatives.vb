@@ -74,7 +74,7 @@ Partial Public Class DebtorForm
     Public Function OpenAddressForm(jsonAddress As String) As String Implements IExternalDebtor.OpenAddressForm
 
         Dim addl = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.Address.Address)(jsonAddress)
-        Dim f = New OBVEVO.WebForms.AddressForm.FormAddress(addl, Nothing)
+        Using f = New OBVEVO.WebForms.AddressForm.FormAddress(addl, Nothing)
 
         Dim dr = f.ShowDialog(Me)
 
@@ -82,6 +82,7 @@ Partial Public Class DebtorForm
             Dim addrl = f.Address
             Return Json.JsonConvert.SerializeObject(addrl)
         End If
+        End Using
 
         Return Nothing
     End Function
@@ -352,7 +353,7 @@ Partial Public Class DebtorForm
         Dim sb As New StringBuilder()
 
         If Not String.IsNullOrWhiteSpace(mtbDeathDate.Text.Trim.Replace(" ", "").Replace(".", "")) Then
-            sb.Append($"Дата смерти {mtbDeathDate.Text},")
+            sb.Append($"Дата смерти {mtbDeathDate.Text}")
         End If
 
         Dim dateMaskText = mtbDeceasedInfoGivenDate.Text.Trim.Replace(" ", "").Replace(".", "")
@@ -360,7 +361,7 @@ Partial Public Class DebtorForm
             Not String.IsNullOrWhiteSpace(txtDeceasedInfoNumber.Text) OrElse
             Not String.IsNullOrWhiteSpace(dateMaskText) Then
             If sb.Length > 0 Then
-                sb.Append(" свидетельство о смерти: ")
+                sb.Append(", свидетельство о смерти: ")
             Else
                 sb.Append("Свидетельство о смерти: ")
             End If
@@ -778,7 +779,7 @@ Partial Public Class DebtorForm
         If Not String.IsNullOrEmpty(own) Then
             ds = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Spouse.Spouse)(own)
         End If
-        Dim f As New GARTARO.Data.CS.Debtor.Forms.FormSpouseProps(ds, New Addresses.DataMartStatistic())
+        Using f As New GARTARO.Data.CS.Debtor.Forms.FormSpouseProps(ds, New Addresses.DataMartStatistic())
 
         Dim apiKey As String = String.Empty
         Dim isSearchAvailable As Boolean = True
@@ -810,6 +811,7 @@ Partial Public Class DebtorForm
         End If
 
         Return rj
+        End Using
     End Function
 
 #End Region
@@ -852,7 +854,7 @@ Partial Public Class DebtorForm
             heir = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.DebtorFamily.Heirs.DebtorHeir)(sJson)
         End If
 
-        Dim f As New GARTARO.Data.CS.Debtor.Forms.FormDebtorHeirProps(heir)
+        Using f As New GARTARO.Data.CS.Debtor.Forms.FormDebtorHeirProps(heir)
 
         Dim apiKey As String = String.Empty
         Dim isSearchAvailable As Boolean = True
@@ -895,6 +897,7 @@ Partial Public Class DebtorForm
         End If
 
         Return rj
+        End Using
     End Function
 
 #End Region
