@@ -260,6 +260,7 @@ Public Class DebtorSelectorForm
     ''' </summary>
     Public Sub OnOkClicked(ByVal sender As Object, ByVal e As EventArgs) Handles btnOK.Click
         Dim row As Xceed.Grid.DataRow = CType(Me.DeptorSelectorGrid.Grid.CurrentRow, Xceed.Grid.DataRow)
+        If row Is Nothing Then Exit Sub
         SelectedDebtorName = row.Cells("name").GetTextToPaint
         Me.m_Controller.DoCommand("BEnter")
         Me.Close()
