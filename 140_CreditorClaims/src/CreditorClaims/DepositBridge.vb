@@ -52,7 +52,7 @@ Public Class DepositBridge
         ' marked without a prompt.
         If selectedList.Count > 1 Then
             If Not OBVEVO.Common.Alert.YesNo(troller, "Вы уверены, что хотите подтвердить получение средств с депозита по всем процедурам?") Then
-                Return Json.JsonConvert.SerializeObject(linqList)
+                Return linqList
             End If
         End If
 
@@ -75,6 +75,9 @@ Public Class DepositBridge
                             ' Only IsReceived changes here. The other stored deposit fields
                             ' survive because the existing JSON is read back and re-serialized.
                             Dim infoAboutDeposit = Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.ManagerProcedure.InfoAboutDeposit)(row.info_about_deposit)
+                            If infoAboutDeposit Is Nothing Then
+                                infoAboutDeposit = New OBVEVO.Domain.ManagerProcedure.InfoAboutDeposit()
+                            End If
                             infoAboutDeposit.IsReceived = True
                             row.info_about_deposit = Json.JsonConvert.SerializeObject(infoAboutDeposit)
 
@@ -128,8 +131,8 @@ Public Class DepositBridge
     End Function
 
     Public Function AskAndCreateDirectory(cal_group_title As String, troller As IWin32Window) As Boolean Implements IDepositBridge.AskAndCreateDirectory
-        ' The prompt shows the parent directory of the requested path, not the full path.
-        If OBVEVO.Common.Alert.OkCancel(troller, String.Format("Папки с названием {0} не существует. Создать и продолжить?", IO.Path.GetDirectoryName(cal_group_title))) Then
+        ' The prompt shows the full requested path.
+        If OBVEVO.Common.Alert.OkCancel(troller, String.Format("Папки с названием {0} не существует. Создать и продолжить?", cal_group_title)) Then
             Try
                 IO.Directory.CreateDirectory(cal_group_title)
             Catch ex As Exception
