@@ -168,6 +168,7 @@ Public Class DepositInfoForm
 
     Private Sub btnOpenDoc_Click(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles btnOpenDoc.Click
 
+        If Not Validate() Then Return
         toolTipForBtnDoc.Active = False
         toolTipForBtnDoc.Hide(Me)
         toolTipForBtnDoc.Dispose()
@@ -180,12 +181,14 @@ Public Class DepositInfoForm
         ' With no row, the form closes with OK after the save, without the petition.
         Dim addition As ActionDocumentDS = ActionDocumentBO.GetByDocumentAndProcedure(Me._documentTypeId, DocId)
 
-        ' The record is saved before the petition opens. ReciveDate is not read from
-        ' mtbReceiveDate here.
+        ' The record is saved before the petition opens. ReciveDate is read from
+        ' mtbReceiveDate as in btnSave_Click.
         _depositInfo.TransferredToDeposit = CDbl(tbOnDeposit.Text)
         _depositInfo.TransferInFavorOfAU = chbTransferInFavorOfAU.Checked
         _depositInfo.IsReceived = chbReceived.Checked
         _depositInfo.ReceivedSum = CDbl(tbReceived.Text)
+        Dim date1 As Date
+        If Date.TryParse(mtbReceiveDate.Text, date1) Then _depositInfo.ReciveDate = date1 Else _depositInfo.ReciveDate = Date.MinValue
         ManagerProcedureBO.UpdateInfoAboutDeposit(Me._depositInfoId, JsonConvert.SerializeObject(_depositInfo), Nothing)
         If addition.ActionDocument.Count = 0 Then
             DialogResult = Windows.Forms.DialogResult.OK
@@ -200,6 +203,7 @@ Public Class DepositInfoForm
         DialogResult = Windows.Forms.DialogResult.OK
         Me.Hide()
         props.ShowDialog(Me._owner)
+        props.Dispose()
         Close()
 
 
