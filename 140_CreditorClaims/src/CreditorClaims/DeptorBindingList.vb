@@ -121,6 +121,9 @@ Public Class DebtorBindingList
     End Property
 
     Private Sub ClearListControls()
+        For i As Integer = pnlItems.Controls.Count - 1 To 0 Step -1
+            pnlItems.Controls(i).Dispose()
+        Next
         pnlItems.Controls.Clear()
     End Sub
 
@@ -136,7 +139,7 @@ Public Class DebtorBindingList
 
     Private Sub linkNewDeptor_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkNewDeptor.LinkClicked
 
-        Dim popup As New FormLookup(New LookupSettings( _
+        Using popup As New FormLookup(New LookupSettings( _
             "Выбор процедуры", _
             New LookupFilter() {LFilters.DebtorsEnterprise, LFilters.DebtorsPhysical}, _
             TypeLookup.Lookup))
@@ -147,6 +150,7 @@ Public Class DebtorBindingList
 
             BindItemToCurrent(row.deptor_id, _parentProcedureID)
         End If
+        End Using
     End Sub
 
     ''' <summary>
