@@ -192,6 +192,7 @@ Namespace CreditorClaims
                    Not PermissionChecker.IsOperationAvailable(
                         WorkspaceState.CurrentUser, projectGroup, AppCommands.CommonEmployer.Update) Then
                     Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
+                    Me.DialogResult = DialogResult.None
                     Return
                 End If
 
@@ -218,6 +219,7 @@ Namespace CreditorClaims
                    Not PermissionChecker.IsOperationAvailable(
                         WorkspaceState.CurrentUser, projectGroup, AppCommands.CommonEmployer.Update) Then
                     Alert.Warning(Me, PermissionChecker.NotEnoughEmplAccessLevel())
+                    Me.DialogResult = DialogResult.None
                     Return
                 End If
 
