@@ -157,6 +157,9 @@ Public Class DistributionForm
         While summ > b
             result.Clear()
             summ = 0
+            c = 0
+            l = 0
+            i = False
             For Each krr In claimsForAssign
                 If krr.Status = ClaimStatus.Included AndAlso krr.DateIn <= paid Then
                     Dim cRound As Double = krr.DistributeValue(total) 'создаем переменную (cRound) округленного распределенного значения
@@ -229,6 +232,7 @@ Public Class DistributionForm
             pReviousItem = chit.SubItem
         Else
             tolTip.SetToolTip(ctlPreview, "")
+            pReviousItem = Nothing
         End If
     End Sub
 
@@ -286,6 +290,10 @@ Public Class DistributionForm
             btnOk.Enabled = IsValidate()
             If btnOk.Enabled Then
                 UpdatePreview()
+                btnOk.Enabled = IsValidate()
+                If Not btnOk.Enabled Then
+                    ctlPreview.Items.Clear()
+                End If
             Else
                 ctlPreview.Items.Clear()
                 ' When only the sum or entry date is wrong, the preview is cleared, but the limit
@@ -304,6 +312,11 @@ Public Class DistributionForm
 
     Private Sub mtbDateIn_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles mtbDateIn.TextChanged
         btnOk.Enabled = IsValidate()
+        If btnOk.Enabled Then
+            UpdatePreview()
+        Else
+            ctlPreview.Items.Clear()
+        End If
     End Sub
 
 
