@@ -9,9 +9,9 @@ Namespace CreditorClaims
     Public Class DocumentGridController
         Inherits AMABaseController
         ''' <summary>
-        ''' The callback is shared, so each new controller replaces it for every instance.
+        ''' The callback is held per instance, so each controller keeps its own.
         ''' </summary>
-        Public Shared _refreshCallback As RefreshHandler
+        Public _refreshCallback As RefreshHandler
 
 #Region " Public Methods & Accessors"
 
