@@ -42,6 +42,7 @@ Public Class DocumentTemplateForm
     Private _canShow As Boolean = True
     Private _templateFile As String
     Private _openDocument As Boolean = False
+    Private _createFailed As Boolean = False
 
     Private _request As TemplateRequest = Nothing
 
@@ -123,6 +124,7 @@ Public Class DocumentTemplateForm
             Else
                 Alert.Warning(Me, "Шаблон пользовательского документа не найден в базе.")
                 _canShow = False
+                Return
             End If
             Text &= " – " & row.name
             tbName.Text = row.name
@@ -303,6 +305,7 @@ Public Class DocumentTemplateForm
             tbFileName.Text = TemplatesFM.VisibleTemplateFileName(_templateFile)
 
         Catch ex As Exception
+            _createFailed = True
             Alert.ShowErrorBox(ex)
         Finally
             Cursor = Cursors.Default
@@ -336,6 +339,7 @@ Public Class DocumentTemplateForm
 
 #Region " ЗАГОЛОВОК И БЛАНКИ "
     Private Sub PrepareTemplateFile()
+        _createFailed = False
 
         ' Cloning copies the source row's file under the new name, and never uses the create or
         ' load choice.
@@ -361,7 +365,7 @@ Public Class DocumentTemplateForm
         ' template's file.
         PrepareTemplateFile()
 
-        If Not Save() Then
+        If _createFailed OrElse Not Save() Then
             ' The button's DialogResult is OK, which would close the form after the click.
             ' Resetting it to None keeps the dialog open after a failed save.
             Me.DialogResult = DialogResult.None
@@ -424,7 +428,7 @@ Public Class DocumentTemplateForm
                         Handles btnSaveAdnEdit.Click
         PrepareTemplateFile()
 
-        If Not Save() Then Return
+        If _createFailed OrElse Not Save() Then Return
 
         ' This button has no DialogResult of its own, so OK is set here. _openDocument tells the
         ' caller to open the saved file.
