@@ -58,7 +58,7 @@ Module EnvelopeBuilder
                 ' Mode 4 uses the full title, declined into padezh. Mode 5 below uses the
                 ' abbreviation undeclined.
                 Dim ap As String = GetManagerTitleAbbreviation(managerProcedureType, False)
-                If ap Is Nothing Then
+                If String.IsNullOrEmpty(ap) Then
                     FromName = deptorName & " " & OBVEVO.Data.BO.ManagerBO.GetManagerName(operatorID, False)
                 Else
                     FromName = String.Format("{0} {1} {2}",
@@ -69,7 +69,7 @@ Module EnvelopeBuilder
                 End If
             Case 5
                 Dim ap As String = GetManagerTitleAbbreviation(managerProcedureType, True)
-                If ap Is Nothing Then
+                If String.IsNullOrEmpty(ap) Then
                     FromName = deptorName & " " & OBVEVO.Data.BO.ManagerBO.GetManagerName(operatorID, False)
                 Else
                     FromName = String.Format("{0} {1} {2}",
