@@ -414,6 +414,19 @@ Namespace CreditorClaims
         End Sub
 
         Protected Sub ShowGroupProps()
+            Try
+                If OBVEVO.Common.Common.g_IsEnterprise Then
+                    If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, CommonEmployer.Update) Then
+                        Alert.Warning(AMAState.MainForm, PermissionChecker.NotEnoughEmplAccessLevel)
+                        Return
+                    End If
+                End If
+            Catch ex As Exception
+                log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
+                Alert.ShowErrorBox(ex)
+                Return
+            End Try
+
             EditRow(AMAState.CurrentRow)
         End Sub
 
@@ -921,7 +934,6 @@ Namespace CreditorClaims
             Public Shared NewObjectAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewObject", "Объект", String.Empty)
             Public Shared NewDebtAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewDebt", "Дебиторская задолженность", String.Empty)
             Public Shared NewGroupAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("NewGroup", "Группа", String.Empty)
-            Public Shared OtherMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, CType(4, OBVEVO.UIBase.ActionTypes), New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction}) With {.IsVisibleText = True}
             Public Shared ShowItemPropsAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ShowItemProps", "Свойства объекта", "TOpenInfo.png")
             Public Shared ShowGroupPropsAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ShowGroupProps", "Свойства группы", "TOpenInfo.png")
             Public Shared DebtorDebtSummaryToolbar As ActionToolbar = New ActionToolbar("ShowDebtorDebtSummary", "Сводный анализ дебиторской задолженности", "TBalance.png") With {.IsVisibleText = True}
@@ -933,6 +945,7 @@ Namespace CreditorClaims
             Public Shared CloneItemToolbar As ActionToolbar = New ActionToolbar("CloneItem", "Клонировать", "TClone.png") With {.IsVisibleText = True}
             Public Shared SplitMassaAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("SplitMassa", "Выделить часть объекта", String.Empty)
             Public Shared ChangeGroupAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ChangeGroup", "Изменить группу", String.Empty)
+            Public Shared OtherMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, CType(4, OBVEVO.UIBase.ActionTypes), New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction}) With {.IsVisibleText = True}
             Public Shared ImportObjectsAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaObject, "Импорт объектов КМ из MS Excel", String.Empty)
             Public Shared ImportVatAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaNDS, "Импорт НДС из MS Excel", String.Empty)
             Public Shared ImportCashAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaCash, "Импорт денежных средств из MS Excel", String.Empty)
