@@ -201,7 +201,7 @@ Public Class FinancialAnalysisController
 
     Private Sub CreateFinanaliz()
         ' Permission checks run only in the enterprise edition. Any exception from the group
-        ' lookup or the check is swallowed, so creation then goes ahead as if allowed.
+        ' lookup or the check is rethrown, so creation does not go ahead.
         Try
             If Common.g_IsEnterprise Then
                 Dim pg As ProjectGroup = ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId)
@@ -211,6 +211,7 @@ Public Class FinancialAnalysisController
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
         CreateFinanaliz(Guid.Empty)
 
@@ -256,7 +257,7 @@ Public Class FinancialAnalysisController
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
         ' Nothing is deleted unless the user confirms. Then every row returned for FinalaizID is
         ' deleted.
@@ -279,7 +280,7 @@ Public Class FinancialAnalysisController
     Private Sub CloneFinanaliz(ByVal dificationId As Guid)
         Try
             ' Cloning is gated by the Create right, the same right as new records. A failing check
-            ' is swallowed here as well.
+            ' is rethrown here as well.
             If Common.g_IsEnterprise Then
                 Dim pg As ProjectGroup = ProjectGroupController.Instance.GetByManProcId(AMAState.ManProcId)
                 If Not PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, pg, AppCommands.CommonEmployer.Create) Then
@@ -288,7 +289,7 @@ Public Class FinancialAnalysisController
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
 
         Dim pf As New FinanalizCloneForm(AMAState.ManProcId, dificationId)
