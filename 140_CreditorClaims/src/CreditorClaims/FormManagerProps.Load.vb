@@ -278,7 +278,7 @@ Partial Class FormManagerProps
             .GivenBy = If(manager.Ispassport_givenNull, Nothing, manager.passport_given),
             .GivenCode = If(manager.Ispassport_codeNull, Nothing, manager.passport_code),
             .GivenDate = passportDate,
-            .BirthPlace = manager.place_birth,
+            .BirthPlace = If(manager.Isplace_birthNull, Nothing, manager.place_birth),
             .BirthDate = birthDate,
             .ManagerPassport = True
             }
@@ -565,7 +565,7 @@ Partial Class FormManagerProps
          Handles cmbScaleFactors.TextChanged, tbHomeIndex.TextChanged, linkSROAddress.TextChanged _
               , tbSROInn.TextChanged, tbSROOgrn.TextChanged, tbInn.TextChanged, tbSnils.TextChanged _
               , tbMemberNo.TextChanged, tbLegalCity.TextChanged, tbLegalIndex.TextChanged _
-              , tbManagerElrolorRegNum.TextChanged
+              , tbManagerElrolorRegNum.TextChanged, tbMemberOf.TextChanged
         btnOk.Enabled = ValidateAllFields()
     End Sub
 
