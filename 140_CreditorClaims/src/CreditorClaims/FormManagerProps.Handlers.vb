@@ -279,8 +279,10 @@ Partial Public Class FormManagerProps
         Try
             ' Выбираем изображение
             Dim img As Image = Image.FromFile(_currentSroName)
+            Dim loadedImg As Image = img
             ' Pixels are recoloured on the full-size image before any scaling.
             MakeWhiteTransparent(img)
+            If img IsNot loadedImg Then loadedImg.Dispose()
             ' Если оно больше допустимого размера, то уменьшаем пропорционально
             If img.Width > 630 OrElse img.Height > 210 * 3 Then
                 OBVEVO.Reports.GeneratorUtil.ProportionalScaleImage(img, 210 * 3, 210 * 3, ratio)
