@@ -164,7 +164,7 @@ Public Class FormRestoreDataWizard
                 Select Case _currentStep
                     Case 1
                         'запускаем шаги
-                        FAnalysis = New BackupWorker(chbDocumentBackup.Checked, CheckBoxDelete.Checked, TextBoxPathZip.Text)
+                        FAnalysis = New BackupWorker(chbDocumentBackup.Checked, CheckBoxDelete.Checked, TextBoxPathZip.Text.Trim)
                         ' The handler is attached before the thread starts so no early Change
                         ' event is missed.
                         AddHandler FAnalysis.Change, AddressOf FAnalysis_Change
