@@ -120,16 +120,16 @@ Public MustInherit Class GridViewBase : Inherits MainController
 
             ' The Length tests below rely on VB converting a non-zero Integer to True, so zero
             ' counts as "no popup actions".
-            Dim actLenth = 0
+            Dim actLenth = -1
 
             If GridActions Is Nothing Then
-                If PopupActions.Length Then
-                    actLenth = PopupActions.Length
+                If PopupActions IsNot Nothing AndAlso PopupActions.Length Then
+                    actLenth = PopupActions.Length - 1
                 End If
 
             Else
 
-                If PopupActions.Length Then
+                If PopupActions IsNot Nothing AndAlso PopupActions.Length Then
                     actLenth = PopupActions.Length + GridActions.Length - 1
                 End If
 
@@ -141,7 +141,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
 
             ' Grid actions are appended after the popup actions only when there is at least one
             ' popup action.
-            If PopupActions.Length Then
+            If PopupActions IsNot Nothing AndAlso PopupActions.Length Then
                 'Список действий на пункте
                 Array.Copy(PopupActions, act_, PopupActions.Length)
                 If Not GridActions Is Nothing Then
@@ -274,7 +274,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
             Return (id.Replace(CommandNames2.SecondFilterPrefix, "") = ContentViewState.CurrentFilter.Second.Name)
 
         Else
-            MyBase.CheckedCommand(id)
+            Return MyBase.CheckedCommand(id)
         End If
 
         Return False
@@ -438,6 +438,7 @@ Public MustInherit Class GridViewBase : Inherits MainController
                 ContentViewState.CurrentFilter.First = namedCustomDBFilter
             End If
         End If
+        dlg.Dispose()
         ContentViewState.SaveStoredFilters()
         If refreshData Then
             DoCommand(CommandNames2.RefreshCommand)
