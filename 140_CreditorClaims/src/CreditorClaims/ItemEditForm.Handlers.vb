@@ -478,6 +478,7 @@ Partial Public Class ItemEditForm
                 linkReasonForExclusion.Text = "Основание"
             End If
         End If
+        reasonForm.Dispose()
     End Sub
 
     ''' <summary>
