@@ -295,8 +295,9 @@ Partial Public Class ItemEditForm
                 Me.Invoke(s, New Object() {recipients})
             Catch ex As System.Reflection.TargetInvocationException
             Catch ex As ObjectDisposedException
+            Catch ex As InvalidOperationException
             End Try
-        Else
+        ElseIf Me.IsHandleCreated AndAlso Not Me.IsDisposed Then
             ApplyRecipients(recipients)
         End If
     End Sub
