@@ -347,7 +347,9 @@ Namespace CreditorClaims
             ' True only when the procedure, its manager and the sign_image value all exist. The
             ' image is decoded here, so stored bytes that are not an image throw instead of giving
             ' False.
-            Return CollectImages(mpId) IsNot Nothing
+            Dim images = CollectImages(mpId)
+            DisposeImages(images)
+            Return images IsNot Nothing
         End Function
 
         ''' <summary>
@@ -406,6 +408,7 @@ Namespace CreditorClaims
                     Dim images = CollectImages(nextProcecdure)
 
                     Dim path = SaveHtmlDocument(toSave.Value, toSave.Key, images)
+                    DisposeImages(images)
 
                     'Сохраняем в одно хранилище. Проверяем на уникальность имени.
                     Dim docName = toSave.Key & ".doc"
@@ -589,6 +592,16 @@ Namespace CreditorClaims
 
             Return images
         End Function
+
+        ''' <summary>
+        ''' Освобождает изображения, полученные из CollectImages
+        ''' </summary>
+        Private Sub DisposeImages(images As Dictionary(Of String, ImageWithSizeInfo))
+            If images Is Nothing Then Return
+            For Each info In images.Values
+                If info.Image IsNot Nothing Then info.Image.Dispose()
+            Next
+        End Sub
 
 
     End Class
