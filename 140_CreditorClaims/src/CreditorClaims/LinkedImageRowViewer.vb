@@ -31,8 +31,8 @@ Public Class LinkedImageRowViewer
 
     Protected Overrides Function LoadImage(ByVal cell As Xceed.Grid.Cell) As Image
         Dim r As Xceed.Grid.DataRow = DirectCast(cell.ParentRow, Xceed.Grid.DataRow)
-        ' Same index mapping as AddingRow. The icon is shown only for joint claims.
-        Dim mrc As CreditorRegistryDS.CreditorClaimRow = CType(cell.GridControl.DataSource, System.Data.DataTable).Rows(r.Index)
+        ' The claim row is taken from the grid row's source object. The icon is shown only for joint claims.
+        Dim mrc As CreditorRegistryDS.CreditorClaimRow = CType(CType(r.SourceObject, System.Data.DataRowView).Row, CreditorRegistryDS.CreditorClaimRow)
 
         If mrc._have_group_id Then
             Return ImgLinked
