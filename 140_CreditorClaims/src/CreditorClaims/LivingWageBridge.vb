@@ -268,14 +268,14 @@ Namespace CreditorClaims
                 ' otherwise the pensioner sum.
                 If DSDeptor.is_employable Then
                     If Not livingWageModel.employable_sum Is Nothing Then
-                        ' The sums arrive as text with a dot. The dot is swapped for a comma
-                        ' because CDbl parses by the current culture, so this expects a comma
+                        ' The sums arrive as text with a dot. They are parsed with the invariant
+                        ' culture, so the result does not depend on the current culture's
                         ' decimal separator.
-                        total = total + CDbl(livingWageModel.employable_sum.Replace(".", ","))
+                        total = total + Double.Parse(livingWageModel.employable_sum, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 Else
                     If Not livingWageModel.pensioner_sum Is Nothing Then
-                        total = total + CDbl(livingWageModel.pensioner_sum.Replace(".", ","))
+                        total = total + Double.Parse(livingWageModel.pensioner_sum, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -287,7 +287,7 @@ Namespace CreditorClaims
 
                     If Not livingWageModel.infant_sum Is Nothing Then
 
-                        Dim AmountINfant As Double = CDbl(livingWageModel.infant_sum.Replace(".", ","))
+                        Dim AmountINfant As Double = Double.Parse(livingWageModel.infant_sum, System.Globalization.CultureInfo.InvariantCulture)
 
                         ' Each disabled infant counts at half the infant sum. Example: base 15000,
                         ' infant sum 12000, 2 infants and 1 disabled infant give 15000 + 24000 +
