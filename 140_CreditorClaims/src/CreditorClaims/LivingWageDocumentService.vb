@@ -197,7 +197,7 @@ Public Class LivingWageDocumentService
 		If groupTitle = "DebtorReceivingPayments" Then
 			Interop.Datamart.DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, Interop.Datamart.DMStatisticSections.OpenReceivingPaymentsTab)
 		End If
-		Dim form As DebtorForm = If(String.IsNullOrEmpty(groupTitle), New DebtorForm(manProcId), New DebtorForm(manProcId, groupTitle))
+		Using form As DebtorForm = If(String.IsNullOrEmpty(groupTitle), New DebtorForm(manProcId), New DebtorForm(manProcId, groupTitle))
 		Dim result = form.ShowDialog(owner)
 		Dim debtorRow As DeptorDS.DeptorRow
 		' Any result other than OK returns Nothing.
@@ -207,6 +207,7 @@ Public Class LivingWageDocumentService
 			debtorRow = Nothing
 		End If
 		Return debtorRow
+		End Using
 	End Function
 
 	Public Function GetLivingWageBridge(manProcId As Guid, debtorId As Guid) As ILivingWageBridge Implements IMassiveRepaymentBridge.GetLivingWageBridge
@@ -248,7 +249,7 @@ Public Class LivingWageDocumentService
 		End If
 
 		Dim debtorDs As DeptorDS = DeptorBO.GetById(debtorId)
-		Dim form As FormCalculationLivingWageMinimum = New FormCalculationLivingWageMinimum(manProcId, debtorDs, GetLivingWageBridge(manProcId, debtorId))
+		Using form As FormCalculationLivingWageMinimum = New FormCalculationLivingWageMinimum(manProcId, debtorDs, GetLivingWageBridge(manProcId, debtorId))
 		form.ShowDialog()
 		' If the dialog is cancelled, info is returned unchanged.
 		If form.DialogResult = DialogResult.OK Then
@@ -269,6 +270,7 @@ Public Class LivingWageDocumentService
             End If
         End If
         Return info
+        End Using
     End Function
 
 	Public Function CheckIsRecursiveOwner(owner As Form) As Boolean Implements IMassiveRepaymentBridge.CheckIsRecursiveOwner
@@ -291,7 +293,16 @@ Public Class LivingWageDocumentService
 	Private Function WriteHtmlDocument(html As String, attachSign As Boolean, fileName As String) As String
 		Dim tempPath = IO.Path.Combine(IO.Path.GetTempPath(), fileName)
 		fileName = IO.Path.ChangeExtension(fileName, ".html")
-		Return printHtmlDocument.WriteDocument(html, tempPath, fileName, If(attachSign, ImageDictionary, Nothing))
+		Dim images As Dictionary(Of String, ImageWithSizeInfo) = If(attachSign, ImageDictionary, Nothing)
+		Try
+			Return printHtmlDocument.WriteDocument(html, tempPath, fileName, images)
+		Finally
+			If images IsNot Nothing Then
+				For Each info In images.Values
+					info.Image?.Dispose()
+				Next
+			End If
+		End Try
 	End Function
 
 	Private ReadOnly Property ImageDictionary As Dictionary(Of String, ImageWithSizeInfo)
@@ -302,7 +313,10 @@ Public Class LivingWageDocumentService
 			If preambleParams IsNot Nothing AndAlso Not String.IsNullOrEmpty(preambleParams.Manager.ManagerSign) Then
 				Dim signBytes = Convert.FromBase64String(preambleParams.Manager.ManagerSign)
 				Using stream = New IO.MemoryStream(signBytes)
-					Dim signImage = Drawing.Image.FromStream(stream)
+					Dim signImage As Drawing.Image
+					Using original = Drawing.Image.FromStream(stream)
+						signImage = New Drawing.Bitmap(original)
+					End Using
 					' The sign is scaled proportionally to fit within SignMaxWidth by
 					' SignMaxHeight.
 					Dim proportionalSize = GeneratorUtil.ProportionalScaleImage(signImage, SignMaxWidth, SignMaxHeight)
