@@ -50,8 +50,8 @@ Public Class LoginForm
         ' Centres on the screen holding the window; for example, a 1920-wide screen and the
         ' 463-wide form give Left = 728.
         Dim screen As System.Windows.Forms.Screen = System.Windows.Forms.Screen.FromHandle(Me.Handle)
-        Me.Left = (screen.Bounds.Width - Me.Width) \ 2
-        Me.Top = (screen.Bounds.Height - Me.Height) \ 2
+        Me.Left = screen.Bounds.Left + (screen.Bounds.Width - Me.Width) \ 2
+        Me.Top = screen.Bounds.Top + (screen.Bounds.Height - Me.Height) \ 2
     End Sub
 
 End Class
