@@ -73,6 +73,19 @@ Public Class LookupsForm
 #Region "Добавление записей"
 
     Private Sub btnNew_Click(ByVal Sender As Object, ByVal e As System.EventArgs) Handles btnNew.Click
+        Try
+            If Common.g_IsEnterprise Then
+                If Not GARTARO.UserPermission.PermissionChecker.IsOperationAvailable( _
+                    WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, _
+                    AppCommands.CommonEmployer.Create) Then
+                    Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
+                    Exit Sub
+                End If
+            End If
+        Catch ex As Exception
+            Alert.Warning(Me, GARTARO.UserPermission.PermissionChecker.NotEnoughEmplAccessLevel)
+            Exit Sub
+        End Try
         If lvExpenses.Visible = True Then
             ChangeAccount(lvExpenses, "E", True)
             Exit Sub
