@@ -8,11 +8,12 @@ Namespace CreditorClaims
         ''' </summary>
         Public Function OpenMailIn(ByVal IdMailIn As Guid, ByVal IdMailInTemplate As Guid, ByVal parentId As Guid, Optional ByVal Owner As System.Windows.Forms.IWin32Window = Nothing) As OBVEVO.Data.MailDS.MailInRow Implements GARTARO.Data.CS.RegisterInfo.Models.IMailInBridge.OpenMailIn
 
-            Dim fmPI As New MailRegistryForms.MailInPropsForm(IdMailIn, IdMailInTemplate, parentId, Nothing, False)
+            Using fmPI As New MailRegistryForms.MailInPropsForm(IdMailIn, IdMailInTemplate, parentId, Nothing, False)
 
-            If fmPI.ShowDialog(Owner) = DialogResult.OK Then
-                Return fmPI.MailInRow
-            End If
+                If fmPI.ShowDialog(Owner) = DialogResult.OK Then
+                    Return fmPI.MailInRow
+                End If
+            End Using
 
             Return Nothing
         End Function
