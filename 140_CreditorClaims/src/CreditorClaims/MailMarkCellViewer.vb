@@ -21,10 +21,11 @@ Public Class MailMarkCellViewer
             Dim markCode As Short = CShort(cell.Value)
             Dim mark As MailMarkModel = CType(cell.Tag, MailMarkModel)
             If mark IsNot Nothing Then
-                Dim markImage As Image = ImageHelper.DrawCirle(mark.ColorCode, 8, 1)
-                ' 5 px from the left and centred vertically. For example, a 20 px cell and a 10 px
-                ' image give y = 5.
-                e.Graphics.DrawImage(markImage, 5, (e.ClientRectangle.Height - markImage.Height) \ 2)
+                Using markImage As Image = ImageHelper.DrawCirle(mark.ColorCode, 8, 1)
+                    ' 5 px from the left and centred vertically. For example, a 20 px cell and a 10 px
+                    ' image give y = 5.
+                    e.Graphics.DrawImage(markImage, 5, (e.ClientRectangle.Height - markImage.Height) \ 2)
+                End Using
                 cell.Tag = mark
                 Return True
             End If
