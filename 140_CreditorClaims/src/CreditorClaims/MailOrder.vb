@@ -229,8 +229,9 @@ Public Class MailOrderController
             mailId = CType(AMAState.CurrentRow, MailOrderDS.MailOrderRow).mail_id
         End If
         ' MailOther passes 5 in the third argument; every other argument is the same.
-        Dim dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, 4, WorkspaceState.CurrentUser.Id, False)
-        dlg.ShowDialog(AMAState.MainForm)
+        Using dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, 4, WorkspaceState.CurrentUser.Id, False)
+            dlg.ShowDialog(AMAState.MainForm)
+        End Using
         ' The list reloads whatever the dialog result, so added or edited entries appear.
         DoCommand("Refresh")
     End Sub
