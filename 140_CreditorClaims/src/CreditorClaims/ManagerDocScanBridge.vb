@@ -17,8 +17,8 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' Сохраняет список сканов в БД
   ''' </summary>
   Public Sub SaveManagerDocumentScanList(dificationId As Guid, documentScanList As DocumentScanList) Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SaveManagerDocumentScanList
-    ' Any failure in serializing or saving is only logged, so the caller is never told that the
-    ' list was not stored.
+    ' Any failure in serializing or saving is logged and then passed on to the caller, so the
+    ' caller learns that the list was not stored.
     Try
       Dim currentListJSON As String = Nothing
 
@@ -30,6 +30,7 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
       OBVEVO.Data.BO.ManagerBO.SaveAddedDocumentsJSON(currentListJSON, dificationId, Nothing, Nothing)
     Catch ex As Exception
       logger.Error(String.Format("Произошла ошибка при сохранении списка документов АУ (ИД: {0}).", dificationId), ex)
+      Throw
     End Try
   End Sub
 
@@ -37,7 +38,7 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' Получает путь к папке сканов документов даной заявки
   ''' </summary>
   Public Function GetManagerFolderPath(dificationId As Guid) As String Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.GetManagerFolderPath
-    ' Unlike saving and loading, this has no try block, so exceptions reach the caller.
+    ' Unlike loading, this has no try block, so exceptions reach the caller.
     Return OBVEVO.Data.BO.FileStorageBO.GetManagerDocumentsFolderPath(dificationId, Nothing)
   End Function
 
