@@ -116,18 +116,15 @@ Public Class ManagerDocumentGenerator
                     ReportName = "Отчет временного управляющего"
                 Case "КП"
                     ReportName = "Отчет конкурсного управляющего"
-                Case "РД"
-                ' VB Select Case does not fall through, so "РД" leaves ReportName at its initial
-                ' general title and only "РИ" gets the financial manager title.
-                Case "РИ"
+                ' Both "РД" and "РИ" get the financial manager title.
+                Case "РД", "РИ"
                     ReportName = "Отчет финансового управляющего"
                 Case Else
                     ReportName = "Отчет арбитражного управляющего"
             End Select
 
-            ' The date is taken in UTC, so shortly after local midnight east of UTC the name
-            ' carries the previous day.
-            Dim Date_update As String = DateTime.UtcNow.ToString("dd.MM.yyyy")
+            ' The date is taken in local time, so the name carries the user's current day.
+            Dim Date_update As String = DateTime.Now.ToString("dd.MM.yyyy")
 
             Dim NewDocName As String = String.Format("{0} ({1}) от {2}", ReportName, ProcName, Date_update)
             ' Path.Combine returns just the file name when id is empty. For example, "КП" gives
