@@ -66,7 +66,7 @@ Public Class ManagerListController
                 End If
             Case CommandNames.NoGroupsCommand
                 Dim groupCount = ParentControl.ManagerList.Grid.GroupTemplates.Count
-                Return False
+                Return groupCount = 0
             Case Else
                 Return False
         End Select
@@ -163,15 +163,17 @@ Public Class ManagerListController
     ''' </summary>
     Private Sub ManagerDetails(ByVal dificationId As Guid)
         If dificationId = Guid.Empty Then
-            Dim newManager As New ManagerSearchForm2(ManagerSearchForm2.StartMode.AdditionManager, False)
-            newManager.ShowDialog(ParentControl)
+            Using newManager As New ManagerSearchForm2(ManagerSearchForm2.StartMode.AdditionManager, False)
+                newManager.ShowDialog(ParentControl)
+            End Using
             ParentControl.RefreshManagers()
         Else
-            Dim managerDetail As New FormManagerProps(dificationId, False)
-            If managerDetail.ShowDialog(ParentControl) = DialogResult.OK Then
-                ManagerListState.SelectedManagerId = managerDetail.ManagerId
-                ParentControl.RefreshManagers()
-            End If
+            Using managerDetail As New FormManagerProps(dificationId, False)
+                If managerDetail.ShowDialog(ParentControl) = DialogResult.OK Then
+                    ManagerListState.SelectedManagerId = managerDetail.ManagerId
+                    ParentControl.RefreshManagers()
+                End If
+            End Using
         End If
     End Sub
 
