@@ -257,7 +257,7 @@ Public Class ManagerListForm
     Private Sub SelectManager(ByVal dificationId As Guid)
         Dim row As Xceed.Grid.DataRow
         For Each row In Me.ManagerList.Grid.DataRows
-            If CType(Me.ManagerList.Grid.DataSource, ManagerDS.ManagerDataTable).Item(row.Index).manager_id = dificationId Then
+            If CType(CType(row.SourceObject, System.Data.DataRowView).Row, ManagerDS.ManagerRow).manager_id = dificationId Then
                 Me.ManagerList.Grid.CurrentRow = row
                 Me.ManagerList.Grid.SelectedRows.Clear()
                 Me.ManagerList.Grid.SelectedRows.Add(row)
