@@ -161,11 +161,19 @@ Partial Public Class ManagerProcedureForm
             Dim oldProcedureId As Guid = _manProcId
             If _procedureState = 1 OrElse _procedureState = 3 Then
                 ' создание процедуры
-                _manProcId = ManagerProcedureBO.Create(_managerProcedureData, WorkspaceState.CurrentUser, transaction)
+                Try
+                    _manProcId = ManagerProcedureBO.Create(_managerProcedureData, WorkspaceState.CurrentUser, transaction)
 
-                DataExchangeBO.CreateNew(_manProcId, transaction)
+                    DataExchangeBO.CreateNew(_manProcId, transaction)
 
-                transaction.Commit()
+                    transaction.Commit()
+                Catch
+                    transaction.Rollback()
+                    _manProcId = oldProcedureId
+                    Throw
+                Finally
+                    transaction.Dispose()
+                End Try
             Else
                 ' редактирование процедуры
                 ManagerProcedureBO.Update(_managerProcedureData, transaction)
