@@ -86,7 +86,7 @@ Partial Public Class ManagerProcedureForm
                 queue = 14
             End If
             Try
-                Dim doc = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
+                Using doc = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
 
 
 
@@ -190,6 +190,8 @@ Partial Public Class ManagerProcedureForm
                     BO.CreditorClaimBO.Create(creditorReg, String.Empty, doc)
 
                 End If
+                doc.Commit()
+                End Using
 
             Catch ex As Exception
                 ' Failures are shown to the user and not rethrown, so the caller continues.
@@ -221,12 +223,11 @@ Partial Public Class ManagerProcedureForm
         Dim _cal As Integer = _wc.GetCalendarIndexByYear(firstDayManagerInProcedure.Year)
         Dim defaultDay As Integer = 0
         ' payment_day 31 means the last day of the month; any other value pays on payment_day + 1,
-        ' so 14 gives the 15th. A month shorter than payment_day + 1 makes the Date constructor
-        ' throw ArgumentOutOfRangeException.
+        ' so 14 gives the 15th. A month shorter than payment_day + 1 uses its last day.
         If manager_team.payment_day = 31 Then
             defaultDay = Date.DaysInMonth(firstDayManagerInProcedure.Year, firstDayManagerInProcedure.Month)
         Else
-            defaultDay = CInt(manager_team.payment_day + 1)
+            defaultDay = Math.Min(CInt(manager_team.payment_day + 1), Date.DaysInMonth(firstDayManagerInProcedure.Year, firstDayManagerInProcedure.Month))
         End If
 
         ' With no work calendar for the year, the default day is used with no holiday shift.
@@ -241,7 +242,7 @@ Partial Public Class ManagerProcedureForm
                 curDay = Date.DaysInMonth(firstDayManagerInProcedure.Year, firstDayManagerInProcedure.Month)
                 datePayment = New Date(firstDayManagerInProcedure.Year, firstDayManagerInProcedure.Month, curDay)
             Else
-                curDay = CInt(manager_team.payment_day + 1)
+                curDay = defaultDay
                 datePayment = New Date(firstDayManagerInProcedure.Year, firstDayManagerInProcedure.Month, curDay)
             End If
             ' payment_on_day_off 1 moves payment back and 2 moves it forward until a non-holiday
@@ -259,7 +260,7 @@ Partial Public Class ManagerProcedureForm
                     ' and holiday list are looked up again.
                     _cal = _wc.GetCalendarIndexByYear(datePayment.Year)
                     If _cal = -1 Then
-                        cr_row.claim_date = New Date(datePayment.Year, datePayment.Month, defaultDay)
+                        curDay = defaultDay
                         Exit While
                     End If
                     _holidays = _wc.Years(_cal).GetHolidaysInMonth(datePayment.Month)
