@@ -261,6 +261,7 @@ Partial Public Class ManagerProcedureForm
         ' shows the change.
         Dim Form As New MailRegistryForms.MailInPropsForm(Me.ManProcId, mailInId, WorkspaceState.CurrentUser.Id, Nothing, False)
         If Form.ShowDialog(Me) = DialogResult.OK Then
+            LoadMeasures(Me._managerProcedureData.ManagerProcedure(0).measure)
             RenumberMeasures()
         End If
     End Sub
