@@ -50,7 +50,7 @@ Namespace CreditorClaims
         ''' <returns>Серилизация новой записи</returns>
         Public Function AddNewManProcTeam() As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).AddNewManProcTeam
             Dim resultSerialization As String
-            Dim teamDetailsFormNew As New ProcedureTeamPropsForm(ManProc.manproc_id, Guid.Empty)
+            Using teamDetailsFormNew As New ProcedureTeamPropsForm(ManProc.manproc_id, Guid.Empty)
             Dim loc As String = "Свойства привлеченного специалиста — Новый"
             GoogleAnalytics.Instance().SendScreen(loc)
             Dim teamItem As New ManProcTeamItem
@@ -65,6 +65,7 @@ Namespace CreditorClaims
             Else
                 resultSerialization = ""
             End If
+            End Using
 
             Return resultSerialization
         End Function
@@ -77,7 +78,7 @@ Namespace CreditorClaims
         Public Function EditManProcTeam(eEfrsbSetting As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).EditManProcTeam
             Dim resultSerialization As String
             ' A malformed id makes the Guid constructor throw, and nothing here catches it.
-            Dim teamDetailsFormEdit As New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(eEfrsbSetting))
+            Using teamDetailsFormEdit As New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(eEfrsbSetting))
             Dim teamItem As New ManProcTeamItem
             teamDetailsFormEdit.ShowDialog()
             If teamDetailsFormEdit.DialogResult = DialogResult.OK Then
@@ -87,6 +88,7 @@ Namespace CreditorClaims
             Else
                 resultSerialization = ""
             End If
+            End Using
             Return resultSerialization
         End Function
 
