@@ -1140,8 +1140,7 @@ Partial Public Class ManagerReportPreviewForm
                     reportTitle = "Отчет временного управляющего"
                 Case "КП"
                     reportTitle = "Отчет конкурсного управляющего"
-                Case "РД"
-                Case "РИ"
+                Case "РД", "РИ"
                     reportTitle = "Отчет финансового управляющего"
                 Case Else
                     reportTitle = "Отчет арбитражного управляющего"
@@ -1322,10 +1321,14 @@ Partial Public Class ManagerReportPreviewForm
         Catch ex As Exception
         End Try
 
-        RemoveHandler _formWorker.DoWork, AddressOf FormWorker_DoWork
-        RemoveHandler _formWorker.RunWorkerCompleted, AddressOf FormWorker_RunWorkerCompleted
+        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
+        RemoveHandler worker.DoWork, AddressOf FormWorker_DoWork
+        RemoveHandler worker.RunWorkerCompleted, AddressOf FormWorker_RunWorkerCompleted
+        worker.Dispose()
         ' Clearing the field marks that no form action is running.
-        _formWorker = Nothing
+        If _formWorker Is worker Then
+            _formWorker = Nothing
+        End If
     End Sub
 #End Region
 
@@ -1818,6 +1821,8 @@ Partial Public Class ManagerReportPreviewForm
 
 #Region "Работа с изображениями"
     Private Sub SaveImagesToTempFolder(template As String, savePath As String, Optional ByRef normalizeSize As Size = Nothing)
+        Dim resizeImg As Image = Nothing
+        Dim signStream As MemoryStream = Nothing
         Try
             Dim imgNames As New List(Of String) From {"manager_sign.png"}
 
@@ -1825,7 +1830,6 @@ Partial Public Class ManagerReportPreviewForm
             ' used in the document.
             Dim resizeMaxHeight As Integer = 110, resizeMaxWidth As Integer = 110
             Dim managerProcedure As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
-            Dim resizeImg As Image = Nothing
 
             For Each imgName As String In imgNames
                 ' Only an img tag with a single-quoted data-src ending in " />" matches. Any other
@@ -1837,7 +1841,8 @@ Partial Public Class ManagerReportPreviewForm
                     If imgName = "manager_sign.png" Then
                         Dim manager As ManagerDS.ManagerRow = ManagerBO.GetById(managerProcedure.manager_id).Manager(0)
                         If Not manager.Issign_imageNull() Then
-                            resizeImg = Image.FromStream(New MemoryStream(manager.sign_image))
+                            signStream = New MemoryStream(manager.sign_image)
+                            resizeImg = Image.FromStream(signStream)
                         End If
                     End If
                     If Not IsNothing(resizeImg) Then
@@ -1855,6 +1860,9 @@ Partial Public Class ManagerReportPreviewForm
             Next
         Catch ex As Exception
             _log.ErrorFormat("Ошибка при сохранении изображений во временную папку: {0}", ex)
+        Finally
+            If resizeImg IsNot Nothing Then resizeImg.Dispose()
+            If signStream IsNot Nothing Then signStream.Dispose()
         End Try
     End Sub
 
@@ -1875,7 +1883,7 @@ Partial Public Class ManagerReportPreviewForm
             Dim i As Integer = 0
             For Each imgName As String In imgNames
                 If imgName = "manager_sign.png" Then
-                    Dim regexImageClass = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase & RegexOptions.Multiline)
+                    Dim regexImageClass = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
                     If regexImageClass.IsMatch(returnValue) Then
                         For Each match As Match In regexImageClass.Matches(returnValue)
