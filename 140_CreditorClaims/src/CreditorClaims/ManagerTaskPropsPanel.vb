@@ -117,7 +117,7 @@ Namespace CreditorClaims
             ' По этой причине при подстановке полного названия СРО из связующего справочника мы должны заменять его на ссылку
             ' В некоторых других местах мы формируем список СРО, но это не критично
             For Each sro As IDictionary(Of String, Object) In result
-                Replace(CType(sro("stitle"), String), "Некоммерческое Партнёрство", "НП")
+                sro("stitle") = Replace(CType(sro("stitle"), String), "Некоммерческое Партнёрство", "НП")
 
             Next
 
@@ -476,6 +476,7 @@ Namespace CreditorClaims
             AddHandler bw_editWordArgs.RunWorkerCompleted, New RunWorkerCompletedEventHandler(AddressOf bw_PrintRequest_RunWorkerCompleted)
 
             If Not bw_editWordArgs.IsBusy Then
+                Me.Enabled = False
                 Progress.Start(Me, "Печать запросов", "Формируем название файла", True, False)
                 bw_editWordArgs.RunWorkerAsync(content)
             End If
@@ -828,7 +829,6 @@ Namespace CreditorClaims
 
         Private Sub bw_PrintRequest_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
             Try
-                Me.Enabled = False
                 Dim fileName = "Пакет_запросов_для_" & PathHelper2.ReplaceInvalidFileNameChars(notdebtorName, "_"c) & "_" & DateTime.UtcNow.Ticks.ToString()
 
 
@@ -1167,7 +1167,7 @@ Namespace CreditorClaims
                     End If
 
                     managerRow.a_index = aAddress.PostIndex
-                    Dim aAddressList As String() = {aAddress.Street.Text, aAddress.House, aAddress.Building, aAddress.Housing}
+                    Dim aAddressList As String() = {aAddress.Street?.Text, aAddress.House, aAddress.Building, aAddress.Housing}
                     If aAddressList.Any(Function(x) Not String.IsNullOrWhiteSpace(x)) Then
                         managerRow.a_address = String.Join(", ", aAddressList.Where(Function(x) Not String.IsNullOrWhiteSpace(x)))
                     End If
@@ -1247,7 +1247,7 @@ Namespace CreditorClaims
                         Dim assembly As AssemblyDS = AssemblyBO.GetCurrentAssemblyDS(id, CType(IIf(DeptorBO.IsBuilder(manprocRow.deptor_id, Nothing), AssemblyType.BuilderCreditors, AssemblyType.Creditors), AssemblyType))
                         GARTARO.Data.CS.CreditorMeeting.ElrolorMeetingMessages.AssemlbyResultMessage(New GARTARO.Data.CS.CreditorMeeting.AssemblyAdapter(assembly), manprocRow.manager_id, manprocRow.procedure_id, manprocRow.deptor_id, Nothing, elrolorClassName)
                     Case Else
-                        If System.Windows.Forms.MessageBox.Show("Открыть личный кабинет на ЕФРСБ", "Автоматическая отправка сообщения " & currentTask.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", System.Windows.Forms.MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then
+                        If System.Windows.Forms.MessageBox.Show("Автоматическая отправка сообщения " & currentTask.Тип.Второстепенный & " не реализована. Открыть личный кабинет на ЕФРСБ?", "Открыть личный кабинет на ЕФРСБ", System.Windows.Forms.MessageBoxButtons.YesNo) = System.Windows.Forms.DialogResult.Yes Then
                             OBVEVO.Interop.Elrolor.ElrolorAuth(manprocRow.manager_id)
                         End If
                 End Select
