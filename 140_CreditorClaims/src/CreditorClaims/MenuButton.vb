@@ -6,10 +6,11 @@ Namespace CreditorClaims
 		Inherits Button
 
 		Private _contextMenuStrip As ContextMenuStrip = Nothing
+		Private _ownMenu As ContextMenuStrip = Nothing
 
 		''' <summary>
 		''' True while the menu is taken to be open; toggled by left clicks and reset when the menu
-		''' closes from a click outside the button.
+		''' closes from a click outside the button, from the keyboard or from focus loss.
 		''' </summary>
 		Private isDropdowned As Boolean = False
 
@@ -19,7 +20,8 @@ Namespace CreditorClaims
 		Public Sub New()
 			' Assigned through the property so the Closed handler is attached; the next two lines
 			' rely on the setter having filled the field.
-			Me.Menu = New ContextMenuStrip()
+			_ownMenu = New ContextMenuStrip()
+			Me.Menu = _ownMenu
 			_contextMenuStrip.ShowImageMargin = False
 			_contextMenuStrip.ShowCheckMargin = False
 		End Sub
@@ -82,7 +84,7 @@ Namespace CreditorClaims
 
 			' If the menu closed because the button itself was clicked, the state stays True so
 			' the following OnClick closes rather than reopens.
-			If Not IsMouseEventInsideBounds(e1) Then
+			If e.CloseReason = ToolStripDropDownCloseReason.Keyboard OrElse e.CloseReason = ToolStripDropDownCloseReason.AppFocusChange OrElse Not IsMouseEventInsideBounds(e1) Then
 				isDropdowned = False
 				InvokeLostFocus(Me, EventArgs.Empty)
 			End If
@@ -122,6 +124,7 @@ Namespace CreditorClaims
 
 				' Рисуем стрелочку
 				pevent.Graphics.FillPolygon(brush, points)
+				brush.Dispose()
 			End If
 
 		End Sub
@@ -129,6 +132,7 @@ Namespace CreditorClaims
 		Protected Overrides Sub Dispose(disposing As Boolean)
 			' Unhooks Closed so the menu no longer calls back into a disposed button.
 			RemoveHandlerContextMenuIfNeed()
+			If disposing AndAlso _ownMenu IsNot Nothing Then _ownMenu.Dispose()
 
 			MyBase.Dispose(disposing)
 		End Sub
