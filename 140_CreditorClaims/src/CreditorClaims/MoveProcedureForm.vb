@@ -200,7 +200,12 @@ Public Class MoveProcedureForm
         ' Assigned before Navigate so the page script can reach this form as soon as it loads.
         wbMoveProcedure.ObjectForScripting = Me
 
+        AddHandler wbMoveProcedure.DocumentCompleted, AddressOf WbMoveProcedureDocumentCompleted
         wbMoveProcedure.Navigate(PathHelper.ManagerProcedureMove)
+    End Sub
+
+    Private Sub WbMoveProcedureDocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs)
+        If wbMoveProcedure.Document Is Nothing Then Return
         ' Подписка на событие необходима для отключения контекстного меню
         RemoveHandler wbMoveProcedure.Document.ContextMenuShowing, AddressOf DocumentContextMenuShowing
         ' Paired with the RemoveHandler above, this keeps a single subscription even if this code
