@@ -65,12 +65,12 @@ Namespace CreditorClaims
         ''' </summary>
         Public Sub ExpandAllItems()
             If Not Me.panel Is Nothing Then
-                panel.CollapseAllExceptCurrent()
+                panel.ExpandAllGroups()
             End If
         End Sub
         Public Sub CollapseAllItems()
             If Not Me.panel Is Nothing Then
-                panel.ExpandAll()
+                panel.CollapseAll()
             End If
         End Sub
         Public Sub ReloadPanel()
