@@ -38,7 +38,7 @@ Public Class OfflineAgreementForm
         End Using
 
         '   если разрешение изменилось
-        If Not scaleFactorX = 1 Then
+        If Not scaleFactorX = 1 AndAlso Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None Then
             '   меняем коэффициент разрешения для элементов формы
             Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
             Me.Scale(New SizeF(scaleFactorX, scaleFactorX))
