@@ -129,7 +129,7 @@ Namespace CreditorClaims
                         DeptorRow.manager_firstname = psppo(1)
                         DeptorRow.manager_middlename = psppo(2)
                         DeptorRow.manager_lastname = psppo(0)
-                        eForm = (String.IsNullOrEmpty(psppo(1)) OrElse String.IsNullOrEmpty(psppo(0)))
+                        eForm = eForm OrElse String.IsNullOrEmpty(psppo(1)) OrElse String.IsNullOrEmpty(psppo(0))
                     Else
                         ' Any count other than three keeps the whole string in manager_lastname
                         ' with manager_type 2.
