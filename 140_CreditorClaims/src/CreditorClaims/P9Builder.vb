@@ -192,7 +192,7 @@ Namespace CreditorClaims
                 ' The user check runs only when both flags are set. Otherwise the stored row is
                 ' returned unchecked.
                 If troller AndAlso eEfrsbSetting Then
-                    Dim forms_test As New ContactEditForm(True, draft_test.contact_id, ManProcId, False, False)
+                    Using forms_test As New ContactEditForm(True, draft_test.contact_id, ManProcId, False, False)
                     If forms_test.ShowDialog() <> DialogResult.OK Then
                         ' Cancelling removes the contact saved above and logs the removal, so no
                         ' unconfirmed creditor stays behind.
@@ -200,6 +200,7 @@ Namespace CreditorClaims
                         ContactController.AddLogsForDataSet(creditorDs, "Удалена запись ", ManProcId, Nothing)
                         Return Nothing
                     End If
+                    End Using
                 End If
                 Return draft_test
             End If
@@ -316,12 +317,13 @@ Namespace CreditorClaims
                 If troller Then
 
                     If nameIsEmpty Then
-                        Dim forms_test As New ContactEditForm(True, creditor.contact_id, ManProcId, False, False)
+                        Using forms_test As New ContactEditForm(True, creditor.contact_id, ManProcId, False, False)
                         If forms_test.ShowDialog() <> DialogResult.OK Then
                             ContactBO.Delete(creditor.contact_id)
                             ContactController.AddLogsForDataSet(creditorDs, "Удалена запись ", ManProcId, Nothing)
                             Return Nothing
                         End If
+                        End Using
                     End If
                 End If
                 Return creditor
