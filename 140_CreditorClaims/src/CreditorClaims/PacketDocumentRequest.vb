@@ -13,7 +13,7 @@ Namespace CreditorClaims
         Public Property Content As String
 
         'список параметров content
-        <JsonProperty("content")>
+        <JsonProperty("contentList")>
         Public Property ContentList As List(Of String)
 
         <JsonProperty("pathToSave")>
