@@ -1071,7 +1071,7 @@ Public Class PacketRequestHost
                                                    New LookupFilter() {LSuiteFilters.ContactsAndChildren}, _
                                                    TypeLookup.Select)
             End Select
-            Dim lookupForm = New FormLookup(lSettings)
+            Using lookupForm = New FormLookup(lSettings)
             If lookupForm.ShowDialog(_owner) = System.Windows.Forms.DialogResult.OK Then
                 Dim contactRow = lookupForm.MyState.SelectRows(True).Cast(Of ContactDS.ContactRow)().FirstOrDefault
                 If contactRow IsNot Nothing Then
@@ -1096,6 +1096,7 @@ Public Class PacketRequestHost
                     Return result
                 End If
             End If
+            End Using
         Catch ex As Exception
             ' Errors become one generic exception. Cancelling, or confirming with no selection,
             ' returns Nothing.
