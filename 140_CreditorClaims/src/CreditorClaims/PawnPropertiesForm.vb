@@ -208,13 +208,14 @@ Partial Public Class PawnPropertiesForm
     Private Sub txtNumberLineNext_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNumberLineNext.TextChanged
         ' Fills the note only when it is empty or ends in an auto tag like "№15; ", so text typed
         ' by the user is kept. Changing the next number to 16 gives "№16; ". A non-numeric value
-        ' clears the note.
+        ' removes the tag.
         If txtNote.Text.Trim.Length = 0 OrElse Regex.IsMatch(txtNote.Text, "№\d+;\s*$") Then
             Dim nextN As Int64
+            Dim userText As String = If(txtNote.Text.Trim.Length = 0, String.Empty, Regex.Replace(txtNote.Text, "№\d+;\s*$", ""))
             If Int64.TryParse(txtNumberLineNext.Text, nextN) Then
-                txtNote.Text = String.Format("№{0}; ", nextN)
+                txtNote.Text = userText & String.Format("№{0}; ", nextN)
             Else
-                txtNote.Clear()
+                txtNote.Text = userText
             End If
         End If
     End Sub
