@@ -141,6 +141,7 @@ Public Class PaymentHistoryForm
             Me.ValidateForm()
         Catch exception As Exception
             LOG.Error("Error", exception)
+            Me.ValidateForm()
         End Try
     End Sub
 
