@@ -122,8 +122,9 @@ Public Class PercentCalculateForm
             Dim redDateIN As Date = dsItogCredClaim.CreditorClaim(0).date_in
 
             ' The period starts at the earlier of the registry inclusion date and the procedure
-            ' start. proc_date stays at Date's default if no procedure row or start date exists.
-            If redDateIN < proc_date Then
+            ' start. proc_date stays at Date's default if no procedure row or start date exists,
+            ' and then the inclusion date is used.
+            If proc_date = Date.MinValue OrElse redDateIN < proc_date Then
                 txtDateBeginPeriod.Text = redDateIN.ToShortDateString
             Else
                 txtDateBeginPeriod.Text = proc_date.ToShortDateString
