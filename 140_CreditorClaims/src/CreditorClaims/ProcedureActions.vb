@@ -16,8 +16,8 @@ Public Class CombinedFilterParams
             Me.FilterParams.AddRange(baseFilter.FilterParams)
             If Not String.IsNullOrEmpty(baseFilter.FilterWhere) Then
                 If String.IsNullOrEmpty(Me.FilterWhere) Then
-                    ' This prefix is always " WHERE ", whatever FilterWherePrefix was passed.
-                    Me.FilterWhere = String.Format(" WHERE {0}", baseFilter.FilterWhere)
+                    ' The clause starts with the FilterWherePrefix that was passed.
+                    Me.FilterWhere = String.Format("{0}{1}", FilterWherePrefix, baseFilter.FilterWhere)
                 Else
                     Me.FilterWhere = String.Format("{0} AND {1}", Me.FilterWhere, baseFilter.FilterWhere)
                 End If
