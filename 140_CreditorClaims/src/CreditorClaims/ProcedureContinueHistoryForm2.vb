@@ -35,7 +35,7 @@ Public Class ProcedureContinueHistoryForm2
 
             Try
                 Me.AMProcedureContinueDates = JsonConvert.DeserializeObject(Of IEnumerable(Of ProcedureContinueInfo))(_procedureContinueDatesJson)
-            Catch ex As InvalidCastException
+            Catch ex As JsonException
                 Me.AMProcedureContinueDates = New List(Of ProcedureContinueInfo)
             End Try
         Else
@@ -134,7 +134,7 @@ Public Class ProcedureContinueHistoryForm2
         Try
             Me.AMProcedureContinueDates = JsonConvert.DeserializeObject(Of IEnumerable(Of ProcedureContinueInfo))(data)
             Me._procedureContinueDate = GetCourtDocDateInfo()
-        Catch ex As System.InvalidCastException
+        Catch ex As JsonException
             Log.Error("Ошибка при десериализации данных о продлении процедуры", ex)
             Alert.Warning(Me, "Произошла ошибка при попытке сохранить данные формы, попробуйте повторить операцию.")
         End Try
