@@ -98,10 +98,12 @@ Public Class ProcedureListLookupForm
 
       ShowNeedObject()
 
-      ' Needs the constructor that takes a control, since that control places the form. The offset
+      ' When the constructor that takes a control is used, that control places the form. The offset
       ' 460 matches the form's fixed width, so both right edges line up. For example, a 600 px
       ' wide control puts the form at x = 140, top = 0 in the control's coordinates.
-      Me.DesktopLocation = m_eEfrsbSetting.PointToScreen(New Point(m_eEfrsbSetting.Width - 460, 0))
+      If m_eEfrsbSetting IsNot Nothing Then
+         Me.DesktopLocation = m_eEfrsbSetting.PointToScreen(New Point(m_eEfrsbSetting.Width - 460, 0))
+      End If
    End Sub
 
    Private Sub AddSearch()
