@@ -73,5 +73,11 @@ Public Class ProcedureReadonlyDialog
         DialogResult = System.Windows.Forms.DialogResult.OK
         Close()
     End Sub
+
+    Private Sub ProcedureReadonlyDialog_Disposed(sender As Object, e As System.EventArgs) Handles Me.Disposed
+        If pbIcon IsNot Nothing AndAlso pbIcon.Image IsNot Nothing Then
+            pbIcon.Image.Dispose()
+        End If
+    End Sub
 End Class
 End Namespace
