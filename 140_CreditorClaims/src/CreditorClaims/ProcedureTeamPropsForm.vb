@@ -673,14 +673,15 @@ Public Class ProcedureTeamPropsForm
                     End If
                 End If
             End If
-            ' For monthly payment on day 29, 30 or 31, every payment month (start + 1 through end
-            ' + 1) must have that day. Example: day 30 with a February among the payment months is
+            ' For monthly payment on day 29, 30 or 31, every payment month (start through end,
+            ' shifted one month when paid in the following month) must have that day. Example:
+            ' day 30 with a February among the payment months is
             ' rejected. CreateNewCurrencyClaimRow builds New Date with this day and would
             ' otherwise throw.
             If cbRegularity.SelectedIndex = 1 Then
                 If cmbDateOnContractPay.SelectedItem = "29" OrElse cmbDateOnContractPay.SelectedItem = "30" OrElse _
                    cmbDateOnContractPay.SelectedItem = "31" Then
-                    For Each paymentMonth In Util.GetMonthsBetweenTwoDate(dtDealStartDate.AddMonths(1), dtDealFinalDate.AddMonths(1))
+                    For Each paymentMonth In Util.GetMonthsBetweenTwoDate(dtDealStartDate.AddMonths(If(cmbInfoPayment.SelectedIndex = 0, 1, 0)), dtDealFinalDate.AddMonths(If(cmbInfoPayment.SelectedIndex = 0, 1, 0)))
                         If Date.DaysInMonth(paymentMonth.Year, paymentMonth.Month) < CInt(cmbDateOnContractPay.SelectedItem) Then
                             Alert.Info(Me, "Выбранный вариант даты оплаты " + cmbDateOnContractPay.SelectedItem + " число - не может быть применен ко всему сроку действия договора " + dtDealStartDate.ToShortDateString() + " - " + dtDealFinalDate.ToShortDateString())
                             DialogResult = Windows.Forms.DialogResult.None
@@ -792,7 +793,7 @@ Public Class ProcedureTeamPropsForm
                     (Not manProcTeamRow.Isexpiration_descNull AndAlso Not manProcTeamRow.expiration_desc.ToString.Equals(cmbEventDesc.Text)) OrElse
                     (Not manProcTeamRow.Isexpiration_dateNull AndAlso Not manProcTeamRow.expiration_date.ToShortDateString.Equals(mtbDealFinalDate.Text)) OrElse
                         (manProcTeamRow.Isdoc_dateNull AndAlso DateIsValid(mtbDealDate, False)) OrElse
-                        (manProcTeamRow.Isdoc_numberNull AndAlso DateIsValid(txtDealNumber, False)) OrElse
+                        (manProcTeamRow.Isdoc_numberNull AndAlso Not String.IsNullOrEmpty(txtDealNumber.Text)) OrElse
                     (manProcTeamRow.Isstarting_dateNull AndAlso DateIsValid(mtbDealStartDate, False)) OrElse
                         (manProcTeamRow.Isexpiration_descNull AndAlso DateIsValid(cmbEventDesc, False)) OrElse
                         (manProcTeamRow.Isexpiration_dateNull AndAlso DateIsValid(mtbDealFinalDate, False)) OrElse
@@ -808,7 +809,7 @@ Public Class ProcedureTeamPropsForm
                 End If
             End If
 
-            If Not manProcTeamRow.is_terminated AndAlso cbTerminated.Created Then
+            If Not manProcTeamRow.is_terminated AndAlso cbTerminated.Checked Then
                 CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SetCheckboxIsTerminatedEarly, Nothing)
             End If
 
@@ -858,9 +859,9 @@ Public Class ProcedureTeamPropsForm
             ' together.
             If cbTerminated.Checked Then
                 DBCommon.SetDbValue(manProcTeamRow, "termination_agreement", (If(String.IsNullOrEmpty(GetFirstManProcTeamRow.termination_agreement), String.Empty, GetFirstManProcTeamRow.termination_agreement)))
+                Dim is_terminated = manProcTeamRow.is_terminated
                 DBCommon.SetDbValue(manProcTeamRow, "is_terminated", CStr(cbTerminated.Checked), DBTypeEnum.Boolean)
                 If DateIsValid(mtbTerminationDate, False) Then
-                    Dim is_terminated = manProcTeamRow.is_terminated
                     ' The termination date text box handler has already copied the date into this
                     ' row; this line writes it back through SetDbValue.
                     DBCommon.SetDbValue(manProcTeamRow, "terminated_date", CStr(GetFirstManProcTeamRow.terminated_date), DBTypeEnum.Date)
@@ -1377,8 +1378,6 @@ Public Class ProcedureTeamPropsForm
             contactId = dsContact.Contact.Item(0).contact_id
         End If
 
-        Dim cn = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
-
         Dim currentKindDate As Date
         Dim currentPayDate As Date
         If DateIsValid(mtbDealStartDate, False) Then
@@ -1391,6 +1390,7 @@ Public Class ProcedureTeamPropsForm
                 Exit Sub
             End If
         End If
+        Dim cn = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
         ' Event-based terms ending at "окончание процедуры" use procedureEndDate; strict terms use
         ' the typed end date.
         If cbEventKind.SelectedIndex = 1 Then
@@ -1501,10 +1501,14 @@ Public Class ProcedureTeamPropsForm
             ' reported, not rethrown.
             If _dsCreditorRegistry.CreditorClaim.Count > 0 AndAlso _dsCreditorRegistry.CreditorRegistry.Count > 0 Then
                 BO.CreditorClaimBO.Create(_dsCreditorRegistry, "", cn)
+                cn.Commit()
                 AMABaseController.Instance.DoCommand("Refresh")
             End If
         Catch ex As Exception
+            If cn.Connection IsNot Nothing Then cn.Rollback()
             Alert.Error("Ошибка при создании текущих требований для привлеченного специалиста", ex)
+        Finally
+            cn.Dispose()
         End Try
     End Sub
     ''' <summary>
