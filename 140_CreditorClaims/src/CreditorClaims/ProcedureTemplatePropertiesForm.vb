@@ -147,7 +147,7 @@ Public Class ProcedureTemplatePropertiesForm
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
         If _IsAdding Then
             ' Adding creates the template by cloning the parent under the entered names.
-            ProcedureBO.Clone(Me._ParentID, txtFullName.Text, txtShortName.Text)
+            ProcedureBO.Clone(Me._ParentID, txtFullName.Text.Trim(), txtShortName.Text.Trim())
         Else
             Dim dr As ProcedureDS.ProcedureRow = _DS.Procedure(0)
             DBCommon.SetDbValue(dr, "readablename", txtFullName.Text.Trim(), DBCommon.DBTypeEnum.String)
