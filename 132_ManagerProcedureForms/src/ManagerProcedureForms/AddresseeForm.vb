@@ -44,6 +44,7 @@ Public Class AddresseeForm
     Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOk.Click
         If lbAddressee.SelectedIndex = -1 Then
             Call Alert.Warning(Me, "Выберите одно из значений.")
+            Me.DialogResult = DialogResult.None
         Else
             Me.SelectedAddressee = CStr(Me.lbAddressee.SelectedItem)
             Me.SelectedValue = CType(AddresseeMap.Item(Me.SelectedAddressee), String)
