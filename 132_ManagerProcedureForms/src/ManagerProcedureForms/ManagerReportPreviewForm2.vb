@@ -1614,7 +1614,7 @@ Public Class ManagerReportPreviewForm2
 
             For Each imgTagWithFile As String In listOfTagImg
                 If imgTagWithFile = "manager_sign.png" Then
-                    Dim imgTagManagerSign = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase & RegexOptions.Multiline)
+                    Dim imgTagManagerSign = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
                     If imgTagManagerSign.IsMatch(newString) Then
 
                         Dim signMatches = imgTagManagerSign.Matches(newString)
