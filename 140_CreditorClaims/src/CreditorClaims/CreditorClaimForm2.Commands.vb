@@ -69,8 +69,8 @@ Partial Public Class CreditorClaimForm2
                 _isReadOnly = True
             End If
         End If
-        If Not dr_BeforeChanging.exclude_reason.Equals(Me.txtExcludeReason.Text) Then
-            ErrorString = ErrorString & ", изменили основание исключения: " & dr_BeforeChanging.exclude_reason & " на " & Me.txtExcludeReason.Text
+        If Not If(dr_BeforeChanging.Isexclude_reasonNull, String.Empty, dr_BeforeChanging.exclude_reason).Equals(Me.txtExcludeReason.Text) Then
+            ErrorString = ErrorString & ", изменили основание исключения: " & If(dr_BeforeChanging.Isexclude_reasonNull, String.Empty, dr_BeforeChanging.exclude_reason) & " на " & Me.txtExcludeReason.Text
             _isReadOnly = True
         End If
         If dr_BeforeChanging.Isexclude_dateNull AndAlso txtExcludeDate.ValidateText IsNot Nothing Then
