@@ -606,7 +606,7 @@ Partial Public Class CreditorClaimForm2
         If Alert.YesNo(Me, msg) Then
             'удаляем выделенную запись
             _coOwnerIds.Remove(_coOwnerIds.Item(lstCoOwners.SelectedIndex))
-            lstCoOwners.Items.Remove(lstCoOwners.SelectedItem)
+            lstCoOwners.Items.RemoveAt(lstCoOwners.SelectedIndex)
         End If
     End Sub
     ''' <summary>
