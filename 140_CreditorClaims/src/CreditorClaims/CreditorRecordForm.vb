@@ -132,7 +132,7 @@ Public Class CreditorRecordForm
         ' followed by the manager name, so text the user typed is never overwritten.
         ' ToShortDateString follows the current culture, so a date written as 03/05/2021 no longer
         ' matches and that note stops being regenerated.
-        Dim strRegExpComment As String = "№\d+\s*от\s*\d{2}\.\d{2}\.(\d{2}|\d{4});\s*\w*\s*\w\.\w\.$"
+        Dim strRegExpComment As String = "^№\d+\s*от\s*\d{2}\.\d{2}\.(\d{2}|\d{4});\s*\w*\s*\w\.\w\.$"
 
         If txtNote.Text.Trim.Length = 0 OrElse Regex.IsMatch(txtNote.Text, strRegExpComment) Then
             Dim iNumberLineNext As Long
