@@ -17,13 +17,14 @@ Namespace ManagerProcedureForms
 
             ' Shown without an owner. Returns the first contact row as a bank model, or Nothing on
             ' cancel or when there is no row.
-            Dim frm As New ContactEditForm(banksonDoc)
+            Using frm As New ContactEditForm(banksonDoc)
             If frm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 Dim contactRow As ContactDS.ContactRow = frm.ContactCache.Contact.FirstOrDefault
                 If contactRow IsNot Nothing Then
                     Return DebtorAccountHelper.ConstructBankModel(contactRow)
                 End If
             End If
+            End Using
             Return Nothing
 
         End Function
