@@ -274,9 +274,9 @@ Public Class DebtorCardsForm
             btnChangeCardData.Enabled = False
             Return
         End If
-        ' The grid row Index selects the typed row in _card. If CurrentRow is Nothing, the card is
+        ' The grid row's bound row in _card becomes current. If CurrentRow is Nothing, the card is
         ' cleared and the row buttons are disabled.
-        Dim row As DebtorBankCardDS.DebtorBankCardRow = CType(_card.DebtorBankCard.Rows(active_row.Index), DebtorBankCardDS.DebtorBankCardRow)
+        Dim row As DebtorBankCardDS.DebtorBankCardRow = CType(CType(active_row.SourceObject, System.Data.DataRowView).Row, DebtorBankCardDS.DebtorBankCardRow)
         _state.CurrentCard = row
     End Sub
 
@@ -289,9 +289,8 @@ Public Class DebtorCardsForm
 
         Dim selectedRows As New ArrayList
         For Each active_row As Xceed.Grid.DataRow In CardGrid.Grid.SelectedRows
-            ' The grid row's Index is used as a position in the source DataTable. This relies on
-            ' the grid row index and the table row order referring to the same card.
-            Dim row As DataRow = CType(CardGrid.Grid.DataSource, DataTable).Rows(active_row.Index)
+            ' The table row is the one the grid row is bound to, so the grid order may differ.
+            Dim row As DataRow = CType(active_row.SourceObject, System.Data.DataRowView).Row
             selectedRows.Add(row)
             If Not hasStatusMoneyBlockedRow AndAlso row("card_status") <> BO.CardStatus.IsBlock Then
                 hasStatusMoneyBlockedRow = True
