@@ -211,15 +211,14 @@ Namespace ManagerProcedureForms
             If livingWageModel IsNot Nothing Then
                 If deptor.is_employable Then
                     If livingWageModel.employable_sum IsNot Nothing Then
-                        ' The service sends a dot decimal that is swapped to a comma before CDbl,
-                        ' which parses with the current culture. So "12345.67" gives 12345.67 only
-                        ' under a comma-decimal culture.
-                        wageResult += CDbl(livingWageModel.employable_sum.Replace(".", ","))
+                        ' The service sends a dot decimal, parsed with the invariant culture so the
+                        ' result does not depend on the current culture's decimal separator.
+                        wageResult += Double.Parse(livingWageModel.employable_sum, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 Else
                     'если деньги пенсионера
                     If livingWageModel.pensioner_sum IsNot Nothing Then
-                        wageResult += CDbl(livingWageModel.pensioner_sum.Replace(".", ","))
+                        wageResult += Double.Parse(livingWageModel.pensioner_sum, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -234,7 +233,7 @@ Namespace ManagerProcedureForms
                         ' Children count at the full infant sum and adults at half, because
                         ' division binds before addition. Infant sum 15000, two children and one
                         ' adult gives 2*15000 + 15000/2 = 37500.
-                        wageResult += childrenDependentCount * CDbl(livingWageModel.infant_sum.Replace(".", ",")) + adultDependentCount * CDbl(livingWageModel.infant_sum.Replace(".", ",")) / 2
+                        wageResult += childrenDependentCount * Double.Parse(livingWageModel.infant_sum, System.Globalization.CultureInfo.InvariantCulture) + adultDependentCount * Double.Parse(livingWageModel.infant_sum, System.Globalization.CultureInfo.InvariantCulture) / 2
                     End If
                 End If
             End If
