@@ -57,7 +57,10 @@ Public Class LivingWageRepaymentBridge
 			If _preambleParams IsNot Nothing AndAlso Not String.IsNullOrEmpty(_preambleParams.Manager.ManagerSign) Then
 				Dim bytes As Byte() = Convert.FromBase64String(_preambleParams.Manager.ManagerSign)
 				Using ms As New MemoryStream(bytes)
-					Dim Image = Drawing.Image.FromStream(ms)
+					Dim Image As Drawing.Image
+					Using original = Drawing.Image.FromStream(ms)
+						Image = New Drawing.Bitmap(original)
+					End Using
 					' The sign is scaled to fit a 110 by 110 pixel box while keeping its
 					' proportions.
 					Dim managerSignSize = CType(OBVEVO.Reports.GeneratorUtil.ProportionalScaleImage(Image, LimitSizeManagerSignX_Pixel, LimitSizeManagerSignY_Pixel, 0.0), Size)
@@ -280,13 +283,14 @@ Public Class LivingWageRepaymentBridge
 		If mode = "DebtorReceivingPayments" Then
 			DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, DMStatisticSections.OpenReceivingPaymentsTab)
 		End If
-		Dim frm = If(String.IsNullOrEmpty(mode), New DebtorForm(manProcId), New DebtorForm(manProcId, mode))
+		Using frm = If(String.IsNullOrEmpty(mode), New DebtorForm(manProcId), New DebtorForm(manProcId, mode))
 		Dim dialogResult = frm.ShowDialog(owner)
 		Select Case dialogResult
 			Case Windows.Forms.DialogResult.OK
 				' Only OK returns the edited row. Any other result returns Nothing.
 				Return frm.DebtorRow
 		End Select
+		End Using
 		Return Nothing
 	End Function
 
@@ -331,7 +335,7 @@ Public Class LivingWageRepaymentBridge
 			Throw New ArgumentException("Не валидный идентификатор должника!")
 		End If
 		Dim deptor = BO.DeptorBO.GetById(debtor_id)
-		Dim dlg = New FormCalculationLivingWageMinimum(manProcId, deptor, GetLivingWageBridge(manProcId, debtor_id))
+		Using dlg = New FormCalculationLivingWageMinimum(manProcId, deptor, GetLivingWageBridge(manProcId, debtor_id))
 		dlg.ShowDialog()
 
 		' On cancel the input object is returned unchanged.
@@ -354,6 +358,7 @@ Public Class LivingWageRepaymentBridge
 				livingWageInfo.Region = If(debtorRow.use_fact_region_for_living_wage, debtorRow.region2, debtorRow.region1)
 			End If
 		End If
+		End Using
 		Return livingWageInfo
 	End Function
 
@@ -386,7 +391,16 @@ Public Class LivingWageRepaymentBridge
 		Dim tmpFolder As String = Path.Combine(Path.GetTempPath, fileName)
 		fileName = Path.ChangeExtension(fileName, ".html")
 		' Sign images are passed only when the user chose to attach the sign.
-		Return _printHtmlDocument.WriteDocument(documentHtml, tmpFolder, fileName, If(attachManagerSign, ImageDictionary, Nothing))
+		Dim images As Dictionary(Of String, ImageWithSizeInfo) = If(attachManagerSign, ImageDictionary, Nothing)
+		Try
+			Return _printHtmlDocument.WriteDocument(documentHtml, tmpFolder, fileName, images)
+		Finally
+			If images IsNot Nothing Then
+				For Each info In images.Values
+					info.Image?.Dispose()
+				Next
+			End If
+		End Try
 	End Function
 
 	''' <summary>
