@@ -77,7 +77,7 @@ Module EnvelopeBuilder
             ' PARTOPROC takes the full manager title and declines it. PROCOPART asks for the short
             ' form, e.g. "К/У", and uses it as is.
             Dim relationName = GetProcedureTitleShort(procedureGuid, False)
-            If relationName Is Nothing Then
+            If String.IsNullOrEmpty(relationName) Then
                Return deptorName & " " & ManagerBO.GetManagerName(managerGuid, False, Nothing, False, Nothing)
             Else
                Return DeclensionUtils.GetTextToPadezh(relationName, declensionCase) & " " &
@@ -86,7 +86,7 @@ Module EnvelopeBuilder
             End If
          Case Settings.EnvelopeFromEnum.PROCOPART
             Dim relationName = GetProcedureTitleShort(procedureGuid, True)
-            If relationName Is Nothing Then
+            If String.IsNullOrEmpty(relationName) Then
                Return deptorName & " " & ManagerBO.GetManagerName(managerGuid, False, Nothing, False, Nothing)
             Else
                Return relationName & " " &
