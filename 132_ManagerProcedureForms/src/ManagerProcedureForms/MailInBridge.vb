@@ -9,12 +9,13 @@ Namespace ManagerProcedureForms
 
             ' Returns the saved row only when the dialog ends with OK, and Nothing otherwise. A
             ' Nothing owner shows the dialog unowned.
-            Dim f1 = New MailRegistryForms.MailInPropsForm(mailInId, DocType, ownerID, Nothing, False)
-            If f1.ShowDialog(owner) = DialogResult.OK Then
-                Return f1.MailInRow
-            Else
-                Return Nothing
-            End If
+            Using f1 = New MailRegistryForms.MailInPropsForm(mailInId, DocType, ownerID, Nothing, False)
+                If f1.ShowDialog(owner) = DialogResult.OK Then
+                    Return f1.MailInRow
+                Else
+                    Return Nothing
+                End If
+            End Using
         End Function
 
     End Class
