@@ -20,8 +20,8 @@ Namespace ManagerProcedureForms
 		''' Nothing replaces whatever list was stored before.
 		''' </summary>
 		Public Sub SaveManagerDocumentScanList(ByVal managerId As Guid, ByVal scanList As DocumentScanList) Implements IManagerDocScanBridge.SaveManagerDocumentScanList
-			' Failures are only logged and never rethrown, so the caller cannot tell that the save
-			' did not happen.
+			' Failures are logged and then rethrown, so the caller learns that the save did not
+			' happen.
 			Try
 				Dim tJson As String = Nothing
 				If scanList IsNot Nothing Then
@@ -30,6 +30,7 @@ Namespace ManagerProcedureForms
 				BO.ManagerBO.SaveAddedDocumentsJSON(tJson, managerId, Nothing, Nothing)
 			Catch ex As Exception
 				_log.Error(String.Format("Произошла ошибка при сохранении списка документов АУ (ИД: {0}).", managerId), ex)
+				Throw
 			End Try
 		End Sub
 
