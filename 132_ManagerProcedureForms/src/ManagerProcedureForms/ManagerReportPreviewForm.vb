@@ -985,8 +985,7 @@ Namespace ManagerProcedureForms
                         reportName = "Отчет временного управляющего"
                     Case "КП"
                         reportName = "Отчет конкурсного управляющего"
-                    Case "РД"
-                    Case "РИ"
+                    Case "РД", "РИ"
                         reportName = "Отчет финансового управляющего"
                     Case Else
                         reportName = "Отчет арбитражного управляющего"
@@ -996,9 +995,9 @@ Namespace ManagerProcedureForms
                 Dim targetDocumentPath As String = String.Empty
                 Select Case preferredCreationPath
                     Case AMAFileStorage.TempReportStore
-                        ' The temporary name ends with the current UTC date in day.month.year
-                        ' form, so near midnight it can differ from the local date.
-                        reportFileName = $"{reportName} ({shortTypeProc}) от {Date.UtcNow.ToString("dd.MM.yyyy")}"
+                        ' The temporary name ends with the current local date in day.month.year
+                        ' form.
+                        reportFileName = $"{reportName} ({shortTypeProc}) от {Date.Now.ToString("dd.MM.yyyy")}"
                         targetDocumentPath = Path.Combine(Path.GetTempPath, AMAFileStorageExtension.GetFolderName(preferredCreationPath))
                     Case AMAFileStorage.DefaultReportFolder
                         Dim runtime = New ReportPreviewBridge(New AMATimeProvider(OBVEVO.Common.Settings.Instance.ManagerReportDateTime))
@@ -1176,9 +1175,10 @@ Namespace ManagerProcedureForms
             End Try
 
             ' Чистим обработчики, чтобы больше этот bgw не выполнил ни одной команды
-            RemoveHandler _backgroundWorker.DoWork, AddressOf BackgroundWorker_DoWork
-            RemoveHandler _backgroundWorker.RunWorkerCompleted, AddressOf BackgroundWorker_RunWorkerCompleted
-            _backgroundWorker = Nothing
+            Dim worker = CType(sender, BackgroundWorker)
+            RemoveHandler worker.DoWork, AddressOf BackgroundWorker_DoWork
+            RemoveHandler worker.RunWorkerCompleted, AddressOf BackgroundWorker_RunWorkerCompleted
+            If _backgroundWorker Is worker Then _backgroundWorker = Nothing
         End Sub
 
 #Region "Открытие форм редактирования"
@@ -1539,6 +1539,8 @@ Namespace ManagerProcedureForms
         ''' <param name="img">размер изображения</param>
         Private Overloads Sub ReplaceHtmlTagsByWordTags(ByVal html As String, ByVal htmlFolderPath As String,
                                                         Optional ByRef img As Size = Nothing)
+            Dim vignette As Image = Nothing
+            Dim signStream As MemoryStream = Nothing
             Try
                 ' The signature is the only image handled. It is written as a PNG file under this
                 ' name so the shape tags can reference it.
@@ -1546,7 +1548,6 @@ Namespace ManagerProcedureForms
                 Dim width As Integer = 110
                 Dim height As Integer = 110
                 Dim managerProcedureData = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
-                Dim vignette As Image = Nothing
 
                 For Each cl In listOfClasses
                     Dim imgRegEx As String = "<img data-src='" & cl & "'(.*?) />"
@@ -1557,7 +1558,10 @@ Namespace ManagerProcedureForms
                     If imageRegex.Match(html).Success Then
                         If cl = "manager_sign.png" Then
                             Dim manager = ManagerBO.GetById(managerProcedureData.manager_id).Manager(0)
-                            If Not manager.Issign_imageNull Then vignette = Image.FromStream(New MemoryStream(manager.sign_image))
+                            If Not manager.Issign_imageNull Then
+                                signStream = New MemoryStream(manager.sign_image)
+                                vignette = Image.FromStream(signStream)
+                            End If
                         End If
 
                         If Not IsNothing(vignette) Then
@@ -1573,6 +1577,9 @@ Namespace ManagerProcedureForms
                 ' Errors are only logged. In that case no image file exists and the size stays at
                 ' its default.
                 _log.ErrorFormat("Ошибка при сохранении изображений во временную папку: {0}", ex)
+            Finally
+                If vignette IsNot Nothing Then vignette.Dispose()
+                If signStream IsNot Nothing Then signStream.Dispose()
             End Try
         End Sub
 
@@ -1604,13 +1611,13 @@ Namespace ManagerProcedureForms
                 For Each cl In listOfClasses
                     If cl = "manager_sign.png" Then
                         'Заменяем для подписи
-                        Dim signRegex = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", CType(RegexOptions.IgnoreCase & RegexOptions.Multiline, RegexOptions))
+                        Dim signRegex = New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
                         ' Each signature container div is replaced by its own shape tag. Shape ids
                         ' count up from zero in document order.
                         If signRegex.IsMatch(htmlAddLine) Then
                             For Each match As Match In signRegex.Matches(htmlAddLine)
-                                Dim posRegex = New Regex("(?<=(<div\sclass=)(.*?)(left:\s))(.*?)(?=;)", CType(RegexOptions.IgnoreCase & RegexOptions.Multiline, RegexOptions))
+                                Dim posRegex = New Regex("(?<=(<div\sclass=)(.*?)(left:\s))(.*?)(?=;)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
                                 Dim imgTag As String = GeneratorUtil.CreateShapeTagById(cl, imgSize.Width, imgSize.Height, CStr(img), fileName & "_files")
                                 ' With two containers and one signature img tag, the shapes get
