@@ -46,41 +46,43 @@ Namespace ManagerProcedureForms
         End Sub
 
         Public Function AddNewManProcTeam() As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).AddNewManProcTeam
-            Dim dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, Guid.Empty)
-            Dim screenName = "Свойства привлеченного специалиста — Новый"
-            OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(screenName)
-            Dim teamItem = New ManProcTeamItem()
-            dialog.ShowDialog()
+            Using dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, Guid.Empty)
+                Dim screenName = "Свойства привлеченного специалиста — Новый"
+                OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(screenName)
+                Dim teamItem = New ManProcTeamItem()
+                dialog.ShowDialog()
 
-            If dialog.DialogResult = DialogResult.OK Then
+                If dialog.DialogResult = DialogResult.OK Then
 
-                ' After OK, the dialog's dataset holds the saved row at index 0.
-                Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
+                    ' After OK, the dialog's dataset holds the saved row at index 0.
+                    Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
 
-                Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
-            Else
-                ' An empty string tells the page the dialog was cancelled and nothing changed.
-                Return ""
-            End If
+                    Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
+                Else
+                    ' An empty string tells the page the dialog was cancelled and nothing changed.
+                    Return ""
+                End If
+            End Using
         End Function
 
         Public Function EditManProcTeam(teamId As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).EditManProcTeam
             ' teamId must be a GUID string. Otherwise the constructor throws, and nothing here
             ' catches it.
-            Dim dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(teamId))
+            Using dialog = New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(teamId))
 
-            Dim teamItem = New ManProcTeamItem()
+                Dim teamItem = New ManProcTeamItem()
 
-            dialog.ShowDialog()
+                dialog.ShowDialog()
 
-            If dialog.DialogResult = DialogResult.OK Then
+                If dialog.DialogResult = DialogResult.OK Then
 
-                Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
+                    Dim teamRow = dialog._savedTeamData.ManagerProcedureTeam(0)
 
-                Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
-            Else
-                Return ""
-            End If
+                    Return JsonConvert.SerializeObject(ToTeamItem(teamRow))
+                Else
+                    Return ""
+                End If
+            End Using
 
         End Function
 
