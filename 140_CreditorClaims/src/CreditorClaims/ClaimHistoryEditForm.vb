@@ -429,15 +429,16 @@ Public Class ClaimHistoryEditForm
 
     Private Sub txtNote_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtNumberLineNext.TextChanged
         ' The note is rewritten only when it is empty or ends in an auto-filled "№<digits>;". In
-        ' that case the whole text is replaced, including anything before it.
+        ' that case only that tag is replaced; any text before it is kept.
         Dim pat As String = "№\d+;\s*$"
 
         If Me.txtNote.Text.Trim.Length = 0 OrElse Regex.IsMatch(txtNote.Text, pat) Then
             Dim id As Long
+            Dim userText As String = If(txtNote.Text.Trim.Length = 0, String.Empty, Regex.Replace(txtNote.Text, pat, ""))
             If Not Long.TryParse(txtNumberLineNext.Text, id) Then
-                txtNote.Clear()
+                txtNote.Text = userText
             Else
-                txtNote.Text = String.Format("№{0}; ", id)
+                txtNote.Text = userText & String.Format("№{0}; ", id)
             End If
         End If
     End Sub
