@@ -43,7 +43,7 @@ Public Class ProcedureContinueHistoryForm
         If (datesJson IsNot Nothing) Then
             Try
                 Me.ProcedureContinueDates = JsonConvert.DeserializeObject(Of IEnumerable(Of ProcedureContinueInfo))(datesJson)
-            Catch ex As InvalidCastException
+            Catch ex As JsonException
                 Me.ProcedureContinueDates = New List(Of ProcedureContinueInfo)
             End Try
         Else
@@ -110,7 +110,7 @@ Public Class ProcedureContinueHistoryForm
         Try
             Me.ProcedureContinueDates = JsonConvert.DeserializeObject(Of IEnumerable(Of ProcedureContinueInfo))(value)
             _procedureContinueDate = GetActualContinueInfoDate()
-        Catch ex As InvalidCastException
+        Catch ex As JsonException
             log.Error("Ошибка при десериализации данных о продлении процедуры", ex)
             OBVEVO.Common.Alert.Warning(Me, "Произошла ошибка при попытке сохранить данные формы, попробуйте повторить операцию.")
         End Try
