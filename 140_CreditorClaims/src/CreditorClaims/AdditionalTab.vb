@@ -188,7 +188,7 @@ Namespace CreditorClaims
             End If
 
             DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenInvoiceFromDepositManagementForm, Nothing)
-            Dim frmDeposit As New DepositInfoForm(ctl, ManProc.manproc_id, ManProc.procedure_id, Parent)
+            Using frmDeposit As New DepositInfoForm(ctl, ManProc.manproc_id, ManProc.procedure_id, Parent)
             frmDeposit.ShowDialog()
             ' The row is changed only on OK, where the new JSON replaces the stored one. On Cancel
             ' the stored amount is returned only when it is above zero. Every other outcome
@@ -201,15 +201,17 @@ Namespace CreditorClaims
                     Return ctl.TransferredToDeposit.ToString
                 End If
             End If
+            End Using
             Return String.Empty
         End Function
 
         Public Sub OpenFormFormationRegisterOfCreditorsClaims() Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).OpenFormFormationRegisterOfCreditorsClaims
-            Dim frmCl As New RegistryReportForm(ManProc.manproc_id, ManProc.registry_report_data, ManProc.p_shortname, ManProc)
+            Using frmCl As New RegistryReportForm(ManProc.manproc_id, ManProc.registry_report_data, ManProc.p_shortname, ManProc)
             ' registry_report_data is written back only when the dialog ends with OK.
             If frmCl.ShowDialog = DialogResult.OK Then
                 ManProc.registry_report_data = frmCl.RegistryReportJson
             End If
+            End Using
         End Sub
 
         Public Function GetMimelioOptions() As String Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).GetMimelioOptions
@@ -258,7 +260,7 @@ Namespace CreditorClaims
             If Not String.IsNullOrEmpty(ownerInfoJson) Then
                 owner = JsonConvert.DeserializeObject(Of RegistryOwner)(ownerInfoJson)
             End If
-            Dim frmDecl As New FormOwnerInfo(owner)
+            Using frmDecl As New FormOwnerInfo(owner)
             Dim dlgResult = frmDecl.ShowDialog(Parent)
             ' The return value means three things. Nothing means OK with an empty owner, so the
             ' owner info is cleared. New JSON means OK with data. The original input means the
@@ -272,12 +274,13 @@ Namespace CreditorClaims
             Else
                 Return ownerInfoJson
             End If
+            End Using
         End Function
 
         Public Function ShowOwnerInfoWillClear(ownerName As String) As Boolean Implements IManagerProcedurePropsAdditionalTabExternal(Of ManProcAdditionalTab).ShowOwnerInfoWillClear
             ' When the warning is suppressed, the change is allowed without asking.
             If Not Settings.Instance.DoNotShowOwnerInfoWillClear Then
-                Dim frmW As New FormMessageWithCheckBox("Вы уверены, что хотите сменить реестродержателя?" & vbNewLine & vbNewLine &
+                Using frmW As New FormMessageWithCheckBox("Вы уверены, что хотите сменить реестродержателя?" & vbNewLine & vbNewLine &
                                                         "Сведения о реестродержателе " & ownerName & " будут удалены.", Nothing, MessageBoxIcon.Information,
                                                         MessageBoxButtons.OKCancel, 450)
                 Dim frmR = frmW.ShowDialog
@@ -289,6 +292,7 @@ Namespace CreditorClaims
                 Else
                     Return False
                 End If
+                End Using
             End If
 
             Return True
