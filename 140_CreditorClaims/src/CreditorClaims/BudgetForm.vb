@@ -126,8 +126,8 @@ Public Class BudgetForm
         If (Not procedureRow.Isp_parent_idNull) Then
             Dim parent_mp As ProcedureDS = ProcedureBO.GetById(procedureRow.p_parent_id, Nothing)
             Me.lblProcFullName.Text = parent_mp.Procedure(0).name.ToUpper()
-            SysMoveControl(lblProcFullNameWidth)
         End If
+        SysMoveControl(lblProcFullNameWidth)
         WindowTitle = Me.Text + " — " + DeptorBO.GetDeptorName(procedureRow.deptor_id, Nothing, Nothing)
         Me.Text = WindowTitle
         ' The resolution start date takes precedence. The procedure start date is used only when
