@@ -761,10 +761,10 @@ Namespace CreditorClaims
                 Return New CreditorRequisiteResponse() With {
                                                             .IsBankRequistites = Requisite.Предъявленный_ИНН_является_реквизитом_банка,
                                                             .Requisites = New CreditorBankRequisites() With {
-                                                                                                            .BIK = Requisite.Реквизиты_банка_кредитора.БИК,
-                                                                                                            .CorrespondentAccount = Requisite.Реквизиты_банка_кредитора.Корреспондентский_счет,
-                                                                                                            .BankName = Requisite.Реквизиты_банка_кредитора.Наименование,
-                                                                                                            .BranchName = Requisite.Реквизиты_банка_кредитора.Наименование_филиала,
+                                                                                                            .BIK = If(IsNothing(Requisite.Реквизиты_банка_кредитора), Nothing, Requisite.Реквизиты_банка_кредитора.БИК),
+                                                                                                            .CorrespondentAccount = If(IsNothing(Requisite.Реквизиты_банка_кредитора), Nothing, Requisite.Реквизиты_банка_кредитора.Корреспондентский_счет),
+                                                                                                            .BankName = If(IsNothing(Requisite.Реквизиты_банка_кредитора), Nothing, Requisite.Реквизиты_банка_кредитора.Наименование),
+                                                                                                            .BranchName = If(IsNothing(Requisite.Реквизиты_банка_кредитора), Nothing, Requisite.Реквизиты_банка_кредитора.Наименование_филиала),
                                                                                                             .CurrentAccount = If(IsNothing(Requisite.Реквизиты_банка_кредитора), Nothing, Requisite.Реквизиты_банка_кредитора.Расчетный_счет)
                                                                                                             }
                                                             }
