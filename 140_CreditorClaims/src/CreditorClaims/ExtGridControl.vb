@@ -413,14 +413,16 @@ Public Class ExtGridControl
         Dim selectedRows As New ArrayList
 
         For Each row As Global.Xceed.Grid.DataRow In Me.ContentViewGrid.Grid.SelectedRows
-            ' The grid row Index is used as the position in the source DataTable, so grid rows and
-            ' table rows must stay in the same order. Rows with a negative index have no table row
-            ' and are skipped.
+            ' The table row is taken from the grid row's source object, so grouping and sorting in
+            ' the grid do not matter. Rows with a negative index have no table row and are skipped.
             If row.Index < 0 Then
                 Continue For
             End If
-            Dim dt As DataTable = CType(Me.ContentViewGrid.Grid.DataSource, DataTable)
-            selectedRows.Add(dt.Rows(row.Index))
+            Dim drv As DataRowView = TryCast(row.SourceObject, DataRowView)
+            If drv Is Nothing Then
+                Continue For
+            End If
+            selectedRows.Add(drv.Row)
         Next
         Me.ContentViewState.SelectedRows = selectedRows
 
@@ -440,8 +442,10 @@ Public Class ExtGridControl
             End If
 
             If currentGridRow.Index >= 0 Then
-                Dim dt As DataTable = CType(Me.ContentViewGrid.Grid.DataSource, DataTable)
-                Me.ContentViewState.CurrentRow = dt.Rows(currentGridRow.Index)
+                Dim drv As DataRowView = TryCast(currentGridRow.SourceObject, DataRowView)
+                If drv IsNot Nothing Then
+                    Me.ContentViewState.CurrentRow = drv.Row
+                End If
             End If
 
         ElseIf Me.ContentViewGrid.Grid.CurrentRow Is Nothing Then
