@@ -519,8 +519,9 @@ Partial Public Class FormProperties
 
 #Region "lnkShowManagerReportSettings"
     Private Sub lnkShowManagerReportSettings_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkShowManagerReportSettings.LinkClicked
-        Dim form = New GARTARO.Data.CS.ManagerProcedure.Report.Forms.FormManagerReportSettings()
-        form.ShowDialog()
+        Using form = New GARTARO.Data.CS.ManagerProcedure.Report.Forms.FormManagerReportSettings()
+            form.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>
