@@ -247,7 +247,7 @@ Namespace CreditorClaims
             FilesFolderName = String.Format("{0}_files", ReportName)
             FilesDirectory = IO.Path.Combine(WorkingDirectory, FilesFolderName)
 
-            If Not IO.Directory.Exists(FilesFolderName) Then
+            If Not IO.Directory.Exists(FilesDirectory) Then
                 IO.Directory.CreateDirectory(FilesDirectory)
             End If
 
