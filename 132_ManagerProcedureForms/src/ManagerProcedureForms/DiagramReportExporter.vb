@@ -163,7 +163,7 @@ Public Class DiagramReportExporter
         FilesDirectory = IO.Path.Combine(WorkingDirectory, FilesFolderName)
 
         ' CreateDirectory does nothing when the directory already exists.
-        If Not IO.Directory.Exists(FilesFolderName) Then
+        If Not IO.Directory.Exists(FilesDirectory) Then
             IO.Directory.CreateDirectory(FilesDirectory)
         End If
     End Sub
