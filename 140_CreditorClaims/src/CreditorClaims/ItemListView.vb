@@ -145,7 +145,7 @@ Namespace CreditorClaims
                 ' attachment icon.
                 If objColumn.FieldName = "has_pinned_file" Then
                     objColumn.CellViewer = New AttachedIconViewer()
-                Else
+                ElseIf objColumn.FieldName <> "name" Then
                     If objColumn.DataType Is GetType(System.Boolean) Then
                         objColumn.CellViewer = New BooleanSimpleViewer
                     Else
@@ -153,6 +153,12 @@ Namespace CreditorClaims
                     End If
                 End If
             Next
+            If tblBottomHint IsNot Nothing Then
+                Dim oldFont As Font = lblStar.Font
+                Me.pnlBodyBottom.Controls.Remove(tblBottomHint)
+                tblBottomHint.Dispose()
+                oldFont.Dispose()
+            End If
             Dim baseFont = New Font(Me.ContentViewGrid.Font.FontFamily, 10)
             tblBottomHint = New TableLayoutPanel()
             lblStar = New Label()
