@@ -393,6 +393,7 @@ Partial Public Class PacketRequestForm
                          saveAsOneFile As Boolean, Optional spouseFIO As String = "") _
         Implements IExternalPacketRequest.SaveAsPDF
         _backgroundWorker = New ComponentModel.BackgroundWorker()
+        Dim saveWorker As BackgroundWorker = _backgroundWorker
         _backgroundWorker.WorkerSupportsCancellation = True
 
         AddHandler _backgroundWorker.DoWork, AddressOf _backgroundWorker_PrintSavePDFDoWork
@@ -426,7 +427,7 @@ Partial Public Class PacketRequestForm
             TransitStatisticToDatamart()
         End If
 
-        While _backgroundWorker.IsBusy
+        While saveWorker.IsBusy
             System.Windows.Forms.Application.DoEvents()
         End While
     End Sub
@@ -720,6 +721,7 @@ Partial Public Class PacketRequestForm
                 Dim imgRegex As New Regex(imgExpr)
 
                 If imgRegex.Match(content).Success Then
+                    sourceImage = Nothing
                     Select Case imageName
                         Case "egrul_barcode_1.png"
                             sourceImage = IconList.GetImage("egrul_barcode_1.png")
@@ -1795,10 +1797,12 @@ Partial Public Class PacketRequestForm
 
             Dim filePath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), String.Format("{0}.html", saveFolderName))
 
-            ' Path.GetTempFileName creates an empty .tmp file; only its base name is reused here,
-            ' with ".html" appended, in the temp folder beside the _files folder.
+            ' Path.GetTempFileName creates an empty .tmp file; it is removed and its path is reused
+            ' with ".html" instead of ".tmp", in the temp folder beside the _files folder.
             If filePath.Length >= 255 Then
-                filePath = Path.Combine(Path.GetTempPath(), String.Concat(Path.GetFileNameWithoutExtension(Path.GetTempFileName()), ".html"))
+                Dim tempFileName As String = Path.GetTempFileName()
+                File.Delete(tempFileName)
+                filePath = Path.ChangeExtension(tempFileName, ".html")
             End If
 
             Dim folderName As String = Path.Combine(Path.GetTempPath(), String.Format("{0}_files", saveFolderName))
