@@ -7,8 +7,8 @@ Imports OBVEVO.Reports
 Namespace CreditorClaims
 Public Class PetitionGenerator
     ''' <summary>
-    ''' Lives as long as this generator and gathers signature parameter rows from every procedure
-    ''' and call. ApplyManagerSign restores signatures from it.
+    ''' Lives as long as this generator and holds the signature parameter rows of the procedure
+    ''' being generated. ApplyManagerSign restores signatures from it.
     ''' </summary>
     Private signProps As New InternalDS
     Private Shared log As log4net.ILog = log4net.LogManager.GetLogger(GetType(PetitionGenerator))
@@ -36,6 +36,7 @@ Public Class PetitionGenerator
                 context.paramCache.Merge(generator.Params)
                 ' Copies of the three signature parameters are stashed before ApplyManagerSign may
                 ' remove them from the context.
+                signProps.Props.Clear()
                 For Each prop In context.paramCache.Props
                     Select Case prop.dataname
                         Case "manager_sign"
@@ -155,7 +156,7 @@ Public Class PetitionGenerator
             If withSign = False Then
                 Dim signRow = context.paramCache.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign")
                 If signRow IsNot Nothing Then
-                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign") IsNot Nothing Then
+                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign") Is Nothing Then
                         signProps.Props.Rows.Add(signRow.ItemArray)
                     End If
                     ' Removing the row drops the facsimile from the generated document.
@@ -163,14 +164,14 @@ Public Class PetitionGenerator
                 End If
                 Dim customSignRow = context.paramCache.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_custom")
                 If customSignRow IsNot Nothing Then
-                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_custom") IsNot Nothing Then
+                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_custom") Is Nothing Then
                         signProps.Props.Rows.Add(customSignRow.ItemArray)
                     End If
                     context.paramCache.Props.RemovePropsRow(customSignRow)
                 End If
                 Dim minSignRow = context.paramCache.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_min")
                 If minSignRow IsNot Nothing Then
-                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_min") IsNot Nothing Then
+                    If signProps.Props.FirstOrDefault(Function(p) p.dataname = "manager_sign_min") Is Nothing Then
                         signProps.Props.Rows.Add(minSignRow.ItemArray)
                     End If
                     context.paramCache.Props.RemovePropsRow(minSignRow)
