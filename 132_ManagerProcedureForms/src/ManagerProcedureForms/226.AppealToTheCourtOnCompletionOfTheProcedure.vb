@@ -9,8 +9,8 @@ Namespace ManagerProcedureForms
 Public Class PetitionGenerator
    Private Shared Logger As ILog = LogManager.GetLogger(GetType(PetitionGenerator))
     ''' <summary>
-    ''' Lives as long as this instance, across procedures and calls. It keeps the signature rows so
-    ''' that they can be put back after a procedure that was generated without a signature.
+    ''' Lives as long as this instance and holds the signature rows of the procedure being
+    ''' generated, so that they can be put back into its parameters.
     ''' </summary>
     Private paramCache As InternalDS
 
@@ -46,8 +46,8 @@ Public Class PetitionGenerator
                 Dim context As New GenerationContext()
                 context.paramCache.Merge(CType(generator.Params, DataTable))
 
-                ' Each pass appends further copies of the signature rows to the instance cache, so
-                ' it can hold duplicates. Later lookups use the first match.
+                ' Each pass replaces the cached signature rows with this procedure's own.
+                paramCache.Props.Clear()
                 For Each propRow As InternalDS.PropsRow In context.paramCache.Props
 
                     Dim dataName As String = propRow.dataname
@@ -182,12 +182,12 @@ Public Class PetitionGenerator
 
         Try
             ' Without a signature, the three facsimile rows are removed from this document's
-            ' parameters. A row is copied back to the cache only when the cache already holds a
-            ' row with that name.
+            ' parameters. A row is copied back to the cache only when the cache holds no row
+            ' with that name yet.
             If withSign = False Then
                 Dim signRow As InternalDS.PropsRow = context.paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign")
                 If Not signRow Is Nothing Then
-                    If Not paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign") Is Nothing Then
+                    If paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign") Is Nothing Then
                         paramCache.Props.Rows.Add(signRow.ItemArray)
                     End If
                     context.paramCache.Props.RemovePropsRow(signRow)
@@ -195,7 +195,7 @@ Public Class PetitionGenerator
 
                 Dim customRow As InternalDS.PropsRow = context.paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_custom")
                 If Not customRow Is Nothing Then
-                    If Not paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_custom") Is Nothing Then
+                    If paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_custom") Is Nothing Then
                         paramCache.Props.Rows.Add(customRow.ItemArray)
                     End If
                     context.paramCache.Props.RemovePropsRow(customRow)
@@ -203,7 +203,7 @@ Public Class PetitionGenerator
 
                 Dim minRow As InternalDS.PropsRow = context.paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_min")
                 If Not minRow Is Nothing Then
-                    If Not paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_min") Is Nothing Then
+                    If paramCache.Props.FirstOrDefault(Function(x) x.dataname = "manager_sign_min") Is Nothing Then
                         paramCache.Props.Rows.Add(minRow.ItemArray)
                     End If
                     context.paramCache.Props.RemovePropsRow(minRow)
