@@ -243,11 +243,7 @@ Namespace CreditorClaims
                 _datamartLoadingThread = Thread.CurrentThread
                 workerArgs = CType(args, BwArgs)
                 Try
-                    If (_datamartProceduresNew Is Nothing) Then
-                        _datamartProceduresNew = New List(Of Procedure)
-                    Else
-                        _datamartProceduresNew.Clear()
-                    End If
+                    Dim loadedProcedures As New List(Of Procedure)
                     Dim datamartResult As New List(Of Exception)
                     For Each managerItem As ManagerDS.ManagerRow In _manager.Manager
                         Try
@@ -255,8 +251,8 @@ Namespace CreditorClaims
                             ' Each manager's batch is filtered against the batches of earlier
                             ' managers, so a debtor returned for two managers is kept once, under
                             ' the first.
-                            datamartProcedures = FilterWithAma(_datamartProceduresNew, datamartProcedures)
-                            _datamartProceduresNew.AddRange(datamartProcedures)
+                            datamartProcedures = FilterWithAma(loadedProcedures, datamartProcedures)
+                            loadedProcedures.AddRange(datamartProcedures)
                         Catch ex As Exception
                             If Not OBVEVO.Common.Common.g_IsEnterprise Then
                                 Throw
@@ -275,12 +271,13 @@ Namespace CreditorClaims
                     End If
                     ' Procedures already on file for any manager are dropped from the datamart
                     ' list.
-                    _datamartProceduresNew = FilterWithAma(_managerProcedures, _datamartProceduresNew)
+                    loadedProcedures = FilterWithAma(_managerProcedures, loadedProcedures)
                     ' Anonymizing writes only FakeInn and FakeDebtorName, so the INN, OGRN and
                     ' SNILS used by the duplicate filters keep their values.
                     If (OBVEVO.Common.Settings.Instance.IsUseFakeDataForDemonstrate = True) Then
-                        AnonimizeProcedureData(_datamartProceduresNew)
+                        AnonimizeProcedureData(loadedProcedures)
                     End If
+                    _datamartProceduresNew = loadedProcedures
                     ' Without a browser handle, for example after closing has disposed it, no
                     ' callback is sent.
                     If WebBrowser.IsHandleCreated Then
@@ -529,7 +526,7 @@ Namespace CreditorClaims
             Dim param As ProcedureLoadSettings
             Dim workerArgs As BwArgs = CType(e.Argument, BwArgs)
             If String.IsNullOrEmpty(workerArgs.Data) Then
-                e.Result = New List(Of Procedure)()
+                e.Result = New BwArgs(workerArgs.CallbackId, JsonConvert.SerializeObject(New List(Of Procedure)()))
                 Return
             End If
             param = JsonConvert.DeserializeObject(Of ProcedureLoadSettings)(workerArgs.Data)
@@ -538,8 +535,9 @@ Namespace CreditorClaims
             Try
                 ' A source that failed, was cancelled or was never loaded holds Nothing and is
                 ' skipped.
-                If param.LoadFromDatamart AndAlso _datamartProceduresNew IsNot Nothing Then
-                    proceduresNew.AddRange(_datamartProceduresNew)
+                Dim datamartProcedures = _datamartProceduresNew
+                If param.LoadFromDatamart AndAlso datamartProcedures IsNot Nothing Then
+                    proceduresNew.AddRange(datamartProcedures)
                 End If
                 If param.LoadFromElrolor AndAlso _elrolorProcedureNew IsNot Nothing Then
                     ' Sources are merged in a fixed order: datamart, then ELROLOR, then the court
