@@ -85,7 +85,7 @@ Public Class ProxySettingsForm
         End If
 
         'Порт
-        context.ValidateInteger(textBoxProxyPort, Integer.MinValue, Integer.MaxValue)
+        context.ValidateInteger(textBoxProxyPort, 0, 65535)
         ' Only the port check decides the return value; the connection result arrives later
         ' through the completion handler.
         success = context.Validated
