@@ -995,8 +995,6 @@ Namespace ManagerProcedureForms
                 Dim targetDocumentPath As String = String.Empty
                 Select Case preferredCreationPath
                     Case AMAFileStorage.TempReportStore
-                        ' The temporary name ends with the current local date in day.month.year
-                        ' form.
                         reportFileName = $"{reportName} ({shortTypeProc}) от {Date.Now.ToString("dd.MM.yyyy")}"
                         targetDocumentPath = Path.Combine(Path.GetTempPath, AMAFileStorageExtension.GetFolderName(preferredCreationPath))
                     Case AMAFileStorage.DefaultReportFolder

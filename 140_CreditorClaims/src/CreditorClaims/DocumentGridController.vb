@@ -8,9 +8,6 @@ Namespace CreditorClaims
     ''' </summary>
     Public Class DocumentGridController
         Inherits AMABaseController
-        ''' <summary>
-        ''' The callback is held per instance, so each controller keeps its own.
-        ''' </summary>
         Public _refreshCallback As RefreshHandler
 
 #Region " Public Methods & Accessors"

@@ -116,14 +116,12 @@ Public Class ManagerDocumentGenerator
                     ReportName = "Отчет временного управляющего"
                 Case "КП"
                     ReportName = "Отчет конкурсного управляющего"
-                ' Both "РД" and "РИ" get the financial manager title.
                 Case "РД", "РИ"
                     ReportName = "Отчет финансового управляющего"
                 Case Else
                     ReportName = "Отчет арбитражного управляющего"
             End Select
 
-            ' The date is taken in local time, so the name carries the user's current day.
             Dim Date_update As String = DateTime.Now.ToString("dd.MM.yyyy")
 
             Dim NewDocName As String = String.Format("{0} ({1}) от {2}", ReportName, ProcName, Date_update)

@@ -16,7 +16,6 @@ Public Class CombinedFilterParams
             Me.FilterParams.AddRange(baseFilter.FilterParams)
             If Not String.IsNullOrEmpty(baseFilter.FilterWhere) Then
                 If String.IsNullOrEmpty(Me.FilterWhere) Then
-                    ' The clause starts with the FilterWherePrefix that was passed.
                     Me.FilterWhere = String.Format("{0}{1}", FilterWherePrefix, baseFilter.FilterWhere)
                 Else
                     Me.FilterWhere = String.Format("{0} AND {1}", Me.FilterWhere, baseFilter.FilterWhere)
