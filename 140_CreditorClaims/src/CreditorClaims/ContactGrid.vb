@@ -69,7 +69,6 @@ Public Class ContactGrid
                 ' Cleared first because names are appended below.
                 mainContConRow.deptorname = String.Empty
                 mainContConRow.deptorfullname = String.Empty
-                Dim counter As Integer = 1
                 For Each pRow As DeptorContactsDS.DeptorContactsRow In dReglAmCont
                     ' Separators go only between names, so three linked debtors give "A; B; C".
                     Dim separator As String = "; "
@@ -79,7 +78,6 @@ Public Class ContactGrid
                     If Not pRow.Isd_fullnameNull Then
                         mainContConRow.deptorfullname = IIf(mainContConRow.deptorfullname = String.Empty, pRow.d_fullname, mainContConRow.deptorfullname + separator + pRow.d_fullname)
                     End If
-                    counter += 1
                 Next
 
                 mainContConRow.attach = True
