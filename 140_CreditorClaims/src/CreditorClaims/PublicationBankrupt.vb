@@ -124,8 +124,8 @@ Namespace CreditorClaims
             End If
 
             Try
-                If Not contactRow.IsNull(cal_group_title) OrElse
-                   contactRow(cal_group_title) = Util.MinDate Then
+                If Not contactRow.IsNull(cal_group_title) AndAlso
+                   contactRow(cal_group_title) <> Util.MinDate Then
 
                     Return contactRow(cal_group_title).ToShortDateString
                 End If
@@ -141,8 +141,8 @@ Namespace CreditorClaims
             End If
 
             Try
-                If Not contactRow.IsNull(cal_group_title) OrElse
-                   contactRow(cal_group_title) = Util.MinDate Then
+                If Not contactRow.IsNull(cal_group_title) AndAlso
+                   contactRow(cal_group_title) <> Util.MinDate Then
 
                     Return Format(contactRow(cal_group_title), "HH:mm")
                 End If
@@ -275,7 +275,7 @@ Namespace CreditorClaims
                 If Not ManProc.Isdeclarant_idNull Then
                     generalTab.Declarant.ContactId = ManProc.declarant_id
                 End If
-                generalTab.Declarant.Title = ManProc.declarant_name
+                generalTab.Declarant.Title = GetStringValue(ManProc, "declarant_name")
             End If
 
             generalTab.Judge.Title = GetStringValue(ManProc, "judge_name")
