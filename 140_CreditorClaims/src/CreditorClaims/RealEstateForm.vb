@@ -29,7 +29,7 @@ Public Class RealEstateForm
     Private main_Group_ID As System.Guid = System.Guid.Empty
     ''' <summary>
     ''' This one instance is reused by every AddObject call on this form. Appointment and
-    ''' SquareObject are assigned only when a value is present, so an empty purpose or area keeps
+    ''' SquareObject are reset when no value is present, so an empty purpose or area does not keep
     ''' the value from the previous record in the JSON.
     ''' </summary>
     Public _realEstate As OBVEVO.Domain.ItemInfo.RealEstateInfo = New OBVEVO.Domain.ItemInfo.RealEstateInfo()
@@ -136,7 +136,7 @@ Public Class RealEstateForm
             AddObject()
             ' The item editor opens only when AddObject has written a row and a group was
             ' resolved. If this condition is false, the form stays open.
-            If mgNMID <> System.Guid.Empty AndAlso secondary_group <> System.Guid.Empty Then
+            If _close_form AndAlso mgNMID <> System.Guid.Empty AndAlso secondary_group <> System.Guid.Empty Then
                 Me.Visible = False
                 ' The dialog is hidden first so that only the editor is visible. The editor is
                 ' opened on the new row with its estate group and procedure.
@@ -202,15 +202,19 @@ Public Class RealEstateForm
 
         If _close_form = True Then
             _realEstate.Address = txtAddress.Text
-            ' With no purpose chosen, Appointment keeps its earlier value on this reused instance.
+            ' With no purpose chosen, Appointment is reset on this reused instance.
             If comboAppointmentObject.SelectedIndex <> -1 Then
                 _realEstate.Appointment = comboAppointmentObject.SelectedItem.ToString
+            Else
+                _realEstate.Appointment = Nothing
             End If
             _realEstate.KadastrNumber = txtKadastrNumber.Text
             If Not txtSquareObject.Text.Equals(String.Empty) Then
                 ' CDbl parses with the current culture and throws InvalidCastException on text it
                 ' cannot convert. Under a culture with a comma separator, "12,5" gives 12.5.
                 _realEstate.SquareObject = CDbl(txtSquareObject.Text)
+            Else
+                _realEstate.SquareObject = Nothing
             End If
             ' Only the JSON copy has double quotes replaced by single quotes. The comment column
             ' below receives txtInfo.Text unchanged.
@@ -373,15 +377,17 @@ Public Class RealEstateForm
             Else
                 e.Graphics.FillRectangle(SystemBrushes.Window, e.Bounds)
             End If
+            Using itemFont As New Font(comboAppointmentObject.Font, FontStyle.Regular)
             If (str.Length <= 50) Then
-                e.Graphics.DrawString(str, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight))
+                e.Graphics.DrawString(str, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight))
             ElseIf (str.Length > 50 AndAlso str.Length <= 90) Then
-                e.Graphics.DrawString(str, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
+                e.Graphics.DrawString(str, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
             ElseIf (str.Length >= 90 AndAlso str.Length <= 149) Then
-                e.Graphics.DrawString(str, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
+                e.Graphics.DrawString(str, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
             Else
-                e.Graphics.DrawString(str, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
+                e.Graphics.DrawString(str, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
             End If
+            End Using
 
         End If
 
