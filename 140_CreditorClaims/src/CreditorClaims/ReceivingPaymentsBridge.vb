@@ -69,6 +69,7 @@ Namespace CreditorClaims
                 End If
             End If
 
+            Try
             If bankForm.ShowDialog(_ownerWindow) = DialogResult.OK Then
                 bankRow = bankForm.ContactCache.Contact.FirstOrDefault
                 ' The model is built from the first contact in the form's cache. On cancel, the
@@ -77,6 +78,9 @@ Namespace CreditorClaims
             Else
                 Return bank
             End If
+            Finally
+                bankForm.Dispose()
+            End Try
         End Function
 
         ''' <summary>
@@ -85,11 +89,15 @@ Namespace CreditorClaims
         Public Function EdiReceiver(Optional receiverContactId As Guid? = Nothing) As PaymentReceiver Implements IReceivingPaymentsBridge.EdiReceiver
             Dim receiverForm = If(receiverContactId.HasValue, New ContactEditForm(receiverContactId.Value),
                                                               New ContactEditForm(DBCommon.ContactType.Person))
+            Try
             If receiverForm.ShowDialog(_ownerWindow) = DialogResult.OK Then
                 Return DebtorAccountHelper.ConstructPaymentReceiver(receiverForm.ContactCache.Contact.FirstOrDefault)
             End If
             ' Cancel gives Nothing here, unlike EditBank, which returns its input.
             Return Nothing
+            Finally
+                receiverForm.Dispose()
+            End Try
         End Function
 
         Public Function GetMassiveRepaymentBridge() As IMassiveRepaymentBridge Implements IReceivingPaymentsBridge.GetMassiveRepaymentBridge
