@@ -73,9 +73,9 @@ Public Class RecipientTextBuilder
 
     Public Function FormatRecipients(recipients As IEnumerable) As String
         Try
-            ' Only an array of RecipientsModel passes this cast. Any other collection, or Nothing,
+            ' Any collection of RecipientsModel is accepted. Nothing, or other element types,
             ' throws here or in Generate, and the caller gets an empty string.
-            Dim text As String = Generate(CType(recipients, RecipientsSerialization.RecipientsModel()))
+            Dim text As String = Generate(recipients.Cast(Of RecipientsSerialization.RecipientsModel)().ToArray())
             If Not _isExtendXSLT Then
                 ' This runs after Generate, so breaks inside bold text become CRLF too. The
                 ' beginbold/endbold markers stay in the plain output.
@@ -118,7 +118,7 @@ Public Class RecipientTextBuilder
                 courtName &= "В "
             End If
             courtName &= court.SenderName
-            sb.AppendFormat(Bold(courtName) & LineBreak)
+            sb.Append(Bold(courtName) & LineBreak)
             Dim courtAddress As String = "_________________"
             If Not String.IsNullOrEmpty(court.Address) Then
                 courtAddress = court.Address
@@ -156,6 +156,7 @@ Public Class RecipientTextBuilder
         Next
 
         creditorsHeaderAdded = False
+        isAddTextForCreditors = False
 
         For Each recipient In recipients.
             Where(Function(r) r.Title = "includeCreditors" OrElse r.Title = "excludeCreditors")
@@ -164,9 +165,8 @@ Public Class RecipientTextBuilder
             creditorsHeaderAdded = False
 
             If (recipient.Title = "includeCreditors" OrElse recipient.Title = "excludeCreditors") Then
-                ' isAddTextForCreditors is an instance field that is never reset. A second call on
-                ' the same instance prints no creditors header. In AU reports the header is never
-                ' printed.
+                ' isAddTextForCreditors is reset at the start of each Generate call. In AU reports
+                ' the header is never printed.
                 If Not isAddTextForCreditors AndAlso Not _isReportAU Then
                     If sb.Length > 0 Then
                         sb.Append(LineBreak)
