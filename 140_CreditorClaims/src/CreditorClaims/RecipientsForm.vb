@@ -146,11 +146,12 @@ Public Class RecipientsForm
             _log.Error("Произошла ошибка при завершении фоновой операции", ex)
         End Try
 
-        ' The handlers are removed and the field cleared after each run, because a new worker is
-        ' created for every operation.
-        RemoveHandler _worker.DoWork, AddressOf OnDoWork
-        RemoveHandler _worker.RunWorkerCompleted, AddressOf OnRunWorkerCompleted
-        _worker = Nothing
+        ' The handlers are removed from the finished worker, and the field cleared if it still
+        ' holds that worker, because a new worker is created for every operation.
+        Dim finished = CType(sender, System.ComponentModel.BackgroundWorker)
+        RemoveHandler finished.DoWork, AddressOf OnDoWork
+        RemoveHandler finished.RunWorkerCompleted, AddressOf OnRunWorkerCompleted
+        If _worker Is finished Then _worker = Nothing
     End Sub
 
     Public Function GetContentModel() As String Implements WebForms.Interfaces.IRecipientsExternal.GetContentModel
