@@ -611,6 +611,7 @@ Namespace CreditorClaims
                 Dim part As Byte = frm.ResultKind
                 Dim _qn As String = String.Empty
                 Dim _pn As String = String.Empty
+                Dim moveMessage As String = getMoveMessage(queue, part)
                 If AMAState.IsBuilderDeptor Then
                     ' For builder debtors the form's queue numbers are remapped before saving: a
                     ' choice of 3 is stored as code 10 and a choice of 4 as code 3. The 3 check
@@ -623,7 +624,7 @@ Namespace CreditorClaims
                     End If
                 End If
 
-                If Alert.YesNo(AMAState.MainForm, getMoveMessage(queue, part)) Then
+                If Alert.YesNo(AMAState.MainForm, moveMessage) Then
                     Dim claimCreditorGroup As Guid = Guid.Empty
                     For Each row As CreditorClaimRow In AMAState.SelectedRows
                         CreditorClaimBO.MoveDraftToOtherQueue(row, queue, part, AMAState.ManProcId,
@@ -904,7 +905,7 @@ Namespace CreditorClaims
                             nm3 = "штрафные санкции"
                     End Select
 
-                    Dim sndc2 As String = "Вы действительно хотите перенести выделенное требование во вторую очередь?"
+                    Dim sndc2 As String = "Вы действительно хотите перенести выделенное требование в " & queue2 & "-ю очередь?"
                     sndc2 =
                         sndc2 & vbCrLf & "Также будут перенесены:" & vbCrLf & "- связанные архивные требования"
                     If ClaimRow.Isclaim_group_idNull = False Then
