@@ -269,13 +269,16 @@ Public Class RegistryClaimCurContentView
         ContentViewGrid.Grid.Columns(DefaultGroupColumn).DataComparer = New RegistryGridView.QueueOrderComparer
     End Sub
 
+    Private Shared ReadOnly ItalicRowFont As New Font("Segoe UI", 12, FontStyle.Italic)
+    Private Shared ReadOnly RegularRowFont As New Font("Segoe UI", 12, FontStyle.Regular)
+
     Private Sub UpdateRowFont(dataRow As Xceed.Grid.DataRow)
         Dim claim_date1 = CDate(CType(dataRow, CellRow).Cells("claim_date").Value)
         ' Future-dated claims are shown in italics. Both branches use 12 pt Segoe UI.
         If claim_date1 > Date.Today Then
-            CType(dataRow, Xceed.Grid.GridElement).Font = New Font("Segoe UI", 12, FontStyle.Italic)
+            CType(dataRow, Xceed.Grid.GridElement).Font = ItalicRowFont
         Else
-            CType(dataRow, Xceed.Grid.GridElement).Font = New Font("Segoe UI", 12, FontStyle.Regular)
+            CType(dataRow, Xceed.Grid.GridElement).Font = RegularRowFont
         End If
     End Sub
 
