@@ -312,9 +312,9 @@ Public Class RegistryClaimView
         Dim worker_confirmed_rest_percent As Double = CDbl(If(sum <> 0, sumRest / sum * 100, 0))
         ' The "old" figures use _sum_paid instead of _confirmed_sum_paid. Each percentage is 0
         ' when its numerator is 0.
-        Dim old_confirmed_pay_percent As Double = CDbl(If(sumPayedDavidByGoliaf = 0, 0, sumPayedDavidByGoliaf / sum * 100))
+        Dim old_confirmed_pay_percent As Double = CDbl(If(sumPayedDavidByGoliaf = 0 OrElse sum = 0, 0, sumPayedDavidByGoliaf / sum * 100))
         sumRestGoliaf = sum - sumPayedDavidByGoliaf
-        Dim old_confirmed_rest_percent As Double = CDbl(If(sumRestGoliaf = 0, 0, sumRestGoliaf / sum * 100))
+        Dim old_confirmed_rest_percent As Double = CDbl(If(sumRestGoliaf = 0 OrElse sum = 0, 0, sumRestGoliaf / sum * 100))
 
         Dim gti As String
         gti = OBVEVO.Common.ViewUtils.GetCopyAllGroupText(ContentViewGrid.Grid.Groups)
@@ -330,7 +330,11 @@ Public Class RegistryClaimView
 
         ' Clearing first keeps repeated calls from stacking panels. The panel height then follows
         ' the new panel's preferred size.
+        Dim oldPanels As Control() = Me.pnlBodyBottom.Controls.Cast(Of Control)().ToArray()
         Me.pnlBodyBottom.Controls.Clear()
+        For Each oldPanel As Control In oldPanels
+            oldPanel.Dispose()
+        Next
         Dim hd As New App.Summary.RegistryClaimsPanelBottom With {
             .Dock = DockStyle.Fill,
             .Padding = New Padding(5, 5, 5, 10)
