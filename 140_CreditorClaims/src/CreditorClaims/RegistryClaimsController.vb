@@ -57,7 +57,7 @@ Public Class RegistryClaimsController
 			Dim include As Boolean = ClaimRow.include
 
 			Dim wrongRows As Func(Of CreditorClaimRow, Boolean) =
-				Function(row) (Not row.Isbuilding_idNull AndAlso row.building_id <> buildingId) OrElse row.include <> include OrElse row._exclude OrElse ClaimRow.is_archive OrElse row.status > 0 OrElse Not row.Isnext_idNull
+				Function(row) (Not row.Isbuilding_idNull AndAlso row.building_id <> buildingId) OrElse row.include <> include OrElse row._exclude OrElse row.is_archive OrElse row.status > 0 OrElse Not row.Isnext_idNull
 
 			Dim list = AMAState.SelectedRows.Cast(Of CreditorClaimRow).ToList()
 			canSetGroup = (Not list.Any(wrongRows))
@@ -237,7 +237,7 @@ Public Class RegistryClaimsController
 		' A new claim starts on the current row's building, or on Guid.Empty when nothing is
 		' selected.
 		Dim buildingId As Guid = Guid.Empty
-		If ClaimRow IsNot Nothing Then
+		If ClaimRow IsNot Nothing AndAlso Not ClaimRow.Isbuilding_idNull Then
 			buildingId = ClaimRow.building_id
 		End If
 
