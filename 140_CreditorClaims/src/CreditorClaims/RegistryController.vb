@@ -193,6 +193,7 @@ Namespace CreditorClaims
 			End If
 
 			registryForm = New CurrentClaimsRegistryForm()
+			Try
 			' Cancelling this dialog ends the print without loading any data.
 			If registryForm.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
 				Dim claimsData As OBVEVO.Data.CreditorRegistryDS = New OBVEVO.Data.CreditorRegistryDS()
@@ -286,6 +287,9 @@ Namespace CreditorClaims
 				Dim generator As OBVEVO.Reports.CS.ReportLib.GenerationController = New OBVEVO.Reports.CS.ReportLib.GenerationController(document, False)
 				generator.Generate()
 			End If
+			Finally
+				registryForm.Dispose()
+			End Try
 		End Sub
 
 		''' <summary>
@@ -336,11 +340,12 @@ Namespace CreditorClaims
 
 				Dim excelTable As New GARTARO.Data.CS.Documents.ExportExcel.Model.CurrentCreditorClaimHistory.CurrentCreditorClaimHistoryExcelTable(MyBase.AMAState.ManProcId, periodForm.GetStartPeriodDate, periodForm.GetEndPeriodDate, historyRows, periodForm.GetCheckBoxStates)
 				Dim exportController As New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(MyBase.AMAState.MainForm, excelTable)
-				Dim progressForm As New OBVEVO.Common.FormProgress("Генерация документа", exportController)
+				Using progressForm As New OBVEVO.Common.FormProgress("Генерация документа", exportController)
 				' Generation is started before the modal progress form is shown. The form stays
 				' open until the export controller finishes.
 				exportController.StartGeneratingProcess()
 				progressForm.ShowDialog(MyBase.AMAState.MainForm)
+				End Using
 
 				' The statistic is sent only after the progress dialog closes.
 				SendStatistic(Interop.Datamart.DMStatisticSections.ExportCurrentCreditorClaimHistoriesInExcel)
@@ -436,13 +441,14 @@ Namespace CreditorClaims
 			Public Shared ExportExcelMenu As OBVEVO.UIBase.ActionToolbar = New OBVEVO.UIBase.ActionToolbar("MenuExportExcel", "Экспорт в MS Excel", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {GridReport, ExportHistoryList}) With {.IsVisibleText = True}
 
 			Public Shared Function NewClaimMenu(ByVal deptorType As ObjectKind) As OBVEVO.UIBase.Action
+				Dim items As OBVEVO.UIBase.Action()
 				If RegistryController.IsPhysicalProcedure() Then
-					Dim items As OBVEVO.UIBase.Action() = New OBVEVO.UIBase.Action() {NewClaimQueue1, NewClaimQueue2, NewClaimQueue3, NewClaimQueue4}
+					items = New OBVEVO.UIBase.Action() {NewClaimQueue1, NewClaimQueue2, NewClaimQueue3, NewClaimQueue4}
 				Else
-					Dim items As OBVEVO.UIBase.Action() = New OBVEVO.UIBase.Action() {NewClaimQueue1, NewClaimQueue2, NewClaimQueue3, NewClaimQueue4, NewClaimQueue5}
+					items = New OBVEVO.UIBase.Action() {NewClaimQueue1, NewClaimQueue2, NewClaimQueue3, NewClaimQueue4, NewClaimQueue5}
 				End If
 
-				Return New OBVEVO.UIBase.ActionToolbar("NewClaimMenu", "Зарегистрировать требование", "new_claim.png") With {.IsAdd = True, .IsVisibleText = True}
+				Return New OBVEVO.UIBase.ActionToolbar("NewClaimMenu", "Зарегистрировать требование", "new_claim.png", OBVEVO.UIBase.ActionTypes.Menu, items) With {.IsAdd = True, .IsVisibleText = True}
 			End Function
 
 
