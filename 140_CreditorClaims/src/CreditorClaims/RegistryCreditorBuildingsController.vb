@@ -121,11 +121,12 @@ Namespace CreditorClaims
                 numberLine = CreditorRow.number_line.ToString()
             End If
 
-            Dim form As CreditorRecordForm = New CreditorRecordForm(CreditorRow.registry_id, CreditorRow.queue, CreditorRow.part, numberLine)
-            Dim result As DialogResult = form.ShowDialog()
-            If result = DialogResult.OK Then
-                DoCommand("Refresh")
-            End If
+            Using form As CreditorRecordForm = New CreditorRecordForm(CreditorRow.registry_id, CreditorRow.queue, CreditorRow.part, numberLine)
+                Dim result As DialogResult = form.ShowDialog()
+                If result = DialogResult.OK Then
+                    DoCommand("Refresh")
+                End If
+            End Using
         End Sub
 
         ''' <summary>
@@ -222,13 +223,14 @@ Namespace CreditorClaims
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
             End Try
 
-            Dim contactForm As ContactEditForm = New ContactEditForm(CreditorRow.contact_id, CreditorRow.manproc_id, False, True)
-            Dim result As DialogResult = contactForm.ShowDialog()
-            If result = DialogResult.OK Then
+            Using contactForm As ContactEditForm = New ContactEditForm(CreditorRow.contact_id, CreditorRow.manproc_id, False, True)
+                Dim result As DialogResult = contactForm.ShowDialog()
+                If result = DialogResult.OK Then
 
-                DoCommand("Refresh")
+                    DoCommand("Refresh")
 
-            End If
+                End If
+            End Using
 
         End Sub
 
