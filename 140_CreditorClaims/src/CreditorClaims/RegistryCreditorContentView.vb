@@ -189,11 +189,11 @@ Partial Public Class RegistryCreditorContentView
         ' repaid.
         Dim confirmed_sum_rest As Decimal = sumClaim - sumPaid
         Dim confirmed_rest_percent As Double = CDbl(If(sumClaim <> 0, confirmed_sum_rest / sumClaim * 100, 0))
-        Dim paid_percent As Double = CDbl(If(_sum_paid = 0, 0, _sum_paid / sumClaim * 100))
+        Dim paid_percent As Double = CDbl(If(_sum_paid = 0 OrElse sumClaim = 0, 0, _sum_paid / sumClaim * 100))
         ' This rest subtracts all paid sums (_sum_paid), while confirmed_sum_rest subtracts only
         ' confirmed payments; both pairs go to the panel.
         Dim calc_rest_sum As Decimal = sumClaim - _sum_paid
-        Dim rest_percent As Double = CDbl(If(calc_rest_sum = 0, 0, calc_rest_sum / sumClaim * 100))
+        Dim rest_percent As Double = CDbl(If(calc_rest_sum = 0 OrElse sumClaim = 0, 0, calc_rest_sum / sumClaim * 100))
 
         Dim copyAllGroupText As String = GetCopyAllGroupText(ContentViewGrid.Grid.Groups)
         ShowTotals(copyAllGroupText, sumClaim,
@@ -207,7 +207,12 @@ Partial Public Class RegistryCreditorContentView
                           ByVal paid As Decimal, ByVal paidPercent As Double,
                           ByVal rest As Decimal, ByVal restPercent As Double)
         ' Clearing first keeps a single summary panel when totals are recomputed.
+        Dim oldControls(pnlBodyBottom.Controls.Count - 1) As System.Windows.Forms.Control
+        pnlBodyBottom.Controls.CopyTo(oldControls, 0)
         pnlBodyBottom.Controls.Clear()
+        For Each oldControl As System.Windows.Forms.Control In oldControls
+            oldControl.Dispose()
+        Next
         Dim summaryPanel As New RegistryClaimsPanelBottom() With {.Dock = DockStyle.Fill, .Padding = New System.Windows.Forms.Padding(5, 5, 5, 10)}
         summaryPanel.SetSums(groupText, claimSum, confirmedPaid, confirmedPaidPercent, confirmedRest, confirmedRestPercent, paid, paidPercent, rest, restPercent)
         pnlBodyBottom.Controls.Add(summaryPanel)
