@@ -151,7 +151,7 @@ Public Class RegistryCreditorController
             number_line = CreditorRow.number_line.ToString
         End If
         ' CR-1086 / 2015-09-19 / Reg.No=X-35
-        Dim frm As New CreditorRegistryForm(CreditorRow.registry_id, _
+        Using frm As New CreditorRegistryForm(CreditorRow.registry_id, _
                            CreditorRow.queue, _
                            CType(IIf(CreditorRow._isPercent = True, 3, CreditorRow.part), Byte), _
                            CreditorRow.manproc_id, _
@@ -161,6 +161,7 @@ Public Class RegistryCreditorController
             ' call returns.
             Me.DoCommand("Refresh")
         End If
+        End Using
     End Sub
 
     Private Sub DeleteRegistryCreditor()
