@@ -132,6 +132,11 @@ Public Class RegistryCreditorCurView
         Me.pnlBodyBottom.AutoSize = True
         pnlBodyBottom.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
         Me.Panel2.Margin = New Padding(10, 0, 0, 0)
+        For Each oldPanel As SumBreakdownPanel In Me.pnlBodyBottom.Controls.OfType(Of SumBreakdownPanel)().ToList()
+            RemoveHandler oldPanel.SumCopied, New System.Action(AddressOf Me.SendDatamartStatistic)
+            Me.pnlBodyBottom.Controls.Remove(oldPanel)
+            oldPanel.Dispose()
+        Next
         Me.pnlBodyBottom.Controls.Add(totalsPanel)
     End Sub
 
@@ -217,7 +222,7 @@ Public Class RegistryCreditorCurView
                 _sum_planningClaimSum += pRow.planning_claim_sum
             Next
 
-            Dim paidPercent As Decimal = If(_sum_rest_confirmed = 0, 0, _sum_rest_confirmed / _sum_TotalSumConfirmed * 100)
+            Dim paidPercent As Decimal = If(_sum_TotalSumConfirmed = 0, 0, _sum_rest_confirmed / _sum_TotalSumConfirmed * 100)
             Dim PplanningSumNotConfirmed As Decimal = _sum_TotalSumConfirmed - _sum_rest_confirmed
             Dim _sum_restPercents As Decimal = 100 - paidPercent
             e.Group.Title = $"{queueTitle} - итого: {_sum_TotalSumConfirmed.ToString("n")} руб., погашено {_sum_rest_confirmed.ToString("n")} руб. ({StringUtils.GetPercentString(paidPercent)}), не погашено {PplanningSumNotConfirmed.ToString("n")} руб. ({StringUtils.GetPercentString(_sum_restPercents)}) "
