@@ -277,11 +277,17 @@ Public Class RegistryParamsForm
         Dim progressCount As Int32 = 3
         Dim pb = New FormProgressBar(progressCount)
     pb.Show(Me)
-    pb.MakeStep()
+    Dim byWordFilePath As String
+    Try
+      pb.MakeStep()
 
-    GenerationBO.GenerateFooter(guidDoc, _procTypeID, _mgrID, _arbitID, _deptorID, generator.SupportFolderName, False, SelectedDates(0),
-                   True, cbAddManagerSign.Checked)
-    Dim byWordFilePath As String = generator.OutputWordDocument
+      GenerationBO.GenerateFooter(guidDoc, _procTypeID, _mgrID, _arbitID, _deptorID, generator.SupportFolderName, False, SelectedDates(0),
+                     True, cbAddManagerSign.Checked)
+      byWordFilePath = generator.OutputWordDocument
+    Catch
+      pb.Close()
+      Throw
+    End Try
     Dim fileFormat As String = "doc"
     pb.MakeStep()
 
