@@ -61,9 +61,9 @@ Public Class RegistryRowImageProvider
     Protected Overrides Function LoadImage(ByVal cell As Xceed.Grid.Cell) As Drawing.Image
 
         Dim row As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-        ' Relies on the grid row index matching the row order of the bound DataTable; a DataSource
-        ' that is not a DataTable fails the cast.
-        Dim dataRow As CreditorRegistryDS.CreditorRegistryRow = CType(CType(cell.GridControl.DataSource, DataTable).Rows(row.Index), CreditorRegistryDS.CreditorRegistryRow)
+        ' Reads the record bound to this grid row; a source object that is not a DataRowView
+        ' fails the cast.
+        Dim dataRow As CreditorRegistryDS.CreditorRegistryRow = CType(CType(row.SourceObject, DataRowView).Row, CreditorRegistryDS.CreditorRegistryRow)
 
         ' State 0 and any value outside 1 to 4 show no icon.
         Select Case dataRow._registry_state
