@@ -24,11 +24,12 @@ Public Class RelativePropsBridge
     ''' the caller's value unchanged.
     ''' </summary>
     Public Function EditAddress(ByVal address As Global.OBVEVO.Domain.Address.Address) As Global.OBVEVO.Domain.Address.Address Implements IRelativePropsBridge.EditAddress
-        Dim f As New AddressForm.FormAddress(address, Nothing)
+        Using f As New AddressForm.FormAddress(address, Nothing)
         f.Text = "Адрес регистрации"
         If f.ShowDialog(_owner) = DialogResult.OK Then
             address = f.Address
         End If
+        End Using
         Return address
     End Function
 
