@@ -128,7 +128,7 @@ Public Class ReplicaSyncControl
     End Sub
 
     Private Sub linkSaveLog_Click(sender As Object, e As EventArgs) Handles linkSaveLog.Click
-        Dim dialog As New SaveFileDialog
+        Using dialog As New SaveFileDialog
 
         dialog.DefaultExt = "txt"
         dialog.Filter = "Файл txt |*.txt"
@@ -141,6 +141,7 @@ Public Class ReplicaSyncControl
             ' Saves the logger's text, not the text box, in the Windows-1251 code page.
             System.IO.File.WriteAllText(dialog.FileName, _syncLogger.Log, System.Text.Encoding.GetEncoding(1251))
         End If
+        End Using
     End Sub
 End Class
 End Namespace
