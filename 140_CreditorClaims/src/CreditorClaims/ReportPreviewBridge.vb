@@ -238,11 +238,11 @@ Namespace CreditorClaims
             ' The name uses the helper's quarter value plus one. If GetQuarterPart returns 1, the
             ' name contains "2кв".
             Dim quartr As Integer = QuarterHelper.GetQuarterPart(DateTime.Now) + 1
-            ' Наименование must have at least two space-separated words, or nameSplit(1) throws.
+            ' Repeated spaces are skipped. The second word's initial is added only when it exists.
             ' The third word's initial is added only when there are exactly three words. For
             ' example, "Ab Cd Ef" gives "Ab_CE".
-            Dim nameSplit() As String = info.Должник.Наименование.Split(" ")
-            Dim deptName As String = nameSplit(0) & "_" & nameSplit(1).ElementAt(0) & If(nameSplit.Length = 3, nameSplit(2).ElementAt(0), "")
+            Dim nameSplit() As String = info.Должник.Наименование.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim deptName As String = nameSplit(0) & If(nameSplit.Length > 1, "_" & nameSplit(1).ElementAt(0), "") & If(nameSplit.Length = 3, nameSplit(2).ElementAt(0), "")
             ' Example: "{year}_2кв_Ab_CE_РД".
             Dim nameReport As String = $"{ DateTime.Now.Year }_{String.Concat(quartr.ToString, "кв")}_{deptName}_{reportType}"
             ' The first name cached for a manProcId wins. Preparing again in a later quarter does
@@ -311,17 +311,17 @@ Namespace CreditorClaims
                 Dim messageDef As String = ОтчетПометенОтправленный
                 Dim answer = OBVEVO.Common.Alert.OkCancelInfo(Nothing, messageDef)
                 If answer = True Then
-                    GenerateReport(params)
+                    generate = GenerateReport(params)
                 Else
                     generate = False
                 End If
             Else
-                GenerateReport(params)
+                generate = GenerateReport(params)
             End If
             Return generate
         End Function
 
-        Private Sub GenerateReport(params As PrintParams)
+        Private Function GenerateReport(params As PrintParams) As Boolean
             Dim generatedFilepath = String.Empty
             ' This name is used only for log messages. It falls back to the GUID text when nothing
             ' is cached.
@@ -331,8 +331,8 @@ Namespace CreditorClaims
             Try
                 _log.Info($"Начали генерировать отчет - {reportName}")
                 ' If the conversion fails, it returns an empty path. The copy then throws and
-                ' lands in the catch below. Errors never leave this method, so
-                ' GenerationWithConfirm still returns True.
+                ' lands in the catch below. Errors never leave this method; it then returns
+                ' False, and so does GenerationWithConfirm.
                 generatedFilepath = ConvertHtmlToWord(params.Template, params.ManProcId)
                 Dim pathTosave = IO.Path.Combine(GetProcedureFolderPath(params.ManProcId), AMAFileStorage.Report.GetFolderName)
                 ' The target name comes from SetFileName, so the cached name from
@@ -341,15 +341,17 @@ Namespace CreditorClaims
                 ' File.Delete throws on a read-only file. ChangeDocumentEditability with editable
                 ' = True has to run before the report can be regenerated, or the error is only
                 ' logged.
-                If IO.File.Exists(pathTosave) Then
+                If IO.File.Exists(pathTosave) AndAlso IO.File.Exists(generatedFilepath) Then
                     IO.File.Delete(pathTosave)
                 End If
                 IO.File.Copy(generatedFilepath, pathTosave, True)
                 _log.Info($"Закончили генерировать отчет - {reportName}")
+                Return True
             Catch ex As Exception
                 _log.Error($"Произошла ошибка при генерации отчета - {reportName}", ex)
+                Return False
             End Try
-        End Sub
+        End Function
 
         ''' <summary>
         ''' The cached name has priority. Without it, the name is built from the debtor row and the
@@ -570,14 +572,15 @@ Namespace CreditorClaims
                 ' The setting is quoted so it reaches the utility as a single argument.
                 Dim arguments As String = $"""{eEfrsbSetting}"" true"
                 Dim par As ProcessStartInfo = New ProcessStartInfo(path, arguments)
-                Dim pr As System.Diagnostics.Process = Process.Start(par)
-                ' The caller blocks until the utility exits.
-                pr.WaitForExit()
-                ' В случае падения утилиты возвращает -1 (в С++ 0xFFFFFFFF).
-                ' Проверяем и отправляем статистику.
-                If (pr.ExitCode = -1) Then
-                    SendStatisticToDatamart(CInt(Interop.Datamart.DMStatisticSections.ПадениеУтилитыПодписи))
-                End If
+                Using pr As System.Diagnostics.Process = Process.Start(par)
+                    ' The caller blocks until the utility exits.
+                    pr.WaitForExit()
+                    ' В случае падения утилиты возвращает -1 (в С++ 0xFFFFFFFF).
+                    ' Проверяем и отправляем статистику.
+                    If (pr.ExitCode = -1) Then
+                        SendStatisticToDatamart(CInt(Interop.Datamart.DMStatisticSections.ПадениеУтилитыПодписи))
+                    End If
+                End Using
             Catch ex As Exception
                 _log.Error("Произошла ошибки, при попытке открытия утилиты подписания документов Мой Арбитр", ex)
                 Throw
@@ -745,6 +748,7 @@ Namespace CreditorClaims
                 Dim width = 110
                 Dim height = 110
                 Dim image As Image = Nothing
+                Dim signStream As IO.MemoryStream = Nothing
 
                 For Each img In imagesFilesList
                     Dim pattern As String = "<img data-src='" & img & "'(.*?) />"
@@ -757,15 +761,23 @@ Namespace CreditorClaims
                         ' or PreparePersonalWithValidation has not run for this manProcId, no file
                         ' is written.
                         If img = "manager_sign.png" AndAlso _signImageCacheData.ContainsKey(manProcId) Then
-                            image = Drawing.Image.FromStream(New IO.MemoryStream(_signImageCacheData.Item(manProcId)))
+                            signStream = New IO.MemoryStream(_signImageCacheData.Item(manProcId))
+                            image = Drawing.Image.FromStream(signStream)
                         End If
 
                         If Not IsNothing(image) Then
-                            Dim path As String = IO.Path.Combine(cal_group_title, img)
-                            If Not IsNothing(size) Then
-                                size = GeneratorUtil.ProportionalScaleImage(image, width, height)
-                            End If
-                            image.Save(path, ImageFormat.Png)
+                            Try
+                                Dim path As String = IO.Path.Combine(cal_group_title, img)
+                                If Not IsNothing(size) Then
+                                    size = GeneratorUtil.ProportionalScaleImage(image, width, height)
+                                End If
+                                image.Save(path, ImageFormat.Png)
+                            Finally
+                                image.Dispose()
+                                image = Nothing
+                                signStream?.Dispose()
+                                signStream = Nothing
+                            End Try
                         End If
                     End If
                 Next
@@ -794,12 +806,12 @@ Namespace CreditorClaims
                     If img = "manager_sign.png" Then
 
                         'Замена тега, если подпись уже в тексте
-                        Dim divPattern As New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase & RegexOptions.Multiline)
+                        Dim divPattern As New Regex("(<div class=""manager-sign-img-container"")(.*?)(</div>)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
 
                         If divPattern.IsMatch(resultHtml) Then
                             Dim matchCollection As MatchCollection = divPattern.Matches(resultHtml)
                             For Each match As Match In matchCollection
-                                Dim vmlPattern As New Regex("(?<=(<div\sclass=)(.*?)(left:\s))(.*?)(?=;)", RegexOptions.IgnoreCase & RegexOptions.Multiline)
+                                Dim vmlPattern As New Regex("(?<=(<div\sclass=)(.*?)(left:\s))(.*?)(?=;)", RegexOptions.IgnoreCase Or RegexOptions.Multiline)
                                 Dim container As String = GeneratorUtil.CreateShapeTagById(img, size.Width, size.Height, n, cal_group_title & "_files")
                                 n += 1
                                 If isWordIntegration Then
