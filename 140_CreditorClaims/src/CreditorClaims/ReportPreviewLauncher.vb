@@ -85,6 +85,7 @@ Public Class ReportPreviewLauncher
                 triggerMassReportAction(oForm._requestedSection)
             End If
         End If
+        oForm.Dispose()
     End Sub
 
     ' NOTE: Вариант метода для форм массового отчета
@@ -126,6 +127,7 @@ Public Class ReportPreviewLauncher
                 triggerMassReportAction(oForm.SelectedSection)
             End If
         End If
+        oForm.Dispose()
     End Sub
 
 End Class
