@@ -162,7 +162,7 @@ Partial Class RepresentativeForm
         'cmbReprStatus
         '
         Me.cmbReprStatus.AllowDrop = True
-        Me.cmbReprStatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.cmbReprStatus.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDown
         Me.cmbReprStatus.Location = New System.Drawing.Point(140, 148)
         Me.cmbReprStatus.MaxLength = 50
         Me.cmbReprStatus.Name = "cmbReprStatus"
