@@ -243,7 +243,11 @@ Partial Public Class RepresentativeForm
             Case StatusRepr.Konkursn_nabludateli
             Case StatusRepr.Vremen_uprav_n_sobran_kreditorov
         End Select
-        ' Only a status change re-runs validation; there is no handler for name edits.
+        ' A status change re-runs validation; name edits do the same in txtName_TextChanged.
+        btnOk.Enabled = IsDataValid()
+    End Sub
+
+    Private Sub txtName_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtName.TextChanged
         btnOk.Enabled = IsDataValid()
     End Sub
 
