@@ -82,7 +82,7 @@ Namespace CreditorClaims
             For Each RepRow As AssemblyRepresentativeDS.AssemblyRepresentativeRow In _reprDS.AssemblyRepresentative.Rows
                 ' Only rows with a set status that is none of 0, 1, 6 or 9 reach the grid. The
                 ' rest stay in _reprDS and are simply not listed.
-                If Not RepRow.IsstatusNull And Not RepRow.status = 9 And Not RepRow.status = 1 And RepRow.status <> 0 And Not RepRow.status = 6 Then 'если это не удаленная запись и не старая запись в статусе не определено
+                If Not RepRow.IsstatusNull AndAlso Not RepRow.status = 9 AndAlso Not RepRow.status = 1 AndAlso RepRow.status <> 0 AndAlso Not RepRow.status = 6 Then 'если это не удаленная запись и не старая запись в статусе не определено
                     rowForVisible.Add(New RepresentativeItem(RepRow))
                 End If
             Next
