@@ -79,6 +79,11 @@ Public Class RequestPackageGenerator
     ''' объявление переменной документа Word
     ''' </summary>
     Protected WordDocument = Nothing
+
+    ''' <summary>
+    ''' путь к последнему сохраненному PDF файлу
+    ''' </summary>
+    Private LastSavedPdfPath As String = Nothing
 #End Region
 #Region "Constructor"
 
@@ -112,19 +117,21 @@ Public Class RequestPackageGenerator
         If WordApplication Is Nothing Then
             Throw New Exception()
         End If
-        ' производит постобработку
-        PostProcess(request)
+        Dim tempFiles As String() = Nothing
+        Try
 
         ' задает путь к папке временных файлов
-        Dim tempFiles = New String(request.DocNames.Count) {}
+        tempFiles = New String(request.DocNames.Count) {}
         ' This folder name must equal the one InsertManagerSign builds from GetFolderPrefix plus
-        ' "_files". PostProcess has already written the sign image and manifest there, and the
+        ' "_files". PostProcess writes the sign image and manifest there, and the
         ' html links to it by a relative path.
         Dim pathForFiles = Path.Combine(Path.GetTempPath(), String.Format("{0}_files", GetFolderPrefix()))
         ' The array has DocNames.Count + 1 slots (the VB bound is inclusive). Slots 0 to Count-1
         ' get temp html paths and the last slot gets the images folder, which DeleteTempFiles
         ' removes recursively.
         tempFiles(request.DocNames.Count) = pathForFiles
+        ' производит постобработку
+        PostProcess(request)
 
         CS.Progress.ShowMessage($"Путь до сохраненных файлов:{vbCrLf}{request.PathToSave}")
         CS.Progress.ShowMessage("Создаём объект Word.Application..")
@@ -144,11 +151,14 @@ Public Class RequestPackageGenerator
             SaveAsSeparateFiles(tempFiles, request, counter)
         End If
 
+        Finally
         ' выгружает документ и приложение Word
         CloseWord(WordDocument, WordApplication)
+        WordDocument = Nothing
 
         ' удаляет временные файлы
-        DeleteTempFiles(tempFiles)
+        If tempFiles IsNot Nothing Then DeleteTempFiles(tempFiles)
+        End Try
 
         CS.Progress.CloseP()
 
@@ -328,7 +338,7 @@ Public Class RequestPackageGenerator
                 ' confirmed.
                 If overwrite OrElse Not File.Exists(pdfFile) Then
                     SaveAsPdf(pdfFile, tempFile, docName)
-                    savedFiles.Add(pdfFile)
+                    If LastSavedPdfPath IsNot Nothing Then savedFiles.Add(LastSavedPdfPath)
                 End If
             Catch ex As Exception
                 CS.Progress.ShowMessage($"Произошла ошибка при сохранении {docName}")
@@ -359,6 +369,11 @@ Public Class RequestPackageGenerator
         Try
             ' The file opens read-only and hidden, parsed as a web page. NoEncodingdialog
             ' suppresses the encoding prompt.
+            If WordDocument IsNot Nothing Then
+                WordDocument.Close(False)
+                Runtime.InteropServices.Marshal.ReleaseComObject(WordDocument)
+                WordDocument = Nothing
+            End If
             WordDocument = WordApplication.Documents.Open(fullPath, ConfirmConversions:=False, ReadOnly:=True, AddToRecentFiles:=False, Revert:=True, Visible:=False, OpenAndRepair:=False, NoEncodingdialog:=True, DocumentDirection:=Word.WdDocumentViewDirection.wdDocumentViewLtr, Format:=Word.WdOpenFormat.wdOpenFormatWebPages)
         Catch ex As Exception
             Progress.ShowMessage($"Не удалось открыть {Path.GetFileName(fullPath)} в Word")
@@ -372,6 +387,7 @@ Public Class RequestPackageGenerator
     ''' Сохраняет файл в PDF.
     ''' </summary>
     Private Sub SaveAsPdf(ByVal pdfPath As String, ByVal htmlPath As String, ByVal documentName As String)
+        LastSavedPdfPath = Nothing
         Try
             ' Paths over 255 chars are shortened instead of saved as is. The cut keeps the folder
             ' and trims only the file stem.
@@ -391,6 +407,8 @@ Public Class RequestPackageGenerator
                     If File.Exists(pdfPath) Then
                         If Alert.OkCancel(Owner, "Пакет документов сохранялся ранее, предыдущие документы будут заменены новыми") Then
                             WordDocument.SaveAs(pdfPath, 17)
+                        Else
+                            Return
                         End If
                     Else
                         WordDocument.SaveAs(pdfPath, 17)
@@ -405,6 +423,7 @@ Public Class RequestPackageGenerator
                 WordDocument.SaveAs(pdfPath, 17)
             End If
 
+            LastSavedPdfPath = pdfPath
             ' The log entry records the final path, which may be the shortened one.
             LogsController.AddInfoToLogAboutGenerationDocument(ProcedureId, UserId, documentName, pdfPath, Nothing, ActionType.GenerateDocument, SectionType.Documents, "Document")
         Catch pathException As PathTooLongException
@@ -622,7 +641,7 @@ Public Class RequestPackageGenerator
         Dim shapeTag As String = String.Empty
         If Not manager.Issign_imageNull Then
             Using stream As New MemoryStream(manager.sign_image)
-                Dim image = Drawing.Image.FromStream(stream)
+                Using image = Drawing.Image.FromStream(stream)
                 ' To make it smaller
                 Dim objImage = image
                 Dim scaleWidth As Integer = maxWidth
@@ -645,6 +664,7 @@ Public Class RequestPackageGenerator
                 ' the shape tag. Saving happens inside the Using because Image.FromStream needs
                 ' its stream open while the image is in use.
                 objImage.Save(signPath, Drawing.Imaging.ImageFormat.Png)
+                End Using
             End Using
         Else
             Return html
