@@ -33,7 +33,7 @@ Public Class RussianPostBatchService
             ' If CreateBatch itself threw, this logs the empty response created above, not server
             ' output.
             Dim responseText = OBVEVO.Analytics.RussianPost.Models.JsonFunctions.WriteToString(Of OBVEVO.Analytics.RussianPost.Models.BatchResponse)(batchResponse)
-            Log.ErrorFormat("Ошибка создания партии: {0}", responseText)
+            Log.ErrorFormat("Ошибка создания партии: {0} {1}", responseText, ex.Message)
             Throw New Exception("Ошибка создания партии")
         End Try
 
