@@ -117,7 +117,7 @@ Public Class TaskScheduler
 
     ''' <summary>
     ''' With SQL Server the refresh is not queued while the main form owns other forms and some
-    ''' other form is active. MessagesUpdateTask calls this from its worker thread.
+    ''' other form is active. MessagesUpdateTask calls this when its worker has completed.
     ''' </summary>
     Public Sub ScheduleCheckTasks()
         If DB.GConnectionType = DB.DBConnectionType.PostgreSQL Then
@@ -330,6 +330,8 @@ Public Class MessagesUpdateTask
 
     Private _lastMaintenanceCheck As Date
 
+    Private _checkTasksDue As Boolean = False
+
     Public Sub New()
         _repeatSeconds = Settings.Instance.MessagesUpdateTime
         _lastMaintenanceCheck = Date.MinValue.Date
@@ -378,7 +380,7 @@ Public Class MessagesUpdateTask
                 cn.Close()
 
                 If Not CancellationPending Then
-                    TaskScheduler.Instance.ScheduleCheckTasks()
+                    _checkTasksDue = True
                 End If
             End Using
         Catch ex As Exception
@@ -387,6 +389,13 @@ Public Class MessagesUpdateTask
         Finally
             _log.Debug("Окончание выполнения CheckNewMessages.")
         End Try
+    End Sub
+
+    Private Sub OnCheckCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles Worker.RunWorkerCompleted
+        If _checkTasksDue Then
+            _checkTasksDue = False
+            TaskScheduler.Instance.ScheduleCheckTasks()
+        End If
     End Sub
 
     Private Function IsSpsSupported() As Boolean
@@ -635,12 +644,13 @@ Public Class DiagnosticsSendTask
                     Logger.ErrorFormat("Файл {0} (файл запуска диагностики) не найден", pathDiagnosticBin)
                 End If
                 'Запуск диагностики
-                Dim diagnosticProcess = New Process()
-                diagnosticProcess.StartInfo.FileName = pathDiagnosticBin
-                diagnosticProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                diagnosticProcess.Start()
-                ' Blocks this worker thread until the tool exits.
-                diagnosticProcess.WaitForExit()
+                Using diagnosticProcess = New Process()
+                    diagnosticProcess.StartInfo.FileName = pathDiagnosticBin
+                    diagnosticProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    diagnosticProcess.Start()
+                    ' Blocks this worker thread until the tool exits.
+                    diagnosticProcess.WaitForExit()
+                End Using
 
                 Dim pathArchiveDiagnostic As String = IO.Path.Combine(IO.Path.GetTempPath(), "diagnostic.zip")
                 If Not IO.File.Exists(pathArchiveDiagnostic) Then
