@@ -21,8 +21,8 @@ Partial Public Class SectionTaskPane
 	End Sub
 	Public Property CurrentGroup As SectionGroup
 		Get
-			If mCurrentGroup Is Nothing AndAlso Items.Count > 0 Then
-				mCurrentGroup = CType(Items(0), SectionGroup)
+			If mCurrentGroup Is Nothing AndAlso groupItems.Count > 0 Then
+				mCurrentGroup = CType(groupItems(0), SectionGroup)
 			End If
 			Return mCurrentGroup
 		End Get
