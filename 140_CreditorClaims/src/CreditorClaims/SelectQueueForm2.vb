@@ -115,7 +115,7 @@ Public Class SelectQueueForm2
         If factor = 1 Then Return
 
         ' Regrows the label to the measured height of its text and pushes every control below it
-        ' down by the difference.
+        ' down by the difference. The bottom-anchored buttons follow the form as it grows.
         Dim measure = GetClientLabelSize()
         Dim delta As Integer = measure.Height - lblInfo.Height
 
@@ -128,8 +128,6 @@ Public Class SelectQueueForm2
         rbThirdQueueUnPawn.Top += delta
         pnlFourthQueue.Top += delta
         cmbRegistryType.Top += delta
-        btnOk.Top += delta
-        btnCancel.Top += delta
         ClientSize = New Size(ClientSize.Width, ClientSize.Height + delta)
     End Sub
 
