@@ -38,7 +38,7 @@ Public Class SelectionItemsState
     Public ReadOnly Property CurrentExpense() As DataRow
         Get
             ' Throws if CurrentRow is Nothing, so check IsSelected first.
-            Return Rows()(CurrentRow.Index)
+            Return CType(CurrentRow.SourceObject, DataRowView).Row
         End Get
     End Property
 
