@@ -58,7 +58,7 @@ Public Class ServiceCommand
 
                 Select Case name
                     Case Else
-                        MyBase.DoCommand(name)
+                        MyBase.DoCommand(name, params)
                 End Select
             Catch ex As Exception
                 OBVEVO.Common.Alert.ShowErrorBox(ex)
