@@ -32,7 +32,7 @@ Public Class SpouseSelectForm
             ' below.
             spouses = debtorContainer.spouses
         Catch ex As Exception
-            LOG.ErrorFormat("ошибка при получении списка супругов", ex)
+            LOG.Error("ошибка при получении списка супругов", ex)
         End Try
 
         For Each spouses_dep As Spouse In spouses
