@@ -44,11 +44,11 @@ Public Class StatedClaimForm
             Return
         End If
 
-        ' The "/" in the mask shows as the current culture's date separator, so this literal
-        ' matches an untouched field only where that separator is a dot. The date is saved even
-        ' when "not sent" is chosen, because disabling the box does not clear it.
-        If Not String.IsNullOrEmpty(Me.mtbDateSent.Text) AndAlso Me.mtbDateSent.Text <> "  .  ." Then
-            Me.claimRow.date_review_sent = CDate(Me.mtbDateSent.Text)
+        ' A field that does not parse as a date in the current culture is stored as null. The
+        ' date is saved even when "not sent" is chosen, because disabling the box does not clear it.
+        Dim dateSent As Date
+        If Date.TryParse(Me.mtbDateSent.Text, dateSent) Then
+            Me.claimRow.date_review_sent = dateSent
         Else
             Me.claimRow.Setdate_review_sentNull()
         End If
@@ -195,12 +195,12 @@ Public Class StatedClaimForm
             Return
         End If
 
-        ttHelp.Hide(Me)
+        ttHelp.Hide(control)
         ttHelp.Show(helpText, control)
     End Sub
 
     Private Sub HideHelp(ByVal sender As Object, ByVal e As EventArgs) Handles pbStatedClaimAmountHelp.MouseLeave
-        ttHelp.Hide(Me)
+        ttHelp.Hide(Me.pbStatedClaimAmountHelp)
     End Sub
 End Class
 End Namespace
