@@ -21,6 +21,7 @@ Public Class StatusCellViewer
         ' The cell text is read as a StatusRequest code and its description is drawn 3 px from the
         ' left.
         e.Graphics.DrawString(CodeAndDescriptionAttribute.GetDescriptionByCode(cell.Value.ToString(), GetType(OBVEVO.Data.StatusRequest)), cell.Font, selectedBrush, New PointF(originX + 3, originY))
+        selectedBrush.Dispose()
 
         Return True
     End Function
