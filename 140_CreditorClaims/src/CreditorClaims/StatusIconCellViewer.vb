@@ -36,6 +36,7 @@ Public Class StatusIconCellViewer
             Case Else
         End Select
 
+        selectedBrush.Dispose()
         Return True
 
     End Function
