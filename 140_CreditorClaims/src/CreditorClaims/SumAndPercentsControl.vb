@@ -10,7 +10,7 @@ Public Class SumAndPercentsControl
         Set(value As Font)
             MyBase.Font = value
             ' The percent label holds its own bold font, so copy the new font and keep it bold.
-            lblPercents.Font = New Font(value, FontStyle.Bold)
+            lblPercents.Font = New Font(MyBase.Font, FontStyle.Bold)
         End Set
     End Property
 
