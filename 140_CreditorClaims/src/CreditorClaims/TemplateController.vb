@@ -293,6 +293,7 @@ Public Class TemplateController
             Dim errorLog As New FormViewLog("Удаление пользовательского документа", errorFilename, False)
             errorLog.ShowDialog()
         End If
+        IO.File.Delete(errorFilename)
     End Sub
 
     ''' <summary>
@@ -331,10 +332,11 @@ Public Class TemplateController
             ' The list is reloaded before the record is read back for logging.
             DoCommand("Refresh")
 
-            Dim dsUsTmpl As DocumentDS = DocumentBO.GetById(MyState.CurrentTemplate.document_id)
+            Dim dsUsTmpl As DocumentDS = DocumentBO.GetById(dlg.DocumentID)
             Dim usRow As DocumentDS.DocumentRow = dsUsTmpl.Document.FirstOrDefault()
             If Not usRow Is Nothing Then
-                usRow.elems = MyState.CurrentTemplate.groupname
+                Dim grpRow As DocumentGroupValuesDS.DocumentGroupValuesRow = DocumentGroupValuesBO.GetRowByDocumentId(dlg.DocumentID)
+                If Not grpRow Is Nothing Then usRow.elems = grpRow.groupname
                 LogDocumentInfo(usRow, Logs.ActionType.CreateRecord)
             End If
 
