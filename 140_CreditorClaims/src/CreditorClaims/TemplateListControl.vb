@@ -79,8 +79,8 @@ Public Class TemplateListControl
 
 
     ''' <summary>
-    ''' Initialize reads ParentForm.Font, so this overload needs ParentForm to already be set when
-    ''' it runs.
+    ''' Initialize reads ParentForm.Font only when ParentForm is set, so with this overload the
+    ''' toolbar keeps its own font.
     ''' </summary>
     Public Sub New(ByVal procedureId As Guid, Optional ByVal AtachmentTypes As DocumentMode = DocumentMode.DocumentAdd)
         Me.New()
@@ -120,7 +120,9 @@ Public Class TemplateListControl
     ''' </summary>
     Public Sub Initialize(ByVal procedureId As System.Guid, Optional ByVal AtachmentTypes As DocumentMode = DocumentMode.DocumentAdd)
 
-        TemplateListToolBar.Font = Me.ParentForm.Font
+        If Me.ParentForm IsNot Nothing Then
+            TemplateListToolBar.Font = Me.ParentForm.Font
+        End If
 
         If AtachmentTypes = DocumentMode.DocumentAdd Then
             ToolBarHelper.SetUpToolBar(TemplateListToolBar, objController.AddModeActions, Me, (New IconList).GetType)
