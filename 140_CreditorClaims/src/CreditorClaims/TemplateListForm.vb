@@ -257,7 +257,7 @@ Public Class TemplateListForm
             _state.CurrentTemplate = Nothing
         Else
             Dim irow As DocumentGroupValuesDS.DocumentGroupValuesRow
-            irow = CType(_vDS.DocumentGroupValues.Rows(row.Index), DocumentGroupValuesDS.DocumentGroupValuesRow)
+            irow = CType(CType(row.SourceObject, System.Data.DataRowView).Row, DocumentGroupValuesDS.DocumentGroupValuesRow)
             _state.CurrentTemplate = irow
         End If
     End Sub
