@@ -53,6 +53,7 @@ Namespace CreditorClaims
             End If
 
             AddHandler Me.Load, AddressOf OnFormLoad
+            AddHandler Me.WebBrowser.PreviewKeyDown, AddressOf OnFormPreviewKeyDown
         End Sub
 
 #End Region
