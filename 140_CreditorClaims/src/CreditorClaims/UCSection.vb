@@ -106,7 +106,9 @@ Public Class UCSection
         ' The two match because the panel is docked at (0,0).
         If _SectionPresenter.IsCurrent Then
             ' Подсветка выбранного раздела
-            Me.DrawRoundedBorder(e.Graphics, New Pen(Theme.Instance.BorderColor), pnlHead.Bounds, Theme.Instance.HoverFillColor)
+            Using borderPen As New Pen(Theme.Instance.BorderColor)
+                Me.DrawRoundedBorder(e.Graphics, borderPen, pnlHead.Bounds, Theme.Instance.HoverFillColor)
+            End Using
 
         Else
 
@@ -216,7 +218,9 @@ Public Class UCSection
         path.AddArc(linearX, linearY, arc * 2, arc * 2, 180, 90)
         path.AddLine(linearX + arc, linearY, linearX + linearWidth, linearY)
 
-        graphics.FillPath(New System.Drawing.SolidBrush(fillColor), path)
+        Using fillBrush As New System.Drawing.SolidBrush(fillColor)
+            graphics.FillPath(fillBrush, path)
+        End Using
         ' The path is not closed. FillPath fills it as if it were closed, while DrawPath leaves
         ' the right edge unstroked.
         graphics.DrawPath(pen, path)
