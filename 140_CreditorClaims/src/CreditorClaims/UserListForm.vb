@@ -98,6 +98,7 @@ Public Class UserListForm
     End Sub
 
     Private Sub ctlList_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ctlList.DoubleClick
+        If Not Me.btnEdit.Enabled Then Exit Sub
         btnEdit_Click(Nothing, Nothing)
     End Sub
 
