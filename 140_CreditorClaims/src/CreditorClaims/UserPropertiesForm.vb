@@ -164,6 +164,8 @@ Public Class UserPropertiesForm
             Alert.ShowErrorBox(ex)
             ' Keeps the dialog open after a failed save so the entries are not lost.
             Me.DialogResult = Windows.Forms.DialogResult.None
+            Me.Cursor = Cursors.Default
+            Exit Sub
         End Try
 
         ' Renaming the signed-in user also refreshes the cached title.
