@@ -132,7 +132,7 @@ Public Class BuilderIconButton
     End Sub
 
     ''' <summary>
-    ''' Draws the icon over the base button face, centred by integer division: a 24 x 24 clip with a
+    ''' Draws the icon over the base button face, centred by integer division: a 24 x 24 client area with a
     ''' 16 x 16 icon puts it at 4, 4.
     ''' </summary>
     Protected Overrides Sub OnPaint(e As System.Windows.Forms.PaintEventArgs)
@@ -140,7 +140,7 @@ Public Class BuilderIconButton
 
         Dim img As Image = OBVEVO.UIBase.IconList.GetImage("builder.png")
 
-        e.Graphics.DrawImage(img, (e.ClipRectangle.Width - img.Width) \ 2, (e.ClipRectangle.Height - img.Height) \ 2)
+        e.Graphics.DrawImage(img, (Me.ClientRectangle.Width - img.Width) \ 2, (Me.ClientRectangle.Height - img.Height) \ 2)
     End Sub
 End Class
 
