@@ -76,6 +76,7 @@ Namespace CreditorClaims
                 ' The status appears both as a number and as an enum name, for example "503
                 ' ServiceUnavailable".
                 log.ErrorFormat("Ошибка при получении или обновлении рабочих календарей с Витрины данных. Адрес: {0}, Код ответа: {1} {2}", Url, CInt(StatusCode), StatusCode)
+                webResponse.Close()
             End If
         End Sub
 
