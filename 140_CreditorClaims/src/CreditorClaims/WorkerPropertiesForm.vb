@@ -120,7 +120,7 @@ Public Class WorkerPropertiesForm
 
         ' Sets the initial button state, since TextChanged may not have fired for every field yet.
         btnOk.Enabled = Validated()
-        btnContinue.Visible = True
+        btnContinue.Visible = _isNewWorker OrElse _worker IsNot Nothing
         btnContinue.Enabled = False
 
     End Sub
@@ -360,6 +360,19 @@ Public Class WorkerPropertiesForm
             ' Continue is enabled only for new workers (see txt_TextChanged), so this always
             ' inserts.
             BO.WorkerBO.Create(_ds)
+
+            Dim mpdsMngPr As ManagerProcedureDS = Nothing
+            Dim mprowMngPr As ManagerProcedureDS.ManagerProcedureRow = Nothing
+            If _managerProcedureID <> Guid.Empty Then
+                mpdsMngPr = BO.ManagerProcedureBO.GetByManProcId(_managerProcedureID)
+                If mpdsMngPr.ManagerProcedure.Count > 0 Then
+                    mprowMngPr = mpdsMngPr.ManagerProcedure(0)
+                    If New Guid() {DBCommon.GetGuid(ManagerProcedureType.ObservationNew), DBCommon.GetGuid(ManagerProcedureType.AbsentDebtorNew), _
+                        DBCommon.GetGuid(ManagerProcedureType.ExternalManagementNew), DBCommon.GetGuid(ManagerProcedureType.CompetitiveProceedingsNew)}.Contains(mprowMngPr.procedure_id) Then
+                        CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.WorkersCreate, Nothing)
+                    End If
+                End If
+            End If
 
 
             If _isNewWorker Then
