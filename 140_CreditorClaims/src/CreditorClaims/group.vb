@@ -140,7 +140,7 @@ Public Class SectionGroup
 	End Sub
 
 	Private Sub group_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
-		If (e.X < SplitterBase) Then
+		If (e.X < SplitterLocal) Then
 			ExecuteCommand()
 		Else
 			DoClick(ClickSource.MouseOrKeyboard)
@@ -169,8 +169,8 @@ Public Class SectionGroup
 						infoManager.Add(item)
 						tool.Items.Add(item)
 					Next
-					' The tool paints its text from Tag, which holds the second child's text.
-					tool.Tag = tool.Items(1).Text
+					' The tool paints its text from Tag, which holds the second child's text, or the only child's.
+					tool.Tag = tool.Items(Math.Min(1, tool.Items.Count - 1)).Text
 					Me.Items.Add(tool)
 					Continue For
 				End If
