@@ -107,11 +107,13 @@ Public Class NavigationTask
         End If
         Cursor = Cursors.Default
     End Sub
+    Private Shared ReadOnly regularTaskFont As New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
+    Private Shared ReadOnly boldTaskFont As New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
     Public Sub ApplyRegularFont()
-        Me.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
+        Me.Font = regularTaskFont
     End Sub
     Public Sub ApplyBoldFont()
-        Me.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
+        Me.Font = boldTaskFont
     End Sub
 
     Private Sub PrepareToolItem()
