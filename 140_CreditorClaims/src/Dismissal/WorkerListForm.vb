@@ -186,8 +186,8 @@ Public Class WorkerListForm
     ''' </summary>
     Private Sub CreateGenerageRequestMenu()
         Dim proc = ManagerProcedureBO.GetByManProcId(m_State.ManProcID)
-        ' With a null procedure_id the menu keeps its designer visibility. Row 0 must exist.
-        If Not proc.ManagerProcedure(0).Isprocedure_idNull Then
+        ' With no procedure row or a null procedure_id the menu keeps its designer visibility.
+        If proc.ManagerProcedure.Count > 0 AndAlso Not proc.ManagerProcedure(0).Isprocedure_idNull Then
             Dim procId = proc.ManagerProcedure(0).procedure_id
             Dim defaultTypes = {
                 DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew),
@@ -382,8 +382,8 @@ Public Class WorkerListForm
             Return
         End If
 
-        ' This relies on the grid row index matching the row's position in m_ds.Worker.
-        Dim dRow As WorkerDS.WorkerRow = CType(m_ds.Worker.Rows(row.Index), WorkerDS.WorkerRow)
+        ' The table row is found by the grid row's worker_id, so grid sorting does not matter.
+        Dim dRow As WorkerDS.WorkerRow = GetWorkerRow(m_ds.Worker, row)
         m_State.CurrentWorker = dRow
 
     End Sub
@@ -396,10 +396,10 @@ Public Class WorkerListForm
 
             For Each row As Xceed.Grid.DataRow In WorkerGrid.Grid.SelectedRows
 
-                ' As in currentWorkerChanged, this relies on the grid row index matching the
-                ' position in the DataSource table. SelectedRows holds DataRow objects that
-                ' btnRegClaim_Click casts to WorkerRow.
-                arrRow.Add(CType(WorkerGrid.Grid.DataSource, DataTable).Rows(row.Index))
+                ' As in currentWorkerChanged, the table row is found by the grid row's
+                ' worker_id. SelectedRows holds DataRow objects that btnRegClaim_Click casts
+                ' to WorkerRow.
+                arrRow.Add(GetWorkerRow(CType(WorkerGrid.Grid.DataSource, DataTable), row))
             Next
 
             m_State.SelectedRows = arrRow
@@ -408,6 +408,11 @@ Public Class WorkerListForm
 
 
     End Sub
+
+    Private Shared Function GetWorkerRow(ByVal table As DataTable, ByVal gridRow As Xceed.Grid.DataRow) As WorkerDS.WorkerRow
+        Dim id As Guid = DirectCast(gridRow.Cells("worker_id").Value, Guid)
+        Return table.Rows.Cast(Of WorkerDS.WorkerRow)().FirstOrDefault(Function(r) r.worker_id = id)
+    End Function
 
     Public Sub ImportFromClipboard(clipboardText As String)
         '  После вставки данных из табличного процессора в буфер обмена, в переменной clipboardText, будет хранится текст.
@@ -463,7 +468,10 @@ Public Class WorkerListForm
             End If
 
             ' Пропускаем уже импортированные строки
-            If PendingImports.Any(Function(item) item.ToString() = worker.ToString()) Then Continue For
+            If PendingImports.Any(Function(item) item.ToString() = worker.ToString()) Then
+                duplicate += 1
+                Continue For
+            End If
 
             ' Пропускаем дубликаты
             If InfoTexts.Any(Function(item) item.ToString() = worker.ToString()) Then
@@ -472,7 +480,10 @@ Public Class WorkerListForm
             End If
 
             ' Пропускаем работников, которые уже есть в списке
-            If m_ds.Worker.Any(Function(row) String.Format("{0} {1} {2}", row.lastname, row.firstname, row.middlename).Trim() = worker.ToString()) Then Continue For
+            If m_ds.Worker.Any(Function(row) String.Format("{0} {1} {2}", row.lastname, row.firstname, row.middlename).Trim() = worker.ToString()) Then
+                duplicate += 1
+                Continue For
+            End If
 
             InfoTexts.Add(worker)
             If worker.HasError Then
@@ -501,9 +512,8 @@ Public Class WorkerListForm
                             + "Пожалуйста , скопируйте в буфер обмена данные в табличном виде" & vbNewLine _
                             + "для импорта и повторите попытку." & vbNewLine & vbNewLine + m_importInstructionWorkers)
         Else
-            ' addedCount comes from line counts, not from InfoTexts.Count. Lines skipped at the
-            ' two Continue For checks without a counter (already pending, already in the list) are
-            ' not subtracted.
+            ' addedCount comes from line counts, not from InfoTexts.Count. Lines already pending or
+            ' already in the list are counted as duplicates and subtracted.
             Dim addedCount As Integer = iProcessedLinesCount - duplicate - processedOrEmpty
             Dim totalCount = prevWorkersCount + addedCount
 
@@ -847,7 +857,7 @@ Public Class WorkerListForm
         Private Function GetStatusImage(ByVal cell As Cell) As Image
             Dim result As Image
             Dim gridRow As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-            Dim workerRow As WorkerDS.WorkerRow = CType(CType(cell.GridControl.DataSource, DataTable).Rows(gridRow.Index), WorkerDS.WorkerRow)
+            Dim workerRow As WorkerDS.WorkerRow = GetWorkerRow(CType(cell.GridControl.DataSource, DataTable), gridRow)
             ' The error icon takes priority over the ok icon for imported rows.
             If workerRow._has_error Then
                 result = ExcelErrorImg
