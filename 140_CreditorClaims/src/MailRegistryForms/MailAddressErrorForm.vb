@@ -92,6 +92,13 @@ Partial Class MailAddressErrorForm
         pictureCustom.Image = _iconImage
     End Sub
 
+    Private Sub MailAddressErrorForm_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        If _iconImage IsNot Nothing Then
+            _iconImage.Dispose()
+            _iconImage = Nothing
+        End If
+    End Sub
+
     ''' <summary>
     ''' Сгенерировать текст ошибки
     ''' </summary>
@@ -144,18 +151,17 @@ Partial Class MailAddressErrorForm
     ''' Задать высоту формы
     ''' </summary>
     Private Sub _setFormHeigth()
-        ' Width is fixed to the label's client width. A height of 0 with WordBreak lets the text
-        ' wrap to whatever height it needs.
-        Dim errorTextSize As Size = TextRenderer.MeasureText(lblAddressError.Text, lblAddressError.Font, New Size(lblAddressError.ClientSize.Width, 0), TextFormatFlags.WordBreak)
+        ' Width is fixed to the label's width. A height of 0 lets the text wrap to whatever height
+        ' it needs; the label measures with its own rendering, border and padding included.
+        Dim errorTextSize As Size = lblAddressError.GetPreferredSize(New Size(lblAddressError.Width, 0))
 
-        ' The new height is the fixed part plus the measured text plus the label's border (Height
-        ' minus ClientSize.Height). For example, with a base of 74, text of 120 and no border, the
-        ' form gets 194.
-        Me.Height = _heightWithoutLabelText + errorTextSize.Height + (lblAddressError.Height - lblAddressError.ClientSize.Height)
+        ' The new height is the fixed part plus the label's preferred height. For example, with a
+        ' base of 74 and a label height of 120, the form gets 194.
+        Me.Height = _heightWithoutLabelText + errorTextSize.Height
 
         ' This is set after the form height because the label is anchored on all sides, and the
         ' height change stretches it too.
-        lblAddressError.ClientSize = errorTextSize
+        lblAddressError.Height = errorTextSize.Height
     End Sub
 
     Private Sub lblAddressError_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblAddressError.LinkClicked
