@@ -748,6 +748,7 @@ Public Class MailOutForm
 
         If _envelope.transaction_id = Guid.Empty Then
             linkPostTransaction.Text = noTransText
+            Return
         End If
 
         Dim accountTransactions = BO.AccountTransactionBO.GetById(_envelope.transaction_id, Nothing)
@@ -950,7 +951,7 @@ Public Class MailOutForm
 
                     End If
 
-                    If adjoiningNotInReportIncomings.Count > 0 Then
+                    If adjoiningNotInReportIncomings.Count > 1 Then
 
                         If measureExcluded And Not otherExcluded Then
                             notificationText = "Внимание! Связанные входящие не отобразятся в отчете АУ в таблице «Меры по обеспечению сохранности имущества должника»"
@@ -1150,7 +1151,9 @@ Public Class MailOutForm
                             filesAsBytes = evrono.[Module].FilePreview(item.FullFilePath)
                             If filesAsBytes IsNot Nothing Then
                                 Using ms As New MemoryStream(filesAsBytes)
-                                    previewImage = CType(System.Drawing.Image.FromStream(ms), Bitmap)
+                                    Using img = System.Drawing.Image.FromStream(ms)
+                                        previewImage = New Bitmap(img)
+                                    End Using
                                 End Using
                                 PreviewBox.Image = previewImage
                                 btnEVRONO.Visible = True
@@ -1660,7 +1663,9 @@ Public Class MailOutForm
             Return
         End If
 
-        Dim linkedMailInId = _mail_outDS.MailIn.FirstOrDefault.mail_id
+        Dim linkedMailInRow = _mail_outDS.MailIn.FirstOrDefault(Function(r) r.mail_id = _mailInId OrElse (Not r.Isreply_idNull AndAlso r.reply_id = _mailId))
+        If linkedMailInRow Is Nothing Then Return
+        Dim linkedMailInId = linkedMailInRow.mail_id
         Using mailInForm As New MailInPropsForm(_manprocId, linkedMailInId, _usageRole, _mailId, False)
             mailInForm._formSettings = New MailInPropsForm.FormSettings2()
             mailInForm._formSettings.AddFlag(MailInPropsForm.FormMode.ReadOnlyForm)
