@@ -432,6 +432,11 @@ Public Class MailPropertiesForm
             Dim target As ItemListFile = CType(lstItems.SelectedItem, ItemListFile)
             If _addedFiles.Contains(target) Then
                 _addedFiles.Remove(target)
+                Dim addedText As String = "файл с именем " & target.FileName & ", расположен: " & target.FilePath
+                Dim addedPos As Integer = _addedAttachments.IndexOf(addedText)
+                If addedPos >= 0 Then
+                    _addedAttachments = _addedAttachments.Remove(addedPos, addedText.Length)
+                End If
             Else
                 If Not Alert.YesNo(Me, String.Format("Удалить файл {0} из файлового хранилища?", CType(lstItems.SelectedItem, ItemListFile).FileName)) Then
                     Exit Sub
@@ -440,10 +445,10 @@ Public Class MailPropertiesForm
                 ' Cancel afterwards does not bring it back. Files added in this session are only
                 ' dropped from the pending list.
                 IO.File.Delete(target.FullFilePath)
+                _deletedAttachments &= target.FullFilePath
             End If
 
             lstItems.Items.Remove(target)
-            _deletedAttachments &= target.FullFilePath
 
         End If
     End Sub
@@ -463,7 +468,7 @@ Public Class MailPropertiesForm
             Alert.ShowErrorBox(ex)
             Exit Sub
         End Try
-        Dim fileDialog As New OpenFileDialog()
+        Using fileDialog As New OpenFileDialog()
         fileDialog.Multiselect = True
         If fileDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
             ' Files are only queued here. They are copied into the case folder when OK saves the
@@ -478,6 +483,7 @@ Public Class MailPropertiesForm
             lstItems.SelectedIndex = lstItems.Items.Count - 1
             lstItems.Focus()
         End If
+        End Using
     End Sub
 
     Private Sub lblDelete_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblDelete.MouseEnter
