@@ -611,7 +611,7 @@ Partial Public Class MailRegistryForm
             If mult Then
                 _commonEnvelopeType = "MULTIPLE"
                 cmbTypeEnvelope.SelectedValue = "MULTIPLE"
-            Else
+            ElseIf groupResult.Any() Then
                 _commonEnvelopeType = groupResult(0).Key
                 cmbTypeEnvelope.SelectedValue = groupResult(0).Key
             End If
@@ -633,7 +633,7 @@ Partial Public Class MailRegistryForm
         If groupResult.Count() > 1 Then
             _commonWeight = -1
             txtWeightType.Text = String.Empty
-        Else
+        ElseIf groupResult.Any() Then
             _commonWeight = groupResult(0).Key
             txtWeightType.Text = groupResult(0).Key.ToString()
         End If
