@@ -192,14 +192,20 @@ Namespace MailRegistryForms
         ''' Обновление информации о количстве адресатов
         ''' </summary>
         Private Sub UpdateTotals()
-            Dim recipientsCount As Integer = _mailOutDataSet.MailOut.Count
+            Dim recipientsCount As Integer =
+                    (From row As MailOutDS.MailOutRow In _mailOutDataSet.MailOut
+                     Where row.RowState <> DataRowState.Deleted).Count()
 
-            ' Picks the Russian plural form from the last digit: 1 gives "адресат", 2 to 4 give
+            ' Picks the Russian plural form from the last digit: 1 (but not 11) gives "адресат", 2 to 4 give
             ' "адресата", everything else gives "адресатов". Example: 3 gives "3 адресата", 7
             ' gives "7 адресатов".
             Select Case recipientsCount Mod 10
                 Case 1
-                    lblRecipientsCount.Text = recipientsCount.ToString & " адресат"
+                    If recipientsCount Mod 100 = 11 Then
+                        lblRecipientsCount.Text = recipientsCount.ToString & " адресатов"
+                    Else
+                        lblRecipientsCount.Text = recipientsCount.ToString & " адресат"
+                    End If
                 Case 2 To 4
                     ' Numbers ending in 12 to 14 take the "адресатов" form, so 13 gives "13
                     ' адресатов" while 23 gives "23 адресата".
@@ -701,6 +707,7 @@ Namespace MailRegistryForms
                 ' The shipping point is remembered as the default only while no online batch
                 ' exists and the selection has a non-empty address.
                 If Not hasPostBatchName() AndAlso
+                   cbOps.SelectedItem IsNot Nothing AndAlso
                    Not String.IsNullOrEmpty(DirectCast(cbOps.SelectedItem, UserShippingPoint).OperatorPostAddress) Then
                     Settings.Instance.AMailRegistryShippingPoint = DirectCast(cbOps.SelectedItem, UserShippingPoint).OperatorPostAddress
                 End If
