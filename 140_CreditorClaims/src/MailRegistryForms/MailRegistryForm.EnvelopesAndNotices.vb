@@ -536,7 +536,7 @@ Namespace MailRegistryForms
         End Sub
 
         ''' <summary>
-        ''' Any failure inside the Try is reported as an invalid identifier, not only a bad cast.
+        ''' Any failure inside the Try is shown to the user with its error, not only a bad cast.
         ''' This includes the statistics call and EditMailRow. A DBNull id also fails the unboxing
         ''' to Guid.
         ''' </summary>
@@ -548,8 +548,8 @@ Namespace MailRegistryForms
                     DMStatisticSections.ManagerPrint, Nothing)
 
                 EditMailRow(idStr)
-            Catch
-                Throw New ArgumentException("Невалидный идентификатор исходящего")
+            Catch ex As Exception
+                Alert.Error(Me, "Произошла ошибка при открытии исходящего.", ex)
             End Try
         End Sub
 
@@ -628,6 +628,7 @@ Namespace MailRegistryForms
 
                 Dim editAddressesDlg = New MailOutForm(_manprocId, mailId, WorkspaceState.CurrentUser.Id, Nothing, False, False, Nothing, 0)
                 Dim dlgResult As DialogResult = editAddressesDlg.ShowDialog(Me)
+                editAddressesDlg.Dispose()
 
                 If dlgResult = Windows.Forms.DialogResult.OK Then
 
