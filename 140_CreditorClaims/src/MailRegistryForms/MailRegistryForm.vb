@@ -73,9 +73,9 @@ Namespace MailRegistryForms
             ' Finally makes the base Dispose run even when releasing _autocomplete or _components
             ' throws.
             Try
-                ' _autocomplete is released whether disposing is True or False, unlike _components
+                ' _autocomplete is released only when disposing is True, like _components
                 ' below.
-                If _autocomplete IsNot Nothing Then
+                If disposing AndAlso _autocomplete IsNot Nothing Then
                     _autocomplete.Dispose()
                 End If
                 ' _components is touched only when disposing is True; it holds the container-owned
