@@ -102,7 +102,7 @@ Partial Public Class MailRegistryForm
             str &= ", изменено название с " & _currentRegistryRow.registry_name & " на " & txtDocumentName.Text
             _hasAttachments = True
         End If
-        If ValidationContext.DateIsValid(mtbSendDate, False) AndAlso Not _currentRegistryRow.Issend_dateNull AndAlso _currentRegistryRow.send_date.Equals(CType(mtbSendDate.Text, Object)) Then
+        If ValidationContext.DateIsValid(mtbSendDate, False) AndAlso Not _currentRegistryRow.Issend_dateNull AndAlso _currentRegistryRow.send_date.Date = CDate(mtbSendDate.Text).Date Then
             str &= ", дата отправки " & mtbSendDate.Text
         ElseIf Not _currentRegistryRow.Issend_dateNull AndAlso ValidationContext.DateIsValid(mtbSendDate, False) Then
             str &= ", изменена дата отправки с " & _currentRegistryRow.send_date.ToShortDateString & " на " & mtbSendDate.Text
@@ -114,7 +114,7 @@ Partial Public Class MailRegistryForm
         If _currentRegistryRow.notes.Equals(txtNotes.Text) Then
             str &= ", " & txtNotes.Text
         Else
-            str &= ", изменены заметки " & _currentRegistryRow.registry_name & " на " & txtNotes.Text
+            str &= ", изменены заметки " & _currentRegistryRow.notes & " на " & txtNotes.Text
             _hasAttachments = True
         End If
         ' _addedAttachment and _noReturnText must not be Nothing here, since Equals is called on
