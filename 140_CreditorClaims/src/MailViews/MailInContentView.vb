@@ -113,10 +113,10 @@ Public Class MailOutContentView
     End Sub
 
     ''' <summary>
-    ''' This relies on the grid row index matching the row's position in the bound DataTable.
+    ''' The typed row is taken from the grid row's bound source object.
     ''' </summary>
     Private Sub Grid_AddingDataRow(ByVal sender As Object, ByVal e As Xceed.Grid.AddingDataRowEventArgs)
-        Dim drv As MailOutRow = CType(CType(ContentViewGrid.Grid.DataSource, DataTable).Rows(e.DataRow.Index), MailOutRow)
+        Dim drv As MailOutRow = CType(CType(e.DataRow.SourceObject, DataRowView).Row, MailOutRow)
         ' Later checks override earlier ones. Evrono wins over a reply, and a reply (gray) wins
         ' over a return (red) or the black default.
         If drv.is_return Then
@@ -149,14 +149,14 @@ Public Class MailOutContentView
 End Class
 
 ''' <summary>
-''' Paints the row's mail_number text into the cell, looking the row up by the same index rule as
+''' Paints the row's mail_number text into the cell, looking the row up by the same source object rule as
 ''' Grid_AddingDataRow.
 ''' </summary>
 Public Class MailNumberCellViewer
     Inherits OBVEVO.UIBase.ViewRowBase
     Public Overrides Function PaintCellValue(ByVal e As Xceed.Grid.GridPaintEventArgs, ByVal cell As Xceed.Grid.Cell) As Boolean
         Dim PN As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-        Dim mailRow As MailOutRow = CType(CType(cell.GridControl.DataSource, DataTable).Rows(PN.Index), MailOutRow)
+        Dim mailRow As MailOutRow = CType(CType(PN.SourceObject, DataRowView).Row, MailOutRow)
         Paint(e, cell, mailRow.mail_number)
         Return True
     End Function
@@ -185,7 +185,7 @@ Public Class MailStatusCellViewer
 
     Public Overrides Function PaintCellValue(ByVal e As Xceed.Grid.GridPaintEventArgs, ByVal cell As Xceed.Grid.Cell) As Boolean
         Dim PN As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-        Dim row As MailOutRow = CType(CType(cell.GridControl.DataSource, DataTable).Rows(PN.Index), MailOutRow)
+        Dim row As MailOutRow = CType(CType(PN.SourceObject, DataRowView).Row, MailOutRow)
 
         ' A null status returns False before the lookup, so no text or colour is set for that
         ' cell.
