@@ -259,11 +259,13 @@ Namespace OBVEVO
                     End If
 
                     ' Only http and https URLs are opened in the default browser. processed is
-                    ' never set here, so the unknown-function reply is still sent afterwards.
+                    ' set only when a URL is opened.
                     Case "trade-etp.open"
                         Dim url As String = Nothing
                         If method = "GET" AndAlso urlGetParam.TryGetValue("url", url) AndAlso url IsNot Nothing AndAlso (url.StartsWith("http://") OrElse url.StartsWith("https://")) Then
                             Process.Start(url)
+
+                            processed = True
                         End If
                 End Select
 
@@ -363,7 +365,7 @@ Namespace OBVEVO
         End Function
 
         ''' <summary>
-        ''' Set on the UI thread when a reconnect starts, and cleared in OnNavigationCompleted.
+        ''' Set when a reconnect is requested, and cleared in OnNavigationCompleted.
         ''' </summary>
         Private reconnectingToRetp As Boolean = False
 
@@ -372,9 +374,9 @@ Namespace OBVEVO
             ' While a reconnect navigation is pending, further requests are ignored.
             If (reconnectingToRetp = False) Then
                 ' The call can arrive off the UI thread, so the navigation is posted to the
-                ' top-level form's thread. The flag is set only when the posted delegate runs.
+                ' top-level form's thread. The flag is set before the delegate is posted.
+                reconnectingToRetp = True
                 browser.TopLevelControl.BeginInvoke(Sub()
-                                                        reconnectingToRetp = True
                                                         NavigateToPageByConditions()
                                                     End Sub)
             End If
