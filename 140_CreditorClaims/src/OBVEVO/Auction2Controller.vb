@@ -422,7 +422,11 @@ Namespace OBVEVO
 		End Sub
 
 		Private Async Sub InvokeBrowserCode(webView As UCWebView2Container, scriptName As String, ParamArray args As Object())
-			Await webView.InvokeScript(scriptName, args)
+			Try
+				Await webView.InvokeScript(scriptName, args)
+			Catch eEx As Exception
+				_log.Error("Раздел торгов RETP - Произошла ошибка при вызове скрипта в браузере.", eEx)
+			End Try
 		End Sub
 
 		''' <summary>
