@@ -106,7 +106,7 @@ Friend NotInheritable Class DataUtils
 
         AddCreditorClaimItems(comboBox, managerProcId, 3, 1, CStr(IIf(isFourthQueue, "4", "3")) & "-я очередь. Требования, обеспеченные залогом", includeOnly)
         AddCreditorClaimItems(comboBox, managerProcId, 43, 1, "За реестром. 3-я очередь. Требования, обеспеченные залогом", includeOnly)
-        AddCreditorClaimItems(comboBox, managerProcId, 44, 1, "За реестром, 4-я очередь. Требования, не обеспеченные залогом", includeOnly)
+        AddCreditorClaimItems(comboBox, managerProcId, 44, 1, "За реестром, 4-я очередь. Требования, обеспеченные залогом", includeOnly)
         AddCreditorClaimItems(comboBox, managerProcId, 50, 1, "Перед ликвид. квотой 3-я очередь. Требования, обеспеченные залогом", includeOnly)
     End Sub
 
@@ -361,6 +361,7 @@ Friend NotInheritable Class DataUtils
                 End If
             Next
         Catch ex As Exception
+            Throw
 
         End Try
 
