@@ -308,7 +308,7 @@ Partial Public Class ElectroSKContentView
         ' permission in the project group decides.
         If Not Common.g_IsEnterprise Then Return True
 
-        Dim operationName As String = Global.GARTARO.Common.CS.AppCommands.CommonEmployer.Create
+        Dim operationName As String = operation
         Return Global.GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, operationName)
     End Function
 End Class
