@@ -221,6 +221,7 @@ Namespace OBVEVO.ServiceAdmin
                 End If
 
                 'проверка рабочих баз
+                Dim replicaAccepted As Boolean = False
                 Try
                     ' The replica check runs only for Access connections and reads only the first
                     ' ReplicaBase row.
@@ -234,6 +235,7 @@ Namespace OBVEVO.ServiceAdmin
                                     ' After the user accepts losing synchronisation, the
                                     ' unsynchronised count for that replica is set to zero before
                                     ' the update wizard runs.
+                                    replicaAccepted = True
                                     com = DB.g_Connection.CreateCommand()
                                     com.CommandText = "UPDATE ReplicaBase SET replicaBase_Count = ? WHERE replica_id = ?"
                                     Dim param As IDbDataParameter
@@ -258,8 +260,12 @@ Namespace OBVEVO.ServiceAdmin
                     End If
                 Catch ex As Exception
                     ' A failing replica check is only logged, and the flow continues to the normal
-                    ' confirmation below.
+                    ' confirmation below. A failure after the user accepted the update ends it here.
                     LogManager.GetLogger(GetType(AdminController)).Error(ex)
+                    If replicaAccepted Then
+                        Alert.ShowErrorBox(ex)
+                        Return False
+                    End If
                 End Try
 
                 ' Count is the number of list entries, which DoUserListDB shows one per computer.
