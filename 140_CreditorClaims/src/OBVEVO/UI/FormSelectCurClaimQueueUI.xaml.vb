@@ -10,7 +10,7 @@ Namespace OBVEVO.UI
 ''' </summary>
 Public Class FormSelectCurClaimQueueUI
 
-    Private SelectedQueue As Byte = 3
+    Private SelectedQueue As Byte = 15
     Private SelectedPart As Byte = 2 ' 2 - Физические лица
     Private IsPhysical As Boolean ' Физическое лицо или юрлицо
     Private LastSelectedRadioButton As RadioButton = Nothing
@@ -33,7 +33,7 @@ Public Class FormSelectCurClaimQueueUI
             ' Видимость 5 очереди
             SetVisibleFifthQ(Visibility.Collapsed)
             ' Последний выбранный пункт
-            LastSelectedRadioButton = RbFifthQueue
+            LastSelectedRadioButton = RbFourthQueue
             ' Очереди
             LinkFirstQueue.ToolTip = "Алименты; судебные расходы; вознаграждение АУ; иные обязательные расходы на процедуру"
             LinkSecondQueue.ToolTip = "Заработная плата"
@@ -54,6 +54,7 @@ Public Class FormSelectCurClaimQueueUI
 
         ' Изменить толщину шрифта у очереди по умолчанию
         SetBoldOrNormalWeight(LastSelectedRadioButton.Tag.ToString, FontWeights.Bold)
+        SetQueue(LastSelectedRadioButton.Tag.ToString)
     End Sub
 
     Private Sub MeKeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
