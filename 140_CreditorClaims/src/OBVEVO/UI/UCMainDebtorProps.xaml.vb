@@ -20,10 +20,11 @@ Partial Public Class UCMainDebtorProps
         CType(UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart( _
             Global.Interop.Datamart.DMStatisticSections.MainToolbarDebtorProps, Nothing)
 
-        Dim eDebtorProps As New DebtorForm(AMAState.ManProcId)
-        eDebtorProps.ShowDialog()
+        Using eDebtorProps As New DebtorForm(AMAState.ManProcId)
+            eDebtorProps.ShowDialog()
 
-        RefreshControls(eDebtorProps)
+            RefreshControls(eDebtorProps)
+        End Using
 
         Analytics.GoogleAnalytics.Instance.SendAction("Должник", "Click", "Верхняя панель")
     End Sub
