@@ -213,8 +213,8 @@ Namespace OBVEVO.UI
 
             Dim importMenuCommands As New List(Of UIActionBase)
             ' Computed once while building the menu rather than as a lambda, so every Excel import
-            ' item keeps this value until the next Refresh. Guest mode is not part of it.
-            Dim IsEnabledImportStandart As Boolean = (HasFullAccess AndAlso Controller.EnabledCommand(AppMenuCommands.Import.StandartForms.MassaObject))
+            ' item keeps this value until the next Refresh. Guest mode disables it.
+            Dim IsEnabledImportStandart As Boolean = (HasFullAccess AndAlso Not WorkspaceState.IsGuest AndAlso Controller.EnabledCommand(AppMenuCommands.Import.StandartForms.MassaObject))
 
             Dim importFromExcelUniversalSubMenuCommands As New List(Of UIActionBase) From
             {
