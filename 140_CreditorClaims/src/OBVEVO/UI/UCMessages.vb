@@ -163,6 +163,12 @@ Public Class UCNotificationState
 		End If
 	End Sub
 
+	Private Sub RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles _worker.RunWorkerCompleted
+		If e.Error IsNot Nothing Then
+			MessageBox.Show(e.Error.Message)
+		End If
+	End Sub
+
 	Private Sub InitMessages()
 		' RunWorkerAsync throws while the worker is busy. Pumping messages lets the cancelled run
 		' finish before the restart.
