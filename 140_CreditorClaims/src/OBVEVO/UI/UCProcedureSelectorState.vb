@@ -199,10 +199,10 @@ Public Class UCProcedureSelectorState
             _procedures.Add(procedureItem)
         Next
         If _procedures.Count = 0 Then
-            ' Placeholder choice when nothing is shown: if the closed count is at least the loaded
-            ' count (e.g. 3 closed, archived hidden, 0 loaded), it reads as "all closed";
+            ' Placeholder choice when nothing is shown: if nothing is loaded at all
+            ' (e.g. 3 closed, archived hidden, 0 loaded), it reads as "all closed";
             ' otherwise the search found nothing.
-            If _countOfClosedProcs >= _allProcedures.Count Then
+            If _allProcedures.Count = 0 Then
                 _procedures.Add(New AllProceduresIsClosedItem())
             Else
                 _procedures.Add(New SearchEmptyProcedureItem)
@@ -248,6 +248,8 @@ Public Class UCProcedureSelectorState
                         ' hidden closed one or one without permission; handled below.
                         _currentProcedure = _allProcedures.FirstOrDefault(Function(item) item.Id = AMAState.ManProcId)
                     End If
+                Else
+                    _currentProcedure = Nothing
                 End If
 
                 ' Also reached when no procedures are loaded but closed ones exist, so the "select
