@@ -15,12 +15,14 @@ Namespace OBVEVO.UI
         ''' </summary>
         Protected Overrides Function MeasureOverride(ByVal availableSize As System.Windows.Size) As System.Windows.Size
             Dim totalWidth As Double = 0
+            Dim maxHeight As Double = 0
             For index As Integer = Children.Count - 1 To 0 Step -1
                 Dim child As UIElement = Children(index)
                 child.Measure(New System.Windows.Size(Math.Max(availableSize.Width - totalWidth, 0), availableSize.Height))
                 totalWidth += child.DesiredSize.Width
+                maxHeight = Math.Max(maxHeight, child.DesiredSize.Height)
             Next
-            Return New System.Windows.Size(totalWidth, availableSize.Height)
+            Return New System.Windows.Size(totalWidth, If(Double.IsInfinity(availableSize.Height), maxHeight, availableSize.Height))
         End Function
 
         ''' <summary>
