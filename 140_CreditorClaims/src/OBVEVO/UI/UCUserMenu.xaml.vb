@@ -24,6 +24,7 @@ Public Class UCUserMenu
         ' Assigning DataContext after the properties are set means the bindings see the finished
         ' title and list. The setters here raise no change notification, so a value set later is
         ' not pushed by them.
+        Me.DataContext = Nothing
         Me.DataContext = Me
     End Sub
 
@@ -251,18 +252,21 @@ Public Class UCUserMenu
     Public Sub InitElrolor()
         SetElrolorMenuItems()
         MenuTitle = "ЕФРСБ"
+        Me.DataContext = Nothing
         Me.DataContext = Me
     End Sub
 
     Public Sub InitArbitr()
         SetArbitrMenuItmes()
         MenuTitle = "Арбитр"
+        Me.DataContext = Nothing
         Me.DataContext = Me
     End Sub
 
     Public Sub InitAUCommunity()
         SetAUCommunityMenuItems()
         MenuTitle = "Сообщество"
+        Me.DataContext = Nothing
         Me.DataContext = Me
     End Sub
 
