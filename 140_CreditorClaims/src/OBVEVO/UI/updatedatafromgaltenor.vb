@@ -16,8 +16,9 @@ Public Class updateDataFromGalteNor
     Public Sub btnUpdateDataFromGalteNor_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         ' With no case open, ManProcId is empty and the click does nothing.
         If AMAState.ManProcId.Equals(Guid.Empty) Then Return
-        Dim form As New DataExchangeForm(AMAState.ManProcId)
-        form.ShowDialog(AMAState.MainForm)
+        Using form As New DataExchangeForm(AMAState.ManProcId)
+            form.ShowDialog(AMAState.MainForm)
+        End Using
     End Sub
 
 
