@@ -200,7 +200,7 @@ Public Class SroPropsForm
                          End Function)
         t.ContinueWith(Sub(completed)
 
-                           If Not Me.IsDisposed OrElse Not Me.Disposing Then
+                           If Not Me.IsDisposed AndAlso Not Me.Disposing Then
                                If completed.Result IsNot Nothing Then
                                    WebViewHost.InvokeExternalObjectFail(requestId, completed.Result.Message)
                                Else
@@ -292,11 +292,12 @@ Public Class SroPropsForm
     Private Sub BeginGetSroDataByTitle(requestId As Guid, shortName As String)
         Task.Run(
             Function()
-                ' Matching is by exact short name, and the first match wins. With no match the
+                ' Matching is by the exact name shown in the page list (the short name, or the full
+                ' name when the short one is empty), and the first match wins. With no match the
                 ' page receives "null". If the list was never loaded, the loop throws and the page
                 ' gets that exception's message.
                 For Each sro In _sroList
-                    If sro.Сокращённое_наименование = shortName Then
+                    If If(Not String.IsNullOrEmpty(sro.Сокращённое_наименование), sro.Сокращённое_наименование, sro.Наименование) = shortName Then
 
                         Dim result = New SroProps.SroRecord
                         With sro
@@ -417,17 +418,15 @@ Public Class SroPropsForm
                 row.member_no = Me._sroProps.Organization.MemberNo
 
                 row.sro_address_json = JsonConvert.SerializeObject(Me._sroProps.Organization.Address)
-                ' If Address is Nothing, this line throws. The error is reported as an
-                ' ApplicationException, but the fields assigned above have already changed the
-                ' row.
-                row.sro_address = Me._sroProps.Organization.Address.полныйАдрес
+                ' If Address is Nothing, the address text is set to Nothing.
+                row.sro_address = Me._sroProps.Organization.Address?.полныйАдрес
 
                 row.datamart_sro_email = Me._sroProps.DataMartSettings.Email
                 row.datamart_sro_has_access = Me._sroProps.DataMartSettings.HasAccess
                 Dim dt As DateTime = DateTime.MinValue
-                ' LoadDate comes from SetLoadDate as dd.MM.yyyy and is parsed with the current
-                ' culture. An empty or unparsable value sets the column to null.
-                If DateTime.TryParse(Me._sroProps.DataMartSettings.LoadDate, dt) Then
+                ' LoadDate comes from SetLoadDate as dd.MM.yyyy and is parsed with that exact
+                ' format. An empty or unparsable value sets the column to null.
+                If DateTime.TryParseExact(Me._sroProps.DataMartSettings.LoadDate, "dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dt) Then
                     row.datamart_sro_access_load_date = dt
                 Else
                     row.Setdatamart_sro_access_load_dateNull()
