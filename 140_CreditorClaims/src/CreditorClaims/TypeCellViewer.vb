@@ -19,6 +19,7 @@ Public Class TypeCellViewer
         Dim selectedBrush = New SolidBrush(cell.ForeColor)
         ' The cell text is read as a TypeRequest code and drawn as its description.
         e.Graphics.DrawString(CodeAndDescriptionAttribute.GetDescriptionByCode(cell.Value.ToString(), GetType(OBVEVO.UIBase.TypeRequest)), cell.Font, selectedBrush, New Point(originX + 3, originY))
+        selectedBrush.Dispose()
 
         Return True
     End Function
