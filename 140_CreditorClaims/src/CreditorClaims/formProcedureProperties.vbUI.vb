@@ -251,7 +251,8 @@ Namespace CreditorClaims
                         End If
                     End Using
                 Catch ex As Exception
-                    l.ErrorFormat("Ошибка при попытки напечатать файл:", ex)
+                    l.ErrorFormat("Ошибка при попытки напечатать файл: {0}", ex)
+                    Alert.ShowErrorBox(ex)
                 End Try
             End If
         End Sub
