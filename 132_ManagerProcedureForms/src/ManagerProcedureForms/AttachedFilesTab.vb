@@ -225,7 +225,8 @@ Public Class AttachedFilesTab
                     End If
                 End Using
             Catch ee As Exception
-                log.ErrorFormat("Ошибка при попытки напечатать файл:", ee)
+                log.ErrorFormat("Ошибка при попытки напечатать файл: {0}", ee)
+                Alert.ShowErrorBox(ee)
             End Try
         End If
     End Sub
