@@ -29,6 +29,7 @@ Public Class RequestPackageGenerator
     ''' </summary>
     Protected _wordApplication As Object = Nothing
     Protected _wordDocument As Object = Nothing
+    Private _lastSavedPath As String = Nothing
 
     ''' <summary>
     ''' Создание объекта класса RequestPackageGenerator
@@ -246,7 +247,7 @@ Public Class RequestPackageGenerator
                 End If
                 If allowWriteLePdf OrElse Not File.Exists(_savePath) Then
                     SaveDocument(_savePath, _realDocumentReceiverPdfPath, bankName)
-                    docs.Add(_savePath)
+                    If _lastSavedPath IsNot Nothing Then docs.Add(_lastSavedPath)
                 End If
 
             Catch ex As Exception
@@ -262,7 +263,7 @@ Public Class RequestPackageGenerator
 
     ''' <summary>
     ''' This is a hook for subclasses. It is called only in separate-files mode, after the loop,
-    ''' with the paths of documents that were passed to SaveDocument.
+    ''' with the paths of documents that SaveDocument wrote.
     ''' </summary>
     Protected Overridable Sub OnPackageSaved(savedFiles As List(Of String), ByVal options As PacketDocumentRequest)
     End Sub
@@ -293,6 +294,7 @@ Public Class RequestPackageGenerator
     End Sub
 
     Private Sub SaveDocument(savePath As String, htmlPath As String, ByVal documentName As String)
+        _lastSavedPath = Nothing
         Try
             If savePath.Length > 255 Then
                 Dim fileName As String = Path.GetFileName(savePath)
@@ -323,6 +325,7 @@ Public Class RequestPackageGenerator
             Else
                 _wordDocument.SaveAs(savePath, 17)
             End If
+            _lastSavedPath = savePath
             ' The log entry is written only after SaveAs returned without an exception.
             LogsController.AddInfoToLogAboutGenerationDocument(_managerProcedureId, _initiatorId, documentName, savePath, Guid.Empty, ActionType.GenerateDocument, SectionType.Documents, "Document")
 
