@@ -74,15 +74,16 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
     End Function
 
     Public Sub OpenAccountTransactionForm(formID As Guid, transactionRow As AccountDS.AccountTransactionRow) Implements ISaleObjectKMBridge.OpenAccountTransactionForm
-        Dim editor = New AccountTransactionForm(formID, transactionRow.transaction_id, transactionRow.account_id, transactionRow.transaction_type, False, False, False, False, Nothing, Nothing, True, Nothing, Nothing, Nothing, False)
+        Using editor = New AccountTransactionForm(formID, transactionRow.transaction_id, transactionRow.account_id, transactionRow.transaction_type, False, False, False, False, Nothing, Nothing, True, Nothing, Nothing, Nothing, False)
         editor.ShowDialog()
+        End Using
     End Sub
 
     ''' <summary>
     ''' Показать ссылку выхода
     ''' </summary>
     Public Function OpenMessageboxWithLink() As Boolean Implements ISaleObjectKMBridge.OpenMessageboxWithLink
-        Dim ff As New FormMessageboxWithLink
+        Using ff As New FormMessageboxWithLink
         ff.ShowDialog()
         ' Ignore opens the link and returns False. Any other result returns True.
         If ff.DialogResult = DialogResult.Ignore Then
@@ -90,6 +91,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
             controller.ShowAccountingSummarySection()
             Return False
         End If : Return True
+        End Using
     End Function
 
 
