@@ -243,7 +243,7 @@ Namespace ManagerProcedureForms
                 If Not ManProc.Isdeclarant_idNull Then
                     obj.Declarant.ContactId = ManProc.declarant_id
                 End If
-                obj.Declarant.Title = ManProc.declarant_name
+                obj.Declarant.Title = StringFromRow(ManProc, "declarant_name")
 
             End If
             obj.Judge.Title = StringFromRow(ManProc, "judge_name")
