@@ -148,7 +148,7 @@ Namespace ManagerProcedureForms
                     resTitle = resTitle & "В "
                 End If
                 resTitle = resTitle & court.SenderName
-                result.AppendFormat(BoldText(resTitle) & minTabs)
+                result.Append(BoldText(resTitle) & minTabs)
                 ' An underscore blank is left for a hand-written address when the court has none.
                 Dim addres As String = "_________________"
                 If Not String.IsNullOrEmpty(court.Address) Then
