@@ -172,11 +172,12 @@ Public Class RecipientsForm
         Catch ex As Exception
             log.Error("Произошла ошибка при завершении фоновой операции", ex)
         End Try
-        ' The handlers are detached and the field cleared so the finished worker is not kept alive
-        ' by this form.
-        RemoveHandler _backgroundWorker.DoWork, AddressOf RunDesctopForm
-        RemoveHandler _backgroundWorker.RunWorkerCompleted, AddressOf RunDesctopFormCompleted
-        _backgroundWorker = Nothing
+        ' The handlers are detached from the finished worker, and the field cleared if it still
+        ' holds that worker, so the finished worker is not kept alive by this form.
+        Dim finished = CType(sender, BackgroundWorker)
+        RemoveHandler finished.DoWork, AddressOf RunDesctopForm
+        RemoveHandler finished.RunWorkerCompleted, AddressOf RunDesctopFormCompleted
+        If _backgroundWorker Is finished Then _backgroundWorker = Nothing
 
     End Sub
 
