@@ -186,6 +186,7 @@ Namespace CreditorClaims
 
                 DoCommand("Refresh")
             End If
+            dlg.Dispose()
         End Sub
 
         Private Sub CreateCreditorOrder()
@@ -315,8 +316,8 @@ Namespace CreditorClaims
                     If listForProcreg.IndexOf(manProcTeamId) = -1 Then listForProcreg.Add(manProcTeamId)
                 End If
 
-                ' Only the first history row of each claim is checked for an outcome.
-                Dim historyRow = historyDS.CreditorClaimHistory.FirstOrDefault(Function(claim As CreditorRegistryDS.CreditorClaimHistoryRow) claim.claim_id = claimId)
+                ' The first history row of each claim that has an outcome is used.
+                Dim historyRow = historyDS.CreditorClaimHistory.FirstOrDefault(Function(claim As CreditorRegistryDS.CreditorClaimHistoryRow) claim.claim_id = claimId AndAlso Not claim.Isoutcome_idNull())
 
                 If historyRow IsNot Nothing AndAlso Not historyRow.Isoutcome_idNull() Then
                     listWithOutcomeId.Add(historyRow.outcome_id)
