@@ -175,6 +175,7 @@ Public Class CreditorClaimController
       End If
       DoCommand("Refresh")
     End If
+    fm.Dispose()
   End Sub
 
   Private Sub KommersantMessageAdd()
@@ -290,8 +291,8 @@ Public Class CreditorClaimController
         End If
       End If
 
-      ' Only the first history row of each claim is checked for an outcome_id.
-      claimHistory = HistoryDs.CreditorClaimHistory.FirstOrDefault(Function(x) x.claim_id = curClaimId)
+      ' The first history row of each claim that has an outcome_id is used.
+      claimHistory = HistoryDs.CreditorClaimHistory.FirstOrDefault(Function(x) x.claim_id = curClaimId AndAlso Not x.Isoutcome_idNull)
 
       If claimHistory IsNot Nothing AndAlso Not claimHistory.Isoutcome_idNull Then
         listIdAccountTransactionExists.Add(claimHistory.outcome_id)
