@@ -392,6 +392,7 @@ Namespace ManagerProcedureForms
                 End If
                 DoCommand("Refresh")
             End If
+            distributeForm.Dispose()
         End Sub
 
         Private Sub NewClaim(ByVal queue As Byte, ByVal part As Byte)
@@ -614,6 +615,7 @@ Namespace ManagerProcedureForms
             If fc.ShowDialog(AMAState.MainForm) = System.Windows.Forms.DialogResult.OK Then
                 DestinationQueue = fc.ResultQueue
                 DestinationPart = fc.ResultKind
+                Dim moveMessage As String = Me.GetQueueLabel(DestinationQueue, DestinationPart)
 
                 ' For builder debtors the form's numbering is shifted: a chosen 3 becomes 10 and a
                 ' chosen 4 becomes 3. The test for 3 must come first; swapped, a chosen 4 would
@@ -622,8 +624,7 @@ Namespace ManagerProcedureForms
                     If DestinationQueue = 3 Then DestinationQueue = 10
                     If DestinationQueue = 4 Then DestinationQueue = 3
                 End If
-                If OBVEVO.Common.Alert.YesNo(AMAState.MainForm,
-                                              Me.GetQueueLabel(DestinationQueue, DestinationPart)) Then
+                If OBVEVO.Common.Alert.YesNo(AMAState.MainForm, moveMessage) Then
 
                     Dim RootGuid As Guid = Guid.Empty
                     ' The same RootGuid variable is passed to every move in this loop, co-creditor
@@ -899,7 +900,7 @@ Namespace ManagerProcedureForms
                     End Select
 
                     Dim addMessage As String
-                    addMessage = "Вы действительно хотите перенести выделенное требование во вторую очередь?" & vbCrLf &
+                    addMessage = "Вы действительно хотите перенести выделенное требование в " & DestQueue & "-ю очередь?" & vbCrLf &
                             "Также будут перенесены:" & vbCrLf &
                             "- связанные архивные требования"
                     If Not ClaimRow.Isclaim_group_idNull Then
