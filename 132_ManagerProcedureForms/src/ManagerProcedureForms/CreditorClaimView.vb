@@ -83,9 +83,9 @@ Public Class CreditorClaimView
         Dim confirmed_paid_percent = If(sum <> 0, confirmed_sum_paid / sum * 100, 0)
         Dim confirmed_not_paid = sum - confirmed_sum_paid
         Dim confirmed_not_paid_percent = If(sum <> 0, confirmed_not_paid / sum * 100, 0)
-        Dim paid_percent = If(sum_paid = 0, 0, sum_paid / sum * 100)
+        Dim paid_percent = If(sum_paid = 0 OrElse sum = 0, 0, sum_paid / sum * 100)
         Dim not_paid = sum - sum_paid
-        Dim not_paid_percent = If(not_paid = 0, 0, not_paid / sum * 100)
+        Dim not_paid_percent = If(not_paid = 0 OrElse sum = 0, 0, not_paid / sum * 100)
         ' sum_paid and not_paid, which count all payments rather than only confirmed ones, fill
         ' the panel's NotConfirm slots.
         Me.ShowSummaryPanel(CDbl(sum), CDbl(confirmed_sum_paid), CDbl(confirmed_paid_percent), CDbl(confirmed_not_paid), CDbl(confirmed_not_paid_percent), CDbl(sum_paid), CDbl(paid_percent), CDbl(not_paid), CDbl(not_paid_percent), CDbl(planned_sum))
@@ -316,9 +316,9 @@ Public Class CreditorClaimView
                 End If
             Next
             ' Example: sum 200 with 50 paid gives 25% paid and 150 (75%) not paid.
-            Dim suma_percent = If(sum_paid = 0, 0, sum_paid / sum * 100)
+            Dim suma_percent = If(sum_paid = 0 OrElse sum = 0, 0, sum_paid / sum * 100)
             Dim sum_not_paid = sum - sum_paid
-            Dim sum_not_paid_percent = If(sum_not_paid = 0, 0, sum_not_paid / sum * 100)
+            Dim sum_not_paid_percent = If(sum_not_paid = 0 OrElse sum = 0, 0, sum_not_paid / sum * 100)
 
             e.Group.Title = $"{queueName} - итого: {sum.ToString("n")} руб., погашено {sum_paid.ToString("n")} руб. ({StringUtils.GetPercentString(suma_percent)}), не погашено {sum_not_paid.ToString("n")} руб. ({StringUtils.GetPercentString(sum_not_paid_percent)}) "
             Dim cGR = CType(e.Group.HeaderRows(0), CustomGroupManagerRow)
