@@ -467,24 +467,26 @@ Namespace CreditorClaims
                 End If
 
                 ' Если возможно -- комбо 1:1, иначе:
+                Using itemFont As New Font(comboRestrictionRight.Font, FontStyle.Regular)
                 If itemText.Length <= 70 Then
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight))
 
                 ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 2))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 2))
 
                 ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 3))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 3))
 
                 ElseIf itemText.Length > 210 And itemText.Length <= 280 Then
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 4))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 4))
 
                 ElseIf itemText.Length > 280 And itemText.Length <= 350 Then
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 5))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 5))
 
                 Else
-                    e.Graphics.DrawString(itemText, New Font(comboRestrictionRight.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 6))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboRestrictionRight.ItemHeight * 6))
                 End If
+                End Using
             End If
         End Sub
 
@@ -536,18 +538,20 @@ Namespace CreditorClaims
                 End If
 
                 ' Если возможно -- комбо 1:1, иначе:
+                Using itemFont As New Font(comboAppointmentObject.Font, FontStyle.Regular)
                 If itemText.Length <= 70 Then
-                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight))
 
                 ElseIf itemText.Length > 70 And itemText.Length <= 140 Then
-                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 2))
 
                 ElseIf itemText.Length > 140 And itemText.Length <= 210 Then
-                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 3))
 
                 Else
-                    e.Graphics.DrawString(itemText, New Font(comboAppointmentObject.Font, FontStyle.Regular), Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
+                    e.Graphics.DrawString(itemText, itemFont, Brushes.Black, New Rectangle(e.Bounds.Left, e.Bounds.Top, e.Bounds.Width, comboAppointmentObject.ItemHeight * 4))
                 End If
+                End Using
             End If
         End Sub
 
