@@ -104,8 +104,8 @@ Namespace CreditorClaims
                     Not isLiquidationQuota
 
                 ' With several rows selected, merging is allowed only when every row shares the
-                ' current row's queue, part and include flag, none is excluded, has status above
-                ' 0, has next_id or sits in part 3, and the current row is not archived.
+                ' current row's queue, part and include flag, none is excluded or archived, has
+                ' status above 0, has next_id or sits in part 3.
                 If AMAState.SelectedRows.Count > 1 Then
                     Dim _include As Boolean = ClaimRow.include
                     Dim selectedRowList As List(Of CreditorClaimRow) = AMAState.SelectedRows.Cast(Of CreditorClaimRow)().ToList()
@@ -114,7 +114,7 @@ Namespace CreditorClaims
                                                                           row._part <> part OrElse
                                                                           row.include <> _include OrElse
                                                                           row._exclude OrElse
-                                                                          ClaimRow.is_archive OrElse
+                                                                          row.is_archive OrElse
                                                                           row.status > 0 OrElse
                                                                           Not row.Isnext_idNull() OrElse
                                                                           row._part = 3)
