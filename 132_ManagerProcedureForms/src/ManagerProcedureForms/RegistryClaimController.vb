@@ -88,9 +88,9 @@ Namespace ManagerProcedureForms
                     ' Cast throws InvalidCastException if any selected row is not a claim row.
                     Dim selectedClaimRows = AMAState.SelectedRows.Cast(Of CreditorRegistryDS.CreditorClaimRow).ToList()
                     ' Grouping needs every selected row to share the current row's queue, part and
-                    ' include state. No row may be excluded, have a status above 0, have next_id
-                    ' set, or sit in part 3.
-                    CheckGroup = Not selectedClaimRows.Any(Function(row) row._queue <> queueNumber OrElse row._part <> partNumber OrElse row.include <> currentInclude OrElse row._exclude OrElse Me.ClaimRow.is_archive OrElse row.status > 0 OrElse Not row.Isnext_idNull OrElse row._part = 3)
+                    ' include state. No row may be excluded or archived, have a status above 0,
+                    ' have next_id set, or sit in part 3.
+                    CheckGroup = Not selectedClaimRows.Any(Function(row) row._queue <> queueNumber OrElse row._part <> partNumber OrElse row.include <> currentInclude OrElse row._exclude OrElse row.is_archive OrElse row.status > 0 OrElse Not row.Isnext_idNull OrElse row._part = 3)
                     ' Rows without a contact drop out of the distinct count but not out of the
                     ' total, so a missing contact also blocks grouping. Example: contacts A, B and
                     ' none give 2 distinct against 3 rows, so False. A, A, B gives the same
