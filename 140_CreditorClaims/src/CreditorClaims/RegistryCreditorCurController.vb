@@ -156,10 +156,11 @@ Public Class RegistryCreditorCurController
         ' When no registry record exists for the id, nothing is shown.
         If registryData.CreditorRegistry.Any() Then
             Dim registryRow As CreditorRegistryDS.CreditorRegistryRow = registryData.CreditorRegistry(0)
-            Dim form = New ContactEditForm(registryRow.contact_id, registryRow.manproc_id, False, False)
+            Using form = New ContactEditForm(registryRow.contact_id, registryRow.manproc_id, False, False)
             If form.ShowDialog() = DialogResult.OK Then
                 Me.DoCommand("Refresh")
             End If
+            End Using
         End If
     End Sub
 
