@@ -249,10 +249,11 @@ Public Class RegistryCreditorController
 
         ' The form is opened for the row's contact_id and manproc_id; the list refreshes only when
         ' it returns OK.
-        Dim frm As New ContactEditForm(CreditorRow.contact_id, CreditorRow.manproc_id, False, False)
+        Using frm As New ContactEditForm(CreditorRow.contact_id, CreditorRow.manproc_id, False, False)
         If frm.ShowDialog() = DialogResult.OK Then
             Me.DoCommand("Refresh")
         End If
+        End Using
     End Sub
 
 End Class
