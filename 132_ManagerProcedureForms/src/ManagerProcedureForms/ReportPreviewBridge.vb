@@ -233,12 +233,12 @@ Public Class ReportPreviewBridge
         ' from the date the report data was prepared with. For example, if GetQuarterPart returns
         ' 2, the name contains "3кв".
         Dim period = OBVEVO.SharpUtils.QuarterHelper.GetQuarterPart(DateTime.Now) + 1
-        Dim nameParts = managerReportData.Должник.Наименование.Split(" "c)
-        ' The debtor name must have at least two space-separated words. The first word is kept
-        ' whole and the second gives one letter. A middle initial is added only when there are
-        ' exactly three words. For example, "Иванов Петр Сергеевич" gives "Иванов_ПС", and "Иванов
-        ' Петр" gives "Иванов_П".
-        Dim shortName = nameParts(0) & "_" & nameParts(1).ElementAt(0) & If(nameParts.Length = 3 AndAlso Not String.IsNullOrWhiteSpace(nameParts(2)), CStr(nameParts(2).ElementAt(0)), "")
+        Dim nameParts = managerReportData.Должник.Наименование.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        ' Repeated spaces are skipped. The first word is kept whole and the second, when there is
+        ' one, gives one letter. A middle initial is added only when there are exactly three words.
+        ' For example, "Иванов Петр Сергеевич" gives "Иванов_ПС", and "Иванов Петр" gives
+        ' "Иванов_П".
+        Dim shortName = nameParts(0) & If(nameParts.Length > 1, "_" & nameParts(1).ElementAt(0), "") & If(nameParts.Length = 3 AndAlso Not String.IsNullOrWhiteSpace(nameParts(2)), CStr(nameParts(2).ElementAt(0)), "")
         Dim fileName = String.Format("{0}_{1}_{2}_{3}", DateTime.Now.Year, String.Concat(period.ToString(), "кв"), shortName, procedure)
 
         ' The first name stored for a procedure is kept for the lifetime of this bridge. A later
@@ -336,7 +336,7 @@ Public Class ReportPreviewBridge
             'Полный путь отчета
             Dim newPath = IO.Path.Combine(IO.Path.Combine(GetProcedureFolderPath(printParams.ManProcId), OBVEVO.Domain.FileStorage.AMAFileStorageExtension.GetFolderName(OBVEVO.Domain.FileStorage.AMAFileStorage.Report)), SetFileName(printParams.ManProcId) & ".doc")
             'Удаляем существующий, если потребуется
-            If IO.File.Exists(newPath) Then
+            If IO.File.Exists(newPath) AndAlso IO.File.Exists(file) Then
                 IO.File.Delete(newPath)
             End If
             'Копируем файл
@@ -589,10 +589,11 @@ Public Class ReportPreviewBridge
             ' The document path is quoted so that a path with spaces reaches the utility as one
             ' argument.
             Dim arguments = String.Format("""{0}"" true", documentPath)
-            Dim signProcess As Process = Process.Start(New ProcessStartInfo(tmp, arguments))
+            Using signProcess As Process = Process.Start(New ProcessStartInfo(tmp, arguments))
             ' The calling thread is blocked until the signing utility exits.
             signProcess.WaitForExit()
             If signProcess.ExitCode = -1 Then SendStatisticToDatamart(415)
+            End Using
         Catch ex As Exception
             Log.Error("Произошла ошибки, при попытке открытия утилиты подписания документов Мой Арбитр", ex)
             Throw
@@ -819,6 +820,7 @@ Public Class ReportPreviewBridge
             'Максимальная высота подписи
             Dim maxHeight As Integer = 110
             Dim image As Image = Nothing
+            Dim imageStream As IO.MemoryStream = Nothing
 
             For Each imageName As String In imageNames
                 ' Matches only the exact form with single quotes and " />" at the end.
@@ -826,7 +828,8 @@ Public Class ReportPreviewBridge
                 Dim imageRegex As New Text.RegularExpressions.Regex(pattern)
                 If imageRegex.Match(html).Success Then
                     If imageName = "manager_sign.png" AndAlso imageSignCache.ContainsKey(manProcId) Then
-                        image = Image.FromStream(New IO.MemoryStream(imageSignCache(manProcId)))
+                        imageStream = New IO.MemoryStream(imageSignCache(manProcId))
+                        image = Image.FromStream(imageStream)
                     End If
 
                     'Сохраняем изображение
@@ -838,6 +841,9 @@ Public Class ReportPreviewBridge
                             imageSize = OBVEVO.Reports.GeneratorUtil.ProportionalScaleImage(image, maxWidth, maxHeight, 0)
                         End If
                         image.Save(imagePath, Drawing.Imaging.ImageFormat.Png)
+                        image.Dispose()
+                        image = Nothing
+                        imageStream.Dispose()
                     End If
                 End If
             Next
