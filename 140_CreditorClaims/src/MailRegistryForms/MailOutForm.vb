@@ -1067,7 +1067,7 @@ Public Class MailOutForm
         Catch ex As Exception
         End Try
 
-        Dim AFileselect As OpenFileDialog = New OpenFileDialog() With {
+        Using AFileselect As OpenFileDialog = New OpenFileDialog() With {
                 .Multiselect = True
         }
         If AFileselect.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
@@ -1081,6 +1081,7 @@ Public Class MailOutForm
             lstItems.SelectedIndex = lstItems.Items.Count - 1
             lstItems.Focus()
         End If
+        End Using
     End Sub
 
     Private Sub DelFileList(sender As Object, e As EventArgs) Handles lblDelete.Click
@@ -1100,15 +1101,20 @@ Public Class MailOutForm
 
             If listItemListFile.Contains(selectedFile) Then
                 listItemListFile.Remove(selectedFile)
+                Dim addedText As String = "файл с именем " + selectedFile.FileName + ", расположен: " + selectedFile.FilePath
+                Dim addedPos As Integer = _addFiles.IndexOf(addedText)
+                If addedPos >= 0 Then
+                    _addFiles = _addFiles.Remove(addedPos, addedText.Length)
+                End If
             Else
                 If Alert.YesNo(Me, String.Format("Удалить файл {0} из файлового хранилища?", DirectCast(lstItems.SelectedItem, Mail.ItemListFile).FileName)) Then
                     File.Delete(selectedFile.FullFilePath)
+                    _deleteFiles += selectedFile.FullFilePath
                 Else
                     Exit Sub
                 End If
             End If
             lstItems.Items.Remove(selectedFile)
-            _deleteFiles += selectedFile.FullFilePath
         End If
     End Sub
 
