@@ -471,6 +471,7 @@ Public Class MailInPropsForm
             _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
         End Try
         dialog = New OpenFileDialog() With {.Multiselect = True}
+        Using dialog
         If dialog.ShowDialog() = DialogResult.OK Then
             For Each fileName As String In dialog.FileNames
                 Dim item As New ItemListFile(fileName)
@@ -482,6 +483,7 @@ Public Class MailInPropsForm
             lstItems.SelectedIndex = lstItems.Items.Count - 1
             lstItems.Focus()
         End If
+        End Using
     End Sub
 
     ''' <summary>
@@ -501,14 +503,19 @@ Public Class MailInPropsForm
             Dim item = CType(lstItems.SelectedItem, ItemListFile)
             If _newFiles.Contains(item) Then
                 _newFiles.Remove(item)
+                Dim addedText As String = "файл с именем " & item.FileName & ", расположен: " & item.FilePath
+                Dim addedPos As Integer = _addedFilesLog.IndexOf(addedText)
+                If addedPos >= 0 Then
+                    _addedFilesLog = _addedFilesLog.Remove(addedPos, addedText.Length)
+                End If
             Else
                 If Not Alert.YesNo(Me, String.Format("Удалить файл {0} из файлового хранилища?", item.FileName)) Then
                     Return
                 End If
                 File.Delete(item.FullFilePath)
+                _deletedFilesLog &= item.FullFilePath
             End If
             lstItems.Items.Remove(item)
-            _deletedFilesLog &= item.FullFilePath
         End If
     End Sub
 
