@@ -560,7 +560,9 @@ Public Class MailInPropsForm
                             data = valvinia.[mod].evrono.[Module].FilePreview(item.FullFilePath)
                             If data IsNot Nothing Then
                                 Using stream As New MemoryStream(data)
-                                    bmp = CType(Image.FromStream(stream), Bitmap)
+                                    Using img = Image.FromStream(stream)
+                                        bmp = New Bitmap(img)
+                                    End Using
                                 End Using
                                 PreviewBox.Image = bmp
                                 btnEVRONO.Visible = True
