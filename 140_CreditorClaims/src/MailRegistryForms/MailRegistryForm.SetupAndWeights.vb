@@ -123,7 +123,7 @@ Partial Public Class MailRegistryForm
     Private ReadOnly Property NotDeletedIncludedMail() As IEnumerable(Of MailOutDS.MailOutRow)
         Get
             If _mailOutDataSet IsNot Nothing Then
-                Return (From mo As MailOutDS.MailOutRow In _mailOutDataSet.MailOut Where mo.IsdeletedNull OrElse mo.deleted = 0)
+                Return (From mo As MailOutDS.MailOutRow In _mailOutDataSet.MailOut Where mo.RowState <> DataRowState.Deleted AndAlso (mo.IsdeletedNull OrElse mo.deleted = 0))
             End If
             Return New List(Of MailOutDS.MailOutRow)
         End Get
