@@ -304,9 +304,8 @@ Public Class MailInView
     ''' <param name="e"></param>
     Private Sub AddBackColor(sender As Object, e As Xceed.Grid.AddingDataRowEventArgs)
 
-        ' Maps by position: the grid row index must equal the row's index in the DataTable, and
-        ' the source must be a MailInRow table.
-        Dim row As OBVEVO.Data.MailDS.MailInRow = CType(CType(Me.ContentViewGrid.Grid.DataSource, DataTable).Rows(e.DataRow.Index), OBVEVO.Data.MailDS.MailInRow)
+        ' The typed row is taken from the grid row's bound source object.
+        Dim row As OBVEVO.Data.MailDS.MailInRow = CType(CType(e.DataRow.SourceObject, DataRowView).Row, OBVEVO.Data.MailDS.MailInRow)
 
         ' Black is the default and gray marks a letter with a reply. For evrono rows, blue
         ' (replied) or dark blue (no reply) overrides gray.
