@@ -859,12 +859,16 @@ Namespace OBVEVO
         End Sub
 
         ''' <summary>
-        ''' Async Sub: the caller moves on without waiting for the script call. No exception from
-        ''' the awaited call reaches the caller's Catch. The arguments go to the script in the
+        ''' Async Sub: the caller moves on without waiting for the script call. An exception from
+        ''' the awaited call is logged here. The arguments go to the script in the
         ''' order: status code, result, callback id.
         ''' </summary>
         Private Async Sub InvokeBrowserCode(webView As UCWebView2Container, scriptName As String, ParamArray args() As Object)
-            Await webView.InvokeScript(scriptName, args)
+            Try
+                Await webView.InvokeScript(scriptName, args)
+            Catch eEx As Exception
+                _log.Error("Раздел торгов RETP - Произошла ошибка при вызове скрипта в браузере.", eEx)
+            End Try
         End Sub
     End Class
 End Namespace
