@@ -145,7 +145,11 @@ Namespace OBVEVO
         End Sub
 
         Private Async Sub InvokeBrowserCode(browser As UCWebView2Container, scriptName As String, ParamArray args() As Object)
-            Await browser.InvokeScript(scriptName, args)
+            Try
+                Await browser.InvokeScript(scriptName, args)
+            Catch ex As Exception
+                _log.Error("Раздел Resk - Произошла ошибка при вызове скрипта в браузере.", ex)
+            End Try
         End Sub
 
         Public Overrides Sub DoCommand(command As String)
