@@ -328,7 +328,7 @@ Namespace OBVEVO
             Dim reg As CreditorRegistryDS.CreditorClaimRow
 
             Dim lst As New List(Of CreditorClaimSerializeItem)
-            ' Any exception ends the loop, and the items added so far are returned.
+            ' Any exception ends the loop and is passed on to the caller.
             Try
                 CreditorClaimBO.GetList(managerProcId, claimQueue, claimType, _sDS, False, Nothing)
                 If (_sDS.CreditorClaim.Count = 0) Then Return lst
@@ -393,6 +393,7 @@ Namespace OBVEVO
                     End If
                 Next
             Catch ex As Exception
+                Throw
 
             End Try
 
