@@ -291,7 +291,6 @@ Public Class CreditorClaimController
         End If
       End If
 
-      ' The first history row of each claim that has an outcome_id is used.
       claimHistory = HistoryDs.CreditorClaimHistory.FirstOrDefault(Function(x) x.claim_id = curClaimId AndAlso Not x.Isoutcome_idNull)
 
       If claimHistory IsNot Nothing AndAlso Not claimHistory.Isoutcome_idNull Then

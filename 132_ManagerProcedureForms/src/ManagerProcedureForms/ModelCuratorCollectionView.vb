@@ -61,7 +61,6 @@ Public Class ClaimImageRow
 
     Protected Overrides Function LoadImage(ByVal cell As Xceed.Grid.Cell) As System.Drawing.Image
         Dim row As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-        ' Reads the claim bound to this grid row.
         Dim drv As CreditorRegistryDS.CreditorClaimRow = CType(CType(row.SourceObject, DataRowView).Row, CreditorRegistryDS.CreditorClaimRow)
         ' Checks run in order and the first match wins. A claim that is both archived and excluded
         ' shows only the archive icon, and any row whose root_id differs from its claim_id counts

@@ -328,7 +328,6 @@ Namespace OBVEVO
             Dim reg As CreditorRegistryDS.CreditorClaimRow
 
             Dim lst As New List(Of CreditorClaimSerializeItem)
-            ' Any exception ends the loop and is passed on to the caller.
             Try
                 CreditorClaimBO.GetList(managerProcId, claimQueue, claimType, _sDS, False, Nothing)
                 If (_sDS.CreditorClaim.Count = 0) Then Return lst

@@ -304,7 +304,6 @@ Public Class MailInView
     ''' <param name="e"></param>
     Private Sub AddBackColor(sender As Object, e As Xceed.Grid.AddingDataRowEventArgs)
 
-        ' The typed row is taken from the grid row's bound source object.
         Dim row As OBVEVO.Data.MailDS.MailInRow = CType(CType(e.DataRow.SourceObject, DataRowView).Row, OBVEVO.Data.MailDS.MailInRow)
 
         ' Black is the default and gray marks a letter with a reply. For evrono rows, blue

@@ -202,7 +202,6 @@ Public Class RealEstateForm
 
         If _close_form = True Then
             _realEstate.Address = txtAddress.Text
-            ' With no purpose chosen, Appointment is reset on this reused instance.
             If comboAppointmentObject.SelectedIndex <> -1 Then
                 _realEstate.Appointment = comboAppointmentObject.SelectedItem.ToString
             Else

@@ -316,7 +316,6 @@ Namespace CreditorClaims
                     If listForProcreg.IndexOf(manProcTeamId) = -1 Then listForProcreg.Add(manProcTeamId)
                 End If
 
-                ' The first history row of each claim that has an outcome is used.
                 Dim historyRow = historyDS.CreditorClaimHistory.FirstOrDefault(Function(claim As CreditorRegistryDS.CreditorClaimHistoryRow) claim.claim_id = claimId AndAlso Not claim.Isoutcome_idNull())
 
                 If historyRow IsNot Nothing AndAlso Not historyRow.Isoutcome_idNull() Then

@@ -61,8 +61,6 @@ Public Class RegistryRowImageProvider
     Protected Overrides Function LoadImage(ByVal cell As Xceed.Grid.Cell) As Drawing.Image
 
         Dim row As Xceed.Grid.DataRow = CType(cell.ParentRow, Xceed.Grid.DataRow)
-        ' Reads the record bound to this grid row; a source object that is not a DataRowView
-        ' fails the cast.
         Dim dataRow As CreditorRegistryDS.CreditorRegistryRow = CType(CType(row.SourceObject, DataRowView).Row, CreditorRegistryDS.CreditorRegistryRow)
 
         ' State 0 and any value outside 1 to 4 show no icon.

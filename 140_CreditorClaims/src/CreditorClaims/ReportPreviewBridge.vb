@@ -238,7 +238,6 @@ Namespace CreditorClaims
             ' The name uses the helper's quarter value plus one. If GetQuarterPart returns 1, the
             ' name contains "2кв".
             Dim quartr As Integer = QuarterHelper.GetQuarterPart(DateTime.Now) + 1
-            ' Repeated spaces are skipped. The second word's initial is added only when it exists.
             ' The third word's initial is added only when there are exactly three words. For
             ' example, "Ab Cd Ef" gives "Ab_CE".
             Dim nameSplit() As String = info.Должник.Наименование.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)

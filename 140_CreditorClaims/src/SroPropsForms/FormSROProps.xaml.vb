@@ -418,7 +418,6 @@ Public Class SroPropsForm
                 row.member_no = Me._sroProps.Organization.MemberNo
 
                 row.sro_address_json = JsonConvert.SerializeObject(Me._sroProps.Organization.Address)
-                ' If Address is Nothing, the address text is set to Nothing.
                 row.sro_address = Me._sroProps.Organization.Address?.полныйАдрес
 
                 row.datamart_sro_email = Me._sroProps.DataMartSettings.Email

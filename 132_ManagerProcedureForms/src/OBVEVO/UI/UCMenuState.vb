@@ -207,7 +207,7 @@ Public Class UCMenuState
             Dim Import As New List(Of UIActionBase)
 
             ' Every Excel import item shares this one flag, taken from the
-            ' StandartForms.MassaObject command at build time. Guest mode disables it.
+            ' StandartForms.MassaObject command at build time.
             Dim EnabledImportExcel As Boolean = hasFullAccess AndAlso Not WorkspaceState.IsGuest AndAlso Controller.EnabledCommand(AppMenuCommands.Import.StandartForms.MassaObject)
 
             Dim universal As New List(Of UIActionBase)()

@@ -213,7 +213,7 @@ Namespace OBVEVO.UI
 
             Dim importMenuCommands As New List(Of UIActionBase)
             ' Computed once while building the menu rather than as a lambda, so every Excel import
-            ' item keeps this value until the next Refresh. Guest mode disables it.
+            ' item keeps this value until the next Refresh.
             Dim IsEnabledImportStandart As Boolean = (HasFullAccess AndAlso Not WorkspaceState.IsGuest AndAlso Controller.EnabledCommand(AppMenuCommands.Import.StandartForms.MassaObject))
 
             Dim importFromExcelUniversalSubMenuCommands As New List(Of UIActionBase) From
