@@ -450,82 +450,82 @@ namespace AmaCore
 
         // Methods
         [DllImport("USER32.DLL", EntryPoint = "SetForegroundWindow")]
-        public static extern int SetForegroundWindow(IntPtr p0);
+        public static extern int SetForegroundWindow(IntPtr hWnd);
 
         [DllImport("USER32.DLL", EntryPoint = "ShowWindow")]
-        public static extern bool ShowWindow(IntPtr p0, int p1);
+        public static extern bool ShowWindow(IntPtr hWnd, int cmdShow);
 
         [DllImport("USER32.DLL", EntryPoint = "BringWindowToTop")]
-        public static extern bool BringWindowToTop(IntPtr p0);
+        public static extern bool BringWindowToTop(IntPtr hWnd);
 
         [DllImport("USER32.DLL", EntryPoint = "MessageBeep")]
-        public static extern int MessageBeep(int p0);
+        public static extern int MessageBeep(int type);
 
         [DllImport("kernel32.dll", EntryPoint = "GetVersionEx")]
-        public static extern bool GetVersionEx(ref NativeMethods.OsVersionInfoEx p0);
+        public static extern bool GetVersionEx(ref NativeMethods.OsVersionInfoEx versionInfo);
 
         [DllImport("kernel32.dll", EntryPoint = "GetUserDefaultLCID")]
         public static extern int GetUserDefaultLCID();
 
         [DllImport("UXTHEME.DLL", EntryPoint = "GetCurrentThemeName", ExactSpelling = true, CharSet = CharSet.Unicode)]
-        public static extern int GetCurrentThemeName(StringBuilder p0, int p1, StringBuilder p2, int p3, StringBuilder p4, int p5);
+        public static extern int GetCurrentThemeName(StringBuilder themeFileName, int themeFileNameLength, StringBuilder colorName, int colorNameLength, StringBuilder sizeName, int sizeNameLength);
 
         [DllImport("USER32.DLL", EntryPoint = "EnumWindows")]
-        public static extern int EnumWindows(NativeMethods.EnumWindowsProc p0, int p1);
+        public static extern int EnumWindows(NativeMethods.EnumWindowsProc callback, int lParam);
 
         [DllImport("USER32.DLL", EntryPoint = "GetClassName")]
-        public static extern int GetClassName(IntPtr p0, StringBuilder p1, int p2);
+        public static extern int GetClassName(IntPtr hWnd, StringBuilder className, int maxCount);
 
         [DllImport("USER32.DLL", EntryPoint = "SendMessage")]
-        public static extern bool SendMessage(IntPtr p0, int p1, int p2, int p3);
+        public static extern bool SendMessage(IntPtr hWnd, int msg, int wParam, int lParam);
 
         [DllImport("USER32.DLL", EntryPoint = "DestroyIcon")]
-        public static extern int DestroyIcon(IntPtr p0);
+        public static extern int DestroyIcon(IntPtr hIcon);
 
         [DllImport("HHCTRL.OCX", EntryPoint = "HtmlHelp", CharSet = CharSet.Auto)]
-        public static extern int HtmlHelp(IntPtr p0, string p1, int p2, int p3);
+        public static extern int HtmlHelp(IntPtr caller, string file, int command, int data);
 
         [DllImport("kernel32.dll", EntryPoint = "FindFirstFile", CharSet = CharSet.Auto)]
-        public static extern IntPtr FindFirstFile(string p0, ref NativeMethods.FindFileData p1);
+        public static extern IntPtr FindFirstFile(string fileName, ref NativeMethods.FindFileData findFileData);
 
         [DllImport("kernel32.dll", EntryPoint = "FindFirstFileEx")]
         public static extern IntPtr FindFirstFileEx(string p0, NativeMethods.FindExSearchOp p1, IntPtr p2, NativeMethods.FindExInfoLevel p3, IntPtr p4, long p5);
 
         [DllImport("kernel32.dll", EntryPoint = "FindNextFile", CharSet = CharSet.Auto)]
-        public static extern bool FindNextFile(IntPtr p0, ref NativeMethods.FindFileData p1);
+        public static extern bool FindNextFile(IntPtr findHandle, ref NativeMethods.FindFileData findFileData);
 
         [DllImport("kernel32.dll", EntryPoint = "FindClose")]
-        public static extern bool FindClose(IntPtr p0);
+        public static extern bool FindClose(IntPtr findHandle);
 
         [DllImport("kernel32.dll", EntryPoint = "GetDiskFreeSpaceEx")]
-        public static extern long GetDiskFreeSpaceEx(string p0, ref long p1, ref long p2, ref long p3);
+        public static extern long GetDiskFreeSpaceEx(string directoryName, ref long freeBytesAvailable, ref long totalBytes, ref long totalFreeBytes);
 
         [DllImport("shell32.dll", EntryPoint = "SHGetFileInfo", CharSet = CharSet.Auto, SetLastError = true)]
-        public static extern IntPtr SHGetFileInfo([MarshalAs(UnmanagedType.VBByRefStr)] ref string p0, int p1, ref NativeMethods.ShFileInfo p2, int p3, int p4);
+        public static extern IntPtr SHGetFileInfo([MarshalAs(UnmanagedType.VBByRefStr)] ref string path, int fileAttributes, ref NativeMethods.ShFileInfo fileInfo, int fileInfoSize, int flags);
 
         [DllImport("shell32.dll", EntryPoint = "SHFileOperation", ExactSpelling = true, CharSet = CharSet.Ansi, SetLastError = true)]
-        public static extern long SHFileOperation(ref NativeMethods.ShFileOpStruct p0);
+        public static extern long SHFileOperation(ref NativeMethods.ShFileOpStruct fileOp);
 
         [DllImport("shfolder.dll", EntryPoint = "SHGetFolderPath", CharSet = CharSet.Auto)]
-        internal static extern int SHGetFolderPath(IntPtr p0, int p1, IntPtr p2, int p3, StringBuilder p4);
+        internal static extern int SHGetFolderPath(IntPtr hwndOwner, int folder, IntPtr token, int flags, StringBuilder path);
 
         [DllImport("advapi32.dll", EntryPoint = "GetTokenInformation")]
-        internal static extern bool GetTokenInformation(IntPtr p0, int p1, ref int p2, int p3, ref int p4);
+        internal static extern bool GetTokenInformation(IntPtr tokenHandle, int tokenInformationClass, ref int tokenInformation, int tokenInformationLength, ref int returnLength);
 
         [DllImport("advapi32.dll", EntryPoint = "SetTokenInformation")]
-        internal static extern bool SetTokenInformation(IntPtr p0, uint p1, ref int p2, int p3);
+        internal static extern bool SetTokenInformation(IntPtr tokenHandle, uint tokenInformationClass, ref int tokenInformation, int tokenInformationLength);
 
         [DllImport("advapi32", EntryPoint = "OpenProcessToken")]
-        internal static extern bool OpenProcessToken(IntPtr p0, int p1, ref IntPtr p2);
+        internal static extern bool OpenProcessToken(IntPtr processHandle, int desiredAccess, ref IntPtr tokenHandle);
 
         [DllImport("kernel32.dll", EntryPoint = "GetCurrentProcess")]
         internal static extern IntPtr GetCurrentProcess();
 
         [DllImport("shell32.dll", EntryPoint = "SHGetStockIconInfo")]
-        internal static extern int SHGetStockIconInfo(NativeMethods.StockIconId p0, NativeMethods.StockIconFlags p1, ref NativeMethods.StockIconInfo p2);
+        internal static extern int SHGetStockIconInfo(NativeMethods.StockIconId iconId, NativeMethods.StockIconFlags flags, ref NativeMethods.StockIconInfo iconInfo);
 
         [DllImport("shlwapi.dll", EntryPoint = "#437", SetLastError = true)]
-        private static extern bool IsOS(int p0);
+        private static extern bool IsOS(int os);
 
         private NativeMethods()
         {
@@ -621,7 +621,7 @@ namespace AmaCore
         public const int Value256C = 0x100;
         private const int OsFeatureCode = 29;
 
-        public delegate int EnumWindowsProc(IntPtr p0, int p1);
+        public delegate int EnumWindowsProc(IntPtr hWnd, int lParam);
 
     }
 
