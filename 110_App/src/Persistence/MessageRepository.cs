@@ -44,7 +44,7 @@ namespace Persistence
                 using (IDbCommand dbCommand = this.dbConnection.CreateCommand())
                 {
                     dbCommand.CommandText = stringBuilder.ToString();
-                    DatabaseHelpers.AddTypedParameter(dbCommand, "in_arbitration_case_id", DbType.Guid, (object)arbitrationCaseId);
+                    DatabaseHelpers.AddTypedParameter(dbCommand, "in_arbitration_case_id", DbType.Guid, arbitrationCaseId);
                     using (IDataReader dataReader = dbCommand.ExecuteReader())
                     {
                         if (!dataReader.Read()) return null;
@@ -172,7 +172,7 @@ namespace Persistence
                 {
                     dbCommand.CommandText = stringBuilder.ToString();
                     // The id is bound as a parameter, not concatenated into the SQL text.
-                    DatabaseHelpers.AddTypedParameter(dbCommand, "in_result_method_section_id", DbType.Guid, (object)arbitrationCaseId);
+                    DatabaseHelpers.AddTypedParameter(dbCommand, "in_result_method_section_id", DbType.Guid, arbitrationCaseId);
                     object obj = dbCommand.ExecuteScalar();
                     if (!DatabaseHelpers.IsNull(obj)) return Convert.ToInt32(obj);
                     return 0;
