@@ -152,7 +152,7 @@ namespace Api
     /// </summary>
     public override bool PreProcessMessage(ref System.Windows.Forms.Message m)
     {
-      if (m.Msg == (int)0x100 && (int)m.WParam == (int)0x08)
+      if (m.Msg == 0x100 && (int)m.WParam == 0x08)
       {  // Если это нажата клавиша Backspace
         if ((Document.ActiveElement != null) && (Document.ActiveElement.TagName != StringTable.InputTagName()))
         {
