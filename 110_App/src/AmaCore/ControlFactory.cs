@@ -537,8 +537,7 @@ namespace AmaCore
         /// </summary>
         public static int MakeLong(int low, int high)
         {
-            int result = checked(high * 65536 + low);
-            return result;
+            return checked(high * 65536 + low);
         }
 
         /// <summary>

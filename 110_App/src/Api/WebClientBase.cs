@@ -116,8 +116,7 @@ namespace Api
                 client.SetInUse(true);
                 // The indexer replaces the header on a reused client instead of appending it.
                 client.Headers[StringTable.CZ()] = StringTable.Cz();
-                string text = client.DownloadString(url);
-                return text;
+                return client.DownloadString(url);
             }
             catch (WebException exceptionsnatch)
             {
@@ -240,8 +239,7 @@ namespace Api
                 client = this.GetClient();
                 client.SetInUse(true);
                 client.Headers[HttpRequestHeader.ContentType] = StringTable.Z();
-                string text = client.UploadString(url, StringTable.aK(), data);
-                return text;
+                return client.UploadString(url, StringTable.aK(), data);
             }
             catch (WebException exceptionsnatch)
             {

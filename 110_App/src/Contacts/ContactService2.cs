@@ -290,8 +290,7 @@ namespace Contacts
 
         // An incompatible JSON shape throws rather than returning null; the "as" cast never fails,
         // because the serializer was built for this exact type.
-        var rezPar = new DataContractJsonSerializer(typeof(MimelioServerContragentResponse<MimelioContragentData>)).ReadObject(stream) as MimelioServerContragentResponse<MimelioContragentData>;
-        return rezPar;
+        return new DataContractJsonSerializer(typeof(MimelioServerContragentResponse<MimelioContragentData>)).ReadObject(stream) as MimelioServerContragentResponse<MimelioContragentData>;
       }
       catch (Exception ex)
       {
