@@ -26,9 +26,9 @@ namespace Accounting
             return this.header;
         }
 
-        public void SetHeader(PaymentService aa)
+        public void SetHeader(PaymentService value)
         {
-            this.header = aa;
+            this.header = value;
         }
 
         public IList<Transaction2> GetLines()
@@ -36,9 +36,9 @@ namespace Accounting
             return this.lines;
         }
 
-        public void SetLines(IList<Transaction2> aa)
+        public void SetLines(IList<Transaction2> value)
         {
-            this.lines = aa;
+            this.lines = value;
         }
 
         public Int32 GetIndex()
@@ -46,9 +46,9 @@ namespace Accounting
             return this.index;
         }
 
-        public void SetIndex(Int32 aa)
+        public void SetIndex(Int32 value)
         {
-            this.index = aa;
+            this.index = value;
         }
 
         public Guid GetId()
@@ -56,9 +56,9 @@ namespace Accounting
             return this.id;
         }
 
-        public void SetId(Guid aa)
+        public void SetId(Guid value)
         {
-            this.id = aa;
+            this.id = value;
         }
 
         public ReferenceNode GetOptions()
@@ -66,9 +66,9 @@ namespace Accounting
             return this.options;
         }
 
-        public void SetOptions(ReferenceNode aa)
+        public void SetOptions(ReferenceNode value)
         {
-            this.options = aa;
+            this.options = value;
         }
 
         public IShellWindow GetContext()
@@ -76,9 +76,9 @@ namespace Accounting
             return this.context;
         }
 
-        public void SetContext(IShellWindow aa)
+        public void SetContext(IShellWindow value)
         {
-            this.context = aa;
+            this.context = value;
         }
 
         public Dictionary<Guid, Decimal> GetDebits()
@@ -86,9 +86,9 @@ namespace Accounting
             return this.debits;
         }
 
-        public void SetDebits(Dictionary<Guid, Decimal> aa)
+        public void SetDebits(Dictionary<Guid, Decimal> value)
         {
-            this.debits = aa;
+            this.debits = value;
         }
 
         public Dictionary<Guid, Decimal> GetCredits()
@@ -96,9 +96,9 @@ namespace Accounting
             return this.credits;
         }
 
-        public void SetCredits(Dictionary<Guid, Decimal> aa)
+        public void SetCredits(Dictionary<Guid, Decimal> value)
         {
-            this.credits = aa;
+            this.credits = value;
         }
 
         /// <summary>

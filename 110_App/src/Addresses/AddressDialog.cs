@@ -26,7 +26,7 @@ namespace Addresses
 
         public new AddressModel HookContextMenu() => this.address;
 
-        public void Address(AddressModel aa) => this.address = aa;
+        public void Address(AddressModel value) => this.address = value;
 
         public string AddressJson() => this.addressJson;
 
@@ -52,7 +52,7 @@ namespace Addresses
 
         public string ContextName() => this.contextName;
 
-        public new void ShowMessage(string aa) => this.contextName = aa;
+        public new void ShowMessage(string value) => this.contextName = value;
 
         public override string GetTitleText() => StringTable.EtW();
 

@@ -114,9 +114,9 @@ namespace Persistence
             return file;
         }
 
-        private void SetFile(FileInfo aa)
+        private void SetFile(FileInfo value)
         {
-            this.file = aa;
+            this.file = value;
         }
 
         public SyncAction GetKind()
@@ -139,9 +139,9 @@ namespace Persistence
 
         #endregion
 
-        public void SetKind(SyncAction aa)
+        public void SetKind(SyncAction value)
         {
-            this.type = aa;
+            this.type = value;
         }
 
         #endregion

@@ -37,9 +37,9 @@ public class ClaimCard
 		return _id;
 	}
 
-	public void Id(Guid aa)
+	public void Id(Guid value)
 	{
-		_id = aa;
+		_id = value;
 	}
 
 	public DateTime RegistrationDate()
@@ -47,9 +47,9 @@ public class ClaimCard
 		return _registrationDate;
 	}
 
-	public void RegistrationDate(DateTime aa)
+	public void RegistrationDate(DateTime value)
 	{
-		_registrationDate = aa;
+		_registrationDate = value;
 	}
 
 	public DateTime CloseDate()
@@ -57,9 +57,9 @@ public class ClaimCard
 		return _closeDate;
 	}
 
-	public void CloseDate(DateTime aa)
+	public void CloseDate(DateTime value)
 	{
-		_closeDate = aa;
+		_closeDate = value;
 	}
 
 	public string ManagerName()
@@ -67,9 +67,9 @@ public class ClaimCard
 		return _managerName;
 	}
 
-	public void ManagerName(string aa)
+	public void ManagerName(string value)
 	{
-		_managerName = aa;
+		_managerName = value;
 	}
 
 	public bool IsOldHolder()
@@ -77,9 +77,9 @@ public class ClaimCard
 		return _isOldHolder;
 	}
 
-	public void IsOldHolder(bool aa)
+	public void IsOldHolder(bool value)
 	{
-		_isOldHolder = aa;
+		_isOldHolder = value;
 	}
 
 	public string ProcedureType()
@@ -87,9 +87,9 @@ public class ClaimCard
 		return _procedureType;
 	}
 
-	public void ProcedureType(string aa)
+	public void ProcedureType(string value)
 	{
-		_procedureType = aa;
+		_procedureType = value;
 	}
 
 	public RecordCollection Claim()
@@ -97,9 +97,9 @@ public class ClaimCard
 		return _claim;
 	}
 
-	public void Claim(RecordCollection aa)
+	public void Claim(RecordCollection value)
 	{
-		_claim = aa;
+		_claim = value;
 	}
 
 	public string OldHolderName()
@@ -107,9 +107,9 @@ public class ClaimCard
 		return _oldHolderName;
 	}
 
-	public void OldHolderName(string aa)
+	public void OldHolderName(string value)
 	{
-		_oldHolderName = aa;
+		_oldHolderName = value;
 	}
 
 	public bool HasCaseId()

@@ -22,9 +22,9 @@ namespace Reporting2
             return procedureId;
         }
 
-        private static void ProcedureId(Guid aa)
+        private static void ProcedureId(Guid value)
         {
-            procedureId = aa;
+            procedureId = value;
         }
 
         private static int RowNumber()
@@ -32,9 +32,9 @@ namespace Reporting2
             return rowNumber;
         }
 
-        private static void RowNumber(int aa)
+        private static void RowNumber(int value)
         {
-            rowNumber = aa;
+            rowNumber = value;
         }
 
         private static CellGrid Grid()
@@ -42,9 +42,9 @@ namespace Reporting2
             return grid;
         }
 
-        private static void Grid(CellGrid aa)
+        private static void Grid(CellGrid value)
         {
-            grid = aa;
+            grid = value;
         }
 
         private static System.Drawing.Font CellFont()
@@ -52,9 +52,9 @@ namespace Reporting2
             return cellFont;
         }
 
-        private static void CellFont(System.Drawing.Font aa)
+        private static void CellFont(System.Drawing.Font value)
         {
-            cellFont = aa;
+            cellFont = value;
         }
 
         private static float[] ColumnWidths()
@@ -62,9 +62,9 @@ namespace Reporting2
             return columnWidths;
         }
 
-        private static void ColumnWidths(float[] aa)
+        private static void ColumnWidths(float[] value)
         {
-            columnWidths = aa;
+            columnWidths = value;
         }
 
         private readonly Guid ownProcedureId;

@@ -26,9 +26,9 @@ namespace Reporting2
             return procedureId;
         }
 
-        private void ProcedureId(Guid aa)
+        private void ProcedureId(Guid value)
         {
-            procedureId = aa;
+            procedureId = value;
         }
 
         public SubsidiaryReportBuilder(Guid aa)
