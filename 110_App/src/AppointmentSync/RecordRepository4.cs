@@ -22,12 +22,12 @@ namespace AppointmentSync
         {
             try
             {
-                ProcedureActionAdapter ab = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                var ac = new ActionDocumentDataSet();
-                ab.DataAdapter.SelectCommand = ab.SelectCommand;
-                DbAdapterHelper.AddValueParameter(ab.DataAdapter.SelectCommand, StringTable.VX(), aa);
-                ab.DataAdapter.Fill(ac);
-                return ac;
+                ProcedureActionAdapter adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                var records = new ActionDocumentDataSet();
+                adapter.DataAdapter.SelectCommand = adapter.SelectCommand;
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.VX(), aa);
+                adapter.DataAdapter.Fill(records);
+                return records;
             }
             catch (Exception ex)
             {
@@ -44,28 +44,28 @@ namespace AppointmentSync
         /// </summary>
         public static ActionDocumentDataSet FetchRecordsWithTransaction(Guid aa, Guid ab)
         {
-            var ac = DbConnectionManager.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
+            var transaction = DbConnectionManager.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
             try
             {
-                ProcedureActionAdapter ad = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                ad.Transaction = ac;
-                var ae = new ActionDocumentDataSet();
+                ProcedureActionAdapter adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                adapter.Transaction = transaction;
+                var records = new ActionDocumentDataSet();
                 // Fill runs whatever command is assigned here, so the adapter's insert command
                 // supplies the query for this read.
-                ad.DataAdapter.SelectCommand = ad.InsertCommand;
-                ad.DataAdapter.SelectCommand.Transaction = ac;
-                DbAdapterHelper.AddValueParameter(ad.DataAdapter.SelectCommand, StringTable.VX(), aa);
-                DbAdapterHelper.AddValueParameter(ad.DataAdapter.SelectCommand, StringTable.VW(), ab);
-                ad.DataAdapter.Fill(ae);
-                ac.Commit();
-                return ae;
+                adapter.DataAdapter.SelectCommand = adapter.InsertCommand;
+                adapter.DataAdapter.SelectCommand.Transaction = transaction;
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.VX(), aa);
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.VW(), ab);
+                adapter.DataAdapter.Fill(records);
+                transaction.Commit();
+                return records;
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception af = ex;
-                ac.Rollback();
-                throw new DataAccessException(StringTable.vb(), af);
+                Exception exception = ex;
+                transaction.Rollback();
+                throw new DataAccessException(StringTable.vb(), exception);
             }
         }
 
@@ -77,16 +77,16 @@ namespace AppointmentSync
         {
             try
             {
-                ProcedureActionAdapter ac = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                var ad = new ActionDocumentDataSet();
-                ac.DataAdapter.SelectCommand = ac.SelectByDocumentIdCommand;
-                DbAdapterHelper.AddValueParameter(ac.DataAdapter.SelectCommand, StringTable.vC(), aa);
+                ProcedureActionAdapter adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                var records = new ActionDocumentDataSet();
+                adapter.DataAdapter.SelectCommand = adapter.SelectByDocumentIdCommand;
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.vC(), aa);
                 if (ab != null)
                 {
-                    ac.DataAdapter.SelectCommand.Transaction = ab;
+                    adapter.DataAdapter.SelectCommand.Transaction = ab;
                 }
-                ac.DataAdapter.Fill(ad);
-                return ad;
+                adapter.DataAdapter.Fill(records);
+                return records;
             }
             catch (Exception ex)
             {
@@ -99,14 +99,14 @@ namespace AppointmentSync
         {
             try
             {
-                ProcedureActionAdapter ac = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                var ad = new ActionDocumentDataSet();
+                ProcedureActionAdapter adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                var records = new ActionDocumentDataSet();
                 // The adapter's update command serves as the query here, keyed on both ids.
-                ac.DataAdapter.SelectCommand = ac.UpdateCommand;
-                DbAdapterHelper.AddValueParameter(ac.DataAdapter.SelectCommand, StringTable.VX(), aa);
-                DbAdapterHelper.AddValueParameter(ac.DataAdapter.SelectCommand, StringTable.vC(), ab);
-                ac.DataAdapter.Fill(ad);
-                return ad;
+                adapter.DataAdapter.SelectCommand = adapter.UpdateCommand;
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.VX(), aa);
+                DbAdapterHelper.AddValueParameter(adapter.DataAdapter.SelectCommand, StringTable.vC(), ab);
+                adapter.DataAdapter.Fill(records);
+                return records;
             }
             catch (Exception ex)
             {
@@ -119,12 +119,12 @@ namespace AppointmentSync
         {
             try
             {
-                ProcedureActionAdapter aa = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                var ab = new ActionDocumentDataSet();
+                ProcedureActionAdapter adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                var records = new ActionDocumentDataSet();
 
-                aa.DataAdapter.SelectCommand = aa.SecondaryCommand;
-                aa.DataAdapter.Fill(ab);
-                return ab;
+                adapter.DataAdapter.SelectCommand = adapter.SecondaryCommand;
+                adapter.DataAdapter.Fill(records);
+                return records;
             }
             catch (Exception ex)
             {
@@ -139,28 +139,28 @@ namespace AppointmentSync
         /// </summary>
         public static void InsertRecord(Guid aa, Guid ab, Guid ac, bool ad = false)
         {
-            var ae = default(ProcedureActionAdapter);
+            var adapter = default(ProcedureActionAdapter);
             try
             {
-                ae = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                ae.Transaction = ae.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
-                ((AdapterBase)ae).InsertCommand.Transaction = ae.Transaction;
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ae).InsertCommand, StringTable.VX(), RecordHelper.ToDbValue(aa));
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ae).InsertCommand, StringTable.VW(), RecordHelper.ToDbValue(ab));
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ae).InsertCommand, StringTable.vC(), RecordHelper.ToDbValue(ac));
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ae).InsertCommand, StringTable.vc(), RecordHelper.ToDbValue(ad));
-                ((AdapterBase)ae).InsertCommand.ExecuteNonQuery();
-                ae.Transaction.Commit();
+                adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                adapter.Transaction = adapter.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
+                ((AdapterBase)adapter).InsertCommand.Transaction = adapter.Transaction;
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).InsertCommand, StringTable.VX(), RecordHelper.ToDbValue(aa));
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).InsertCommand, StringTable.VW(), RecordHelper.ToDbValue(ab));
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).InsertCommand, StringTable.vC(), RecordHelper.ToDbValue(ac));
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).InsertCommand, StringTable.vc(), RecordHelper.ToDbValue(ad));
+                ((AdapterBase)adapter).InsertCommand.ExecuteNonQuery();
+                adapter.Transaction.Commit();
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception af = ex;
-                if (ae != null && ae.Transaction != null)
+                Exception exception = ex;
+                if (adapter != null && adapter.Transaction != null)
                 {
-                    ae.Transaction.Rollback();
+                    adapter.Transaction.Rollback();
                 }
-                throw new DataAccessException(StringTable.vD(), af);
+                throw new DataAccessException(StringTable.vD(), exception);
             }
         }
 
@@ -170,62 +170,62 @@ namespace AppointmentSync
         /// </summary>
         public static void UpdateRecord(Guid aa, Guid ab, Guid ac)
         {
-            var ad = default(ProcedureActionAdapter);
+            var adapter = default(ProcedureActionAdapter);
             try
             {
-                ad = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
-                ad.Transaction = ad.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
-                ((AdapterBase)ad).DeleteCommand.Transaction = ad.Transaction;
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ad).DeleteCommand, StringTable.VX(), RecordHelper.ToDbValue(aa));
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ad).DeleteCommand, StringTable.VW(), RecordHelper.ToDbValue(ab));
-                DbAdapterHelper.AddValueParameter(((AdapterBase)ad).DeleteCommand, StringTable.vC(), RecordHelper.ToDbValue(ac));
-                ((AdapterBase)ad).DeleteCommand.ExecuteNonQuery();
-                ad.Transaction.Commit();
+                adapter = new ProcedureActionAdapter(ref DbConnectionManager.Connection);
+                adapter.Transaction = adapter.Connection.BeginTransaction(IsolationLevel.ReadCommitted);
+                ((AdapterBase)adapter).DeleteCommand.Transaction = adapter.Transaction;
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).DeleteCommand, StringTable.VX(), RecordHelper.ToDbValue(aa));
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).DeleteCommand, StringTable.VW(), RecordHelper.ToDbValue(ab));
+                DbAdapterHelper.AddValueParameter(((AdapterBase)adapter).DeleteCommand, StringTable.vC(), RecordHelper.ToDbValue(ac));
+                ((AdapterBase)adapter).DeleteCommand.ExecuteNonQuery();
+                adapter.Transaction.Commit();
             }
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception ae = ex;
-                // ad is still null if the adapter constructor threw, and its Transaction is null if
+                Exception exception = ex;
+                // adapter is still null if its constructor threw, and its Transaction is null if
                 // BeginTransaction threw, so there is no transaction to roll back.
-                if (ad != null && ad.Transaction != null)
+                if (adapter != null && adapter.Transaction != null)
                 {
-                    ad.Transaction.Rollback();
+                    adapter.Transaction.Rollback();
                 }
-                throw new DataAccessException(StringTable.vd(), ae);
+                throw new DataAccessException(StringTable.vd(), exception);
             }
         }
 
         /// <summary>
         /// Returns true only when the page lookup for ac finds at least one item and no link for aa
-        /// and ab already has SourceId equal to ac. On a duplicate, ad receives a message and
-        /// nothing is written. When no pages are found, it returns false and leaves ad unchanged.
+        /// and ab already has SourceId equal to ac. On a duplicate, message receives the text and
+        /// nothing is written. When no pages are found, it returns false and leaves message unchanged.
         /// </summary>
-        public static bool TryAddRecord(Guid aa, Guid ab, Guid ac, ref string ad)
+        public static bool TryAddRecord(Guid aa, Guid ab, Guid ac, ref string message)
         {
-            var ae = new KeyFilter();
-            ae.Key = ac;
-            var af = FetchRecordsWithTransaction(aa, ab);
-            bool ag = false;
-            if (PageGateway.LoadPagesById(ae.Key).A.j > 0)
+            var filter = new KeyFilter();
+            filter.Key = ac;
+            var records = FetchRecordsWithTransaction(aa, ab);
+            bool added = false;
+            if (PageGateway.LoadPagesById(filter.Key).A.j > 0)
             {
-                if (af.Documents.LongCount(ae.IsSameKey) > 0L)
+                if (records.Documents.LongCount(filter.IsSameKey) > 0L)
                 {
-                    ad = StringTable.vE();
+                    message = StringTable.vE();
                 }
-                else if (FetchRecordsWithTransaction(aa, ab).Documents.Where(ae.IsSameKeyInTable).Count() > 0)
+                else if (FetchRecordsWithTransaction(aa, ab).Documents.Where(filter.IsSameKeyInTable).Count() > 0)
                 {
                     // Both checks use the same SourceId test, so this branch is reached only when
                     // a matching link shows up in the fresh read but not in the first one.
-                    ad = StringTable.ve();
+                    message = StringTable.ve();
                 }
                 else
                 {
-                    InsertRecord(aa, ab, ae.Key, true);
-                    ag = true;
+                    InsertRecord(aa, ab, filter.Key, true);
+                    added = true;
                 }
             }
-            return ag;
+            return added;
         }
 
         /// <summary>
@@ -234,14 +234,14 @@ namespace AppointmentSync
         sealed class KeyFilter
         {
             public Guid Key;
-            internal bool IsSameKey(ActionDocumentDataSet.ContractLink aa)
+            internal bool IsSameKey(ActionDocumentDataSet.ContractLink link)
             {
-                return aa.SourceId == Key;
+                return link.SourceId == Key;
             }
 
-            internal bool IsSameKeyInTable(ActionDocumentDataSet.ContractLink aa)
+            internal bool IsSameKeyInTable(ActionDocumentDataSet.ContractLink link)
             {
-                return aa.SourceId == Key;
+                return link.SourceId == Key;
             }
         }
     }
