@@ -35,13 +35,13 @@ namespace Addresses
         /// so bad input leaves the previous address and JSON in place and shows an error dialog
         /// instead.
         /// </summary>
-        public new void ShowPage(string aa)
+        public new void ShowPage(string json)
         {
             try
             {
-                AddressModel aa1 = this.serializer.Deserialize<AddressModel>(aa);
-                this.addressJson = aa;
-                this.Address(aa1);
+                AddressModel address = this.serializer.Deserialize<AddressModel>(json);
+                this.addressJson = json;
+                this.Address(address);
             }
             catch (Exception ex)
             {
@@ -65,23 +65,23 @@ namespace Addresses
         /// </summary>
         public string GetHeaderValue()
         {
-            Dictionary<string, object> aa = new Dictionary<string, object>();
+            Dictionary<string, object> data = new Dictionary<string, object>();
             if (string.IsNullOrEmpty(this.AddressJson()))
                 this.ShowPage(this.serializer.Serialize((object) new AddressModel()));
-            object ab = this.serializer.DeserializeObject(this.AddressJson());
-            aa.Add(StringTable.bMh(), ab);
-            aa.Add(StringTable.EtX(), true);
-            aa.Add(StringTable.Etx(), false);
-            return this.serializer.Serialize((object) aa);
+            object address = this.serializer.DeserializeObject(this.AddressJson());
+            data.Add(StringTable.bMh(), address);
+            data.Add(StringTable.EtX(), true);
+            data.Add(StringTable.Etx(), false);
+            return this.serializer.Serialize((object) data);
         }
 
         /// <summary>
         /// Called from page script. It closes with OK even when parsing fails, and in that case the
         /// previously stored address is kept.
         /// </summary>
-        public void SetFooter(string aa)
+        public void SetFooter(string json)
         {
-            this.ShowPage(aa);
+            this.ShowPage(json);
             this.DialogResult = DialogResult.OK;
             this.Close();
         }
@@ -92,14 +92,14 @@ namespace Addresses
             this.Close();
         }
 
-        public AddressDialog(string aa, string ab = "")
+        public AddressDialog(string addressJson, string contextName = "")
         {
             this.InitializeLayout();
             this.AutoScaleDimensions = new System.Drawing.SizeF(96f, 96f);
             this.AutoScaleMode = AutoScaleMode.Dpi;
             this.serializer = new JavaScriptSerializer();
-            this.ShowPage(aa);
-            this.ShowMessage(ab);
+            this.ShowPage(addressJson);
+            this.ShowMessage(contextName);
             // Turns script errors back on after the base constructor suppressed them.
             this.Browser.ScriptErrorsSuppressed = false;
             this.FormBorderStyle = FormBorderStyle.FixedDialog;
@@ -131,11 +131,11 @@ namespace Addresses
             this.ResumeLayout(false);
         }
 
-        private void Browser_PreviewKeyDown(object aa, PreviewKeyDownEventArgs ab)
+        private void Browser_PreviewKeyDown(object sender, PreviewKeyDownEventArgs e)
         {
             // Key code 27 is Escape. Closing a modal form without setting DialogResult leaves it
             // at Cancel.
-            if (ab.KeyValue != 27)
+            if (e.KeyValue != 27)
                 return;
             this.Close();
         }
