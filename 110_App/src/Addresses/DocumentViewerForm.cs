@@ -41,20 +41,20 @@ namespace Addresses
         /// Sets only the id. There is no window setup, no scripting object and no Load handler, so
         /// this constructor never navigates.
         /// </summary>
-        public DocumentViewerForm(string aa) => this.documentId = new Guid(aa);
+        public DocumentViewerForm(string documentId) => this.documentId = new Guid(documentId);
 
-        public DocumentViewerForm(string aa, Guid ab, string ac, DocumentViewerForm.SavePathProvider ad, DocumentViewerForm.OpenFileCallback ae, DocumentViewerForm.ResultCallback af)
+        public DocumentViewerForm(string documentId, Guid ownerId, string parametersJson, DocumentViewerForm.SavePathProvider savePathProvider, DocumentViewerForm.OpenFileCallback openFile, DocumentViewerForm.ResultCallback resultCallback)
         {
-            this.documentId = new Guid(aa);
-            this.savePathProvider = ad;
-            this.openFile = ae;
-            this.resultCallback = af;
-            this.ownerId = ab;
+            this.documentId = new Guid(documentId);
+            this.savePathProvider = savePathProvider;
+            this.openFile = openFile;
+            this.resultCallback = resultCallback;
+            this.ownerId = ownerId;
             // Takes the first entry of A and throws if it is empty.
             this.linkedId = ProcedureService.LoadByIdentifier(this.ownerId).A[0].a;
             // Kept as the deserialized object graph. GetMode sends it back as is, and SetLabel
             // round-trips it to read keys.
-            this.parameters = (object) new JavaScriptSerializer().DeserializeObject(ac);
+            this.parameters = (object) new JavaScriptSerializer().DeserializeObject(parametersJson);
             this.ConfigureWindow();
             this.Browser.ObjectForScripting = (object) this;
             this.Browser.ScriptErrorsSuppressed = false;
@@ -70,21 +70,21 @@ namespace Addresses
         public string GetMode()
         {
             // The value is built per call for the owning procedure.
-            IValueBox aa = (IValueBox) new DebtorManagerReport(this.ownerId);
-            return JsonConvert.SerializeObject((object) new { First = this.parameters, Second = aa.GetValue() });
+            IValueBox report = (IValueBox) new DebtorManagerReport(this.ownerId);
+            return JsonConvert.SerializeObject((object) new { First = this.parameters, Second = report.GetValue() });
         }
 
-        public string Combine(string aa, string ab)
+        public string Combine(string reportName, string parametersJson)
         {
-            IValueBox aa1 = (IValueBox) null;
+            IValueBox report = (IValueBox) null;
             System.Collections.Generic.IDictionary<string, string> dictionary = (System.Collections.Generic.IDictionary<string, string>) new System.Collections.Generic.Dictionary<string, string>();
-            if (!string.IsNullOrEmpty(ab))
-                dictionary = new JavaScriptSerializer().Deserialize<System.Collections.Generic.IDictionary<string, string>>(ab);
-            if (aa == StringTable.EtY())
-                aa1 = (IValueBox) new ParameterizedReport(dictionary);
+            if (!string.IsNullOrEmpty(parametersJson))
+                dictionary = new JavaScriptSerializer().Deserialize<System.Collections.Generic.IDictionary<string, string>>(parametersJson);
+            if (reportName == StringTable.EtY())
+                report = (IValueBox) new ParameterizedReport(dictionary);
             // Only one report name is recognized. Any other name, or an unrecognized one with
             // parameters, yields {"Value":{}}.
-            return JsonConvert.SerializeObject((object) new { Value = aa1 != null ? aa1.GetValue() : (object) new { } });
+            return JsonConvert.SerializeObject((object) new { Value = report != null ? report.GetValue() : (object) new { } });
         }
 
         /// <summary>
@@ -98,8 +98,8 @@ namespace Addresses
             }, RecordState.Clean));
             if (searchForm.ShowDialog() != DialogResult.OK)
                 return string.Empty;
-            IEnumerable<BankContactCollection.ContactRow> aa = (IEnumerable<BankContactCollection.ContactRow>) searchForm.CurrentPresenter().A(true);
-            return new JavaScriptSerializer().Serialize((object) aa);
+            IEnumerable<BankContactCollection.ContactRow> contacts = (IEnumerable<BankContactCollection.ContactRow>) searchForm.CurrentPresenter().A(true);
+            return new JavaScriptSerializer().Serialize((object) contacts);
         }
 
         /// <summary>
@@ -124,7 +124,7 @@ namespace Addresses
             this.ResumeLayout(false);
         }
 
-        public void LoadPage(object aa, EventArgs ab)
+        public void LoadPage(object sender, EventArgs e)
         {
             // An absolute file URI under the assembly folder, navigated on Load so the form exists
             // first.
@@ -132,22 +132,22 @@ namespace Addresses
             this.Browser.Navigate(new Uri(str, UriKind.Absolute));
         }
 
-        public void SetMode(string aa)
+        public void SetMode(string content)
         {
-            string ab = StringTable.EUB();
+            string name = StringTable.EUB();
             // The temp name is fixed, so each call overwrites the previous file before it is
             // opened.
-            string aa1 = Path.Combine(Path.GetTempPath(), string.Format(StringTable.EUb(), (object) ab));
-            using (StreamWriter streamWriter = new StreamWriter(aa1, false, Encoding.UTF8))
-                streamWriter.Write(aa);
-            this.openFile(aa1);
+            string path = Path.Combine(Path.GetTempPath(), string.Format(StringTable.EUb(), (object) name));
+            using (StreamWriter streamWriter = new StreamWriter(path, false, Encoding.UTF8))
+                streamWriter.Write(content);
+            this.openFile(path);
         }
 
         /// <summary>
         /// Picks the name prefix by bulletin stage. Stages without a branch, or parameters without
         /// the key, keep the default prefix.
         /// </summary>
-        public void SetLabel(string aa)
+        public void SetLabel(string content)
         {
             string json = new JavaScriptSerializer().Serialize(this.parameters);
             Dictionary<string, object> dictionary = new JavaScriptSerializer().Deserialize<Dictionary<string, object>>(json);
@@ -176,20 +176,20 @@ namespace Addresses
                     str1 = StringTable.EUF();
             }
             DateTime now = DateTime.Now;
-            string aa2 = now.ToString(StringTable.ci());
+            string dateText = now.ToString(StringTable.ci());
             // A date in the parameters takes precedence over now. Convert.ToDateTime parses with
             // the current culture and throws on text it can't read.
             if (dictionary.ContainsKey(StringTable.dhr()))
             {
                 now = Convert.ToDateTime(dictionary[StringTable.dhr()].ToString());
-                aa2 = now.ToString(StringTable.ci());
+                dateText = now.ToString(StringTable.ci());
             }
             string str2 = ProcedureService.LoadByIdentifier(this.ownerId).A[0].e;
             string format1 = StringTable.EUf();
             object[] objArray = new object[4];
             objArray[0] = (object) str1;
             objArray[1] = (object) Regex.Replace(str2, StringTable.EUG(), StringTable.ao());
-            objArray[2] = (object) aa2;
+            objArray[2] = (object) dateText;
             int index = 3;
             // UTC ticks make each generated name unique per call, even for the same case and date.
             now = DateTime.UtcNow;
@@ -200,11 +200,11 @@ namespace Addresses
             string str3 = Regex.Replace(input, StringTable.Bnp(), StringTable.x());
             string path1 = Path.Combine(Path.GetTempPath(), str3);
             using (StreamWriter streamWriter = new StreamWriter(path1, false, Encoding.UTF8))
-                streamWriter.Write(aa);
+                streamWriter.Write(content);
             // The provider gets the temp file path, and whatever it returns is passed to
             // resultCallback.
-            string aa3 = this.savePathProvider(path1);
-            this.resultCallback(aa3);
+            string result = this.savePathProvider(path1);
+            this.resultCallback(result);
         }
 
         public void Toggle()
