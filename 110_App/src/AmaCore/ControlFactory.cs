@@ -394,15 +394,15 @@ namespace AmaCore
             public string Path;
         }
 
-        public enum ProcessStatusKind
+        public enum HTMLHelpCommand
         {
             // Fields
-            Zero,
-            One,
-            Two,
-            Three,
-            Fifteen = 15,
-            Eighteen = 18
+            HH_DISPLAY_TOPIC,
+            HH_DISPLAY_TOC,
+            HH_DISPLAY_INDEX,
+            HH_DISPLAY_SEARCH,
+            HH_HELP_CONTEXT = 15,
+            HH_CLOSE_ALL = 18
         }
 
         public enum FindExSearchOp

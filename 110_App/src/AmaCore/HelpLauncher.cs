@@ -104,14 +104,14 @@ namespace AmaCore
             {
                 // Navigators other than TableOfContents and Index fall back to this default and
                 // open the contents.
-                NativeMethods.ProcessStatusKind command = NativeMethods.ProcessStatusKind.One;
+                NativeMethods.HTMLHelpCommand command = NativeMethods.HTMLHelpCommand.HH_DISPLAY_TOC;
                 switch (navigator)
                 {
                     case HelpNavigator.TableOfContents:
-                        command = NativeMethods.ProcessStatusKind.One;
+                        command = NativeMethods.HTMLHelpCommand.HH_DISPLAY_TOC;
                         break;
                     case HelpNavigator.Index:
-                        command = NativeMethods.ProcessStatusKind.Two;
+                        command = NativeMethods.HTMLHelpCommand.HH_DISPLAY_INDEX;
                         break;
                 }
                 // A zero owner handle means the help window is not tied to any form.
