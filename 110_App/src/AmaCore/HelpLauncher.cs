@@ -124,7 +124,7 @@ namespace AmaCore
             {
                 // 15 is the HTML Help command HH_HELP_CONTEXT. It opens the topic mapped to the
                 // numeric id in the help file.
-                NativeMethods.HtmlHelp(IntPtr.Zero, AppConfig.k().AppConfigPath(), 15, topicId);
+                NativeMethods.HtmlHelp(IntPtr.Zero, AppConfig.k().AppConfigPath(), (int)NativeMethods.HTMLHelpCommand.HH_HELP_CONTEXT, topicId);
             }
         }
     }
