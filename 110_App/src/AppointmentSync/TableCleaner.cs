@@ -274,28 +274,28 @@ namespace AppointmentSync
         /// </summary>
         private void BuildPatterns(ref Regex prefixPattern, ref Regex suffixPattern, string[] parts)
         {
-            string ad = this.EscapeTemplate(parts[0]);
-            Regex ae = new Regex(StringTable.nv());
+            string leadingText = this.EscapeTemplate(parts[0]);
+            Regex prefixMarker = new Regex(StringTable.nv());
             // With a single part, whether nv() matches inside the escaped text decides if that
             // text is stripped as a prefix or as a suffix.
             if (parts.Length == 1)
             {
-                if (ae.Match(ad).Length > 0)
+                if (prefixMarker.Match(leadingText).Length > 0)
                 {
-                    prefixPattern = new Regex(StringTable.nv() + ad);
+                    prefixPattern = new Regex(StringTable.nv() + leadingText);
                     suffixPattern = new Regex(StringTable.nW());
                 }
                 else
                 {
-                    prefixPattern = ae;
-                    suffixPattern = new Regex(ad + StringTable.nW());
+                    prefixPattern = prefixMarker;
+                    suffixPattern = new Regex(leadingText + StringTable.nW());
                 }
             }
             else
             {
-                string af = this.EscapeTemplate(parts[1]);
-                prefixPattern = new Regex(StringTable.nv() + ad);
-                suffixPattern = new Regex(af + StringTable.nW());
+                string trailingText = this.EscapeTemplate(parts[1]);
+                prefixPattern = new Regex(StringTable.nv() + leadingText);
+                suffixPattern = new Regex(trailingText + StringTable.nW());
             }
         }
 

@@ -16,30 +16,30 @@ namespace DataAccess
         public System.Collections.ArrayList Inputs;
         public ReportWriter(){}
 
-        public void AppendReport(System.Text.StringBuilder aa)
+        public void AppendReport(System.Text.StringBuilder builder)
         {
-            aa.Append(App.Resources.StringTable.alq());
+            builder.Append(App.Resources.StringTable.alq());
             // Inputs, Outputs and Warnings must be assigned before this call; a null list throws
             // NullReferenceException, while an empty one leaves only its heading.
-            foreach(DebtorRecord ac in Inputs)
+            foreach(DebtorRecord input in Inputs)
             {
                 // Each element is cast to DebtorRecord by foreach, so any other type in the
                 // ArrayList throws InvalidCastException.
-                aa.AppendFormat(App.Resources.StringTable.alR(), ac.Code, ac.Title);
+                builder.AppendFormat(App.Resources.StringTable.alR(), input.Code, input.Title);
             }
             // The same separator follows Inputs and Outputs but not Warnings, so the text ends
             // right after the last warning line.
-            aa.Append(App.Resources.StringTable.CachedString745());
-            aa.Append(App.Resources.StringTable.alr());
-            foreach(DebtorRecord ae in Outputs)
+            builder.Append(App.Resources.StringTable.CachedString745());
+            builder.Append(App.Resources.StringTable.alr());
+            foreach(DebtorRecord output in Outputs)
             {
-                aa.AppendFormat(App.Resources.StringTable.alR(), ae.Code, ae.Title);
+                builder.AppendFormat(App.Resources.StringTable.alR(), output.Code, output.Title);
             }
-            aa.Append(App.Resources.StringTable.CachedString745());
-            aa.Append(App.Resources.StringTable.alS());
-            foreach(DebtorRecord ag in Warnings)
+            builder.Append(App.Resources.StringTable.CachedString745());
+            builder.Append(App.Resources.StringTable.alS());
+            foreach(DebtorRecord warning in Warnings)
             {
-                aa.AppendFormat(App.Resources.StringTable.alR(), ag.Code, ag.Title);
+                builder.AppendFormat(App.Resources.StringTable.alR(), warning.Code, warning.Title);
             }
         }// end of AppendReport
     }//end of ReportWriter
