@@ -64,8 +64,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                                                                             bool isThousand,
                                                                             DateTime? reportDate = null)
         {
-            decimal? iw = null;
-            decimal? w3 = null;
+            decimal? totalSaleSum = null;
+            decimal? paidSaleSum = null;
 
             ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества report = new ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества
             {
@@ -97,10 +97,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                                 seledet.Оплачено = itemListRow.is_sale_paid;
                             report.Проданные_объекты_КМ.Add(seledet);
 
-                            iw = Plus(iw, (decimal)itemListRow.price_sold);
+                            totalSaleSum = Plus(totalSaleSum, (decimal)itemListRow.price_sold);
                             if (seledet.Оплачено == true)
                             {
-                                w3 = Plus(w3, (decimal)itemListRow.price_sold);
+                                paidSaleSum = Plus(paidSaleSum, (decimal)itemListRow.price_sold);
                             }
                         }
                 }
@@ -134,7 +134,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                     // The creditor's price is added to the sold total but never to the paid total.
                     // The Цена text is left blank for a zero price, but zero still adds nothing
                     // here, so the two agree.
-                    iw = Plus(iw, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
+                    totalSaleSum = Plus(totalSaleSum, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
                 }
             }
 
@@ -164,10 +164,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             Оплачено = deptorsDebtRow.is_sale_paid
                         };
                         report.Проданные_объекты_КМ.Add(seledet);
-                        iw = Plus(iw, Nullable(SoldSum));
+                        totalSaleSum = Plus(totalSaleSum, Nullable(SoldSum));
                         if (seledet.Оплачено == true)
                         {
-                            w3 = Plus(w3, Nullable(SoldSum));
+                            paidSaleSum = Plus(paidSaleSum, Nullable(SoldSum));
                         }
                     }
                 }
@@ -228,10 +228,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             Оплачено = p.IsSalePaid
                         };
                         report.Проданные_объекты_КМ.Add(seledet);
-                        iw = Plus(iw, Nullable(values["object_sale_value"].ToString()));
+                        totalSaleSum = Plus(totalSaleSum, Nullable(values["object_sale_value"].ToString()));
                         if (seledet.Оплачено == true)
                         {
-                            w3 = Plus(w3, Nullable(values["object_sale_value"].ToString()));
+                            paidSaleSum = Plus(paidSaleSum, Nullable(values["object_sale_value"].ToString()));
                         }
                     }
                 }
@@ -265,13 +265,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         Сумма = null,
                         СведенияОбОставлении = pledgeInfo,
                     });
-                    iw = Plus(iw, Nullable(values["owned_by_price"].ToString()));
+                    totalSaleSum = Plus(totalSaleSum, Nullable(values["owned_by_price"].ToString()));
                 }
 
             }
 
-            report.Итоговая_сумма_продажи = Round(iw, isThousand);
-            report.Итоговая_сумма_оплаченной_продажи = Round(w3, isThousand);
+            report.Итоговая_сумма_продажи = Round(totalSaleSum, isThousand);
+            report.Итоговая_сумма_оплаченной_продажи = Round(paidSaleSum, isThousand);
             // The second OrderBy replaces the first as the primary key, and OrderBy is stable, so
             // rows end up sorted by sale date with name breaking ties; swapping them would sort by
             // name first. Rows with an empty or unparseable date map to DateTime.MinValue and so
@@ -302,8 +302,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
         /// </summary>
         private static ReportPreviewPersonal.Report.Models.СведенияОПродажеИмущества CollectFromBuffer(ManagerReportPreviewDataBuffer dataBuffer, DateTime? reportDate = null)
         {
-            decimal? i = null;
-            decimal? j3 = null;
+            decimal? totalSaleSum = null;
+            decimal? paidSaleSum = null;
 
             var isThousand = dataBuffer.IsThousand;
 
@@ -336,10 +336,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             seledet.Оплачено = itemListRow.is_sale_paid;
                             report.Проданные_объекты_КМ.Add(seledet);
 
-                            i = Plus(i, (decimal)itemListRow.price_sold);
+                            totalSaleSum = Plus(totalSaleSum, (decimal)itemListRow.price_sold);
                             if (seledet.Оплачено == true)
                             {
-                                j3 = Plus(j3, (decimal)itemListRow.price_sold);
+                                paidSaleSum = Plus(paidSaleSum, (decimal)itemListRow.price_sold);
                             }
                         }
                 }
@@ -366,7 +366,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         Сумма = null,
                         СведенияОбОставлении = pledgeInfo,
                     });
-                    i = Plus(i, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
+                    totalSaleSum = Plus(totalSaleSum, itemListRow.Isowned_by_priceNull() ? (decimal?)null : (decimal)itemListRow.owned_by_price);
                 }
             }
 
@@ -390,10 +390,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             Оплачено = deptorsDebtRow.is_sale_paid
                         };
                         report.Проданные_объекты_КМ.Add(seledet);
-                        i = Plus(i, Nullable(SoldSum));
+                        totalSaleSum = Plus(totalSaleSum, Nullable(SoldSum));
                         if (seledet.Оплачено == true)
                         {
-                            j3 = Plus(j3, Nullable(SoldSum));
+                            paidSaleSum = Plus(paidSaleSum, Nullable(SoldSum));
                         }
                     }
                 }
@@ -446,10 +446,10 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                             Оплачено = p.IsSalePaid
                         };
                         report.Проданные_объекты_КМ.Add(seledet);
-                        i = Plus(i, Nullable(values["object_sale_value"].ToString()));
+                        totalSaleSum = Plus(totalSaleSum, Nullable(values["object_sale_value"].ToString()));
                         if (seledet.Оплачено == true)
                         {
-                            j3 = Plus(j3, Nullable(values["object_sale_value"].ToString()));
+                            paidSaleSum = Plus(paidSaleSum, Nullable(values["object_sale_value"].ToString()));
                         }
                     }
                 }
@@ -479,13 +479,13 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
                         СведенияОбОставлении = pledgeInfo,
                     });
 
-                    i = Plus(i, Nullable(values["owned_by_price"].ToString()));
+                    totalSaleSum = Plus(totalSaleSum, Nullable(values["owned_by_price"].ToString()));
                 }
 
             }
 
-            report.Итоговая_сумма_продажи = Round(i, isThousand);
-            report.Итоговая_сумма_оплаченной_продажи = Round(j3, isThousand);
+            report.Итоговая_сумма_продажи = Round(totalSaleSum, isThousand);
+            report.Итоговая_сумма_оплаченной_продажи = Round(paidSaleSum, isThousand);
             report.Проданные_объекты_КМ = report.Проданные_объекты_КМ.OrderBy(x=>x.Наименование).OrderBy(x=>ParseSaleDate(x.ДатаПродажи)).ToList();
 
             return report;
