@@ -260,9 +260,9 @@ namespace GARTARO.Data.CS.DebitorDebt.Reports
             else
             {
                 string ap = tableRow.analyse_price.Replace('.', ',');
-                if (Double.TryParse(ap, out double yyy))
+                if (Double.TryParse(ap, out double price))
                 {
-                    builder.AppendFormat("{0}", StringUtils.FormatCurrency(yyy));
+                    builder.AppendFormat("{0}", StringUtils.FormatCurrency(price));
                 }
                 else
                 {
