@@ -24,20 +24,20 @@ namespace OBVEVO.CaseBook.Procedures
         /// </summary>
         private void Login()
         {
-            var xx1 = Convert.FromBase64String(@"BASE64_LOGIN_PLACEHOLDER");
-            var xx2 = Convert.FromBase64String(@"BASE64_PASSWORD_PLACEHOLDER");
-            var xx3 = System.Text.Encoding.UTF8.GetString(xx1);
-            var xx4 = System.Text.Encoding.UTF8.GetString(xx2);
+            var loginBytes = Convert.FromBase64String(@"BASE64_LOGIN_PLACEHOLDER");
+            var passwordBytes = Convert.FromBase64String(@"BASE64_PASSWORD_PLACEHOLDER");
+            var login = System.Text.Encoding.UTF8.GetString(loginBytes);
+            var password = System.Text.Encoding.UTF8.GetString(passwordBytes);
             
             try
             {
                 if (_caseBookService != null)
                 {
-                    _caseBookService.Login(xx3, xx4);
+                    _caseBookService.Login(login, password);
                 }
                 else
                 {
-                    _caseBookService = new CaseBookAPIService(xx3, xx4);
+                    _caseBookService = new CaseBookAPIService(login, password);
                     _caseBookService.SetRepeatAttempts(1);
                     _caseBookService.SetRepeatTimeoutTicks(1000);
                 }
