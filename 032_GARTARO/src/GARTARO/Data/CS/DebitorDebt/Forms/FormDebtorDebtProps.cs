@@ -55,7 +55,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         private readonly Guid m_userId;
         private readonly Guid m_manProcId;
         private readonly Guid m_procedureTypeId;
-        private readonly Guid m_dbdbrid;
+        private readonly Guid m_debtorDebtId;
         private DeptorsDebtDS m_ds;
 
         private DeptorsDebtDS.DeptorsDebtRow m_row; // Текущий дебитор
@@ -98,7 +98,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             m_token = debtorDebtBridge.LicenseToken;
             m_HasSupportLicense = debtorDebtBridge.HasSupportLicense;
 
-            m_dbdbrid = debtorDebtId;
+            m_debtorDebtId = debtorDebtId;
             m_manProcId = manProcId;
             m_procedureTypeId = procedureTypeId;
             m_userId = userId;
@@ -126,7 +126,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             DeptorDS dsDeptor = DeptorBO.GetById(dsManagerProcedure.ManagerProcedure[0].deptor_id);
             m_isPhys = DeptorBO.IsPhysical(dsDeptor.Deptor[0]);
 
-            m_ds = DeptorDebtsBO.GetByID(m_dbdbrid, null);
+            m_ds = DeptorDebtsBO.GetByID(m_debtorDebtId, null);
 
             // The receivable must exist: an unknown id leaves the table empty, and indexing row 0
             // throws out of the constructor.
@@ -138,7 +138,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
             m_DebtorDebtBridge = debtorDebtBridge;
             m_SaleObjectKMBridge = saleObjectKMBridge;
-            m_PhotoBo = new PhotoBO(m_dbdbrid, m_manProcId);
+            m_PhotoBo = new PhotoBO(m_debtorDebtId, m_manProcId);
 
             // Fills currentFileList before the page loads. GetDebitorDebtModel hands this list to
             // the script as the initial attachment list.
@@ -370,7 +370,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
                     openFileDialog.Multiselect = true;
                     if (openFileDialog.ShowDialog() == DialogResult.OK)
                     {
-                        var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_dbdbrid, AttachedFilePath.Photo);
+                        var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_debtorDebtId, AttachedFilePath.Photo);
 
                         foreach (string _fileName in openFileDialog.FileNames)
                         {
@@ -527,7 +527,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             //добавляем метод обработки события выполнения операции не в бэкграунд
 
             var arg = new AnalyseCallbackArgs();
-            arg.Data = m_dbdbrid.ToString();
+            arg.Data = m_debtorDebtId.ToString();
             arg.CallbackId = callBackId;
             // A fresh worker is never busy, so this always starts the request.
             if (!bw.IsBusy)
@@ -796,7 +796,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         /// <returns></returns>
         public string OpenFormOfRepaintment(string repaynmentJson, string sumRepaid)
         {
-            var formRepaynmentDebtDebtor = new FormRepaymentDebtorDebt(m_dbdbrid,m_DebtorDebtBridge, m_manProcId,
+            var formRepaynmentDebtDebtor = new FormRepaymentDebtorDebt(m_debtorDebtId,m_DebtorDebtBridge, m_manProcId,
                 sumRepaid, m_row.DebitorName, m_ds, RepaynmentDebtorDebtModel.GetRepaynmentDebtorDebt(repaynmentJson));
             // Statistics are sent when the form opens, whether or not the user saves.
             m_DebtorDebtBridge.SendStatisticsToDatamartSpecifyRepaidSum();
@@ -818,7 +818,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         public string OpenFormDebtExact(string exactJson)
         {
 
-            var fh = new FormDebtExact(m_dbdbrid, m_DebtorDebtBridge, m_manProcId, DebtExactModel.GetDebtExact(exactJson));
+            var fh = new FormDebtExact(m_debtorDebtId, m_DebtorDebtBridge, m_manProcId, DebtExactModel.GetDebtExact(exactJson));
             DialogResult result = fh.ShowDialog();
 
             if (result == DialogResult.OK)
@@ -1075,7 +1075,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
                     // Registers the income transaction immediately, before this row is saved
                     // below.
-                    m_SaleObjectKMBridge.AddTransactionForObjectKM(m_manProcId, deptorId, m_dbdbrid, true, hint,
+                    m_SaleObjectKMBridge.AddTransactionForObjectKM(m_manProcId, deptorId, m_debtorDebtId, true, hint,
                         comment, hintInner, amount, false);
                 }
 
@@ -1287,7 +1287,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         /// <param name="jsonString">Дебиторская задолжнность в формате json</param>
         public string OpenDebtorDebts(string jsonString)
         {
-            FormDebtorDebtRegister formDebtRegister = new FormDebtorDebtRegister(m_manProcId, m_dbdbrid, m_userId, m_DebtorDebtBridge, m_SaleObjectKMBridge);
+            FormDebtorDebtRegister formDebtRegister = new FormDebtorDebtRegister(m_manProcId, m_debtorDebtId, m_userId, m_DebtorDebtBridge, m_SaleObjectKMBridge);
             formDebtRegister.ShowDialog(this);
             if (formDebtRegister.DialogResult == DialogResult.OK)
             {
@@ -1555,7 +1555,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
         
         private void SaveChangeFileList(List<FileItem> listFiles)
         {
-            var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_dbdbrid, AttachedFilePath.Photo);
+            var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_debtorDebtId, AttachedFilePath.Photo);
 
             StringBuilder stringBuilder = new StringBuilder();
 
@@ -1592,7 +1592,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
 
         private void ClearChangedList(IEnumerable<FileItem> listFiles)
         {
-            var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_dbdbrid, AttachedFilePath.Photo);
+            var folderPath = AttachedFileHelper.GetCurrentFilesPath(m_manProcId, m_debtorDebtId, AttachedFilePath.Photo);
 
             StringBuilder stringBuilder = new StringBuilder();
 
