@@ -638,7 +638,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     using (var cmd = conn.CreateCommand())
                     {
                         cmd.CommandText = _getSelectCommandText();
-                        cmd.AddParameterWithValue("@manproc_id", (object)manproc_id, System.Data.DbType.Guid);
+                        cmd.AddParameterWithValue("@manproc_id", manproc_id, System.Data.DbType.Guid);
 
                         using (var reader = cmd.ExecuteReader())
                         {
