@@ -1499,7 +1499,7 @@ namespace GARTARO.Data.CS.DebitorDebt.Forms
             // closing a modal dialog from the title bar. A successful save sets OK and skips it.
             if (DialogResult == DialogResult.Cancel)
             {
-                var data = ((object)OBVEVO.WebForms.Browsers.BrowserExtension.InvokeScript(WebBrowser, "return window.externalObj.getData();"))?.ToString() ?? string.Empty;
+                var data = OBVEVO.WebForms.Browsers.BrowserExtension.InvokeScript(WebBrowser, "return window.externalObj.getData();")?.ToString() ?? string.Empty;
                 if (!string.IsNullOrEmpty(data))
                 {
                     var model = JsonConvert.DeserializeObject<DebtorDebtRecord>(data);
