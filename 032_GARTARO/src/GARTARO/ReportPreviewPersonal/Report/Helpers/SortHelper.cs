@@ -38,7 +38,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Helpers
             }
             // Any non-string key counts as set once it is non-null; only strings can also be
             // blank.
-            string text = (object)value as string;
+            string text = value as string;
             return text == null || !string.IsNullOrWhiteSpace(text);
         }
     }
