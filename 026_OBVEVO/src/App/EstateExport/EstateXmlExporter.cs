@@ -33,8 +33,7 @@ namespace App.EstateExport
             {
                 var current_claims_info = BuildEstateDocument( manProcId );
                 var memoryStream = SerializeToStream( current_claims_info );
-                var rows = memoryStream.ToArray();
-                return rows;
+                return memoryStream.ToArray();
             }
             catch ( Exception ex )
             {
