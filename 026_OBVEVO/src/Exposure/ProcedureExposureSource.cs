@@ -223,8 +223,7 @@ namespace Exposure
         public ОбъектКМ_для_экспозиции Получить_объект_КМ(Процедура_над_должником процедура, string ID_Object)
         {
             if (_Procedure != процедура) return null;
-            var exposure = _exposures.FirstOrDefault(i => i.ID_Object == ID_Object);
-            return exposure;
+            return _exposures.FirstOrDefault(i => i.ID_Object == ID_Object);
         }
 
         /// <summary>
