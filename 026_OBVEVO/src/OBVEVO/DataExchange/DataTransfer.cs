@@ -2753,8 +2753,7 @@ namespace OBVEVO.DataExchange
         private DateTime ConvertDateTimeKind(DateTime inputDate, DateTimeKind kind = DateTimeKind.Utc)
         {
             DateTime _dt = inputDate;
-            DateTime result = new DateTime(_dt.Year, _dt.Month, _dt.Day, _dt.Hour, _dt.Minute, _dt.Second, DateTimeKind.Utc);
-            return result;
+            return new DateTime(_dt.Year, _dt.Month, _dt.Day, _dt.Hour, _dt.Minute, _dt.Second, DateTimeKind.Utc);
         }
     }
 }
