@@ -38,8 +38,7 @@ namespace OBVEVO.DataExchange.Xml
             // that has already been checked against the schema.
             var reportPersonType = FillOperationInfo(manProcId);
             MemoryStream memoryStream = BuildXml(reportPersonType);
-            var byteArray = memoryStream.ToArray();
-            return byteArray;
+            return memoryStream.ToArray();
         }
 
         public MemoryStream BuildXml(Оперативно_рабочая_информация_о_требованиях_кредиторов_Тип data)
