@@ -659,8 +659,7 @@ namespace GARTARO.Data.CS.AnalysisOfCompletedProcedure.Forms
                     // successful import and anything else as false.
                     using (var progresWorker = new ImportProgressForm(depositeParser))
                     {
-                        bool res = progresWorker.ShowDialog(this) == DialogResult.OK;
-                        return res;
+                        return progresWorker.ShowDialog(this) == DialogResult.OK;
                     }
                 }));
                 // The table is refreshed only when data were actually saved and the import
