@@ -69,8 +69,7 @@ namespace GARTARO.Data.CS
                 throw new ArgumentException("Enum " + e + " has no EnumGuid defined!");
             var customAttributes = fieldInfo[0].GetCustomAttributes(typeof(EnumGuid), false);
             // Index 0 throws if the member has no EnumGuid attribute.
-            var result = ((EnumGuid)customAttributes[0]).Guid;
-            return result;
+            return ((EnumGuid)customAttributes[0]).Guid;
         }
 
         /// <summary>
