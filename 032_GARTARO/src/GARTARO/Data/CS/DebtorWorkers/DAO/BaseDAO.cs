@@ -163,8 +163,7 @@ namespace GARTARO.Data.CS.DebtorWorkers.DAO
 
                     using (reader = command.ExecuteReader())
                     {
-                        var results = ReadAs(reader);
-                        return results;
+                        return ReadAs(reader);
                     }
                 }
             }
