@@ -112,14 +112,12 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
             docInfo.PublishDate = dateTimeUtc;
         }
 
-        var dataResult = JsonConvert.SerializeObject(data);
-        return dataResult;
+        return JsonConvert.SerializeObject(data);
     }
 
     public string GetSettings()
     {
-        var dataResult = JsonConvert.SerializeObject(FormSettings);
-        return dataResult;
+        return JsonConvert.SerializeObject(FormSettings);
     }
 
     public string GetMessageData()
@@ -436,8 +434,7 @@ public class FormFedresursMessagePrepare : Form, IFedresursMessagePrepareExterna
             }
         }
 
-        var dataResult = JsonConvert.SerializeObject(MessageData);
-        return dataResult;
+        return JsonConvert.SerializeObject(MessageData);
     }
 
     /// <summary>
