@@ -48,8 +48,7 @@ namespace GARTARO.Data.CS.Managers.Insurance.Models
         {
             // Only Name, Number, StartDate and EndDate are written, because every other public
             // member of DataInsurance is marked JsonIgnore.
-            string tempString = JsonConvert.SerializeObject(InsurancesList);
-            return tempString;
+            return JsonConvert.SerializeObject(InsurancesList);
         }
 
 
