@@ -30,8 +30,7 @@ namespace GARTARO.Data.CS.Managers.ManagerAccount.Models
 
         public static ManagerBankAccount GetManagerAccountFromJson(string json)
         {
-            var result = JsonConvert.DeserializeObject<ManagerBankAccount>(json);
-            return result;
+            return JsonConvert.DeserializeObject<ManagerBankAccount>(json);
         }
 
         public static string GetDisplayTextForManagerBankAccount(string json)
