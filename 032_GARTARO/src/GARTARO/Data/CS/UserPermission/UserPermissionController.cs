@@ -123,8 +123,7 @@ namespace GARTARO.Data.CS.UserPermission
             try
             {
                 var userDAO = new UserService(_connection);
-                var user = userDAO.GetUserById(userId);
-                return user;
+                return userDAO.GetUserById(userId);
             }
             catch (Exception ex)
             {
@@ -138,8 +137,7 @@ namespace GARTARO.Data.CS.UserPermission
             try
             {
                 var userDAO = new UserService(_connection);
-                var userList = userDAO.GetAllUsers();
-                return userList;
+                return userDAO.GetAllUsers();
             }
             catch (Exception ex)
             {
@@ -155,8 +153,7 @@ namespace GARTARO.Data.CS.UserPermission
             try
             {
                 var userDAO = new UserService(_connection);
-                var userList = userDAO.GetUsersByArbitrationManager(managerId);
-                return userList;
+                return userDAO.GetUsersByArbitrationManager(managerId);
             }
             catch (Exception ex)
             {
@@ -344,8 +341,7 @@ namespace GARTARO.Data.CS.UserPermission
             try
             {
                 var pgrUserRoleDAO = new UserRoleService(_connection);
-                var result = pgrUserRoleDAO.GetUserProjectGroupRoles(user.Id);
-                return result;
+                return pgrUserRoleDAO.GetUserProjectGroupRoles(user.Id);
             }
             catch (Exception ex)
             {
@@ -362,8 +358,7 @@ namespace GARTARO.Data.CS.UserPermission
         public IList<GARTARO.Domain.ProjectGroupUserRole> GetProjectGroupUserRoles(GARTARO.Domain.User user)
         {
             var pgrUserRoleDAO = new UserRoleService(_connection);
-            var result = pgrUserRoleDAO.GetUserProjectGroupRoles(user.Id);
-            return result;
+            return pgrUserRoleDAO.GetUserProjectGroupRoles(user.Id);
         }
 
         /// <summary>
@@ -372,8 +367,7 @@ namespace GARTARO.Data.CS.UserPermission
         public IList<GARTARO.Domain.ProjectGroupUserRole> GetInitialProjectGroupRoles()
         {
             var pgrUserRoleDAO = new UserRoleService(_connection);
-            var result = pgrUserRoleDAO.CreateInitialUserRoles();
-            return result;
+            return pgrUserRoleDAO.CreateInitialUserRoles();
         }
 
         public void UpdateProjectGroupUserRole(GARTARO.Domain.User user, GARTARO.Domain.ProjectGroup projectGroup, GARTARO.Domain.Role role)
