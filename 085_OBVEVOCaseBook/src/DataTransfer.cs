@@ -616,8 +616,7 @@ namespace OBVEVO.CaseBook
             try
             {
                 // EFRSB_PROCEDURES_DEBTORS, which is 100, also serves as the page size here.
-                CaseBookPageData pageData = CaseBookApi.GetCaseDocumentsArbitrEx(caseNo, pageNumber, EFRSB_PROCEDURES_DEBTORS, startDate);
-                return pageData;
+                return CaseBookApi.GetCaseDocumentsArbitrEx(caseNo, pageNumber, EFRSB_PROCEDURES_DEBTORS, startDate);
             }
             catch (CaseBookException e)
             {
@@ -3243,8 +3242,7 @@ namespace OBVEVO.CaseBook
         {
             try
             {
-                var result = CaseBookCreditorClaimBO.GetClaimsByManProcId(manProcId);
-                return result;
+                return CaseBookCreditorClaimBO.GetClaimsByManProcId(manProcId);
             }
             catch (Exception e)
             {
