@@ -25,8 +25,7 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
             // Rows with a null, empty or whitespace-only body, or with no done date, are dropped;
             // ordering by done_date needs the date to be present.
             var actionStatusRows = (from x in actionStatusDS.ActionStatus where !x.Isdocument_bodyNull() && x.document_body.Trim() != string.Empty && !x.Isdone_dateNull() orderby x.done_date select x).ToList();
-            List<string> reports = new List<string>((from x in actionStatusRows select x.document_body).ToList());
-            return reports;
+            return new List<string>((from x in actionStatusRows select x.document_body).ToList());
         }
     }
 }
