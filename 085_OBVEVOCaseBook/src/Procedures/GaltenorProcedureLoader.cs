@@ -369,8 +369,7 @@ namespace OBVEVO.CaseBook.Procedures
             {
                 try
                 {
-                    var getCaseCards = _caseBookService.GetCaseCardsByInn(inn);
-                    return getCaseCards;
+                    return _caseBookService.GetCaseCardsByInn(inn);
                 }
                 catch (System.ServiceModel.Security.MessageSecurityException exc)
                 {
