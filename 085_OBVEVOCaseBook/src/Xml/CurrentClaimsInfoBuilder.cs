@@ -37,8 +37,7 @@ namespace OBVEVO.CaseBook.Xml
 
 				MemoryStream ms = BuildXml(xmlData);
 
-				var outBytes = ms.ToArray();
-				return outBytes;
+				return ms.ToArray();
 			}
 			catch (Exception ex)
 			{
