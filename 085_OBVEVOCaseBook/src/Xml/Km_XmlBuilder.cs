@@ -37,8 +37,7 @@ namespace OBVEVO.CaseBook.Xml
             try
             {
                 var operatingInfo = GetOperatingInfoXml(ManagerProcedureId);
-                var xmlData = XmlBuilder(operatingInfo).ToArray();
-                return xmlData;
+                return XmlBuilder(operatingInfo).ToArray();
             }
             catch (Exception ex)
             {
