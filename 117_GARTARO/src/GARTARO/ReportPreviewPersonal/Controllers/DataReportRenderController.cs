@@ -429,8 +429,7 @@ namespace GARTARO.ReportPreviewPersonal.Controllers
         {
             // The debtor block is the base and the manager block is merged over it, so on a key
             // clash the manager's value replaces the debtor's.
-            var xmlData = Должник(dataBuffer, dateReport).MergeObjects(Арбитражный_управляющий(dataBuffer, dateReport));
-            return xmlData;
+            return Должник(dataBuffer, dateReport).MergeObjects(Арбитражный_управляющий(dataBuffer, dateReport));
         }
 
         public static object План_реструктуризации(ManagerReportPreviewDataBuffer dataBuffer, DateTime? dateReport = null)
