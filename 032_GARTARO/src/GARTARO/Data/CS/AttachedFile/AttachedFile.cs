@@ -13,7 +13,7 @@ namespace GARTARO.Data.CS.AttachedFile
     /// </summary>
     public class AttachedFile
     {
-        private static readonly ILog _l = LogManager.GetLogger(typeof(AttachedFile));
+        private static readonly ILog _log = LogManager.GetLogger(typeof(AttachedFile));
         private List<AttachedFileInfo> _FileList;
 
         public List<AttachedFileInfo> FileList
@@ -120,7 +120,7 @@ namespace GARTARO.Data.CS.AttachedFile
             catch (Exception ex)
             {
                 // With no format placeholder, the exception is not part of the logged message.
-                _l.ErrorFormat("Ошибка при попытке применить изменения файлов:", ex);
+                _log.ErrorFormat("Ошибка при попытке применить изменения файлов:", ex);
                 return undeletedFiles;
             }
         }
@@ -150,7 +150,7 @@ namespace GARTARO.Data.CS.AttachedFile
             }
             catch (Exception ex)
             {
-                _l.ErrorFormat("Ошибка при попытке отменить изменения файлов:", ex);
+                _log.ErrorFormat("Ошибка при попытке отменить изменения файлов:", ex);
                 return undeletedFiles;
             }
         }
@@ -203,7 +203,7 @@ namespace GARTARO.Data.CS.AttachedFile
             }
             catch (Exception ex)
             {
-                _l.ErrorFormat("Ошибка при попытке добавить приложенный файл:", ex);
+                _log.ErrorFormat("Ошибка при попытке добавить приложенный файл:", ex);
                 return result;
             }
         }
@@ -294,7 +294,7 @@ namespace GARTARO.Data.CS.AttachedFile
             }
             catch (Exception ex)
             {
-                _l.ErrorFormat("Ошибка при попытке копирования файлов в новую папку:", ex);
+                _log.ErrorFormat("Ошибка при попытке копирования файлов в новую папку:", ex);
             }
         }
 
@@ -319,7 +319,7 @@ namespace GARTARO.Data.CS.AttachedFile
 
     public static class AttachedFileHelper
     {
-        private static readonly ILog _l = LogManager.GetLogger(typeof(AttachedFileHelper));
+        private static readonly ILog _log = LogManager.GetLogger(typeof(AttachedFileHelper));
 
         /// <summary>
         /// Returns true when the folder is gone or never existed, and false for an empty path or a
@@ -345,7 +345,7 @@ namespace GARTARO.Data.CS.AttachedFile
             }
             catch (Exception ex)
             {
-                _l.ErrorFormat("Ошибка при попытке удалить папку:", ex);
+                _log.ErrorFormat("Ошибка при попытке удалить папку:", ex);
                 if (owner != null)
                 {
                      Alert.Info(owner, string.Format("Не удалось удалить папку с файлами\"{0}\". Возможно открыты файлы или используется в другом приложении.", dirPath));
