@@ -17,12 +17,12 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
         /// Connection is used as given and never opened or closed here; the caller must pass an
         /// open connection.
         /// </summary>
-        private IDbConnection cvs = null;
+        private IDbConnection connection = null;
 
 
         public AuctionDebtorDuplicateDAO(IDbConnection conn)
         {
-            this.cvs = conn;
+            this.connection = conn;
         }
 
 
@@ -72,7 +72,7 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
             sbSql.AppendLine(") SUB ON SUB.deptor_id = D.deptor_id ");
             sbSql.AppendLine("WHERE D.inn = @inn");
 
-            IDbCommand cmd = cvs.CreateCommand();
+            IDbCommand cmd = connection.CreateCommand();
             cmd.CommandText = sbSql.ToString();
             Common.AddTypedParameter(cmd, "@inn", DbType.String, inn);
 
@@ -150,7 +150,7 @@ namespace GARTARO.Data.CS.AuctionRETP.DAO
             sbSql.AppendLine(") SUB ON SUB.deptor_id = D.deptor_id ");
             sbSql.AppendLine("WHERE D.inn = @inn");
 
-            IDbCommand cmd = cvs.CreateCommand();
+            IDbCommand cmd = connection.CreateCommand();
             cmd.CommandText = sbSql.ToString();
             Common.AddTypedParameter(cmd, "@user_id", DbType.Guid, userId);
             Common.AddTypedParameter(cmd, "@inn", DbType.String, inn);
