@@ -61,8 +61,8 @@ namespace ProgressReporting
             {
                 // The number before the first ')' becomes the current procedure number. A message
                 // without ')' throws, and unparsable text sets the count to 0.
-                var sh_ = message.Substring(0, message.IndexOf(")"));
-                int.TryParse(sh_, out CompletedCount);
+                var processedProcedureNumberStr = message.Substring(0, message.IndexOf(")"));
+                int.TryParse(processedProcedureNumberStr, out CompletedCount);
                 StartTimer();
 
                 return;
