@@ -66,8 +66,8 @@ namespace ProgressReporting
             {
                 // The procedure number is taken from the text before the first ')'. Failed parsing
                 // gives 0, and a missing ')' throws.
-                var locatorZet = message.Substring(0, message.IndexOf(")"));
-                int.TryParse(locatorZet, out CompletedCount);
+                var processedProcedureNumberStr = message.Substring(0, message.IndexOf(")"));
+                int.TryParse(processedProcedureNumberStr, out CompletedCount);
                 StartTimer();
 
                 return;
