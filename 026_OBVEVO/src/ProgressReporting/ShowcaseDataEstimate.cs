@@ -70,8 +70,8 @@ namespace ProgressReporting
                 // The text before the first ')' is read as the current procedure number. If there
                 // is no ')', IndexOf returns -1 and Substring throws ArgumentOutOfRangeException.
                 // If parsing fails, TryParse sets CompletedCount to 0.
-                var procedreAlfaNumer = message.Substring(0, message.IndexOf(")"));
-                int.TryParse(procedreAlfaNumer, out CompletedCount);
+                var processedProcedureNumberStr = message.Substring(0, message.IndexOf(")"));
+                int.TryParse(processedProcedureNumberStr, out CompletedCount);
                 StartTimer();
             }
             else if (StageMessages.Any(x => message.Contains(x)))
