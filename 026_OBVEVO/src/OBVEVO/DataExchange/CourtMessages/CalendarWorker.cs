@@ -82,13 +82,13 @@ namespace OBVEVO.DataExchange.CourtMessages
             // Existing appointments are indexed by procedure and hearing minute so that hearings
             // already on the calendar are not created again. ManProcID.Value throws if an existing
             // appointment has no procedure id.
-            var pyramide = new Dictionary<string, Appointment>();
+            var mappedAppointments = new Dictionary<string, Appointment>();
             foreach (Appointment appoint in existAppointments)
             {
                 string key = GetKey(appoint.ManProcID.Value, appoint.AppointmentDate);
-                if (!pyramide.ContainsKey(key))
+                if (!mappedAppointments.ContainsKey(key))
                 {
-                    pyramide.Add(key, appoint);
+                    mappedAppointments.Add(key, appoint);
                 }
             }
 
@@ -114,7 +114,7 @@ namespace OBVEVO.DataExchange.CourtMessages
                 // appointment. Later messages only fill in a missing Url or hearing place and
                 // refresh the address.
                 string containerKey = GetKey(procInfo.ManProcID, startTimeAppoint);
-                if (!pyramide.ContainsKey(containerKey))
+                if (!mappedAppointments.ContainsKey(containerKey))
                 {
                     var appointment = new Appointment()
                     {
@@ -144,13 +144,13 @@ namespace OBVEVO.DataExchange.CourtMessages
                     availableAppointments.Add(appointment);
                     // The new appointment is registered under its key so that a later message with
                     // the same hearing time updates it instead of adding a duplicate.
-                    pyramide.Add(containerKey, appointment);
+                    mappedAppointments.Add(containerKey, appointment);
                 }
                 else
                 {
                     // This may be an existing calendar appointment that is not in the returned
                     // list, so changes made here to it are not saved by SaveAppointmentsToDB.
-                    var appointment = pyramide[containerKey];
+                    var appointment = mappedAppointments[containerKey];
                     if (string.IsNullOrEmpty(appointment.Url) && !string.IsNullOrEmpty(courtMessage.FileName))
                     {
                         appointment.Url = GetCasebookExportDocumentUrl(procInfo.CaseBookProcedureId, courtMessage.CaseBookId, courtMessage.FileName);
