@@ -179,10 +179,10 @@ namespace OBVEVO.CaseBook.DatamartExport.Xml.ReportPreviewService
             var confirmedRows = creditorRows.Where(k => k.Istransaction_idNull()).ToList();
             if (acrDS.AccountTransaction.Count == 0)
                 return;
-            var tramas = acrDS.AccountTransaction.ToList();
+            var transactions = acrDS.AccountTransaction.ToList();
             foreach (var creditor in creditorRows.Where(k => !k.Istransaction_idNull()))
             {
-                var n = tramas.Find(f => f.transaction_id == creditor.transaction_id);
+                var n = transactions.Find(f => f.transaction_id == creditor.transaction_id);
                 // Keeps claims whose transaction is not found or whose outcome is confirmed. Only
                 // known, unconfirmed transactions are dropped.
                 if (n == null || n.outcome_is_confirmed)
