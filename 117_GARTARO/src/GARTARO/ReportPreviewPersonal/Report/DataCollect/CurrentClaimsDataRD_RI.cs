@@ -278,8 +278,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 							united.Histories.AddRange(claimToUnite.Histories);
 						united.Histories = united.Histories.OrderBy(o => o.DatePaid).ToList();
 						lstResult.Add(united);
-						foreach (var ltrat in lsClmsToUnion)
-							hashToRemove.Add(ltrat);
+						foreach (var mergedClaim in lsClmsToUnion)
+							hashToRemove.Add(mergedClaim);
 					}
 					else
 					{
@@ -331,8 +331,8 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 							united.Histories.AddRange(claimToUnite.Histories);
 						united.Histories = united.Histories.OrderBy(o => o.DatePaid).ToList();
 						lstResult.Add(united);
-						foreach (var ltrat in lsClmsToUnion)
-							hashToRemove.Add(ltrat);
+						foreach (var mergedClaim in lsClmsToUnion)
+							hashToRemove.Add(mergedClaim);
 					}
 					else
 					{
@@ -353,23 +353,23 @@ namespace GARTARO.ReportPreviewPersonal.Report.DataCollect
 		/// <returns></returns>
 		private static ТекущееТребование CreateCurClaim(ClaimRecord clm, string format, int divides)
 		{
-			ТекущееТребование ltrat = new ТекущееТребование();
+			ТекущееТребование currentClaim = new ТекущееТребование();
 
 			List<PaymentRecord> lsHistories = GroupSameDayPayments(clm.Histories);
-			ltrat.Дата_Погашения = string.Join("\r\n", lsHistories.Select(o => o.DatePaid.ToString("dd.MM.yyyy")));
-			ltrat.ИНН_Кредитора = clm.CreditorInn;
-			ltrat.Назначение = clm.Commitment;
-			ltrat.Наименование_кредитора = clm.CreditorName;
+			currentClaim.Дата_Погашения = string.Join("\r\n", lsHistories.Select(o => o.DatePaid.ToString("dd.MM.yyyy")));
+			currentClaim.ИНН_Кредитора = clm.CreditorInn;
+			currentClaim.Назначение = clm.Commitment;
+			currentClaim.Наименование_кредитора = clm.CreditorName;
 			// The remainder uses the raw payments, not the same-day totals below, and can be
 			// negative if payments exceed the claim sum.
 			decimal restClaim = clm.ClaimSum - clm.Histories.Sum(o => o.SumPaid);
 			// Amounts are divided after summing. For example, 1234.5 rubles in thousands mode
 			// prints as 1.235 (rounded by the format); in rubles mode it prints as 1234.50.
-			ltrat.Непогашенный_остаток = string.Format(format, restClaim / divides);
-			ltrat.Основание_возникновения = clm.Claim;
-			ltrat.Погашено = string.Join("\r\n", lsHistories.Select(o => string.Format(format, o.SumPaid / divides)));
-			ltrat.Сумма = string.Format(format, clm.ClaimSum / divides);
-			return ltrat;
+			currentClaim.Непогашенный_остаток = string.Format(format, restClaim / divides);
+			currentClaim.Основание_возникновения = clm.Claim;
+			currentClaim.Погашено = string.Join("\r\n", lsHistories.Select(o => string.Format(format, o.SumPaid / divides)));
+			currentClaim.Сумма = string.Format(format, clm.ClaimSum / divides);
+			return currentClaim;
 		}
 
 		private static List<PaymentRecord> GroupSameDayPayments(List<PaymentRecord> lsHistory)
