@@ -1849,14 +1849,14 @@ namespace GARTARO.Data.CS.CreditorMeeting
                             case InitiatorType.CommCreditors:
                                 return "комитет кредиторов";
                             case InitiatorType.CreditorPerson:
-                                List<string> reti = new List<string>();
+                                List<string> nameParts = new List<string>();
                                 if (!String.IsNullOrEmpty(row.LastName))
-                                    reti.Add(row.LastName);
+                                    nameParts.Add(row.LastName);
                                 if (!String.IsNullOrEmpty(row.FirstName))
-                                    reti.Add(row.FirstName);
+                                    nameParts.Add(row.FirstName);
                                 if (!String.IsNullOrEmpty(row.MiddleName))
-                                    reti.Add(row.MiddleName);
-                                return String.Join(" ", reti);
+                                    nameParts.Add(row.MiddleName);
+                                return String.Join(" ", nameParts);
                             case InitiatorType.CreditorCompany:
                                 return String.IsNullOrEmpty(row.ShortName) ? row.FullName : row.ShortName;
                             default:
