@@ -94,7 +94,7 @@ namespace OBVEVO.DataExchange.Utility
 
                     String fileName = Path.GetFileName(file.Name);
 
-                    using (Stream fielz = zf.GetInputStream(file))
+                    using (Stream entryStream = zf.GetInputStream(file))
                     {
                         // Get file path to extract
                         string fullFileOutPutPath = Path.Combine(extractDir, fileName);
@@ -107,7 +107,7 @@ namespace OBVEVO.DataExchange.Utility
                         if (!string.IsNullOrEmpty(extractDirectory) && extractDirectory.Length > 0)
                             Directory.CreateDirectory(extractDirectory);
 
-                        SaveFile(fielz, fullFileOutPutPath);
+                        SaveFile(entryStream, fullFileOutPutPath);
                     }
                 }
             }
