@@ -74,17 +74,17 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             double total_sum = 0.0;
             double total_pawn = 0.0;
             var result = new List<OBVEVO.Data.QueueItem>();
-            var g = new OBVEVO.Data.RegistryTotalsArgs(
+            var args = new OBVEVO.Data.RegistryTotalsArgs(
                 manProcRow.manager_id,
                 manProcRow.procedure_id,
                 manProcRow.deptor_id);
 
-            g.InitAdvancedQueue(
+            args.InitAdvancedQueue(
                 OBVEVO.Common.Settings.Instance.AdvancedQueue1,
                 OBVEVO.Common.Settings.Instance.AdvancedQueue2,
                 OBVEVO.Common.Settings.Instance.AdvancedQueue3,
                 OBVEVO.Common.Settings.Instance.AdvancedQueue4);
-            g.RegistryOff = OBVEVO.Common.Settings.Instance.ARegistryOff;
+            args.RegistryOff = OBVEVO.Common.Settings.Instance.ARegistryOff;
 
             // All transactions of the procedure are loaded once and reused to filter the payment
             // history of every queue.
@@ -104,7 +104,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     || (queueItem.Number >= (char)OBVEVO.Common.Settings.Queue.FourFirst && queueItem.Number <= (char)OBVEVO.Common.Settings.Queue.FourFour)
                     || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
                 {
-                    if (!g.RegistryOff)
+                    if (!args.RegistryOff)
                     {
                         continue;
                     }
@@ -115,11 +115,11 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 // steps matters.
                 if (
                      (
-                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 == false
+                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Three && args.AdvancedQueue3 == false
                      )
                      ||
                      (
-                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 == false
+                        queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && args.AdvancedQueue10 == false
                      )
                    )
                 {
@@ -133,7 +133,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     result.Add(temp);
                 }
 
-                _fillQueueClaims(temp, g, bydate, claimsTransaction);
+                _fillQueueClaims(temp, args, bydate, claimsTransaction);
 
                 // Only heading items add to the running totals. Parts are already inside their
                 // heading, so adding them too would count them twice.
@@ -153,7 +153,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
             // The grand total row is added only when RegistryOff is set, which is also when the
             // fourth-queue items were kept.
-            if (g.RegistryOff)
+            if (args.RegistryOff)
             {
                 result.Add(OBVEVO.Data.QueueItem.CreateTotalItem("Всего:", total_sum, total_pawn));
             }
@@ -162,8 +162,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
 
         private static void _fillQueueClaims(
             OBVEVO.Data.QueueItem queueItem,
-            OBVEVO.Data.RegistryTotalsArgs g,
-            DateTime h, IEnumerable<TransactionRecord> i)
+            OBVEVO.Data.RegistryTotalsArgs args,
+            DateTime bydate, IEnumerable<TransactionRecord> claimsTransaction)
         {
             // Heading items of queues Three and Ten and of the priority schedule take totals over
             // their whole queue, with part 0, and list no creditors.
@@ -173,7 +173,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten
                     || queueItem.Number == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule)
                 {
-                    var claims = _getCreditorClaimsByQueue(g, h, queueItem.Number, queueItem.Include, i);
+                    var claims = _getCreditorClaimsByQueue(args, bydate, queueItem.Number, queueItem.Include, claimsTransaction);
                     double sum = 0.0, cancel = 0.0;
                     // A Partly claim adds its repaid amount, not its claimed amount, to the queue
                     // sum. Example: claims of 100 (Partly, 40 repaid) and 50 (60 repaid) give Sum
@@ -200,10 +200,10 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // its own with the item's Include.
             if (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Four)
             {
-                var regcliams = _getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFirst, queueItem.Include, i);
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourSecond, queueItem.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourThird, queueItem.Include, i));
-                regcliams.AddRange(_getCreditorClaimsByQueue(g, h, (byte)OBVEVO.Common.Settings.Queue.FourFour, queueItem.Include, i));
+                var regcliams = _getCreditorClaimsByQueue(args, bydate, (byte)OBVEVO.Common.Settings.Queue.FourFirst, queueItem.Include, claimsTransaction);
+                regcliams.AddRange(_getCreditorClaimsByQueue(args, bydate, (byte)OBVEVO.Common.Settings.Queue.FourSecond, queueItem.Include, claimsTransaction));
+                regcliams.AddRange(_getCreditorClaimsByQueue(args, bydate, (byte)OBVEVO.Common.Settings.Queue.FourThird, queueItem.Include, claimsTransaction));
+                regcliams.AddRange(_getCreditorClaimsByQueue(args, bydate, (byte)OBVEVO.Common.Settings.Queue.FourFour, queueItem.Include, claimsTransaction));
 
                 double sum = 0.0, cancel = 0.0;
                 foreach (var item in regcliams)
@@ -224,15 +224,15 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
             else
             {
-                var claims = _getCreditorClaimsByQueue(g, h, queueItem.Number, queueItem.Include, i);
+                var claims = _getCreditorClaimsByQueue(args, bydate, queueItem.Number, queueItem.Include, claimsTransaction);
 
                 // Creditor rows are attached only to queues One and Two when their advanced flag
                 // is on, and to parts of Three or Ten when that flag is on. Other items carry
                 // totals only.
-                if ((queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.One && g.AdvancedQueue1) ||
-                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Two && g.AdvancedQueue2) ||
-                    (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && g.AdvancedQueue10 && queueItem.Include > 0) ||
-                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Three && g.AdvancedQueue3 && queueItem.Include > 0)
+                if ((queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.One && args.AdvancedQueue1) ||
+                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Two && args.AdvancedQueue2) ||
+                    (queueItem.Number == (char)OBVEVO.Common.Settings.Queue.Ten && args.AdvancedQueue10 && queueItem.Include > 0) ||
+                    (queueItem.Number == (byte)OBVEVO.Common.Settings.Queue.Three && args.AdvancedQueue3 && queueItem.Include > 0)
                     )
                 {
                     queueItem.Claims.AddRange(claims);
@@ -258,8 +258,8 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
         }
 
         private static List<OBVEVO.Data.ClaimItem> _getCreditorClaimsByQueue(
-            OBVEVO.Data.RegistryTotalsArgs args, DateTime h, byte i,
-            byte part, IEnumerable<TransactionRecord> j)
+            OBVEVO.Data.RegistryTotalsArgs args, DateTime bydate, byte queue,
+            byte part, IEnumerable<TransactionRecord> claimsTransaction)
         {
             var result = new List<OBVEVO.Data.ClaimItem>();
 
@@ -271,9 +271,9 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // For part 3 of these queues, _fillByQueuesingle still fills the current-claim,
             // registry and history lists. The claim list is then replaced by the result of
             // GetListByQueue for the converted part.
-            if (part == 3 && (i == 3 || i == 10 || i == (char)OBVEVO.Common.Settings.Queue.FourThird || i == (char)OBVEVO.Common.Settings.Queue.FourFour))
+            if (part == 3 && (queue == 3 || queue == 10 || queue == (char)OBVEVO.Common.Settings.Queue.FourThird || queue == (char)OBVEVO.Common.Settings.Queue.FourFour))
             {
-                _fillByQueuesingle(args, i, part, h, j,
+                _fillByQueuesingle(args, queue, part, bydate, claimsTransaction,
                     ref creditorClaim,
                     ref creditorClaimCurrent,
                     ref creditorRegistry,
@@ -283,14 +283,14 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 var claimDS = new OBVEVO.Data.CreditorRegistryDS();
                 OBVEVO.Data.BO.CreditorClaimBO.GetListByQueue(
                     args.ManProcId,
-                    i,
-                    (int)OBVEVO.Data.BO.CreditorClaimBO.ConvertClaimPart(i, part),
-                    h, claimDS);
+                    queue,
+                    (int)OBVEVO.Data.BO.CreditorClaimBO.ConvertClaimPart(queue, part),
+                    bydate, claimDS);
                 creditorClaim = claimDS.CreditorClaim.ToList();
             }
             else
             {
-                _fillByQueuesingle(args, i, part, h, j,
+                _fillByQueuesingle(args, queue, part, bydate, claimsTransaction,
                     ref creditorClaim,
                     ref creditorClaimCurrent,
                     ref creditorRegistry,
@@ -303,7 +303,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             {
                 // A claim counts if it was never excluded or was excluded after the report date.
                 // Exclusion on the report date itself removes it.
-                if (item.Isexclude_dateNull() || item.exclude_date > h)
+                if (item.Isexclude_dateNull() || item.exclude_date > bydate)
                 {
                     var root_id = item.root_id;
                     // A derived claim, whose claim_id differs from root_id, is also dropped when
@@ -314,7 +314,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                         var claim_curent = creditorClaimCurrent.FirstOrDefault(g => g.claim_id == root_id);
                         if (claim_curent != null)
                         {
-                            if (!claim_curent.Isexclude_dateNull() && claim_curent.exclude_date <= h)
+                            if (!claim_curent.Isexclude_dateNull() && claim_curent.exclude_date <= bydate)
                             {
                                 continue;
                             }
@@ -324,14 +324,14 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                     // In part 3, claims without claim_ref_id are skipped. For the rest, the
                     // history list is reloaded for this one claim and replaces what
                     // _fillByQueuesingle gave.
-                    if (part == 3 && (i == 3 || i == 10 || i == (char)OBVEVO.Common.Settings.Queue.FourThird || i == (char)OBVEVO.Common.Settings.Queue.FourFour || i == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule))
+                    if (part == 3 && (queue == 3 || queue == 10 || queue == (char)OBVEVO.Common.Settings.Queue.FourThird || queue == (char)OBVEVO.Common.Settings.Queue.FourFour || queue == (char)OBVEVO.Common.Settings.Queue.CreditorPrioritySchedule))
                     {
                         if (item.Isclaim_ref_idNull())
                         {
                             continue;
                         }
                         var ds = new OBVEVO.Data.CreditorRegistryDS();
-                        OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListByClaimID(item.claim_id, h, ds);
+                        OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListByClaimID(item.claim_id, bydate, ds);
                         creditorClaimHistory = ds.CreditorClaimHistory.ToList();
                     }
                     string strName = string.Empty;
@@ -362,7 +362,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                             var creditorClaimHistoryDS = new OBVEVO.Data.CreditorRegistryDS();
                             // Group payments are read up to the report date. The status and
                             // claimed sum come from the first claim of the group only.
-                            OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaimsByGroupId(currentClaimGroupID, h, creditorClaimHistoryDS);
+                            OBVEVO.Data.BO.CreditorClaimHistoryBO.GetListHistoryForGroupClaimsByGroupId(currentClaimGroupID, bydate, creditorClaimHistoryDS);
                             var claimsByGroup = creditorClaimHistoryDS.CreditorClaimHistory.ToList();
                             var paidSum = claimsByGroup.Sum(g => g.sum_paid);
 
@@ -418,11 +418,11 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             return result;
         }
 
-        private static void _fillByQueuesingle(OBVEVO.Data.RegistryTotalsArgs g,
+        private static void _fillByQueuesingle(OBVEVO.Data.RegistryTotalsArgs args,
             byte column,
             byte part_num,
-            DateTime h,
-            IEnumerable<TransactionRecord> i,
+            DateTime bydate,
+            IEnumerable<TransactionRecord> claimsTransaction,
             ref List<OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow> part_claim,
             ref List<OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow> fullclaim,
             ref List<OBVEVO.Data.CreditorRegistryDS.CreditorRegistryRow> registry,
@@ -440,14 +440,14 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 part = OBVEVO.Data.BO.CreditorClaimBO.ConvertClaimPart(column, part_num);
             }
 
-            var tdsCClaim1 = OBVEVO.Data.RegistryFacade.GetCreditorClaimListByQueue(g, column, part, h);
+            var tdsCClaim1 = OBVEVO.Data.RegistryFacade.GetCreditorClaimListByQueue(args, column, part, bydate);
             // Only root claims up to the report date go into part_claim.
             part_claim.AddRange(OBVEVO.Data.RegistryFacade.GetRootClaims(tdsCClaim1));
 
-            fullclaim.AddRange(OBVEVO.Data.RegistryFacade.GetCreditorClaimListByQueue(g, column, part, DateTime.MaxValue));
+            fullclaim.AddRange(OBVEVO.Data.RegistryFacade.GetCreditorClaimListByQueue(args, column, part, DateTime.MaxValue));
 
             // The registry query takes the raw part_num, not the converted part.
-            var tdsReestr = OBVEVO.Data.RegistryFacade.GetCreditorRegistryListByQueue(g, column, part_num, h);
+            var tdsReestr = OBVEVO.Data.RegistryFacade.GetCreditorRegistryListByQueue(args, column, part_num, bydate);
             registry.AddRange(OBVEVO.Data.RegistryFacade.GetRootCreditors(tdsReestr));
 
             // A history row with no outcome transaction always counts. A row linked to a
@@ -455,7 +455,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             // outcome. Type 3 needs a confirmed outcome when the amount is negative and a
             // confirmed income when it is positive. A zero type 3 amount and any other type drop
             // the row.
-            foreach (var item in OBVEVO.Data.RegistryFacade.GetCreditorClaimHistoryListByQueue(g, column, part, false, h))
+            foreach (var item in OBVEVO.Data.RegistryFacade.GetCreditorClaimHistoryListByQueue(args, column, part, false, bydate))
             {
                 if (item.Isoutcome_idNull())
                 {
@@ -463,7 +463,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
                 }
                 else
                 {
-                    var claim = i.FirstOrDefault(t => t.Id == item.outcome_id);
+                    var claim = claimsTransaction.FirstOrDefault(t => t.Id == item.outcome_id);
                     if (claim != null)
                     {
                         if (claim.TransactionType == 2 && claim.IsConfirmedOutcome == true)
@@ -487,28 +487,28 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.DataCollect
             }
         }
 
-        private static ТребованиеКредитора[] GetClaims(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow manProcRow, bool isThousand, DateTime h)
+        private static ТребованиеКредитора[] GetClaims(OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow manProcRow, bool isThousand, DateTime bydate)
         {
             var result = new List<ТребованиеКредитора>();
-            var queues = GetQueues(manProcRow, h);
-            foreach (var g in queues)
+            var queues = GetQueues(manProcRow, bydate);
+            foreach (var queue in queues)
             {
                 // The heading row is always numbered "0", and its creditors are numbered from 1
                 // within each queue.
                 int i = 0;
                 var query = new ТребованиеКредитора()
                 {
-                    Наименование = g.Name,
-                    Сумма = GetSumAsString(g.Sum, isThousand),
-                    Погашено = GetSumAsString(g.Cancel, isThousand),
-                    Процент_погашения = g.Percent == 0 ? "0" : g.Percent.ToString("F2"),
+                    Наименование = queue.Name,
+                    Сумма = GetSumAsString(queue.Sum, isThousand),
+                    Погашено = GetSumAsString(queue.Cancel, isThousand),
+                    Процент_погашения = queue.Percent == 0 ? "0" : queue.Percent.ToString("F2"),
                     Дата_погашения = string.Empty,
                     Признак_кредитора = false,
                     Номер = i.ToString(),
                 };
                 result.Add(query);
 
-                foreach (var registryCommitmentsItem in g.Claims)
+                foreach (var registryCommitmentsItem in queue.Claims)
                 {
                     // A Partly claim with nothing repaid is left out of the report. Otherwise its
                     // Sum is overwritten with the repaid amount, which changes the ClaimItem held
