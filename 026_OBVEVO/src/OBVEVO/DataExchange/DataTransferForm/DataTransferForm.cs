@@ -297,31 +297,31 @@ namespace OBVEVO.DataExchange.DataTransferForm
         /// <summary>
         /// Обработка информационного сообщения обмена данными
         /// </summary>
-        /// <param name="i"></param>
-        private void AddMessage(string i)
+        /// <param name="message"></param>
+        private void AddMessage(string message)
         {
             // A null message is treated as empty, so the IndexOf and Contains calls below never
             // see null.
-            if (string.IsNullOrEmpty(i))
-                i = string.Empty;
+            if (string.IsNullOrEmpty(message))
+                message = string.Empty;
 
             // The text before the first tab is the source shown in grey, and the rest is the
             // message. With no tab, the whole string is the message and the source is empty.
-            int s = i.IndexOf("\t");
-            string k = string.Empty;
+            int tabIndex = message.IndexOf("\t");
+            string partName = string.Empty;
 
             string line = string.Empty;
-            if (s > -1)
+            if (tabIndex > -1)
             {
-                k = i.Substring(0, s);
-                line = i.Substring(s + 1);
+                partName = message.Substring(0, tabIndex);
+                line = message.Substring(tabIndex + 1);
             }
             else
             {
-                line = i;
+                line = message;
             }
 
-            this.AddInfoMessageToBox(k, line);
+            this.AddInfoMessageToBox(partName, line);
 
             // An iCheker of -1 means the form was attached to an automatic transfer that was
             // already running. The first recognised header fixes the current operation index.
@@ -1115,40 +1115,40 @@ namespace OBVEVO.DataExchange.DataTransferForm
         /// <summary>
         /// Обработка сообщения об ошибке обмена данными
         /// </summary>
-        /// <param name="i"></param>
-        private void AddError(string i)
+        /// <param name="message"></param>
+        private void AddError(string message)
         {
             // Error lines share the tab-separated format of info lines. They also drive the result
             // and cancel state, so the status texts must match the whole message exactly.
-            if (string.IsNullOrEmpty(i))
-                i = string.Empty;
+            if (string.IsNullOrEmpty(message))
+                message = string.Empty;
 
-            int s = i.IndexOf("\t");
-            string k = string.Empty;
-            string message = string.Empty;
-            if (s > -1)
+            int tabIndex = message.IndexOf("\t");
+            string partName = string.Empty;
+            string text = string.Empty;
+            if (tabIndex > -1)
             {
-                k = i.Substring(0, s);
-                message = i.Substring(s + 1);
+                partName = message.Substring(0, tabIndex);
+                text = message.Substring(tabIndex + 1);
             }
             else
             {
-                message = i;
+                text = message;
             }
 
-            this.AddErrorMessageToBox(k, message);
+            this.AddErrorMessageToBox(partName, text);
 
             // This text comes from the sender when cancelling starts. The form then only disables
             // its buttons and waits for DT_CANCEL.
-            if (message == CANCELLING)
+            if (text == CANCELLING)
             {
                 this.CancelDataExchange();
             }
-            else if (message == DT_CANCEL)
+            else if (text == DT_CANCEL)
             {
                 Result = DataTransferResult.Cancel;
             }
-            else if (message == DT_ERROR)
+            else if (text == DT_ERROR)
             {
                 Result = DataTransferResult.Error;
             }
@@ -1160,7 +1160,7 @@ namespace OBVEVO.DataExchange.DataTransferForm
                 int OldProgress = estimates[iCheker4].Progress;
                 long OldTime = estimates[iCheker4].RemainTime;
 
-                estimates[iCheker4].EstimateProgress(message);
+                estimates[iCheker4].EstimateProgress(text);
 
                 if (OldProgress != estimates[iCheker4].Progress)
                 {
