@@ -56,25 +56,25 @@ namespace App.Http
       if (!HttpClientBase.ConfigurationCache.TryGetValue(fullName, out serviceConfiguration))
       {
         ILog log = LogManager.GetLogger(type);
-        HttpClientBase.EndpointSettings k = new HttpClientBase.EndpointSettings();
-        k.ErrorSink = message => log.Error((object) message);
-        k.DebugSink = message => log.Debug((object) message);
+        HttpClientBase.EndpointSettings settings = new HttpClientBase.EndpointSettings();
+        settings.ErrorSink = message => log.Error((object) message);
+        settings.DebugSink = message => log.Debug((object) message);
         NameValueCollection appSettings = ConfigurationManager.AppSettings;
         string urlKey = fullName + StringTable.CachedString1();
         string debugKey = StringTable.CachedString2();
         string url = appSettings[urlKey];
         string debug = appSettings[debugKey];
         if (!string.IsNullOrEmpty(url))
-          k.Url = url;
+          settings.Url = url;
         if (!string.IsNullOrEmpty(debug))
         {
           string mode = debug.ToUpper();
           if (mode == StringTable.CachedString3())
-            k.DebugEnabled = true;
+            settings.DebugEnabled = true;
           else if (mode == StringTable.CachedString4())
-            k.DebugEnabled = false;
+            settings.DebugEnabled = false;
         }
-        serviceConfiguration = k;
+        serviceConfiguration = settings;
       }
       this.ErrorLog = serviceConfiguration.ErrorSink;
       this.DebugLog = serviceConfiguration.DebugSink;
