@@ -126,7 +126,7 @@ namespace App.Http
       byte[] buffer = new byte[21];
       using (System.IO.FileStream fileStream = new System.IO.FileStream(mbpath, System.IO.FileMode.Open, System.IO.FileAccess.Read))
         fileStream.Read(buffer, 0, buffer.Length);
-      if (Enum.IsDefined(typeof (JetVersion), (object) (int) buffer[20]))
+      if (Enum.IsDefined(typeof (JetVersion), (int) buffer[20]))
         return (JetVersion) buffer[20];
       else
         return JetVersion.Unknown;
@@ -160,7 +160,7 @@ namespace App.Http
       string directoryName = System.IO.Path.GetDirectoryName(fileName);
       string extension = System.IO.Path.GetExtension(fileName);
       string withoutExtension = System.IO.Path.GetFileNameWithoutExtension(fileName);
-      return string.Format(StringTable.CachedString34(), (object) System.IO.Path.Combine(directoryName, withoutExtension), (object) DateTime.Now.ToString(StringTable.CachedString35()), (object) extension);
+      return string.Format(StringTable.CachedString34(), System.IO.Path.Combine(directoryName, withoutExtension), DateTime.Now.ToString(StringTable.CachedString35()), extension);
     }
 
     public IList<CompactError> ReadCompactErrors(string masterdb)
@@ -188,20 +188,20 @@ namespace App.Http
             }
           }
         }
-        return (IList<CompactError>) compactErrorList;
+        return compactErrorList;
       }
       catch (OleDbException ex)
       {
         // This one error code returns an empty list without logging. Other OleDb errors are logged
         // and return whatever rows were read so far. Any other exception is wrapped and rethrown.
         if (ex.ErrorCode == -2147217865)
-          return (IList<CompactError>) compactErrorList;
-        DatabaseRepairer.log.Error((object) StringTable.CachedString37(), (Exception) ex);
-        return (IList<CompactError>) compactErrorList;
+          return compactErrorList;
+        DatabaseRepairer.log.Error(StringTable.CachedString37(), ex);
+        return compactErrorList;
       }
       catch (Exception ex)
       {
-        DatabaseRepairer.log.Error((object) StringTable.CachedString37(), ex);
+        DatabaseRepairer.log.Error(StringTable.CachedString37(), ex);
         throw new Exception(StringTable.CachedString38(), ex);
       }
       finally
@@ -213,7 +213,7 @@ namespace App.Http
 
     public void ReplaceInErrors(string before, string after, IList<CompactError> errors)
     {
-      foreach (CompactError compactError in (IEnumerable<CompactError>) errors)
+      foreach (CompactError compactError in errors)
       {
         // A null Description would throw here.
         if (compactError.Description.Contains(before))
@@ -232,9 +232,9 @@ namespace App.Http
       {
         DataSource = mdbpath,
         Provider = StringTable.CachedString39(),
-        [StringTable.CachedString40()] = (object) jet_ver,
-        [StringTable.CachedString41()] = (object) StringTable.CachedString42(),
-        [StringTable.CachedString43()] = (object) true
+        [StringTable.CachedString40()] = jet_ver,
+        [StringTable.CachedString41()] = StringTable.CachedString42(),
+        [StringTable.CachedString43()] = true
       }.ConnectionString;
     }
 
@@ -267,7 +267,7 @@ namespace App.Http
 
     public string GetDriveRoot(string dirpath)
     {
-      DriveInfo driveInfo = System.Linq.Enumerable.FirstOrDefault<DriveInfo>((IEnumerable<DriveInfo>) DriveInfo.GetDrives(), (Func<DriveInfo, bool>) (x => dirpath.StartsWith(x.Name)));
+      DriveInfo driveInfo = System.Linq.Enumerable.FirstOrDefault<DriveInfo>(DriveInfo.GetDrives(), x => dirpath.StartsWith(x.Name));
       if (driveInfo != null)
         return driveInfo.Name;
       else
@@ -281,13 +281,13 @@ namespace App.Http
     public static string FormatSize(long byteCount)
     {
       if (byteCount > 1073741824L)
-        return string.Format(StringTable.CachedString44(), (object) Math.Round((double) byteCount / 1073741824.0, 1));
+        return string.Format(StringTable.CachedString44(), Math.Round((double) byteCount / 1073741824.0, 1));
       if (byteCount > 1048576L)
-        return string.Format(StringTable.CachedString45(), (object) Math.Round((double) byteCount / 1048576.0, 1));
+        return string.Format(StringTable.CachedString45(), Math.Round((double) byteCount / 1048576.0, 1));
       if (byteCount > 1024L)
-        return string.Format(StringTable.CachedString46(), (object) Math.Round((double) byteCount / 1024.0, 1));
+        return string.Format(StringTable.CachedString46(), Math.Round((double) byteCount / 1024.0, 1));
       else
-        return string.Format(StringTable.CachedString47(), (object) byteCount);
+        return string.Format(StringTable.CachedString47(), byteCount);
     }
 
     public bool BackupExists(string filepath)
@@ -299,7 +299,7 @@ namespace App.Http
 
     public void ShowErrorReport()
     {
-      MessageDialogs.ShowWarning((IWin32Window) null, this.CreateReplaceGudidelineMessage());
+      MessageDialogs.ShowWarning(null, this.CreateReplaceGudidelineMessage());
     }
 
     private string CreateReplaceGudidelineMessage()
@@ -332,7 +332,7 @@ namespace App.Http
       }
       catch (Exception ex)
       {
-        DatabaseRepairer.log.Error((object) StringTable.CachedString52(), ex);
+        DatabaseRepairer.log.Error(StringTable.CachedString52(), ex);
         throw new Exception(StringTable.CachedString52(), ex);
       }
     }
@@ -370,7 +370,7 @@ namespace App.Http
           using (OleDbCommand command = connection.CreateCommand())
           {
             command.CommandText = s;
-            command.Parameters.AddWithValue(StringTable.CachedString56(), (object) StringTable.CachedString57());
+            command.Parameters.AddWithValue(StringTable.CachedString56(), StringTable.CachedString57());
             object obj = command.ExecuteScalar();
             if (obj != null && obj != System.DBNull.Value)
               return obj.ToString();
@@ -380,7 +380,7 @@ namespace App.Http
       }
       catch (Exception ex)
       {
-        DatabaseRepairer.log.Error((object) StringTable.CachedString58(), ex);
+        DatabaseRepairer.log.Error(StringTable.CachedString58(), ex);
         throw new Exception(StringTable.CachedString58(), ex);
       }
     }

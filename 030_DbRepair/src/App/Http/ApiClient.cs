@@ -57,7 +57,7 @@ namespace App.Http
     private void applyAuthHeader()
     {
       if (!string.IsNullOrEmpty(this.AuthToken))
-        this.HeaderInitializer = (Action<WebHeaderCollection>) (webheadercollection => webheadercollection.Add(StringTable.CachedString344(), this.AuthToken));
+        this.HeaderInitializer = webheadercollection => webheadercollection.Add(StringTable.CachedString344(), this.AuthToken);
     }
   }
 }

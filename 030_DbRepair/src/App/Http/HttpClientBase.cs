@@ -57,8 +57,8 @@ namespace App.Http
       {
         ILog log = LogManager.GetLogger(type);
         HttpClientBase.EndpointSettings settings = new HttpClientBase.EndpointSettings();
-        settings.ErrorSink = message => log.Error((object) message);
-        settings.DebugSink = message => log.Debug((object) message);
+        settings.ErrorSink = message => log.Error(message);
+        settings.DebugSink = message => log.Debug(message);
         NameValueCollection appSettings = ConfigurationManager.AppSettings;
         string urlKey = fullName + StringTable.CachedString1();
         string debugKey = StringTable.CachedString2();
@@ -93,8 +93,8 @@ namespace App.Http
       {
         WebProxy webProxy = new WebProxy(this.ProxyHost, this.ProxyPort);
         if (!string.IsNullOrEmpty(this.ProxyUser))
-          webProxy.Credentials = (ICredentials) new NetworkCredential(this.ProxyUser, this.ProxyPassword);
-        httpRequest.Proxy = (IWebProxy) webProxy;
+          webProxy.Credentials = new NetworkCredential(this.ProxyUser, this.ProxyPassword);
+        httpRequest.Proxy = webProxy;
       }
     }
 
@@ -112,14 +112,14 @@ namespace App.Http
       if (!string.IsNullOrEmpty(this.MethodOverride))
       {
         httpRequest.Method = this.MethodOverride;
-        this.MethodOverride = (string) null;
+        this.MethodOverride = null;
       }
       httpRequest.ContentType = this.ContentType;
       this.ContentType = StringTable.CachedString0();
       if (this.HeaderInitializer != null)
       {
         this.HeaderInitializer(httpRequest.Headers);
-        this.HeaderInitializer = (Action<WebHeaderCollection>) null;
+        this.HeaderInitializer = null;
       }
       return httpRequest;
     }
@@ -183,7 +183,7 @@ namespace App.Http
     protected void ThrowIfNotOk(string url, HttpStatusCode statusCode, string response)
     {
       if (HttpStatusCode.OK != statusCode)
-        throw this.LogException((Exception) new HttpClientBase.UnsuccessfulStatusException(url, statusCode, response));
+        throw this.LogException(new HttpClientBase.UnsuccessfulStatusException(url, statusCode, response));
     }
 
     protected T DeserializeBody<T>(string url, HttpStatusCode statusCode, string response)
@@ -195,7 +195,7 @@ namespace App.Http
       }
       catch (Exception ex)
       {
-        throw this.LogException((Exception) new HttpClientBase.ResponseParseException(url, statusCode, response, ex));
+        throw this.LogException(new HttpClientBase.ResponseParseException(url, statusCode, response, ex));
       }
     }
 
@@ -212,7 +212,7 @@ namespace App.Http
       }
       catch (Exception ex)
       {
-        throw this.LogException((Exception) new HttpClientBase.WrappedRequestException(StringTable.CachedString15(), url, statusCode, response, ex));
+        throw this.LogException(new HttpClientBase.WrappedRequestException(StringTable.CachedString15(), url, statusCode, response, ex));
       }
     }
 
@@ -339,7 +339,7 @@ namespace App.Http
             using (StreamReader sr = new StreamReader(responseStream, Encoding.UTF8))
             {
               string response1 = HttpClientBase.ReadLines(sr);
-              throw this.LogException((Exception) new HttpClientBase.UnsuccessfulStatusException(url, statusCode, response1));
+              throw this.LogException(new HttpClientBase.UnsuccessfulStatusException(url, statusCode, response1));
             }
           }
           else if (string.IsNullOrEmpty(response.Headers[HttpResponseHeader.ContentLength]))
@@ -391,7 +391,7 @@ namespace App.Http
       {
         statusCode = ex.Response is HttpWebResponse response ? response.StatusCode : default(HttpStatusCode);
         ex.Response?.Close();
-        throw this.LogException((Exception) new HttpClientBase.ApiRequestException(StringTable.CachedString20(), httpRequest.RequestUri.OriginalString, statusCode, StringTable.CachedString21(), (Exception) ex));
+        throw this.LogException(new HttpClientBase.ApiRequestException(StringTable.CachedString20(), httpRequest.RequestUri.OriginalString, statusCode, StringTable.CachedString21(), ex));
       }
       return str;
     }

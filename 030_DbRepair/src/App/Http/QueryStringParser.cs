@@ -42,7 +42,7 @@ namespace App.Http
           key = StringTable.CachedString21();
         }
         else
-          throw new FormatException(string.Format(StringTable.CachedString31(), (object) arg));
+          throw new FormatException(string.Format(StringTable.CachedString31(), arg));
       }
       return dictionary;
     }
@@ -56,8 +56,8 @@ namespace App.Http
       if (strArray.Length == 2)
         return new KeyValuePair<string, string>(strArray[0], strArray[1]);
       if (strArray.Length == 1)
-        return new KeyValuePair<string, string>(strArray[0], (string) null);
-      throw new FormatException(string.Format(StringTable.CachedString31(), (object) arg));
+        return new KeyValuePair<string, string>(strArray[0], null);
+      throw new FormatException(string.Format(StringTable.CachedString31(), arg));
     }
   }
 }
