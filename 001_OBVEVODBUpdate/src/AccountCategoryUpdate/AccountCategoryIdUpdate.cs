@@ -118,9 +118,7 @@ namespace OBVEVO.DBUpdate.AccountCategoryUpdate
             // This relies on the values listed in the same order as the columns. The value must
             // parse as a Guid once its quotes are removed, or the Guid constructor throws.
             string categoryId = valueList[categoryIdIndex].Trim(stringIndicator);
-            Guid id = new Guid(categoryId);
-
-            return id;
+            return new Guid(categoryId);
         }
 
         /// <summary>
