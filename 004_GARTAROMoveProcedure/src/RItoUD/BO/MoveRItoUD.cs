@@ -346,8 +346,7 @@ namespace GARTARO.MoveProcedure.RItoUD.BO
         private IEnumerable<ActionDocumentIds> GetListActionDocumentsByProcedureId(Guid procedureId)
         {
             var actionDocumentDao = new ActionDocumentDAO(_conn);
-            var actionDocumentsIds = actionDocumentDao.GetCustomActionDocumentsByProcedureId(procedureId, _tr);
-            return actionDocumentsIds;
+            return actionDocumentDao.GetCustomActionDocumentsByProcedureId(procedureId, _tr);
         }
 
         /// <summary>
