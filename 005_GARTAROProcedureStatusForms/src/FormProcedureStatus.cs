@@ -65,8 +65,7 @@ namespace GARTARO.ProcedureStatus.Forms
 			{
 				// Invoke blocks the pool thread until the data form, owned by this form, closes on
 				// the UI thread, so the page call returns at once.
-				var result = this.Invoke(new Func<string>(() => _controllerProvider.OpenEfrsbMessageDataForm(model, _isRd, this)));
-				return result;
+				return this.Invoke(new Func<string>(() => _controllerProvider.OpenEfrsbMessageDataForm(model, _isRd, this)));
 			});
 
 			task.ContinueWith(t =>
