@@ -77,8 +77,7 @@ namespace GARTARO.MassReport.Core
         {
             if (!_isEnt)
                 filterProps.ManagerId = _managerId;
-            var reports = _reportDAO.GetReportsByFilters(filterProps);
-            return reports;
+            return _reportDAO.GetReportsByFilters(filterProps);
         }
 
         public void CatchAction(MassReportAction action, WinForms.IWin32Window owner = null)
@@ -369,8 +368,7 @@ namespace GARTARO.MassReport.Core
         public Report GetByManProcId(Guid manProcId)
         {
             var quarter = QuarterHelper.GetQuarterByDate(DateTime.Now);
-            var report = _reportDAO.GetByCustomKey(manProcId, quarter.EndDate) ?? _reportDAO.GetReportWithoutStatus(manProcId, quarter);
-            return report;
+            return _reportDAO.GetByCustomKey(manProcId, quarter.EndDate) ?? _reportDAO.GetReportWithoutStatus(manProcId, quarter);
         }
 
         public void SendStatusChangeStatistic(ReportStatus status)

@@ -118,9 +118,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
         // string is returned as the "nothing to report" signal.
         if (alreadyInMessage.Count == 0)
             messageBuilder.Clear();
-        var message = messageBuilder.ToString();
-
-        return message;
+        return messageBuilder.ToString();
     }
 
     public List<string> GetManagersWithoutSign(int startReportIndex)
@@ -153,9 +151,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
     /// </summary>
     private SentManagerShortInfo GetManagerModel(Guid managerId, Guid manProcId)
     {
-        var result = _dao.GetManagerInfo(manProcId);
-
-        return result;
+        return _dao.GetManagerInfo(manProcId);
     }
 
     private string PrepareMessageText(CreditorMessageModel model, List<SentReportCreditor> creditors)
@@ -215,8 +211,7 @@ public class ReportSentCreditorsController : IReportSentCreditorsController, IDi
         messageBuilder.AppendLine("Письмо подготовлено и направлено посредством программного продукта «Помощник арбитражного управляющего».");
         messageBuilder.AppendLine();
         messageBuilder.AppendLine("Если Вы НЕ желаете получать подобные письма в будущем, пожалуйста, напишите на адрес производителя программного продукта: support@software-vendor.example.");
-        var message = messageBuilder.ToString();
-        return message;
+        return messageBuilder.ToString();
     }
 
     private string GetSubject(string fullDebtorName, string verdictNumber)
