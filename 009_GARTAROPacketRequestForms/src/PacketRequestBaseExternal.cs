@@ -478,8 +478,7 @@ namespace GARTARO.PacketRequest.Forms
 
             Task.Run(() =>
             {
-                var invokeResult = View.Invoke(new Func<DebtorInfo>(() => this._baseController.OpenDebtorProps(tabName)));
-                return invokeResult;
+                return View.Invoke(new Func<DebtorInfo>(() => this._baseController.OpenDebtorProps(tabName)));
             }).ContinueWith(t =>
             {
                 if (t.IsFaulted)
@@ -501,8 +500,7 @@ namespace GARTARO.PacketRequest.Forms
 
             Task.Run(() =>
             {
-                var invokeResult = View.Invoke(new Func<ManagerInfo>(() => this._baseController.EditApiInfo()));
-                return invokeResult;
+                return View.Invoke(new Func<ManagerInfo>(() => this._baseController.EditApiInfo()));
             }).ContinueWith(t =>
             {
                 if (t.IsFaulted)

@@ -300,9 +300,7 @@ namespace GARTARO.PacketRequest.Forms
 
             var task = System.Threading.Tasks.Task.Run(() =>
             {
-                var result = _controller.GetSimilarOrgFromLookup(type);
-
-                return result;
+                return _controller.GetSimilarOrgFromLookup(type);
             });
 
             task.ContinueWith(t =>
