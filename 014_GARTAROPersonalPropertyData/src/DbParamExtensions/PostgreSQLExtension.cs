@@ -37,8 +37,7 @@ namespace GARTARO.PersonalProperty.Data.DbParamExtensions
         {
             // Both rewrites run, TOP first.
             var c1 = FixCommandTextTop(commandText);
-            var c2 = FixConcatinationSymbol(c1);
-            return c2;
+            return FixConcatinationSymbol(c1);
         }
 
         public IDbDataAdapter GetAdapter()
