@@ -74,8 +74,7 @@ namespace gartaro.datamart
         r.Headers.Add("gartaro-datamart-access-token", access_token);
       }
 
-      byte[] result = read_binary_stream(r);
-      return result;
+      return read_binary_stream(r);
     }
 
     public AnketaNP[] GetAnketaNPList(string query)
