@@ -831,9 +831,7 @@ namespace MIRENOR.App.Core.FileCache
             // FileShare.Read lets several readers open the same file; writers and deletion need
             // this reader to be disposed first.
             FileStream fs = new FileStream(filePath, FileMode.OpenOrCreate, FileAccess.Read, FileShare.Read);
-            StreamReader sr = new StreamReader(fs, ENCODING, false, BUFFER_SIZE);
-
-            return sr;
+            return new StreamReader(fs, ENCODING, false, BUFFER_SIZE);
         }
 
         /// <summary>
@@ -856,9 +854,7 @@ namespace MIRENOR.App.Core.FileCache
             // A full GUID keeps copies and backups from colliding with each other or with the
             // cache file.
             string tempFileName = $"{Guid.NewGuid()}.mirenor";
-            string newCopyFilePath = Path.Combine(_baseDir, tempFileName);
-
-            return newCopyFilePath;
+            return Path.Combine(_baseDir, tempFileName);
         }
 
         /// <summary>
@@ -870,9 +866,7 @@ namespace MIRENOR.App.Core.FileCache
             CreateDirectoryIfNotExist(filePath);
             // append is true, but the path is always a fresh GUID name or a new copy, so appending
             // either starts an empty file or extends the copied content.
-            StreamWriter sw = new StreamWriter(filePath, true, ENCODING, BUFFER_SIZE);
-
-            return sw;
+            return new StreamWriter(filePath, true, ENCODING, BUFFER_SIZE);
         }
 
         /// <summary>

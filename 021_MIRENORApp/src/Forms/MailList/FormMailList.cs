@@ -379,9 +379,7 @@ namespace MIRENOR.App.Forms.MailList
 
                 try
                 {
-                    var result = (bool)Invoke(signMails, mailIndexesJson, this);
-
-                    return result;
+                    return (bool)Invoke(signMails, mailIndexesJson, this);
                 }
                 catch (Exception ex)
                 {

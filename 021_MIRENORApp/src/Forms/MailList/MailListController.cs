@@ -611,9 +611,7 @@ namespace MIRENOR.App.Forms.MailList
                 i++;
             }
 
-            var paging = new PagingData<MailInfo>(index, GetMailInfoCount(), list);
-
-            return paging;
+            return new PagingData<MailInfo>(index, GetMailInfoCount(), list);
         }
 
         /// <summary>
