@@ -51,8 +51,7 @@ namespace GALRIRIX.PrintEnvelope
 
 			// Device units divided by dots per inch give inches, e.g. an offset of 50 at 600 dpi
 			// is about 0.083 in.
-			PointF o = new PointF(Convert.ToSingle(offsetXInPixels) / logPixelsInchX, Convert.ToSingle(offsetYInPixels) / logPixelsInchY);
-			return o;
+			return new PointF(Convert.ToSingle(offsetXInPixels) / logPixelsInchX, Convert.ToSingle(offsetYInPixels) / logPixelsInchY);
 		}
 
 		/// <summary>

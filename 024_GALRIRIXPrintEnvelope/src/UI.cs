@@ -51,8 +51,7 @@ namespace GALRIRIX.PrintEnvelope
 					ICustomBlank blank =manager.Blanks[manager.CurrentIndex];
 					// In envelope mode any custom blank is accepted; notification mode needs a
 					// Notify blank.
-					bool checktype = !PrintNotification || blank.TypeBlank.Equals(ETypeBlank.Notify);
-					return checktype;
+					return !PrintNotification || blank.TypeBlank.Equals(ETypeBlank.Notify);
 				}
 			}
 			return false;

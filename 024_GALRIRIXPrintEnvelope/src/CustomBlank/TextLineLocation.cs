@@ -152,8 +152,7 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
         /// </summary>
         public ITextLineLocation Clone()
         {
-            ITextLineLocation tl = MemberwiseClone() as ITextLineLocation;
-            return tl;
+            return MemberwiseClone() as ITextLineLocation;
         }
     }
 }
