@@ -515,8 +515,7 @@ namespace GARTARO.CurrentClaims.Data.DAO
                 {
                     // Returns the number of rows actually deleted, which can be less than the
                     // number of ids when some no longer exist.
-                    var result = cmd.ExecuteNonQuery();
-                    return result;
+                    return cmd.ExecuteNonQuery();
                 }
             }
             catch (Exception ex)
