@@ -62,8 +62,7 @@ namespace GARTARO.CreditorMeetings.Core
         private CreditorMemberDS GetFromCacheByMeetingId(Guid meetingId, DateTime? date)
         {
             // The cache key holds the meeting id and the date, so each date gets its own data set.
-            CreditorMemberDS ds = (CreditorMemberDS)this._memberCache.GetOrCreate(meetingId.ToString() + "|" + (date.HasValue ? date.Value.Ticks.ToString() : ""), date, FillMethod);
-            return ds;
+            return (CreditorMemberDS)this._memberCache.GetOrCreate(meetingId.ToString() + "|" + (date.HasValue ? date.Value.Ticks.ToString() : ""), date, FillMethod);
         }
 
         //S - выборка групповых требований
