@@ -116,9 +116,7 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI.Models
             if (string.IsNullOrEmpty(gmt))
                 gmt = "Z";
 
-            string value = dateTemp.ToString("yyyy-MM-ddTHH:mm:ss") + gmt;
-
-            return value;
+            return dateTemp.ToString("yyyy-MM-ddTHH:mm:ss") + gmt;
         }
 
         /// <summary>
