@@ -59,8 +59,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.Controllers {
         /// <returns>Количество процедур</returns>
         public int GetCount(ProcedureListQuery query) {
             try {
-                var result = _dao.GetProcedureListCount(query);
-                return result;
+                return _dao.GetProcedureListCount(query);
             } catch (Exception ex) {
                 var errorText = new System.Text.StringBuilder();
                 errorText.AppendLine("Произошла ошибка при получении количества процедур, на вкладке \"Процедуры\", формы мониторинга процедур.");
@@ -78,8 +77,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.Controllers {
         /// <returns>Список процедур</returns>
         public IEnumerable<DataProcedureInfo> GetProcedures(ProcedureListQuery query) {
             try {
-                var result = _dao.GetProcedureList(query);
-                return result;
+                return _dao.GetProcedureList(query);
             } catch (Exception ex) {
                 var errorText = new System.Text.StringBuilder();
                 errorText.AppendLine("Произошла ошибка при получении списка процедур, на вкладку \"Процедуры\", формы мониторинга процедур.");
@@ -105,8 +103,7 @@ namespace GARTARO.MonitoringProcedures.ProcedureList.Controllers {
         /// </summary>
         /// <returns>Словарь, где ключ - это код региона, значение - название региона.</returns>
         public Dictionary<int, string> GetRegions() {
-            var result = _bridge.GetRegions();
-            return result;
+            return _bridge.GetRegions();
         }
 
         /// <summary>
