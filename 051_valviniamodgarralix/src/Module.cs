@@ -60,21 +60,18 @@ namespace valvinia.mod.garralix
 		public На_заказ Заказать_отправку(На_отправку задание)
 		{
 			var impl_Client = prep_client();
-			var ответ = impl_Client.Заказать_отправку(задание);
-			return ответ;
+			return impl_Client.Заказать_отправку(задание);
 		}
 		public Об_отправке Проверить_отправку(string id_Email_Message)
 		{
 			var impl_Client = prep_client();
-			var ответ = impl_Client.Проверить_отправку(id_Email_Message);
-			return ответ;
+			return impl_Client.Проверить_отправку(id_Email_Message);
 		}
 
 
 		private IEmailer prep_client()
 		{
-			var client = new Client();
-			return client;
+			return new Client();
 		}
 
 	}
