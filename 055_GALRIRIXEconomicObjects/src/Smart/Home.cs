@@ -59,38 +59,32 @@ namespace GALRIRIX.Economic.Objects.Smart
 		/// </summary>
 		public IAccountTransaction AddIncome(ITransaction t)
 		{
-			IAccountTransaction at = BufferHome.AddIncome(t);
-			return at;
+			return BufferHome.AddIncome(t);
 		}
 
 		public IAccountTransaction AddOutcome(ITransaction t)
 		{
-			IAccountTransaction at = BufferHome.AddOutcome(t);
-			return at;
+			return BufferHome.AddOutcome(t);
 		}
 
 		public IMassaObject AddMassaObject(ITransaction t)
 		{
-			IMassaObject em = BufferHome.AddMassaObject(t);
-			return em;
+			return BufferHome.AddMassaObject(t);
 		}
 
 		public IMassaCash AddMassaCash(ITransaction t)
 		{
-			IMassaCash em = BufferHome.AddMassaCash(t);
-			return em;
+			return BufferHome.AddMassaCash(t);
 		}
 
 		public IMassaNDS AddMassaNDS(ITransaction t)
 		{
-			IMassaNDS em = BufferHome.AddMassaNDS(t);
-			return em;
+			return BufferHome.AddMassaNDS(t);
 		}
 
 		public IMassaDeptorsDebt AddMassaDeptorsDebt(ITransaction t)
 		{
-			IMassaDeptorsDebt em = BufferHome.AddMassaDeptorsDebt(t);
-			return em;
+			return BufferHome.AddMassaDeptorsDebt(t);
 		}
 
 
