@@ -175,8 +175,7 @@ namespace MIRENOR.API.Service
 
        };
 
-            Stylesheet st = new Stylesheet(ele);
-            return st;
+            return new Stylesheet(ele);
         }
 
         /// <summary>
@@ -317,9 +316,7 @@ namespace MIRENOR.API.Service
                 // Numbers and booleans come back as their stored text, for example "1" for TRUE,
                 // which ParseBoolFromString accepts.
                 case CellValues.Number:
-                    String text = cell.InnerText ?? String.Empty;
-
-                    return text;
+                    return cell.InnerText ?? String.Empty;
 
                 default:
                     return String.Empty;

@@ -66,8 +66,6 @@ internal static class EncryptionUtils
 		// validity; a mismatch throws CryptographicException.
 		signCms.CheckSignature(true);
 
-		var certificates = signCms.Certificates;
-
-		return certificates;
+		return signCms.Certificates;
 	}
 }
