@@ -536,8 +536,7 @@ namespace OBVEVO.Model.Auction
         }
 
         private WebProxy GetWebProxy(Settings settings){
-            var proxy = new WebProxy(settings.AProxyServer, settings.AProxyPort);
-            return proxy;
+            return new WebProxy(settings.AProxyServer, settings.AProxyPort);
         }
 
         /// <summary>
