@@ -100,22 +100,22 @@ namespace GALRIRIX.PrintEnvelope
 		/// every key press in either box. One edit can therefore raise it several times.
 		/// </summary>
 		public delegate void ChangeHandler();
-		private ChangeHandler ax;
+		private ChangeHandler changeEvent;
 		public event ChangeHandler ChangeEvent
 		{ 
 			// add and remove lock on the instance, so subscribing from another thread does not
 			// lose handlers.
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-			add { ax += value;} 
+			add { changeEvent += value;} 
 			[System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-			remove { ax -= value;} 
+			remove { changeEvent -= value;} 
 		} 
 		
 		private void OnChange ()
 		{
-			if	(ax != null)
+			if	(changeEvent != null)
 			{
-				ax ();
+				changeEvent ();
 			}
 		}
 		#endregion
