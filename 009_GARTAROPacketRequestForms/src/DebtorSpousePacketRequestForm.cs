@@ -94,11 +94,11 @@ namespace GARTARO.PacketRequest.Forms
             // Every argument becomes a single-quoted JS string with backslash and quote escaped,
             // e.g. 5 and O'Neil give '5', 'O\'Neil'.
             var argsString = $"'{string.Join("', '", args.Select(t => t.ToString().Replace("\\", "\\\\").Replace("'", "\\'")))}'";
-            var why = string.Format("{0}({1});", script, argsString);
+            var scriptCall = string.Format("{0}({1});", script, argsString);
 
             // Scripts sent before the container has a handle are dropped.
             if (ucWebView2Container.IsHandleCreated)
-                ucWebView2Container.InvokeScript(why);
+                ucWebView2Container.InvokeScript(scriptCall);
         }
 
         private void DebtorSpousePacketRequestForm_FormClosed(object sender, FormClosedEventArgs e)
