@@ -19,17 +19,17 @@ namespace OBVEVO.DBUpdate.MailUpdate
     {
         private readonly ILog log = LogManager.GetLogger(typeof(MailUpdateReportString));
 
-        private string v396;
+        private string targetVersion;
 
         public void Update(IDbConnection connection, string version)
         {
             // Stored in a field because the per-letter methods read it to choose the wording.
-            v396 = version;
-            if (v396 == "3.96")
+            targetVersion = version;
+            if (targetVersion == "3.96")
                 log.InfoFormat("Обновляем данные для отчетов: {0} -- {1}",
                                 "3.95.1",
                                 "3.96");
-            else if (v396 == "3.99.1")
+            else if (targetVersion == "3.99.1")
                 log.InfoFormat("Обновляем данные для отчетов: {0} -- {1}",
                                 "3.99.0",
                                 "3.99.1");
@@ -68,9 +68,9 @@ namespace OBVEVO.DBUpdate.MailUpdate
                 {
                     // For any other version report_string is left as it is, and include_report is
                     // still set if the existing string is not empty.
-                    if (v396 == "3.96")
+                    if (targetVersion == "3.96")
                         mail.report_string = GetMailOutReportString(manProc, mail);
-                    else if (v396 == "3.99.1")
+                    else if (targetVersion == "3.99.1")
                         mail.report_string = GetMailOutReportString3991(manProc, mail);
 
                     // include_report is only ever set to true here, never cleared, so an empty
