@@ -280,55 +280,55 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
                 // Each label is matched as a prefix of a template field name, so numbered fields
                 // such as "Строки «Кому» 2" pick up the same value. Every matching label draws, so
                 // a label that prefixes another would draw twice.
-                IDictionary ltraFieldValues = new Dictionary<string, InfoField>();
-                ltraFieldValues.Add("Строки «Кому»", new InfoField(data.ToName, wrap, false));
-                ltraFieldValues.Add("Строки «Куда»", new InfoField(data.ToAddr, wrapAddress, false));
+                IDictionary letterFieldValues = new Dictionary<string, InfoField>();
+                letterFieldValues.Add("Строки «Кому»", new InfoField(data.ToName, wrap, false));
+                letterFieldValues.Add("Строки «Куда»", new InfoField(data.ToAddr, wrapAddress, false));
                 // Stretch is true only for postcodes, which are spread across the whole line.
-                ltraFieldValues.Add("Индекс места назначения", new InfoField(data.ToIndex, wrap, true));
-                ltraFieldValues.Add("Телефон получателя", new InfoField(data.ToPhoneToPrint, wrap, false));
-                ltraFieldValues.Add("Строки «От кого»", new InfoField(data.FromName, wrap, false));
-                ltraFieldValues.Add("Строки «Откуда»", new InfoField(data.FromAddr, wrapAddress, false));
-                ltraFieldValues.Add("Индекс места отправления", new InfoField(data.FromIndex, wrap, true));
-                ltraFieldValues.Add("Телефон отправителя", new InfoField(data.FromPhoneToPrint, wrap, false));
-                ltraFieldValues.Add("Отметки отправителя", new InfoField(data.NoteToPrint, wrap, false));
-                ltraFieldValues.Add("Исходящий номер", new InfoField(data.Number, wrap, false));
-                ltraFieldValues.Add("Почтампт", new InfoField(data.PostOfficeNameToPrint, wrap, false));
-                ltraFieldValues.Add("Вес", new InfoField(data.WeightToPrint, wrap, false));
-                ltraFieldValues.Add("Плата за пересылку", new InfoField(data.FeeForShippingToPrint, wrap, false));
-                ltraFieldValues.Add("Особые отметки", new InfoField(data.SpecialNote, wrap, false));
-                ltraFieldValues.Add("Сумма объявленной ценности", new InfoField(data.PriceToPrint, wrap, false));
-                ltraFieldValues.Add("Сумма наложенного платежа", new InfoField(data.AmountOfCODToPrint, wrap, false));
-                ltraFieldValues.Add("Номера документов", new InfoField(data.DocNumbers, wrap, false));
-                ltraFieldValues.Add("Расчетный счет отправителя", new InfoField(data.SenderRS, wrap, false));
-                ltraFieldValues.Add("Название банка отправителя", new InfoField(data.SenderNameBank, wrap, false));
-                ltraFieldValues.Add("БИК отправителя", new InfoField(data.SenderBIK, wrap, false));
-                ltraFieldValues.Add("К/с отправителя", new InfoField(data.SenderKS, wrap, false));
-                ltraFieldValues.Add("Название РКЦ отправителя", new InfoField(data.SenderNameRKC, wrap, false));
-                ltraFieldValues.Add("Расчетный счет получателя", new InfoField(data.RecipientRS, wrap, false));
-                ltraFieldValues.Add("Название банка получателя", new InfoField(data.RecipientNameBank, wrap, false));
-                ltraFieldValues.Add("БИК получателя", new InfoField(data.RecipientBIK, wrap, false));
-                ltraFieldValues.Add("К/с получателя", new InfoField(data.RecipientKS, wrap, false));
-                ltraFieldValues.Add("Название РКЦ получателя", new InfoField(data.RecipientNameRKC, wrap, false));
-                ltraFieldValues.Add("Серия паспорта отправителя", new InfoField(data.SenderPassportSeries, wrap, false));
-                ltraFieldValues.Add("Номер паспорта отправителя", new InfoField(data.SenderPassportNumber, wrap, false));
-                ltraFieldValues.Add("Дата выдачи паспорта отправителя", new InfoField(data.SenderPassportDateOfIssues, wrap, false));
-                ltraFieldValues.Add("Где выдан паспорт отправителя", new InfoField(data.SenderPassportWhoIssued, wrap, false));
-                ltraFieldValues.Add("Серия паспорта получателя", new InfoField(data.RecipientPassportSeries, wrap, false));
-                ltraFieldValues.Add("Номер паспорта получателя", new InfoField(data.RecipientPassportNumber, wrap, false));
-                ltraFieldValues.Add("Дата выдачи паспорта получателя", new InfoField(data.RecipientPassportDateOfIssues, wrap, false));
-                ltraFieldValues.Add("Где выдан паспорт получателя", new InfoField(data.RecipientPassportWhoIssued, wrap, false));
-                ltraFieldValues.Add("ИНН отправителя", new InfoField(data.SenderINN, wrap, false));
-                ltraFieldValues.Add("ИНН получателя", new InfoField(data.RecipientINN, wrap, false));
-                ltraFieldValues.Add("ОГРН отправителя", new InfoField(data.SenderOGRN, wrap, false));
-                ltraFieldValues.Add("ОГРН получателя", new InfoField(data.RecipientOGRN, wrap, false));
+                letterFieldValues.Add("Индекс места назначения", new InfoField(data.ToIndex, wrap, true));
+                letterFieldValues.Add("Телефон получателя", new InfoField(data.ToPhoneToPrint, wrap, false));
+                letterFieldValues.Add("Строки «От кого»", new InfoField(data.FromName, wrap, false));
+                letterFieldValues.Add("Строки «Откуда»", new InfoField(data.FromAddr, wrapAddress, false));
+                letterFieldValues.Add("Индекс места отправления", new InfoField(data.FromIndex, wrap, true));
+                letterFieldValues.Add("Телефон отправителя", new InfoField(data.FromPhoneToPrint, wrap, false));
+                letterFieldValues.Add("Отметки отправителя", new InfoField(data.NoteToPrint, wrap, false));
+                letterFieldValues.Add("Исходящий номер", new InfoField(data.Number, wrap, false));
+                letterFieldValues.Add("Почтампт", new InfoField(data.PostOfficeNameToPrint, wrap, false));
+                letterFieldValues.Add("Вес", new InfoField(data.WeightToPrint, wrap, false));
+                letterFieldValues.Add("Плата за пересылку", new InfoField(data.FeeForShippingToPrint, wrap, false));
+                letterFieldValues.Add("Особые отметки", new InfoField(data.SpecialNote, wrap, false));
+                letterFieldValues.Add("Сумма объявленной ценности", new InfoField(data.PriceToPrint, wrap, false));
+                letterFieldValues.Add("Сумма наложенного платежа", new InfoField(data.AmountOfCODToPrint, wrap, false));
+                letterFieldValues.Add("Номера документов", new InfoField(data.DocNumbers, wrap, false));
+                letterFieldValues.Add("Расчетный счет отправителя", new InfoField(data.SenderRS, wrap, false));
+                letterFieldValues.Add("Название банка отправителя", new InfoField(data.SenderNameBank, wrap, false));
+                letterFieldValues.Add("БИК отправителя", new InfoField(data.SenderBIK, wrap, false));
+                letterFieldValues.Add("К/с отправителя", new InfoField(data.SenderKS, wrap, false));
+                letterFieldValues.Add("Название РКЦ отправителя", new InfoField(data.SenderNameRKC, wrap, false));
+                letterFieldValues.Add("Расчетный счет получателя", new InfoField(data.RecipientRS, wrap, false));
+                letterFieldValues.Add("Название банка получателя", new InfoField(data.RecipientNameBank, wrap, false));
+                letterFieldValues.Add("БИК получателя", new InfoField(data.RecipientBIK, wrap, false));
+                letterFieldValues.Add("К/с получателя", new InfoField(data.RecipientKS, wrap, false));
+                letterFieldValues.Add("Название РКЦ получателя", new InfoField(data.RecipientNameRKC, wrap, false));
+                letterFieldValues.Add("Серия паспорта отправителя", new InfoField(data.SenderPassportSeries, wrap, false));
+                letterFieldValues.Add("Номер паспорта отправителя", new InfoField(data.SenderPassportNumber, wrap, false));
+                letterFieldValues.Add("Дата выдачи паспорта отправителя", new InfoField(data.SenderPassportDateOfIssues, wrap, false));
+                letterFieldValues.Add("Где выдан паспорт отправителя", new InfoField(data.SenderPassportWhoIssued, wrap, false));
+                letterFieldValues.Add("Серия паспорта получателя", new InfoField(data.RecipientPassportSeries, wrap, false));
+                letterFieldValues.Add("Номер паспорта получателя", new InfoField(data.RecipientPassportNumber, wrap, false));
+                letterFieldValues.Add("Дата выдачи паспорта получателя", new InfoField(data.RecipientPassportDateOfIssues, wrap, false));
+                letterFieldValues.Add("Где выдан паспорт получателя", new InfoField(data.RecipientPassportWhoIssued, wrap, false));
+                letterFieldValues.Add("ИНН отправителя", new InfoField(data.SenderINN, wrap, false));
+                letterFieldValues.Add("ИНН получателя", new InfoField(data.RecipientINN, wrap, false));
+                letterFieldValues.Add("ОГРН отправителя", new InfoField(data.SenderOGRN, wrap, false));
+                letterFieldValues.Add("ОГРН получателя", new InfoField(data.RecipientOGRN, wrap, false));
 
-                ltraFieldValues.Add(ToStreetLink.Name, ToStreetLink.CreateInfoField(data.ToStreet, wrap));
-                ltraFieldValues.Add(ToCorpsLink.Name, ToCorpsLink.CreateInfoField(data.ToCorps, wrap));
-                ltraFieldValues.Add(ToBuildingLink.Name, ToBuildingLink.CreateInfoField(data.ToBuilding, wrap));
-                ltraFieldValues.Add(ToFlatLink.Name, ToFlatLink.CreateInfoField(data.ToFlat, wrap));
-                ltraFieldValues.Add(ToCityLink.Name, ToCityLink.CreateInfoField(data.ToCity, wrap));
-                ltraFieldValues.Add(ToHouseNoLink.Name, ToHouseNoLink.CreateInfoField(data.ToHouseNo, wrap));
-                ltraFieldValues.Add("Республика/край/область места назначения", ToStateLink.CreateInfoField(data.ToState, wrap));
+                letterFieldValues.Add(ToStreetLink.Name, ToStreetLink.CreateInfoField(data.ToStreet, wrap));
+                letterFieldValues.Add(ToCorpsLink.Name, ToCorpsLink.CreateInfoField(data.ToCorps, wrap));
+                letterFieldValues.Add(ToBuildingLink.Name, ToBuildingLink.CreateInfoField(data.ToBuilding, wrap));
+                letterFieldValues.Add(ToFlatLink.Name, ToFlatLink.CreateInfoField(data.ToFlat, wrap));
+                letterFieldValues.Add(ToCityLink.Name, ToCityLink.CreateInfoField(data.ToCity, wrap));
+                letterFieldValues.Add(ToHouseNoLink.Name, ToHouseNoLink.CreateInfoField(data.ToHouseNo, wrap));
+                letterFieldValues.Add("Республика/край/область места назначения", ToStateLink.CreateInfoField(data.ToState, wrap));
 
                 foreach (string fname in fhash.Keys) {
                     // Tested before the text labels, so this field is drawn only as big digits and
@@ -336,9 +336,9 @@ namespace GALRIRIX.PrintEnvelope.CustomBlank
                     if (fname.StartsWith("Индекс для машинной обработки".ToUpper())) {
                         DrawPostIndex(fhash[fname] as IFieldSpecification, data.ToIndex, g, real);
                     } else {
-                        foreach (string key in ltraFieldValues.Keys) {
+                        foreach (string key in letterFieldValues.Keys) {
                             if (fname.StartsWith(key.ToUpper())) {
-                                InfoField f = ltraFieldValues[key] as InfoField;
+                                InfoField f = letterFieldValues[key] as InfoField;
                                 // Only null values are skipped. Empty strings still reach
                                 // DrawField and its frame drawing.
                                 if(f.Value != null){
