@@ -358,7 +358,7 @@ namespace DataAccess
                     // This takes the first fetched item and assumes FetchByKey returned at least
                     // one; an empty result throws here.
                     ItemDataSet.ItemRow expectedSignatureRoleEntity = expectedSignatureRoleEntities.A[0];
-                    int index = EnumTitles.A(typeof(RecordHelper.CashFlowItem), EnumTitles.a(expectedSignatureRoleEntity.b, typeof(RecordHelper.j)));
+                    int index = EnumTitles.FindValueByName(typeof(RecordHelper.CashFlowItem), EnumTitles.GetName(expectedSignatureRoleEntity.b, typeof(RecordHelper.j)));
                     if (index != -1)
                     {
                         if (index != commentRow.E)

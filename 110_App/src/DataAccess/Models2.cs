@@ -412,7 +412,7 @@ namespace DataAccess
             notification.F = 2;
             if (status.c == 1)
             {
-                notification.d = string.Format(StringTable.aED(), EnumTitles.A(status.B, typeof(ReportCategory)), status.e);
+                notification.d = string.Format(StringTable.aED(), EnumTitles.GetDescriptionByName(status.B, typeof(ReportCategory)), status.e);
             }
             else
             {
@@ -440,7 +440,7 @@ namespace DataAccess
             // SaveReport's result is written into G before the statuses are saved, so the report
             // link is stored in the same save. The message is HTML-decoded first. The empty-string
             // defaults stand for null columns.
-            status.G = ReportStorage.SaveReport(title, Conversions.ToInteger(number.ToString()), EnumTitles.A(status.B, typeof(RegistryKind)), ScriptBrowser.HtmlDecodeText(message), registryText, code, status.B, status.d.ToString());
+            status.G = ReportStorage.SaveReport(title, Conversions.ToInteger(number.ToString()), EnumTitles.GetDescriptionByName(status.B, typeof(RegistryKind)), ScriptBrowser.HtmlDecodeText(message), registryText, code, status.B, status.d.ToString());
             CaseStatusRepository repository = new CaseStatusRepository();
             // All rows of the loaded status set are saved, not only this one, so any other pending
             // changes in that set are written too.

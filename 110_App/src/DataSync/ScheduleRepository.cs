@@ -329,13 +329,13 @@ namespace DataSync
 					text2 = prefix + row.g.ToString() + global::Microsoft.VisualBasic.Interaction.IIf(row.g % 10 == 1, StringTable.apS(), StringTable.apR()).ToString();
 				}
 			}
-			global::System.String title = EnumTitles.A(row.H, typeof(RecordHelper.DateField));
+			global::System.String title = EnumTitles.GetDescriptionByName(row.H, typeof(RecordHelper.DateField));
 			global::System.String result;
 			if (row.w() || global::System.String.IsNullOrEmpty(row.h))
 			{
 				result = title + StringTable.BJ();
 			}
-			else if (EnumTitles.A(typeof(RecordHelper.DateField), row.H) == 7)
+			else if (EnumTitles.FindValueByName(typeof(RecordHelper.DateField), row.H) == 7)
 			{
 				// Only the first letter of the title is lowercased, and the title is then put into
 				// the genitive case. The title must not be empty, because Substring(0, 1) would

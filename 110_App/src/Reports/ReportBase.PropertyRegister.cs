@@ -126,7 +126,7 @@ namespace Reports
                     DebtSaleData debtSaleData = new System.Web.Script.Serialization.JavaScriptSerializer().Deserialize<DebtSaleData>(item.Category);
 
                     // Продажа
-                    ret.Append(StringTable.bqG() + EnumTitles.a(RecordHelper.AssetGroup.DebtorsDebt) + StringTable.bqg());
+                    ret.Append(StringTable.bqG() + EnumTitles.GetTitle(RecordHelper.AssetGroup.DebtorsDebt) + StringTable.bqg());
                     ret.Append(StringTable.bqH() + item.Code + StringTable.BoV());
 
                     if (string.IsNullOrEmpty(debtSaleData.SoldDate))

@@ -484,10 +484,10 @@ namespace Reports
          {
             new ArrayList();
             this.CustomList.BeginUpdate();
-            this.values.Add(EnumTitles.a(BankruptcyOutcome.Terminated));
-            this.CustomList.Items.Add(EnumTitles.a(BankruptcyOutcome.Terminated));
-            this.values.Add(EnumTitles.a(BankruptcyOutcome.Declared));
-            this.CustomList.Items.Add(EnumTitles.a(BankruptcyOutcome.Declared));
+            this.values.Add(EnumTitles.GetTitle(BankruptcyOutcome.Terminated));
+            this.CustomList.Items.Add(EnumTitles.GetTitle(BankruptcyOutcome.Terminated));
+            this.values.Add(EnumTitles.GetTitle(BankruptcyOutcome.Declared));
+            this.CustomList.Items.Add(EnumTitles.GetTitle(BankruptcyOutcome.Declared));
             this.CustomList.EndUpdate();
             this.pendingAction = StringTable.bPf();
             this.HintLabel.Text = StringTable.bPd();

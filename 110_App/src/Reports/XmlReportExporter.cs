@@ -1496,7 +1496,7 @@ namespace Reports
 				{
 					System.Xml.XmlNode node = root.AppendChild(doc.CreateElement(StringTable.bMy()));
 					AppendCData(ref doc, ref node, StringTable.bLC(), Conversions.ToString((items.IndexOf(item) + 1)));
-					AppendCData(ref doc, ref node, StringTable.vy(), App.Core2.EnumTitles.A(item.B, typeof(DataSync.RegistryKind)));
+					AppendCData(ref doc, ref node, StringTable.vy(), App.Core2.EnumTitles.GetDescriptionByName(item.B, typeof(DataSync.RegistryKind)));
 					if (!item.o())
 					{
 						AppendCData(ref doc, ref node, StringTable.Ks(), item.e);
@@ -1511,7 +1511,7 @@ namespace Reports
 					}
 					if (!item.k())
 					{
-						AppendCData(ref doc, ref node, StringTable.CachedString773(), App.Core2.EnumTitles.A(Conversions.ToString(item.c), typeof(DataSync.ReportState)));
+						AppendCData(ref doc, ref node, StringTable.CachedString773(), App.Core2.EnumTitles.GetDescriptionByName(Conversions.ToString(item.c), typeof(DataSync.ReportState)));
 					}
 					if (!item.l())
 					{

@@ -519,8 +519,8 @@ namespace App.Appointments
         {
             log.WarnFormat(StringTable.Bjb());
 
-            string creditorStatus = EnumTitles.a(CreditorRole.CompetitiveCreditor);
-            string buildingStatus = EnumTitles.a(CreditorRole.PartyBuilding);
+            string creditorStatus = EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor);
+            string buildingStatus = EnumTitles.GetTitle(CreditorRole.PartyBuilding);
             byte firstKind = 1;
             byte secondKind = 2;
             byte registryType = 10;
@@ -589,7 +589,7 @@ namespace App.Appointments
             log.WarnFormat(StringTable.Bje());
 
             List<OBVEVO.Domain.CreditorMeetings.Member.NotifyMember> members = new List<OBVEVO.Domain.CreditorMeetings.Member.NotifyMember>();
-            string status = EnumTitles.a(CreditorRole.CompetitiveCreditor);
+            string status = EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor);
             byte firstKind = 1;
             byte secondKind = 2;
             byte otherType = 3;
@@ -617,8 +617,8 @@ namespace App.Appointments
         {
             log.WarnFormat(StringTable.BjG());
 
-            string creditorStatus = EnumTitles.a(CreditorRole.CompetitiveCreditor);
-            string buildingStatus = EnumTitles.a(CreditorRole.PartyBuilding);
+            string creditorStatus = EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor);
+            string buildingStatus = EnumTitles.GetTitle(CreditorRole.PartyBuilding);
             byte firstKind = 1;
             byte secondKind = 2;
             byte registryType = 10;
@@ -1417,7 +1417,7 @@ namespace App.Appointments
         {
             log.WarnFormat(StringTable.BKG());
 
-            string status = EnumTitles.a(CreditorRole.CompetitiveCreditor);
+            string status = EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor);
             List<OBVEVO.Domain.CreditorMeetings.Member.NotifyMember> members = new List<OBVEVO.Domain.CreditorMeetings.Member.NotifyMember>();
 
             CreditorRegistryDataSet buildingClaims = new CreditorRegistryDataSet();
@@ -1438,7 +1438,7 @@ namespace App.Appointments
                 if (groupClaims.Any())
                 {
                     amount = groupClaims.Sum(r => r.Balance2);
-                    AddBuildingNotifyMembers(groupContacts, members, EnumTitles.a(CreditorRole.PartyBuilding), procedureId, amount, buildingClaims, date);
+                    AddBuildingNotifyMembers(groupContacts, members, EnumTitles.GetTitle(CreditorRole.PartyBuilding), procedureId, amount, buildingClaims, date);
                 }
             }
 
@@ -1511,7 +1511,7 @@ namespace App.Appointments
         {
             log.WarnFormat(StringTable.BKi());
 
-            string status = EnumTitles.a(CreditorRole.CompetitiveCreditor);
+            string status = EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor);
             byte firstKind = 1;
             byte secondKind = 2;
             byte registryType = 10;
@@ -1540,7 +1540,7 @@ namespace App.Appointments
                     amount = groupClaims.Sum(r => r.Balance2);
                     // Building members here get the competitive creditor status, while
                     // GetNotifyMembersForMeeting uses the building status for the same people.
-                    AddBuildingCreditorMembers(groupContacts, members, EnumTitles.a(CreditorRole.CompetitiveCreditor), procedureId, amount, buildingClaims, date);
+                    AddBuildingCreditorMembers(groupContacts, members, EnumTitles.GetTitle(CreditorRole.CompetitiveCreditor), procedureId, amount, buildingClaims, date);
                 }
             }
 
@@ -2622,7 +2622,7 @@ namespace App.Appointments
                 Id = dm.A,
                 FullName = dm.B,
                 ShortName = dm.B,
-                Status = EnumTitles.a((CreditorRole)dm.C),
+                Status = EnumTitles.GetTitle((CreditorRole)dm.C),
                 Address = ma,
             };
 

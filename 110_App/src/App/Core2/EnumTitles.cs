@@ -58,27 +58,10 @@ namespace App.Core2
             return GetTitle(value);
         }
 
-        public static string a(Enum value)
-        {
-            return GetTitle(value);
-        }
-
         /// <summary>Exchange code of the member of <paramref name="enumType"/> with the given value.</summary>
-        public static string a(object value, Type enumType)
+        public static string GetName(object value, Type enumType)
         {
             return GetName((Enum)Enum.ToObject(enumType, value));
-        }
-
-        /// <summary>Title of the member of <paramref name="enumType"/> with the given exchange code.</summary>
-        public static string A(string name, Type enumType)
-        {
-            return GetDescriptionByName(name, enumType);
-        }
-
-        /// <summary>Value of the member of <paramref name="enumType"/> with the given exchange code.</summary>
-        public static int A(Type enumType, string name)
-        {
-            return FindValueByName(enumType, name);
         }
 
         public static IList GetNames(Type enumType)
