@@ -8,14 +8,14 @@ public class IndexMessage : INamedValue
 {
     public IndexMessage(long id)
     {
-        ib = id;
+        this.id = id;
     }
 
-    private long ib;
+    private long id;
 
     public string GetName()
     {
         // The cast to int overflows for ids above int.MaxValue.
-        return string.Format(StringTable.IndexMessageFormat(), ib, PluralForm.QuaternaryForms().Pluralize((int)ib));
+        return string.Format(StringTable.IndexMessageFormat(), id, PluralForm.QuaternaryForms().Pluralize((int)id));
     }
 }
