@@ -18,26 +18,26 @@ namespace App.Data4
 		/// <summary>
 		/// The third argument is not stored.
 		/// </summary>
-		public PercentageFee(Guid aa, decimal ab, DateTime ac)
+		public PercentageFee(Guid subjectId, decimal baseAmount, DateTime date)
 		{
-			SubjectId = aa;
-			BaseAmount = ab;
+			SubjectId = subjectId;
+			BaseAmount = baseAmount;
 		}
 
-		public PercentageFee(Guid aa, string ab, string ac, byte ad, byte ae, DateTime af, string ag)
+		public PercentageFee(Guid subjectId, string surname, string givenName, byte partNumber, byte partCount, DateTime dueDate, string comment)
 		{
-			SubjectId = aa;
-			Surname = ab;
-			GivenName = ac;
-			PartNumber = ad;
-			PartCount = ae;
-			DueDate = af;
-			Comment = ag;
+			SubjectId = subjectId;
+			Surname = surname;
+			GivenName = givenName;
+			PartNumber = partNumber;
+			PartCount = partCount;
+			DueDate = dueDate;
+			Comment = comment;
 		}
 
-		public double ComputePercentOf(double aa)
+		public double ComputePercentOf(double percent)
 		{
-			return Math.Round(Convert.ToDouble(Amount) * (aa / 100.0), 2);
+			return Math.Round(Convert.ToDouble(Amount) * (percent / 100.0), 2);
 		}
 
 		public string FormatPercent()
