@@ -32,10 +32,10 @@ namespace App.Import2
         /// The host is an invisible 1x1, fully transparent form that never shows in the taskbar; it
         /// only gives the wrapped dialog a loaded window to run from.
         /// </summary>
-        private DialogHost(System.Windows.Forms.CommonDialog aa)
+        private DialogHost(System.Windows.Forms.CommonDialog dialog)
         {
 
-            dialog = aa;
+            this.dialog = dialog;
 
             Size = new System.Drawing.Size(1, 1);
             this.Visible = false;
@@ -44,11 +44,11 @@ namespace App.Import2
             Opacity = 0.0;
         }
 
-        private DialogHost(System.Windows.Forms.Form aa, System.Windows.Forms.IWin32Window ab)
+        private DialogHost(System.Windows.Forms.Form form, System.Windows.Forms.IWin32Window owner)
         {
 
-            form = aa;
-            owner = ab;
+            this.form = form;
+            this.owner = owner;
 
             Size = new System.Drawing.Size(1, 1);
             this.Visible = false;
@@ -61,22 +61,22 @@ namespace App.Import2
         /// Shows the dialog form with specified owner.
         /// </summary>
         /// <returns></returns>
-        public static System.Windows.Forms.DialogResult ShowFormDialog(System.Windows.Forms.IWin32Window aa, System.Windows.Forms.Form ab)
+        public static System.Windows.Forms.DialogResult ShowFormDialog(System.Windows.Forms.IWin32Window owner, System.Windows.Forms.Form form)
         {
-            return new DialogHost(ab, aa).ShowDialog(aa);
+            return new DialogHost(form, owner).ShowDialog(owner);
         }
         /// <summary>
         /// Displays a dialog of type System.Windows.Forms.OpenFileDialog or System.Windows.Forms.SaveFileDialog. Or opens a Color dialog instead of the both above listed types.
         /// </summary>
-        /// <param name="aa">System.IWin32Window that represents the owner window of the dialog box.</param>
-        /// <param name="ab">The dialog to show.</param>
+        /// <param name="owner">System.IWin32Window that represents the owner window of the dialog box.</param>
+        /// <param name="dialog">The dialog to show.</param>
         /// <returns>System.Windows.Forms.DialogResult.OK if the user clicked OK in the dialog box; otherwise, System.Windows.Forms.DialogResult.Cancel.</returns>
-        public static System.Windows.Forms.DialogResult ShowCommonDialog(System.Windows.Forms.IWin32Window aa, System.Windows.Forms.CommonDialog ab)
+        public static System.Windows.Forms.DialogResult ShowCommonDialog(System.Windows.Forms.IWin32Window owner, System.Windows.Forms.CommonDialog dialog)
         {
-            return new DialogHost(ab).ShowDialog(aa);
+            return new DialogHost(dialog).ShowDialog(owner);
         }
 
-        private void OnTimerTick(object aa, System.EventArgs ab)
+        private void OnTimerTick(object sender, System.EventArgs e)
         {
             timer.Stop();
             if (dialog != null)
@@ -107,8 +107,8 @@ namespace App.Import2
         /// <summary>
         /// Raises the Load event.
         /// </summary>
-        /// <param name="aa">An EventArgs that contains the event data.</param>
-        protected override void OnLoad(System.EventArgs aa)
+        /// <param name="e">An EventArgs that contains the event data.</param>
+        protected override void OnLoad(System.EventArgs e)
         {
             timer = new Timer();
             // One millisecond only defers to the next message loop pass; the host does not wait on
