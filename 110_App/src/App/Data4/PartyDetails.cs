@@ -13,20 +13,20 @@ namespace App.Data4
 		/// <summary>
 		/// A non-PartyDetails argument returns false.
 		/// </summary>
-		public override bool Equals(object aa)
+		public override bool Equals(object other)
 		{
 			bool flag;
-			if (object.ReferenceEquals(null, aa))
+			if (object.ReferenceEquals(null, other))
 			{
 				flag = false;
 			}
-			else if (object.ReferenceEquals(this, aa))
+			else if (object.ReferenceEquals(this, other))
 			{
 				flag = true;
 			}
 			else
 			{
-				flag = aa is PartyDetails && this.IsSameAs((PartyDetails)aa);
+				flag = other is PartyDetails && this.IsSameAs((PartyDetails)other);
 			}
 			return flag;
 		}
@@ -35,9 +35,9 @@ namespace App.Data4
 		/// Compares only the part names; the part codes and IsRequired are ignored. The
 		/// non-short-circuit &amp; evaluates every comparison.
 		/// </summary>
-		public bool IsSameAs(PartyDetails aa)
+		public bool IsSameAs(PartyDetails other)
 		{
-			return string.Equals(this.Label, aa.Label) & string.Equals(this.PrimaryPart?.Name, aa.PrimaryPart?.Name) & string.Equals(this.SecondaryPart?.Name, aa.SecondaryPart?.Name) & string.Equals(this.ExtraPart?.Name, aa.ExtraPart?.Name) & string.Equals(this.MainPart?.Name, aa.MainPart?.Name) & string.Equals(this.Region, aa.Region) & string.Equals(this.City, aa.City) & string.Equals(this.Notes, aa.Notes);
+			return string.Equals(this.Label, other.Label) & string.Equals(this.PrimaryPart?.Name, other.PrimaryPart?.Name) & string.Equals(this.SecondaryPart?.Name, other.SecondaryPart?.Name) & string.Equals(this.ExtraPart?.Name, other.ExtraPart?.Name) & string.Equals(this.MainPart?.Name, other.MainPart?.Name) & string.Equals(this.Region, other.Region) & string.Equals(this.City, other.City) & string.Equals(this.Notes, other.Notes);
 		}
 
 		public string ToDisplayString()
@@ -99,11 +99,11 @@ namespace App.Data4
 		/// Null or empty JSON leaves every field unset. Parts missing from the JSON keep their
 		/// default null instead of being overwritten.
 		/// </summary>
-		public PartyDetails(string aa)
+		public PartyDetails(string json)
 		{
-			if (!string.IsNullOrEmpty(aa))
+			if (!string.IsNullOrEmpty(json))
 			{
-				PartyDetails details = new JavaScriptSerializer().Deserialize<PartyDetails>(aa);
+				PartyDetails details = new JavaScriptSerializer().Deserialize<PartyDetails>(json);
 				if (details.PrimaryPart != null)
 				{
 					this.PrimaryPart = details.PrimaryPart;
