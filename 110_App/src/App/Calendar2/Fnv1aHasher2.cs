@@ -9,20 +9,20 @@ namespace App.Calendar2
         /// FNV-1a over UTF-16 code units. Null gives 0 and an empty string gives 2166136261. The
         /// uint multiplication wraps modulo 2^32.
         /// </summary>
-        internal static uint ComputeHash(string aa)
+        internal static uint ComputeHash(string text)
         {
-            uint ab = default(uint);
-            if (aa != null)
+            uint hash = default(uint);
+            if (text != null)
             {
-                ab = 2166136261;
-                for (int ac = 0; ac < aa.Length; ac++)
+                hash = 2166136261;
+                for (int index = 0; index < text.Length; index++)
                 {
                     // Each character is XORed into the hash before the multiplication, which is
                     // the FNV-1a order. Reversing the two steps changes every hash.
-                    ab = (aa[ac] ^ ab) * 16777619;
+                    hash = (text[index] ^ hash) * 16777619;
                 }
             }
-            return ab;
+            return hash;
         }
     }
 }
