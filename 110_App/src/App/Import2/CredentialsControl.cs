@@ -31,25 +31,25 @@ public class CredentialsControl : System.Windows.Forms.UserControl {
 		InitializeComponent();
 	}
 
-	public void SetValues(System.String aa, System.String ab) {
-		serverNameTextBox.Text = aa;
-		userTextBox.Text = ab;
+	public void SetValues(System.String serverName, System.String userName) {
+		serverNameTextBox.Text = serverName;
+		userTextBox.Text = userName;
 	}
 
 	/// <summary>
 	/// Reads the current text box contents into both outputs. An empty field comes back as an empty
 	/// string, never null.
 	/// </summary>
-	public void GetValues(ref System.String aa, ref System.String ab) {
-		aa = serverNameTextBox.Text;
-		ab = userTextBox.Text;
+	public void GetValues(ref System.String serverName, ref System.String userName) {
+		serverName = serverNameTextBox.Text;
+		userName = userTextBox.Text;
 	}
 
-	protected override void Dispose(System.Boolean aa) {
-		if (aa && components != null) {
+	protected override void Dispose(System.Boolean disposing) {
+		if (disposing && components != null) {
 			components.Dispose();
 		}
-		base.Dispose(aa);
+		base.Dispose(disposing);
 	}
 
 	private void InitializeComponent() {
