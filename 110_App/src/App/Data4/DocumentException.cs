@@ -7,13 +7,13 @@ namespace App.Data4
 	public class DocumentException : Exception
 	{
 		/// <summary>
-		/// aa becomes Code, ab becomes Details, ac becomes the message, and ad becomes the inner
-		/// exception.
+		/// code becomes Code, details becomes Details, message becomes the message, and
+		/// innerException becomes the inner exception.
 		/// </summary>
-		public DocumentException(string aa, string ab, string ac, Exception ad) : base(ac, ad)
+		public DocumentException(string code, string details, string message, Exception innerException) : base(message, innerException)
 		{
-			this.Code = aa;
-			this.Details = ab;
+			this.Code = code;
+			this.Details = details;
 		}
 
 		public readonly string Code;
