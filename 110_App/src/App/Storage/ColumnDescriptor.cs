@@ -55,9 +55,9 @@ namespace App.Storage
             return _key;
         }
 
-        public void SetKey(ReportLine aa)
+        public void SetKey(ReportLine value)
         {
-            _key = aa;
+            _key = value;
         }
 
         public ReportLine GetGroup()
@@ -65,9 +65,9 @@ namespace App.Storage
             return _group;
         }
 
-        public void SetGroup(ReportLine aa)
+        public void SetGroup(ReportLine value)
         {
-            _group = aa;
+            _group = value;
         }
 
         public string GetLabel()
@@ -75,9 +75,9 @@ namespace App.Storage
             return _label;
         }
 
-        public void SetLabel(string aa)
+        public void SetLabel(string value)
         {
-            _label = aa;
+            _label = value;
         }
 
         /// <summary>
@@ -90,9 +90,9 @@ namespace App.Storage
             return _type;
         }
 
-        public void SetType(BalanceSection aa)
+        public void SetType(BalanceSection value)
         {
-            _type = aa;
+            _type = value;
         }
 
         public BalanceSection GetFormat()
@@ -100,9 +100,9 @@ namespace App.Storage
             return _format;
         }
 
-        public void SetFormat(BalanceSection aa)
+        public void SetFormat(BalanceSection value)
         {
-            this._format = aa;
+            this._format = value;
         }
 
         /// <summary>
