@@ -12,12 +12,12 @@ namespace App.Core
         public string Path;
         public string Author;
 
-        public DocumentMeta(Guid aa, string ab, string ac, string ad)
+        public DocumentMeta(Guid identifier, string title, string path, string author)
         {
-            this.Identifier = aa;
-            this.Title = ab;
-            this.Path = ac;
-            this.Author = ad;
+            this.Identifier = identifier;
+            this.Title = title;
+            this.Path = path;
+            this.Author = author;
         }
     }
 }

@@ -10,10 +10,10 @@ namespace App.Core
         public Guid Identifier;
         public string Label;
 
-        public SessionKey(Guid aa, string ab)
+        public SessionKey(Guid identifier, string label)
         {
-            this.Identifier = aa;
-            this.Label = ab;
+            this.Identifier = identifier;
+            this.Label = label;
         }
     }
 }
