@@ -12,7 +12,7 @@ namespace App.Data4
 		/// <summary>
 		/// All fifteen lists start empty and non-null, which HasAnyItems and CountItems depend on.
 		/// </summary>
-		public ValueListHolder(string aa)
+		public ValueListHolder(string name)
 		{
 			PrimaryItems = new List<string>();
 			SecondaryItems = new List<string>();
@@ -29,7 +29,7 @@ namespace App.Data4
 			TredenaryItems = new List<string>();
 			QuattuordenaryItems = new List<string>();
 			QuindenaryItems = new List<string>();
-			Name = aa;
+			Name = name;
 		}
 
 		/// <summary>
@@ -38,12 +38,12 @@ namespace App.Data4
 		/// </summary>
 		public bool HasAnyItems()
 		{
-			return GetType().GetFields(BindingFlags.Instance | BindingFlags.Public).Where(delegate(FieldInfo aa)
+			return GetType().GetFields(BindingFlags.Instance | BindingFlags.Public).Where(delegate(FieldInfo field)
 			{
-				return aa.FieldType == typeof(List<string>);
-			}).ToArray<FieldInfo>().Any(delegate(FieldInfo aa)
+				return field.FieldType == typeof(List<string>);
+			}).ToArray<FieldInfo>().Any(delegate(FieldInfo field)
 			{
-				return ((List<string>)aa.GetValue(this)).Any<string>();
+				return ((List<string>)field.GetValue(this)).Any<string>();
 			});
 		}
 
@@ -54,12 +54,12 @@ namespace App.Data4
 		public int CountItems()
 		{
 			int totalCount = 0;
-			GetType().GetFields(BindingFlags.Instance | BindingFlags.Public).Where(delegate(FieldInfo aa)
+			GetType().GetFields(BindingFlags.Instance | BindingFlags.Public).Where(delegate(FieldInfo field)
 			{
-				return aa.FieldType == typeof(List<string>);
-			}).ToList<FieldInfo>().ForEach(delegate(FieldInfo aa)
+				return field.FieldType == typeof(List<string>);
+			}).ToList<FieldInfo>().ForEach(delegate(FieldInfo field)
 			{
-				totalCount = checked(totalCount + ((List<string>)aa.GetValue(this)).Count);
+				totalCount = checked(totalCount + ((List<string>)field.GetValue(this)).Count);
 			});
 			return totalCount;
 		}
