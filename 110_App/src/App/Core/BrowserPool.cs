@@ -33,24 +33,24 @@ namespace App.Core
         [CompilerGenerated]
         public static WebBrowser TertiaryBrowser() => GetOrCreate(2);
 
-        public static WebBrowser GetBrowser(int aa) => GetOrCreate(aa);
+        public static WebBrowser GetBrowser(int index) => GetOrCreate(index);
 
         /// <summary>
-        /// Grows the list up to index aa and returns that entry, so index 2 on an empty pool
+        /// Grows the list up to index and returns that entry, so index 2 on an empty pool
         /// creates three browsers and returns the last one. Existing browsers are reused, never
         /// replaced. A negative index throws from the indexer.
         /// </summary>
-        private static WebBrowser GetOrCreate(int aa)
+        private static WebBrowser GetOrCreate(int index)
         {
-            if (BrowserPool.browsers.Count >= aa + 1)
+            if (BrowserPool.browsers.Count >= index + 1)
             {
                 BrowserPool.log.Info((object) (StringTable.biV() + (object) BrowserPool.browsers.Count));
-                return BrowserPool.browsers[aa];
+                return BrowserPool.browsers[index];
             }
-            while (BrowserPool.browsers.Count < aa + 1)
+            while (BrowserPool.browsers.Count < index + 1)
                 BrowserPool.browsers.Add(new WebBrowser());
             BrowserPool.log.Info((object) (StringTable.biV() + (object) BrowserPool.browsers.Count));
-            return BrowserPool.browsers[aa];
+            return BrowserPool.browsers[index];
         }
     }
 }
