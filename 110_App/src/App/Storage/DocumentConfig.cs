@@ -46,9 +46,9 @@ namespace App.Storage
             return _error;
         }
 
-        internal void SetLoadError(Exception aa)
+        internal void SetLoadError(Exception error)
         {
-            _error = aa;
+            _error = error;
         }
 
         /// <summary>
@@ -59,7 +59,7 @@ namespace App.Storage
         {
             if (_inst_id == System.Int32.MinValue)
             {
-                System.Xml.XmlNode xmlNodeParam = System.Linq.Enumerable.FirstOrDefault<System.Xml.XmlNode>(System.Linq.Enumerable.Cast<System.Xml.XmlNode>(this.Document().DocumentElement.ChildNodes), (aa) => string.CompareOrdinal(aa.Name.ToLower(), StringTable.dfE()) == 0);
+                System.Xml.XmlNode xmlNodeParam = System.Linq.Enumerable.FirstOrDefault<System.Xml.XmlNode>(System.Linq.Enumerable.Cast<System.Xml.XmlNode>(this.Document().DocumentElement.ChildNodes), (node) => string.CompareOrdinal(node.Name.ToLower(), StringTable.dfE()) == 0);
                 int inst_id = 0;
                 // If the element or attribute is missing, or the value does not parse, the
                 // sentinel stays. The call then returns Int32.MinValue and searches the file again
@@ -81,7 +81,7 @@ namespace App.Storage
             if (_start_inst_id == System.Int32.MinValue)
             {
                 _start_inst_id = 1000;
-                System.Xml.XmlNode xmlNodeParam = System.Linq.Enumerable.FirstOrDefault<System.Xml.XmlNode>(System.Linq.Enumerable.Cast<System.Xml.XmlNode>(this.Document().DocumentElement.ChildNodes), (aa) => string.CompareOrdinal(aa.Name.ToLower(), StringTable.dfE()) == 0);
+                System.Xml.XmlNode xmlNodeParam = System.Linq.Enumerable.FirstOrDefault<System.Xml.XmlNode>(System.Linq.Enumerable.Cast<System.Xml.XmlNode>(this.Document().DocumentElement.ChildNodes), (node) => string.CompareOrdinal(node.Name.ToLower(), StringTable.dfE()) == 0);
                 int start_inst_id = 0;
                 if (xmlNodeParam != null && xmlNodeParam.Attributes != null && xmlNodeParam.Attributes[StringTable.Bgj()] != null && int.TryParse(xmlNodeParam.Attributes[StringTable.Bgj()].Value, out start_inst_id))
                 {
