@@ -278,8 +278,8 @@ namespace App.Data2 {
         /// commands are built by different methods from the same-named properties on this class.
         /// Keep each pair of methods in step.
         /// </summary>
-        public MailRegistryAdapter(ref global::System.Data.IDbConnection ac) : 
-                base(ref ac) {
+        public MailRegistryAdapter(ref global::System.Data.IDbConnection connection) : 
+                base(ref connection) {
             // Table mappings are registered first so that any fill made through DataAdapter lands
             // in the mapped dataset table, not in a table named after the source result.
             this.InitTableMappings();

@@ -171,9 +171,9 @@ namespace App.Data4
             {
                 try
                 {
-                    var ac = connection.CreateCommand();
-                    ac.CommandText = StringTable.SessionSetupCommand();
-                    ac.ExecuteNonQuery();
+                    var command = connection.CreateCommand();
+                    command.CommandText = StringTable.SessionSetupCommand();
+                    command.ExecuteNonQuery();
                 }
                 catch (Exception ex)
 

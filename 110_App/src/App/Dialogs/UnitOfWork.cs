@@ -22,10 +22,10 @@ namespace App.Dialogs
 		internal IDbConnection connection;
 		internal IDbTransaction transaction;
 
-		public UnitOfWork(IDbConnection aa)
+		public UnitOfWork(IDbConnection connection)
 		{
 			this.transaction = null;
-			this.connection = aa;
+			this.connection = connection;
 			this.Copy();
 		}
 
