@@ -44,12 +44,12 @@ namespace App.Core
         {
             if (BrowserPool.browsers.Count >= index + 1)
             {
-                BrowserPool.log.Info((object) (StringTable.biV() + (object) BrowserPool.browsers.Count));
+                BrowserPool.log.Info(StringTable.biV() + BrowserPool.browsers.Count);
                 return BrowserPool.browsers[index];
             }
             while (BrowserPool.browsers.Count < index + 1)
                 BrowserPool.browsers.Add(new WebBrowser());
-            BrowserPool.log.Info((object) (StringTable.biV() + (object) BrowserPool.browsers.Count));
+            BrowserPool.log.Info(StringTable.biV() + BrowserPool.browsers.Count);
             return BrowserPool.browsers[index];
         }
     }

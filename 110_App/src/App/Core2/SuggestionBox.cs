@@ -91,7 +91,7 @@ namespace App.Core2
         {
             ToolStripMenuItem toolStripMenuItem = new ToolStripMenuItem();
             toolStripMenuItem.Text = name;
-            toolStripMenuItem.Tag = (object)value;
+            toolStripMenuItem.Tag = value;
             toolStripMenuItem.Click += new EventHandler(this.OnItemClick);
             this.dropDown.Items.Add((ToolStripItem)toolStripMenuItem);
         }

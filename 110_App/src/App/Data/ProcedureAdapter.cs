@@ -363,7 +363,7 @@ namespace App.Data {
         public IDbCommand CreateByNameAndIdCommand(string name, Guid id) {
             string sql = App.Resources.StringTable.DkZ();
             IDbCommand command = base.CreateCommand2(sql);
-            App.Data4.DbAdapterHelper.AddParameter(command, App.Resources.StringTable.Dkz(), RuntimeHelpers.GetObjectValue(App.Data4.RecordHelper.ToDbValue((object)name)), DbType.String);
+            App.Data4.DbAdapterHelper.AddParameter(command, App.Resources.StringTable.Dkz(), RuntimeHelpers.GetObjectValue(App.Data4.RecordHelper.ToDbValue(name)), DbType.String);
             App.Data4.DbAdapterHelper.AddParameter(command, App.Resources.StringTable.vf(), id, DbType.Guid);
             return command;
         }

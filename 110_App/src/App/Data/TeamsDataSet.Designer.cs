@@ -130,8 +130,8 @@ namespace App.Data {
             sqlCommand.Append(StringTable.DRd());
             sqlCommand.Append(StringTable.DRE());
             System.Data.IDbCommand command = base.CreateCommand2(sqlCommand.ToString());
-            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.LocalText649(), ((object)(versionId)), System.Data.DbType.Guid);
-            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.Dqm(), ((object)(DOHDate)), System.Data.DbType.DateTime);
+            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.LocalText649(), versionId, System.Data.DbType.Guid);
+            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.Dqm(), DOHDate, System.Data.DbType.DateTime);
             return command;
         }
     }
@@ -260,7 +260,7 @@ namespace App.Data {
             else {
                 throw new global::System.NotSupportedException((StringTable.DIK()));
             }
-            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.VX(), ((object)(versionId)), System.Data.DbType.Guid);
+            global::App.Data4.DbAdapterHelper.AddParameter(command, StringTable.VX(), versionId, System.Data.DbType.Guid);
             return command;
         }
     }

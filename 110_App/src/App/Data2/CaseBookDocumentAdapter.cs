@@ -169,7 +169,7 @@ namespace App.Data2 {
             global::System.Data.IDbCommand cmd = base.CreateCommand2(sql.ToString());
             // Bound under the same parameter name as the task adapter's Guid lookup, so the SQL
             // fragments must use that name.
-            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), (object)manprocId, global::System.Data.DbType.Guid);
+            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), manprocId, global::System.Data.DbType.Guid);
             return cmd;
         }
         
@@ -183,7 +183,7 @@ namespace App.Data2 {
             sql.Append(global::App.Resources.StringTable.cQS());
             sql.Append(global::App.Resources.StringTable.CachedString16310());
             global::System.Data.IDbCommand cmd = base.CreateCommand2(sql.ToString());
-            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), (object)manprocId, global::System.Data.DbType.Guid);
+            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), manprocId, global::System.Data.DbType.Guid);
             return cmd;
         }
     }

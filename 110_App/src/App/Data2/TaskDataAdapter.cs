@@ -399,7 +399,7 @@ namespace App.Data2 {
         /// </summary>
         public global::System.Data.IDbCommand CreateSelectByGuidCommand(global::System.Guid query_id) {
             global::System.Data.IDbCommand cmd = base.CreateCommand2(global::App.Resources.StringTable.CachedString16277());
-            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), (object)query_id, global::System.Data.DbType.Guid);
+            global::App.Data4.DbAdapterHelper.AddParameter(cmd, global::App.Resources.StringTable.LocalText649(), query_id, global::System.Data.DbType.Guid);
             return cmd;
         }
     }
