@@ -836,10 +836,10 @@ namespace App.Data
 
 			if (DbConnectionManager.GetConnectionKind(this.Connection) == DbConnectionManager.ConnectionKind.OleDb)
 			{
-				return ((string)Microsoft.VisualBasic.CompilerServices.Conversions.ToString(StringTable.cNh()));
+				return StringTable.cNh();
 			}
 
-			return ((string)Microsoft.VisualBasic.CompilerServices.Conversions.ToString(StringTable.CachedString16413()));
+			return StringTable.CachedString16413();
 		}
 
 		/// <summary>
@@ -851,9 +851,9 @@ namespace App.Data
 
 			if (DbConnectionManager.GetConnectionKind(this.Connection) == DbConnectionManager.ConnectionKind.OleDb)
 			{
-				return ((string)Microsoft.VisualBasic.CompilerServices.Conversions.ToString(StringTable.Dfl()));
+				return StringTable.Dfl();
 			}
-			return ((string)Microsoft.VisualBasic.CompilerServices.Conversions.ToString(StringTable.DfM()));
+			return StringTable.DfM();
 		}
 
         /// <summary>

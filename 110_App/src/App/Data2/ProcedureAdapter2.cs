@@ -120,7 +120,7 @@ namespace App.Data2 {
         /// </summary>
         private string GetDialectFragment()
         {
-            return (string) Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.Interaction.IIf(DbConnectionManager.GetConnectionKind(Connection) == DbConnectionManager.ConnectionKind.OleDb, StringTable.OleDbSqlFragment(), StringTable.CachedString16413()));
+            return Microsoft.VisualBasic.CompilerServices.Conversions.ToString(Microsoft.VisualBasic.Interaction.IIf(DbConnectionManager.GetConnectionKind(Connection) == DbConnectionManager.ConnectionKind.OleDb, StringTable.OleDbSqlFragment(), StringTable.CachedString16413()));
         }
 
         private void InitializeCommands()
