@@ -13,8 +13,7 @@ namespace App.Appointments
         public static string Serialize(UserDataExchangeSettings settings)
         {
             Correct(settings);
-            var result = JsonConvert.SerializeObject(settings);
-            return result;
+            return JsonConvert.SerializeObject(settings);
         }
 
         public static UserDataExchangeSettings Deserialize(string str)

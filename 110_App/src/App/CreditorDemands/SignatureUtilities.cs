@@ -29,8 +29,7 @@ namespace App.CreditorDemands
                 // are wrapped with a localized message and the original exception is kept as the
                 // inner one.
                 cms.ComputeSignature(signer);
-                byte[] signedBytes = cms.Encode();
-                return signedBytes;
+                return cms.Encode();
             }
             catch (Exception exc)
             {

@@ -48,8 +48,7 @@ namespace App.CreditorDemands
         {
             // Average throws on an empty queue, so only the seeded constructor is safe before the
             // first recorded step.
-            long estimatedMilliseconds = (long)_queue.Average();
-            return estimatedMilliseconds;
+            return (long)_queue.Average();
         }
     }//ThroughputMeter
 

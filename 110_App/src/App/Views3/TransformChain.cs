@@ -36,8 +36,7 @@ namespace App.Views3
             {
                 if (second != null)
                 {
-                    IValueConverter2 chain = new TransformChain(first, second);
-                    return chain;
+                    return new TransformChain(first, second);
                 }
 
                 return first;
