@@ -19,8 +19,6 @@ Imports GARTARO.PersonalProperty.Core
 
 Partial Public MustInherit Class BaseGenerator
 
-    Private gg As ILog
-
     Public Shared TimeProvider As ITimeProvider = New SimpleTimeProvider()
 
 #Region "Implementation"
@@ -363,7 +361,7 @@ Partial Public MustInherit Class BaseGenerator
                 End If
             Next
         Catch ex As Exception
-            gg.ErrorFormat("Ошибка при вычислении количества знаков после запятой: {0}", ex)
+            log.ErrorFormat("Ошибка при вычислении количества знаков после запятой: {0}", ex)
         End Try
 
         Try
@@ -438,7 +436,7 @@ Partial Public MustInherit Class BaseGenerator
                 i += 1
             Next
         Catch ex As Exception
-            gg.ErrorFormat("Ошибка при обработке данных о дебиторской задолженности: {0}", ex)
+            log.ErrorFormat("Ошибка при обработке данных о дебиторской задолженности: {0}", ex)
         End Try
 
         Dim jss As New System.Web.Script.Serialization.JavaScriptSerializer()
@@ -495,7 +493,7 @@ Partial Public MustInherit Class BaseGenerator
                         i += 1
                     End If
                 Catch ex As Exception
-                    gg.ErrorFormat("Ошибка при обработке данных о движимом имуществе: {0}", ex)
+                    log.ErrorFormat("Ошибка при обработке данных о движимом имуществе: {0}", ex)
                 End Try
             Next
         End If

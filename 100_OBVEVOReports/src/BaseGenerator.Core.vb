@@ -101,7 +101,6 @@ Partial Public MustInherit Class BaseGenerator
     Public Sub New(ByVal documentId As Guid, ByVal manProcId As Guid, ByVal managerId As Guid, ByVal deptorId As Guid, ByVal procedureId As Guid,
                    Optional ByVal isView As Boolean = False, Optional ByVal testDateTimeNow As Date = Nothing, Optional ByVal assemblyByProcedureIds As Boolean = False)
         log = log4net.LogManager.GetLogger(Me.GetType())
-        gg = log
         Me.DocumentID = documentId
         Me.ManProcID = manProcId
         Me.ManagerID = managerId
