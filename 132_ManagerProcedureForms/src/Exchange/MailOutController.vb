@@ -601,10 +601,10 @@ Public Class MailOutController
                     rastNumCheckCount = (lineList.Count Mod 14)
                     If rastNumCheckCount + currentsFiles.Count > 14 Then
 
-                        Dim keg As Integer = 14 - rastNumCheckCount
+                        Dim blankRows As Integer = 14 - rastNumCheckCount
 
-                        For item As Integer = 1 To keg
-                            If (item = keg) Then
+                        For item As Integer = 1 To blankRows
+                            If (item = blankRows) Then
                                 lineList.Add(String.Format(htmlBorderRowPosition, "", "", "", ""))
                             Else
                                 lineList.Add(String.Format(htmlRowPosition, "", "", "", ""))
@@ -649,9 +649,9 @@ Public Class MailOutController
 
 
                 If rastNumCheckCount <> 0 Then
-                    Dim keg As Integer = 14 - rastNumCheckCount
-                    For item As Integer = 1 To keg
-                        If (item = keg) Then
+                    Dim blankRows As Integer = 14 - rastNumCheckCount
+                    For item As Integer = 1 To blankRows
+                        If (item = blankRows) Then
                             lineList.Add(String.Format(htmlBorderRowPosition, "", "", "", ""))
                         Else
                             lineList.Add(String.Format(htmlRowPosition, "", "", "", ""))
