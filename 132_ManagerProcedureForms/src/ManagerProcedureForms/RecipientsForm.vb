@@ -48,14 +48,14 @@ Public Class RecipientsForm
     ''' Before OkForm runs, the page gets an empty string rather than a JSON array.
     ''' </summary>
     Public Function GetRecipientList() As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.GetRecipientList
-        Dim jb As String
+        Dim recipientsJson As String
         If Not IsNothing(_selectedRecipients) Then
 
-            jb = JsonConvert.SerializeObject(_selectedRecipients)
+            recipientsJson = JsonConvert.SerializeObject(_selectedRecipients)
         Else
-            jb = String.Empty
+            recipientsJson = String.Empty
         End If
-        Return jb
+        Return recipientsJson
     End Function
 
     Private Sub RunDesctopFormBeginInvoke(args As OBVEVO.WebForms.Model.BwFormArgs)
@@ -69,40 +69,40 @@ Public Class RecipientsForm
     End Sub
 
     Private Sub RunDesctopForm(sender As Object, e As DoWorkEventArgs)
-        Dim tSpouseFolder1 = CType(e.Argument, OBVEVO.WebForms.Model.BwFormArgs)
-        Dim Data = New OBVEVO.WebForms.Model.BwFormArgs(tSpouseFolder1.CallbackId, tSpouseFolder1.FormName, tSpouseFolder1.FormOperation, String.Empty)
-        Dim ak = String.Empty
+        Dim formArgs = CType(e.Argument, OBVEVO.WebForms.Model.BwFormArgs)
+        Dim Data = New OBVEVO.WebForms.Model.BwFormArgs(formArgs.CallbackId, formArgs.FormName, formArgs.FormOperation, String.Empty)
+        Dim contactJson = String.Empty
         Try
             ' DoWork runs on a pool thread, so the dialogs are shown on the UI thread through
             ' Invoke. The worker waits here until the dialog closes, and it sets Result inside the
             ' lambda.
             Me.Invoke(Sub()
-                          Select Case tSpouseFolder1.FormName
+                          Select Case formArgs.FormName
                               Case "OpenContactForm"
 
-                                  Dim mobjFormManager = New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Все контрагенты", {OBVEVO.UIBase.Lookup.LFilters.Contacts}))
-                                  If mobjFormManager.ShowDialog() = DialogResult.OK AndAlso mobjFormManager.MyState.SelectItem IsNot Nothing Then
+                                  Dim lookupForm = New OBVEVO.UIBase.Lookup.StandartLookup.FormLookup(New OBVEVO.UIBase.Lookup.LookupSettings("Все контрагенты", {OBVEVO.UIBase.Lookup.LFilters.Contacts}))
+                                  If lookupForm.ShowDialog() = DialogResult.OK AndAlso lookupForm.MyState.SelectItem IsNot Nothing Then
                                       Dim sAddress As String = String.Empty
                                       Dim shortname As String = String.Empty
                                       Dim labelInfo As String = String.Empty
-                                      shortname = mobjFormManager.MyState.SelectItem("ContactFullName")
+                                      shortname = lookupForm.MyState.SelectItem("ContactFullName")
                                       ' IIf evaluates both branches. The DBNull check only decides
                                       ' which value is cast, so a null column becomes an empty
                                       ' string.
-                                      labelInfo = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("shortname")), String.Empty, mobjFormManager.MyState.SelectItem("shortname")), String)
-                                      Dim index = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("post_index")), String.Empty, mobjFormManager.MyState.SelectItem("post_index")), String)
-                                      Dim region As String = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("a_address")), String.Empty, mobjFormManager.MyState.SelectItem("a_address")), String)
-                                      Dim district As String = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("region1")), String.Empty, mobjFormManager.MyState.SelectItem("region1")), String)
-                                      Dim city As String = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("city")), String.Empty, mobjFormManager.MyState.SelectItem("city")), String)
+                                      labelInfo = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("shortname")), String.Empty, lookupForm.MyState.SelectItem("shortname")), String)
+                                      Dim index = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("post_index")), String.Empty, lookupForm.MyState.SelectItem("post_index")), String)
+                                      Dim region As String = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("a_address")), String.Empty, lookupForm.MyState.SelectItem("a_address")), String)
+                                      Dim district As String = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("region1")), String.Empty, lookupForm.MyState.SelectItem("region1")), String)
+                                      Dim city As String = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("city")), String.Empty, lookupForm.MyState.SelectItem("city")), String)
 
 
                                       ' A row without contact_id yields Guid.Empty, which is sent
                                       ' as all zeros in the JSON.
-                                      Dim ContactId As Guid = CType(IIf(IsDBNull(mobjFormManager.MyState.SelectItem("contact_id")), Guid.Empty, mobjFormManager.MyState.SelectItem("contact_id")), Guid)
+                                      Dim ContactId As Guid = CType(IIf(IsDBNull(lookupForm.MyState.SelectItem("contact_id")), Guid.Empty, lookupForm.MyState.SelectItem("contact_id")), Guid)
                                       sAddress = StringUtils.Address(index, district, city, region, StringUtils.AddressForm.STRING_ONE_LINE)
                                       ' The Title takes the shortname column when it is not empty
                                       ' and falls back to ContactFullName otherwise.
-                                      ak = JsonConvert.SerializeObject(New OBVEVO.RecipientsSerialization.RecipientContactModel() With _
+                                      contactJson = JsonConvert.SerializeObject(New OBVEVO.RecipientsSerialization.RecipientContactModel() With _
                                                                        {
                                                                            .Title = CType(IIf(labelInfo <> String.Empty, labelInfo, shortname), String),
                                                                            .Address = sAddress,
@@ -111,15 +111,15 @@ Public Class RecipientsForm
 
                                   End If
                               Case "OpenContactProps"
-                                  Dim ilo As Guid = Util.ParseGuid(tSpouseFolder1.Data)
+                                  Dim contactId As Guid = Util.ParseGuid(formArgs.Data)
                                   ' An empty Guid shows a message, and the page then receives an
                                   ' empty string.
-                                  If ilo <> Guid.Empty Then
-                                      Dim frm As New ContactEditForm(ilo)
+                                  If contactId <> Guid.Empty Then
+                                      Dim frm As New ContactEditForm(contactId)
                                       If frm.ShowDialog(Me) = DialogResult.OK Then
                                           ' The row is reread after the dialog closes with OK, so
                                           ' the title and address include the edits just saved.
-                                          Dim row = BO.ContactBO.GetById(ilo, Nothing, Nothing).Contact(0)
+                                          Dim row = BO.ContactBO.GetById(contactId, Nothing, Nothing).Contact(0)
                                           Dim shortname As String = CType(IIf(Not row.IsContactFullNameNull(), row.ContactFullName, String.Empty), String)
 
                                           Dim labelInfo As String = CType(IIf(Not row.IsshortnameNull(), row.shortname, String.Empty), String)
@@ -130,11 +130,11 @@ Public Class RecipientsForm
                                           Dim address = StringUtils.Address(index, district, city, region, StringUtils.AddressForm.STRING_ONE_LINE)
                                           ' ContactId repeats the text the page sent, not the
                                           ' parsed Guid.
-                                          ak = JsonConvert.SerializeObject(New OBVEVO.RecipientsSerialization.RecipientContactModel() With _
+                                          contactJson = JsonConvert.SerializeObject(New OBVEVO.RecipientsSerialization.RecipientContactModel() With _
                                                                            {
                                                                                .Title = CType(IIf(labelInfo <> String.Empty, labelInfo, shortname), String),
                                                                                .Address = address,
-                                                                               .ContactId = tSpouseFolder1.Data
+                                                                               .ContactId = formArgs.Data
                                                                            })
                                       End If
                                   Else
@@ -144,9 +144,9 @@ Public Class RecipientsForm
 
                                   Exit Select
                           End Select
-                          ' If the FormName is unknown or the dialog is cancelled, ak stays empty,
+                          ' If the FormName is unknown or the dialog is cancelled, contactJson stays empty,
                           ' and the page gets an empty string.
-                          Data.Data = ak
+                          Data.Data = contactJson
                           e.Result = Data
                       End Sub)
         Catch ex As Exception
