@@ -249,15 +249,15 @@ Namespace ManagerProcedureForms
 
             Dim fromPathMainLogLines As String = validPath.ToString()
 
-            Dim bj = "\r"
-            Dim nx = "\n"
+            Dim carriageReturnPattern = "\r"
+            Dim lineFeedPattern = "\n"
 
             ' In a VB string "\r" and "\n" are two plain characters, but as regex patterns they
             ' match a carriage return and a line feed. Both are removed rather than replaced, so
             ' the result can be shorter than the input.
             Dim withoutLineBreaks = System.Text.RegularExpressions.Regex.Replace( _
                 System.Text.RegularExpressions.Regex.Replace( _
-                       fromPathMainLogLines, bj, ""), nx, "")
+                       fromPathMainLogLines, carriageReturnPattern, ""), lineFeedPattern, "")
             Return withoutLineBreaks
         End Function
 
