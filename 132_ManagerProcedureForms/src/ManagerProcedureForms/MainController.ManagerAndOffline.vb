@@ -156,13 +156,13 @@ Partial Public Class MainController
     End Function
 
     Public Sub OpenProcedureDialog(ByVal tabName As String, ByVal fieldName As String)
-        Dim dcsr As New ManagerProcedureForm(AMAState.ManProcId, tabName, fieldName)
-        dcsr.ShowDialog(AMAState.MainForm)
+        Dim procedureForm As New ManagerProcedureForm(AMAState.ManProcId, tabName, fieldName)
+        procedureForm.ShowDialog(AMAState.MainForm)
     End Sub
 
     Public Sub OpenProcedureEditor(initialTabName As String)
-        Dim cud As New DebtorForm(AMAState.ManProcId, initialTabName)
-        cud.ShowDialog(AMAState.MainForm)
+        Dim debtorForm As New DebtorForm(AMAState.ManProcId, initialTabName)
+        debtorForm.ShowDialog(AMAState.MainForm)
     End Sub
 
     Public Sub OpenDebtorCard()
@@ -184,8 +184,8 @@ Partial Public Class MainController
         ' Requires a procedure row for the current ManProcId; index 0 on an empty result throws.
         Dim row As ManagerProcedureDS.ManagerProcedureRow = BO.ManagerProcedureBO.GetByManProcId(AMAState.ManProcId).ManagerProcedure(0)
 
-        Dim frl As New RegistryReportForm(AMAState.ManProcId, row.registry_report_data, row.p_shortname, row)
-        frl.ShowDialog(AMAState.MainForm)
+        Dim reportForm As New RegistryReportForm(AMAState.ManProcId, row.registry_report_data, row.p_shortname, row)
+        reportForm.ShowDialog(AMAState.MainForm)
     End Sub
 
     Public Sub ShowUserPermissions()
@@ -212,8 +212,8 @@ Partial Public Class MainController
                 End Try
             End Using
         Else
-            Dim cad As New UserListForm
-            cad.ShowDialog(AMAState.MainForm)
+            Dim userListForm As New UserListForm
+            userListForm.ShowDialog(AMAState.MainForm)
         End If
         'Обновляем всё
         Me.DoCommand("Refresh")
