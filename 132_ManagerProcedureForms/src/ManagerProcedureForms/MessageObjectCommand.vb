@@ -374,7 +374,7 @@ Namespace ManagerProcedureForms
 
             ' The procedure is selected in the main window before the notice form opens.
             CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).SelectManagerProcedure(managerProcedureRow.manager_id, managerProcedureRow.deptor_id, managerProcedureRow.procedure_id, Nothing)
-            Dim T As Guid = Guid.Empty
+            Dim templateId As Guid = Guid.Empty
             Dim actionId As Guid
             Dim parentProcId As Guid = procedureId
             ' The parent procedure, when set, decides the template. The action lookup below still
@@ -383,38 +383,38 @@ Namespace ManagerProcedureForms
                 parentProcId = managerProcedureRow.p_parent_id
             End If
 
-            ' A procedure id that matches no case leaves T at Guid.Empty, and then no form is
+            ' A procedure id that matches no case leaves templateId at Guid.Empty, and then no form is
             ' shown.
             Select Case parentProcId
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtor),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.AbsentDebtorNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.SroCreditors)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.SroCreditors)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.Observation),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ObservationNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyNabludCreditor)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyNabludCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagement),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.ExternalManagementNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyRestructCreditor)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyRestructCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedings),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyBankrotCreditor)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyBankrotCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DebtRestructuring)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyVneshCreditor)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyVneshCreditor)
                 Case OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.PropertyRealization),
                     OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ManagerProcedureType.DeceasedDebtor)
-                    T = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyUippCreditor)
+                    templateId = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.NotifyAssemblyTemplate.NotifyUippCreditor)
             End Select
             ' Any exception in this block, including one raised while the form is shown, is
             ' reported as a missing document template.
             Try
-                Dim actionDocumentDS As OBVEVO.Data.ActionDocumentDS = OBVEVO.Data.BO.ActionDocumentBO.GetByDocumentAndProcedure(procedureId, T)
+                Dim actionDocumentDS As OBVEVO.Data.ActionDocumentDS = OBVEVO.Data.BO.ActionDocumentBO.GetByDocumentAndProcedure(procedureId, templateId)
                 ' Throws when no action links the template to the procedure. The alert below
                 ' handles it.
                 actionId = actionDocumentDS.ActionDocument(0).action_id
 
 
-                If T <> Guid.Empty Then
-                    Dim documentGroupValuesDS As OBVEVO.Data.DocumentGroupValuesDS = OBVEVO.Data.BO.DocumentGroupValuesBO.GetByDocumentIdAndActionID(T, actionId)
+                If templateId <> Guid.Empty Then
+                    Dim documentGroupValuesDS As OBVEVO.Data.DocumentGroupValuesDS = OBVEVO.Data.BO.DocumentGroupValuesBO.GetByDocumentIdAndActionID(templateId, actionId)
                     Dim documentGroupValuesRow As OBVEVO.Data.DocumentGroupValuesDS.DocumentGroupValuesRow = documentGroupValuesDS.DocumentGroupValues(0)
 
                     ' The meeting is deserialized once, before the form is created, and the
