@@ -562,27 +562,27 @@ Partial Public Class ActionEditForm
                             If Not dd.Isdebt_pretenzionNull Then
                                 ' The pretension data is stored as JSON in the column. An empty
                                 ' SendDate leaves the cached value in place.
-                                Dim sdwp As New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim х As GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData)(dd.debt_pretenzion)
-                                If Not String.IsNullOrEmpty(х.SendDate) Then row.Item(5) = String.Format("{0} г.", х.SendDate)
+                                Dim serializer As New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_pretenzion As GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtPretenzionInfoData)(dd.debt_pretenzion)
+                                If Not String.IsNullOrEmpty(debt_pretenzion.SendDate) Then row.Item(5) = String.Format("{0} г.", debt_pretenzion.SendDate)
                             End If
                         ElseIf tp.IndexOf("series_and_number_executive_doc" & __name) > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
                                 Dim series_and_number_executive_doc As String = String.Empty
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim х As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
-                                If Not х.DocSeries.Equals(String.Empty) Then series_and_number_executive_doc += х.DocSeries
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
+                                If Not debt_executive_documents.DocSeries.Equals(String.Empty) Then series_and_number_executive_doc += debt_executive_documents.DocSeries
                                 ' Series and number are joined by a space; for example, series
                                 ' "AB" and number "123" give "AB 123".
-                                If Not х.DocNumber.Equals(String.Empty) Then series_and_number_executive_doc = String.Format("{0} {1}", series_and_number_executive_doc, х.DocNumber)
+                                If Not debt_executive_documents.DocNumber.Equals(String.Empty) Then series_and_number_executive_doc = String.Format("{0} {1}", series_and_number_executive_doc, debt_executive_documents.DocNumber)
                                 row.Item(5) = series_and_number_executive_doc
                             End If
                         ElseIf tp.IndexOf("dateexecutive_doc" & __name) > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
                                 Dim dateexecutive_doc As String = String.Empty
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim х As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
-                                If Not х.DocDate.Equals(String.Empty) Then row.Item(5) = String.Format("{0} г.", х.DocDate)
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
+                                If Not debt_executive_documents.DocDate.Equals(String.Empty) Then row.Item(5) = String.Format("{0} г.", debt_executive_documents.DocDate)
                             End If
                         ElseIf tp.IndexOf("case_number" & __name) > -1 Then
                             ' "collection_case_number" also contains "case_number", so both keys
@@ -590,45 +590,45 @@ Partial Public Class ActionEditForm
                             ' collection case, and the debtor bankruptcy data otherwise.
                             If tp.IndexOf("collection_case_number" & __name) > -1 Then
                                 If Not dd.Isdebt_courtNull Then
-                                    Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                    Dim х As GARTARO.Domain.DebtorDebt.DebtCourtData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
-                                    If Not х.CaseNumber.Equals(String.Empty) Then row.Item(5) = х.CaseNumber
+                                    Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                    Dim debt_court As GARTARO.Domain.DebtorDebt.DebtCourtData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
+                                    If Not debt_court.CaseNumber.Equals(String.Empty) Then row.Item(5) = debt_court.CaseNumber
                                 End If
                             Else
                                 If Not dd.Isdebtor_bankruptcyNull Then
-                                    Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                    Dim х As GARTARO.Domain.DebtorDebt.DebitorBankruptcyData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebitorBankruptcyData)(dd.debtor_bankruptcy)
-                                    If Not х.CaseNumber.Equals(String.Empty) Then row.Item(5) = х.CaseNumber
+                                    Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                    Dim debtor_bankruptcy As GARTARO.Domain.DebtorDebt.DebitorBankruptcyData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebitorBankruptcyData)(dd.debtor_bankruptcy)
+                                    If Not debtor_bankruptcy.CaseNumber.Equals(String.Empty) Then row.Item(5) = debtor_bankruptcy.CaseNumber
                                 End If
                             End If
                         ElseIf tp.IndexOf("collection_case_court" & __name) > -1 Then
                             If Not dd.Isdebt_courtNull Then
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim х As GARTARO.Domain.DebtorDebt.DebtCourtData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
-                                If Not х.CourtTitle.Equals(String.Empty) Then row.Item(5) = х.CourtTitle
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_court As GARTARO.Domain.DebtorDebt.DebtCourtData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
+                                If Not debt_court.CourtTitle.Equals(String.Empty) Then row.Item(5) = debt_court.CourtTitle
 
                                 If tp.IndexOf("collection_case_court_tvor" & __name) > -1 Then
-                                    If Not х.CourtTitle.Equals(String.Empty) Then
-                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(х.CourtTitle, OBVEVO.Domain.Declension.Padezh.Ablative)
+                                    If Not debt_court.CourtTitle.Equals(String.Empty) Then
+                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debt_court.CourtTitle, OBVEVO.Domain.Declension.Padezh.Ablative)
                                     End If
                                 ElseIf tp.IndexOf("collection_case_court_rod" & __name) > -1 Then
-                                    If Not х.CourtTitle.Equals(String.Empty) Then
-                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(х.CourtTitle, OBVEVO.Domain.Declension.Padezh.Genitive)
+                                    If Not debt_court.CourtTitle.Equals(String.Empty) Then
+                                        row.Item(5) = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(debt_court.CourtTitle, OBVEVO.Domain.Declension.Padezh.Genitive)
                                     End If
                                 End If
 
                             End If
                         ElseIf tp.IndexOf("date_of_action" & __name) > -1 Then
                             If Not dd.Isdebt_courtNull Then
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim х As GARTARO.Domain.DebtorDebt.DebtCourtData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
-                                If Not х.SendDate.Equals(String.Empty) Then row.Item(5) = String.Format("{0} г.", х.SendDate)
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_court As GARTARO.Domain.DebtorDebt.DebtCourtData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtCourtData)(dd.debt_court)
+                                If Not debt_court.SendDate.Equals(String.Empty) Then row.Item(5) = String.Format("{0} г.", debt_court.SendDate)
                             End If
 
                         ElseIf tp.IndexOf("fio_of_bailiff") > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
 
                                 If Not String.IsNullOrEmpty(debt_executive_documents.NameOfTheBailiff) Then row.Item(5) = debt_executive_documents.NameOfTheBailiff
 
@@ -661,14 +661,14 @@ Partial Public Class ActionEditForm
                             End If
                         ElseIf tp.IndexOf("enforcement_proceedings_number") > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
                                 If Not String.IsNullOrEmpty(debt_executive_documents.NumberOfEnforcementProceedings) Then row.Item(5) = debt_executive_documents.NumberOfEnforcementProceedings
                             End If
                         ElseIf tp.IndexOf("date_of_enforcement_proceedings") > -1 Then
                             If Not dd.Isdebt_executive_documentsNull Then
-                                Dim sdwp = New System.Web.Script.Serialization.JavaScriptSerializer()
-                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = sdwp.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
+                                Dim serializer = New System.Web.Script.Serialization.JavaScriptSerializer()
+                                Dim debt_executive_documents As GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData = serializer.Deserialize(Of GARTARO.Domain.DebtorDebt.DebtExecutiveDocumentsData)(dd.debt_executive_documents)
                                 If Not String.IsNullOrEmpty(debt_executive_documents.DateOfInitiationOfEnforcementProceedings) Then row.Item(5) = debt_executive_documents.DateOfInitiationOfEnforcementProceedings + " г."
                             End If
                         End If
