@@ -356,7 +356,7 @@ Partial Public Class ActionEditForm
 
         ' The suffix taken from the grid row at creditorRowNumber narrows the "name" and "claims"
         ' matches below to that parameter.
-        Dim vsdp As String = GetNumberSuffix(CStr(ctlParamGrid.Grid.DataRows(_generationContext.creditorRowNumber).Cells("dataname").Value))
+        Dim numberSuffix As String = GetNumberSuffix(CStr(ctlParamGrid.Grid.DataRows(_generationContext.creditorRowNumber).Cells("dataname").Value))
 
         Dim cId As Guid
         Dim vId As String = Nothing
@@ -377,7 +377,7 @@ Partial Public Class ActionEditForm
 
                 Dim propsRowCred As String = CStr(propsRow(2)).Split("."c)(0).ToLower()
 
-                If (propsRowCred = "creditor" OrElse propsRowCred = "allcreditor" OrElse propsRowCred = "deptorcreditor") AndAlso CStr(propsRow(2)).ToLower().IndexOf("name" & vsdp) > -1 Then
+                If (propsRowCred = "creditor" OrElse propsRowCred = "allcreditor" OrElse propsRowCred = "deptorcreditor") AndAlso CStr(propsRow(2)).ToLower().IndexOf("name" & numberSuffix) > -1 Then
                     ' Continue For skips the claims test for this row. Both branches assign the
                     ' same values.
                     vValue = ContactBO.GetFullName(contact.Contact(0))
@@ -385,7 +385,7 @@ Partial Public Class ActionEditForm
                     Continue For
                 End If
 
-                If propsRowCred = "allcreditor" AndAlso CStr(propsRow(2)).ToLower().IndexOf("claims" & vsdp) > -1 Then
+                If propsRowCred = "allcreditor" AndAlso CStr(propsRow(2)).ToLower().IndexOf("claims" & numberSuffix) > -1 Then
                     vValue = ContactBO.GetFullName(contact.Contact(0))
                     vId = ContactBO.GetContactAddress(cId)
 
