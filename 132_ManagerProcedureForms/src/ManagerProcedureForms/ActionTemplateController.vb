@@ -366,9 +366,9 @@ Namespace ManagerProcedureForms
             If frm.ActivityItems.Count < 11 Then
                 MenuDialogHelpers.ShowContextMenuAt(BuildProcedureMenu(), frm.FormActionTemplate.toolbarMain, Control.MousePosition)
             Else
-                Dim ams As New ProcedureListLookupForm(frm.FormActionTemplate.toolbarMain)
-                If ams.ShowDialog(frm.FormActionTemplate) = DialogResult.OK Then
-                    Me.SelectProcedure(ams.ProcedureID)
+                Dim procedureLookup As New ProcedureListLookupForm(frm.FormActionTemplate.toolbarMain)
+                If procedureLookup.ShowDialog(frm.FormActionTemplate) = DialogResult.OK Then
+                    Me.SelectProcedure(procedureLookup.ProcedureID)
                 End If
             End If
         End Sub
