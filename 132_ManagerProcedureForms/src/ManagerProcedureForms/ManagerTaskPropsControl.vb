@@ -976,10 +976,10 @@ Namespace ManagerProcedureForms
                     End If
                     manager.a_index = address.PostIndex
 
-                    Dim araka As String() = {If(address.Street IsNot Nothing, address.Street.Text, Nothing), address.House, address.Building, address.Housing}
+                    Dim addressParts As String() = {If(address.Street IsNot Nothing, address.Street.Text, Nothing), address.House, address.Building, address.Housing}
 
-                    If araka.Any(Function(x) (Not String.IsNullOrWhiteSpace(x))) Then
-                        manager.a_address = String.Join(", ", araka.Where(Function(x) (Not String.IsNullOrWhiteSpace(x))))
+                    If addressParts.Any(Function(x) (Not String.IsNullOrWhiteSpace(x))) Then
+                        manager.a_address = String.Join(", ", addressParts.Where(Function(x) (Not String.IsNullOrWhiteSpace(x))))
                     End If
 
                 End If
