@@ -711,7 +711,6 @@ Namespace BO
           If Not rowsRow.IsogrnNull Then AppendChildNode(xmlDoc, node, "ogrn", rowsRow.ogrn)
 
           If Not rowsRow.Isprocedure_type_nameNull Then AppendChildNode(xmlDoc, node, "p_name", rowsRow.procedure_type_name)
-          'fixbug 4661
           If Not rowsRow.Isprocedure_startNull Then AppendChildNode(xmlDoc, node, "procedure_start", rowsRow.procedure_start.ToString("yyyy-MM-ddTHH:mm:ss"))
           If Not rowsRow.Isprocedure_finishNull Then AppendChildNode(xmlDoc, node, "procedure_finish", rowsRow.procedure_finish.ToString("yyyy-MM-ddTHH:mm:ss"))
           If Not rowsRow.Isprocedure_continueNull Then AppendChildNode(xmlDoc, node, "procedure_continue", rowsRow.procedure_continue.ToString("yyyy-MM-ddTHH:mm:ss"))
@@ -942,7 +941,7 @@ Namespace BO
       Dim Date2 As Date = Date.Today()    'Временная переменная
 
 
-      'fixbug 4327: даты разбиваются по календарным месяцам
+      'Даты разбиваются по календарным месяцам
       strDateXML.Append("<month name=""")
       ' The month name is written with the current culture's full "MMMM" format.
       strDateXML.Append(Date1.ToString("MMMM"))
@@ -1125,7 +1124,7 @@ Namespace BO
             AppendChildNode(xmlDoc, nodroot, "foundation", CType(mngProcedure.procedure_start, String))
           End If
 
-          'fixbug 3714, выводим решение суда о введении процедуры наблюдения
+          'Выводим решение суда о введении процедуры наблюдения
           If Not mngProcedure.Isverdict_def_idNull Then
             AppendChildNode(xmlDoc, nodroot, "verdict", mngProcedure.verdict_def_id)
           End If
