@@ -759,9 +759,9 @@ Public Class DatabaseUpdateWorker
         ' that is never reset, so once the columns are added this instance does not try again.
         If Me._addMailOutColumns Then
             Try
-                Dim textTableType As String = CType(String.Empty, String)
-                Dim integerTableType As String = CType(String.Empty, String)
-                Dim doubleTableType As String = CType(String.Empty, String)
+                Dim textTableType As String = String.Empty
+                Dim integerTableType As String = String.Empty
+                Dim doubleTableType As String = String.Empty
 
                 ' Amounts use Currency on Access and numeric(19,4) on PostgreSQL, that is 19
                 ' digits with 4 after the point.
@@ -815,8 +815,8 @@ Public Class DatabaseUpdateWorker
         ' leaves the flag True, and the flag is never reset.
         If Me._addMailRegistryColumns Then
             Try
-                Dim textTableType As String = CType(String.Empty, String)
-                Dim doubleTableType As String = CType(String.Empty, String)
+                Dim textTableType As String = String.Empty
+                Dim doubleTableType As String = String.Empty
 
                 If GConnectionType = DBConnectionType.MSAccess Then
                     textTableType = "Text"

@@ -325,7 +325,7 @@ Public Class RecipientsBuilder
                          .Address = GetAddress(creditor, True),
                          .RecipientType = "category",
                          .Value = If(creditor._registry_state = OBVEVO.Data.DBCommon.RegistryState.VKL, "includeCreditors",
-                                       CStr("excludeCreditors")),
+                                       "excludeCreditors"),
                          .ContactId = creditor.contact_id.ToString
                 })
                 addedNames.Add(creditor._name)
