@@ -322,7 +322,7 @@ Public Class DatabaseUpdateWorker
         ' version is below the app version, and GetUpdatePath then either adds at least one
         ' release or throws. The \ operator divides as whole numbers and drops the remainder, so a
         ' budget of 70 over 4 releases gives 17.
-        stepSize = CInt((progressStep \ releases.Count))
+        stepSize = progressStep \ releases.Count
 
             Me.UpdateWithoutTransaction(stepSize, oldReleases, connection)
 
