@@ -178,8 +178,7 @@ Namespace Lookup.StandartLookup
             If ArrRows.Count > indexRow Then
                 Return CType(ArrRows(indexRow), DataRow)
             Else
-                Dim row As DataRow = Table.Rows(indexRow)
-                Return row
+                Return Table.Rows(indexRow)
             End If
         End Function
 
