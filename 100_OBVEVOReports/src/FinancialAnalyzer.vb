@@ -109,15 +109,13 @@ Public Class FinancialAnalyzer
         Get
             ' Needs at least one state. An empty list throws here instead of returning a
             ' default date.
-            Dim Result As Date = CType(fStates(0), FinancialState).AtDate
-            Return Result
+            Return CType(fStates(0), FinancialState).AtDate
         End Get
     End Property
 
     Friend ReadOnly Property EndAnalisysDate() As Date
         Get
-            Dim Result As Date = CType(fStates(fStates.Count - 1), FinancialState).AtDate
-            Return Result
+            Return CType(fStates(fStates.Count - 1), FinancialState).AtDate
         End Get
     End Property
 

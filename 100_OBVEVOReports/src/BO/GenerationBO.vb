@@ -336,9 +336,7 @@ Namespace BO
 
             ' Replace removes every occurrence of the matched text, not only the trailing one, so
             ' "A_5 B_5" becomes "A B".
-            Dim buf As String = fileName.Replace(match.Value, String.Empty)
-
-            Return buf
+            Return fileName.Replace(match.Value, String.Empty)
         End Function
 
         ''' <summary>
@@ -1402,9 +1400,7 @@ Namespace BO
                 textDocumentFiles.Add(textDocumentFile)
             Next
 
-            Dim htmlDocumentFile As String = ComBO.MoreWordInSingle(fileName, textDocumentFiles)
-
-            Return htmlDocumentFile
+            Return ComBO.MoreWordInSingle(fileName, textDocumentFiles)
         End Function
 
 #Region "Копирование документа во временный файл и открытие его в Word или Excel"
