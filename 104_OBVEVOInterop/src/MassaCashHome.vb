@@ -15,9 +15,7 @@ Public Class MassaCashHome
     ''' creates the rows in ds_massa.
     ''' </summary>
     Protected Overrides Function CreateTransaction(connection As System.Data.IDbConnection) As OBVEVO.Common.CS.BLL.ITransaction
-        Dim tran = New Global.App.CreditorImport.CashTransaction(Me, connection)
-
-        Return tran
+        Return New Global.App.CreditorImport.CashTransaction(Me, connection)
     End Function
 
 End Class

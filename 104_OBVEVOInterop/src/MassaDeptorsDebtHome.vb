@@ -15,9 +15,7 @@ Public Class MassaDeptorsDebtHome
     ''' pending row before creating the rows.
     ''' </summary>
     Protected Overrides Function CreateTransaction(connection As System.Data.IDbConnection) As OBVEVO.Common.CS.BLL.ITransaction
-        Dim tran = New Global.App.CreditorImport.DeptorsDebtTransaction(Me, connection)
-
-        Return tran
+        Return New Global.App.CreditorImport.DeptorsDebtTransaction(Me, connection)
     End Function
 End Class
 End Namespace

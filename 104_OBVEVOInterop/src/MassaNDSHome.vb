@@ -14,9 +14,7 @@ Public Class MassaNDSHome
     ''' number, then the rows in ds_massa are created.
     ''' </summary>
     Protected Overrides Function CreateTransaction(connection As System.Data.IDbConnection) As OBVEVO.Common.CS.BLL.ITransaction
-        Dim tran = New Global.App.CreditorImport.NdsTransaction(Me, connection)
-
-        Return tran
+        Return New Global.App.CreditorImport.NdsTransaction(Me, connection)
     End Function
 End Class
 End Namespace

@@ -15,9 +15,7 @@ Public Class ObjectsKMHome
     ''' then creates the ds_massa rows.
     ''' </summary>
     Protected Overrides Function CreateTransaction(connection As System.Data.IDbConnection) As OBVEVO.Common.CS.BLL.ITransaction
-        Dim tran = New Global.App.CreditorImport.ObjectsTransaction(Me, connection)
-
-        Return tran
+        Return New Global.App.CreditorImport.ObjectsTransaction(Me, connection)
     End Function
 
 

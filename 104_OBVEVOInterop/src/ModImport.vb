@@ -31,8 +31,7 @@ Public Class SelectPanelItem
     ''' when no panel fits.
     ''' </summary>
     Public Function SelectPanel(ByVal type As System.Type) As PanelItem Implements ISelectPanelItem.SelectPanel
-        Dim res As PanelItem = (From p In Panels Where p.CurrentType Is type).FirstOrDefault()
-        Return res
+        Return (From p In Panels Where p.CurrentType Is type).FirstOrDefault()
     End Function
 
 End Class
