@@ -163,15 +163,12 @@ Namespace Assembly.Views
 
         Public Overrides Function GetViewContent() As String
             _log.WarnFormat("BaseBrowserContentView - начали IAssembly.GetViewContent")
-            Dim s = AssemblyController.GetJsonAssemblyCurrent()
-
-            Return s
+            Return AssemblyController.GetJsonAssemblyCurrent()
         End Function
 
         Function CreateNewAssembly(json As String) As String Implements IAssembly.CreateNewAssembly
             _log.WarnFormat("AssemblyContentView - начали IAssembly.CreateNewAssembly")
-            Dim e = AssemblyController.CreateNewAssembly(json)
-            Return e
+            Return AssemblyController.CreateNewAssembly(json)
         End Function
 
         Sub DeleteAssembly() Implements IAssembly.DeleteAssembly
@@ -207,26 +204,22 @@ Namespace Assembly.Views
 
         Function GetAssemblyJsonByIdAndSetAssemblyCacheInAMA(json As String) As String Implements IAssembly.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA
             _log.Warn("AssemblyContentView - начали IAssembly.GetAssemblyJsonByIdAndSetAssemblyCacheInAMA")
-            Dim s = AssemblyController.GetAssemblyJsonById(json)
-            Return s
+            Return AssemblyController.GetAssemblyJsonById(json)
         End Function
 
         Function EditContact(json As String) As String Implements IAssembly.EditContact
             _log.Warn("AssemblyContentView - начали IAssembly.EditContact")
-            Dim ContactStr = AssemblyController.BuildContactJson(json)
-            Return ContactStr
+            Return AssemblyController.BuildContactJson(json)
         End Function
 
         Function ContactAllLookup() As String Implements IAssembly.ContactAllLookup
             _log.Warn("AssemblyContentView - начали IAssembly.ContactAllLookup")
-            Dim s = AssemblyController.SelectNotificationContacts()
-            Return s
+            Return AssemblyController.SelectNotificationContacts()
         End Function
 
         Function ContactOneLookup() As String Implements IAssembly.ContactOneLookup
             _log.Warn("AssemblyContentView - начали IAssembly.ContactOneLookup")
-            Dim lookup = AssemblyController.SelectNotificationContact()
-            Return lookup
+            Return AssemblyController.SelectNotificationContact()
         End Function
 
         Function GetSRO() As String Implements IAssembly.GetSRO
@@ -252,8 +245,7 @@ Namespace Assembly.Views
 
         Function GetRosreestr() As String Implements IAssembly.GetRosreestr
             _log.WarnFormat("AssemblyContentView - начали IAssembly.GetRosreestr")
-            Dim str = AssemblyController.GetRosreestr()
-            Return str
+            Return AssemblyController.GetRosreestr()
         End Function
 
         Sub SaveRosreestr(json As String) Implements IAssembly.SaveRosreestr
@@ -263,22 +255,19 @@ Namespace Assembly.Views
 
         Function GetCommCreditors(json As String) As String Implements IAssembly.GetCommCreditors
             _log.Warn("AssemblyContentView - начали IAssembly.GetCommCreditors")
-            Dim s = AssemblyController.GetCommCreditorsJson(AMAState.ManProcId, json)
-            Return s
+            Return AssemblyController.GetCommCreditorsJson(AMAState.ManProcId, json)
         End Function
 
         Function GetCreditorsForMembers(jsonManagerProcedureList As String) As String _
             Implements IAssembly.GetCreditorsForMembers
             _log.Warn("AssemblyContentView - начали IAssembly.GetCreditorsForMembers")
-            Dim s = AssemblyController.GetVoteMembersJson(jsonManagerProcedureList)
-            Return s
+            Return AssemblyController.GetVoteMembersJson(jsonManagerProcedureList)
         End Function
 
         Function GetGroupClaimsForMembers(jsonManagerProcedureList As String) As String _
             Implements IAssembly.GetGroupClaimsForMembers
             _log.Warn("AssemblyContentView - начали IAssembly.GetGroupClaimsForMembers")
-            Dim s = AssemblyController.GetGroupVoteMembersJson(jsonManagerProcedureList)
-            Return s
+            Return AssemblyController.GetGroupVoteMembersJson(jsonManagerProcedureList)
         End Function
 
         Function GetGroupClaimsBuildersCreditorsForMembers(jsonManagerProcedureList As String, json As String) As _
@@ -300,27 +289,23 @@ Namespace Assembly.Views
 
         Public Overridable Function GetCreditorsForNotification(jsonManagerProcedureList As String) As String Implements IAssembly.GetCreditorsForNotification
             _log.Warn("AssemblyContentView - начали IAssembly.GetCreditorsForNotification")
-            Dim result As String = AssemblyController.GetNotificationMembersJson(jsonManagerProcedureList)
-            Return result
+            Return AssemblyController.GetNotificationMembersJson(jsonManagerProcedureList)
         End Function
 
         Public Overridable Function GetWorkersForNotification(jsonManagerProcedureList As String) As String Implements IAssembly.GetWorkersForNotification
             _log.Warn("AssemblyContentView - начали IAssembly.GetWorkersForNotification")
-            Dim result As String = AssemblyController.GetWorkersNotificationJson(jsonManagerProcedureList)
-            Return result
+            Return AssemblyController.GetWorkersNotificationJson(jsonManagerProcedureList)
         End Function
 
         Function GetWorkersForMembers(jsonManagerProcedureList As String) As String _
             Implements IAssembly.GetWorkersForMembers
             _log.Warn("AssemblyContentView - начали IAssembly.GetWorkersForMembers")
-            Dim s = AssemblyController.WorkersForMembersJson(jsonManagerProcedureList)
-            Return s
+            Return AssemblyController.WorkersForMembersJson(jsonManagerProcedureList)
         End Function
 
         Function GetRepresentatives() As String Implements IAssembly.GetRepresentatives
             _log.Warn("AssemblyContentView - начали IAssembly.GetRepresentatives")
-            Dim s = AssemblyController.RepresentativesJson()
-            Return s
+            Return AssemblyController.RepresentativesJson()
         End Function
 
         Function GetRepresentativeListByMember(json As String) As String _
@@ -553,33 +538,28 @@ Namespace Assembly.Views
         Function GetRepresentativeById(json As String) As String _
             Implements IAssembly.GetRepresentativeById
             _log.Warn("AssemblyContentView - начали IAssembly.GetRepresentativeById")
-            Dim s = AssemblyController.GetRepresentativeById(json)
-            Return s
+            Return AssemblyController.GetRepresentativeById(json)
         End Function
 
         Function GetListBuildersObjects() As String Implements IAssembly.GetListBuildersObjects
             _log.Warn("AssemblyContentView - начали IAssembly.GetListBuildersObjects")
-            Dim lookup = AssemblyController.GetBuildersList()
-            Return lookup
+            Return AssemblyController.GetBuildersList()
         End Function
 
         'Запрос на получение списка шаблонов Уведомления
         Function GetTemplatesByGroup() As String Implements IAssembly.GetTemplatesByGroup
             _log.Warn("AssemblyContentView - начали IAssembly.GetTemplatesByGroup")
-            Dim lookup = AssemblyController.GetTemplatesByGroup()
-            Return lookup
+            Return AssemblyController.GetTemplatesByGroup()
         End Function
 
         Function OpenFolderDialog(json As String) As String Implements IPdfForm.OpenFolderDialog
             _log.Warn("AssemblyContentView - начали IPdfForm.OpenFolderDialog")
-            Dim selectFolderPath = AssemblyController.BrowseForFolder(json)
-            Return selectFolderPath
+            Return AssemblyController.BrowseForFolder(json)
         End Function
 
         Function ValidatePath(json As String) As Boolean Implements IPdfForm.ValidatePath
             _log.Warn("AssemblyContentView - начали IPdfForm.ValidatePath")
-            Dim isCheck = AssemblyController.IsEmptyOrExistingFolder(json)
-            Return isCheck
+            Return AssemblyController.IsEmptyOrExistingFolder(json)
         End Function
 
         Sub OpenFolder(json As String) Implements IPdfForm.OpenFolder
@@ -665,8 +645,7 @@ Namespace Assembly.Views
 
         Function GetActionId(assemblyId As String) As String Implements IAssembly.GetActionId
             _log.Warn("AssemblyContentView - начали IAssembly.GetActionId")
-            Dim Id = AssemblyController.GetActionId(assemblyId)
-            Return Id
+            Return AssemblyController.GetActionId(assemblyId)
         End Function
 
         Function GetCustomAddress(strJsonProcedureList As String, isFromIndividual As Boolean) As String Implements IAssembly.GetCustomAddress
@@ -707,8 +686,7 @@ Namespace Assembly.Views
         Function GetFIOCommCreditorVP(json As String) As String Implements IAssembly.GetFIOCommCreditorVP
             _log.Warn("AssemblyContentView - начали IAssembly.GetFIOCommCreditorVP")
             ' Returns the text declined into the instrumental case.
-            Dim res As String = GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(json, OBVEVO.Domain.Declension.Padezh.Ablative)
-            Return res
+            Return GARTARO.NameDeclension.Core.DeclensionUtils.GetTextToPadezh(json, OBVEVO.Domain.Declension.Padezh.Ablative)
         End Function
 
         Function GetCountWorker() As String Implements IAssembly.GetCountWorker
@@ -803,8 +781,7 @@ Namespace Assembly.Views
         End Function
 
         Public Function GetManagerPhone() As String Implements IAssembly.GetManagerPhone
-            Dim ManagerPhone = ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0).phone
-            Return ManagerPhone
+            Return ManagerBO.GetById(Global.CreditorClaims.WorkspaceState.CurrentManagerId).Manager(0).phone
         End Function
 
         Public Sub OpenUrl(link As String) Implements IAssembly.OpenUrl
