@@ -34,8 +34,7 @@ Friend Class TerminationAgreementHelper
         If mpt.Istermination_agreementNull() OrElse String.IsNullOrEmpty(mpt.termination_agreement) Then
             Dim AgreementDate As Date? = Nothing
             If Not mpt.Isterminated_dateNull() Then AgreementDate = mpt.terminated_date
-            Dim ddto = CreateAgreementOnDate(AgreementDate)
-            Return ddto
+            Return CreateAgreementOnDate(AgreementDate)
         End If
 
         Dim dto As TerminationAgreementInfo = JsonConvert.DeserializeObject(Of TerminationAgreementInfo)(mpt.termination_agreement)

@@ -181,8 +181,7 @@ Namespace BackgroundTasks
         End Function
         Public Function GetViewContent() As String Implements IExternalPacketRequestBank.GetViewContent
             Dim content = GetBankRequestContent()
-            Dim result As String = JsonConvert.SerializeObject(content)
-            Return result
+            Return JsonConvert.SerializeObject(content)
         End Function
 
         ''' <summary>
@@ -747,20 +746,17 @@ Namespace BackgroundTasks
 
         Private Function GetDebtorModel() As DebtorFullInfo
             Dim currentDebtorId As Guid = Me.debtorId
-            Dim info = DeptorBO.GetDebtorInfo(currentDebtorId)
-            Return info
+            Return DeptorBO.GetDebtorInfo(currentDebtorId)
         End Function
 
         Private Function GetManagerModel() As ManagerFullInfo
             Dim currentManagerId As Guid = Me.managerId
-            Dim info = ManagerBO.GetManagerInfo(currentManagerId)
-            Return info
+            Return ManagerBO.GetManagerInfo(currentManagerId)
         End Function
 
         Private Function GetProcedureModel() As Object
             Dim currentManagerProcedureId As Guid = Me.managerProcedureId
-            Dim info = OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(currentManagerProcedureId)
-            Return info
+            Return OBVEVO.Data.BO.ManagerProcedureBO.GetManagerProcedureInfo(currentManagerProcedureId)
         End Function
 
         Public Sub OpenFolder(startPath As String) Implements IExternalPacketRequestBank.OpenFolder
@@ -830,14 +826,12 @@ Namespace BackgroundTasks
             Dim contact = ContactBO.FindBankByString(query, True).Contact
             Dim serializedData = contact.Select(
                 Function(dr) MajorBankHelper.GetBankModel(dr))
-            Dim searchResult = JsonConvert.SerializeObject(serializedData)
-            Return searchResult
+            Return JsonConvert.SerializeObject(serializedData)
         End Function
 
         Public Function FindRbnkBank(ByVal query As String) As String Implements IExternalPacketRequestBank.FindRbnkBank
             Dim banks = majorBankService.FindBankByQuery(query, True)
-            Dim serializedData = JsonConvert.SerializeObject(banks)
-            Return serializedData
+            Return JsonConvert.SerializeObject(banks)
         End Function
 
         Public Function GetBankMimelioOptions() As String Implements IExternalPacketRequestBank.GetBankMimelioOptions

@@ -194,8 +194,7 @@ Namespace BackgroundTasks
             ' Title is not set here and comes from InternalProcedureInfo. String.Compare is
             ' culture-sensitive and puts Nothing before any text.
             lstProcedures.Sort(New TitleComparer())
-            Dim json = New JavaScriptSerializer().Serialize(lstProcedures)
-            Return json
+            Return New JavaScriptSerializer().Serialize(lstProcedures)
         End Function
 
         Private Class TitleComparer
@@ -433,8 +432,7 @@ Namespace BackgroundTasks
         Public Function GetAppointmentsForMonth(ByVal month As Integer, ByVal year As Integer) As String Implements ISchedullerExternal.GetAppointmentsForMonth
             Dim appointments = BO.AppointmentBO.GetAppointmentsForMonth(month, year, m_DS)
             If Not appointments Is Nothing AndAlso appointments.Count > 0 Then
-                Dim json = New JavaScriptSerializer().Serialize(appointments)
-                Return json
+                Return New JavaScriptSerializer().Serialize(appointments)
             End If
 
             Return "[]"
@@ -558,8 +556,7 @@ Namespace BackgroundTasks
         End Sub
 
         Public Function GetManagerList() As String Implements ISchedullerExternal.GetManagerList
-            Dim result As String = "[]"
-            Return result
+            Return "[]"
         End Function
 
         ''' <summary>

@@ -985,8 +985,7 @@ Partial Public Class CreditorsNotificationForm
             If manager.Issign_imageNull() Then
                 Return String.Empty
             End If
-            Dim sign_base64 As String = Convert.ToBase64String(New MemoryStream(manager.sign_image).ToArray())
-            Return sign_base64
+            Return Convert.ToBase64String(New MemoryStream(manager.sign_image).ToArray())
         Catch ex As Exception
             Return String.Empty
         End Try

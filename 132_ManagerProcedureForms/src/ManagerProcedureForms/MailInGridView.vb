@@ -150,9 +150,7 @@ Namespace ManagerProcedureForms
         End Sub
 
         Private Function CreatePictureMark(ByVal picIm As Drawing.Image) As PictureBox
-            Dim pictureBox1 = New PictureBox With {.Image = picIm, .Height = 16, .Width = 16}
-
-            Return pictureBox1
+            Return New PictureBox With {.Image = picIm, .Height = 16, .Width = 16}
         End Function
 
         ''' <summary>

@@ -1388,9 +1388,7 @@ Namespace ManagerProcedureForms
                 Directory.CreateDirectory(defaultFolder)
             End If
 
-            Dim onlypath As String = System.IO.Path.Combine(defaultFolder, onlyFirstLevel)
-
-            Return onlypath
+            Return System.IO.Path.Combine(defaultFolder, onlyFirstLevel)
         End Function
 
         Public Sub OpenRequrestWord(content As String) Implements OBVEVO.WebForms.Interfaces.IManagerTaskPropsExternal.OpenRequrestWord

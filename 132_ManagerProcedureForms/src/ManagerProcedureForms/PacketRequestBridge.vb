@@ -591,8 +591,7 @@ Public Class PacketRequestBridge
     Public Function CreateTempHtml(html As String, withImages As Boolean, fileName As String) As String Implements IPacketRequestBridge.CreateTempHtml
         Dim directory = Path.Combine(Path.GetTempPath(), fileName)
         fileName = Path.ChangeExtension(fileName, ".html")
-        Dim differencenBetweenDocumentAndPartitionTemplateFile = _html2DocumentConverter.WriteDocument(html, directory, fileName, If(withImages, ImageDictionary, Nothing))
-        Return differencenBetweenDocumentAndPartitionTemplateFile
+        Return _html2DocumentConverter.WriteDocument(html, directory, fileName, If(withImages, ImageDictionary, Nothing))
     End Function
 
     ''' <summary>

@@ -555,9 +555,7 @@ Namespace ManagerProcedureForms
 
         Public Function SerializeToJson(passports As Dictionary(Of String, String)) As String
             Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
-            Dim json As String = serializer.Serialize(passports)
-
-            Return json
+            Return serializer.Serialize(passports)
         End Function
 
         ''' <summary>
@@ -1223,8 +1221,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim js = New JavaScriptSerializer
                 Dim controller = New UserPermissionController(DB.g_Connection)
-                Dim result = js.Serialize(controller.GetAvailableProjectGroup(WorkspaceState.CurrentUser, PermissionType.InitProcedure))
-                Return result
+                Return js.Serialize(controller.GetAvailableProjectGroup(WorkspaceState.CurrentUser, PermissionType.InitProcedure))
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при получении списка доступных пользователю рабочих групп: {0}", ex)
                 ' On failure the page still gets valid JSON: an empty array.

@@ -225,8 +225,7 @@ Public Class RecipientsForm
     Private _backgroundWorker As BackgroundWorker
 
     Public Function GetKO(debtor As String) As String Implements OBVEVO.WebForms.Interfaces.IRecipientsExternal.GetKO
-        Dim contact = _regulationContactsBO.GetRegulationContactFromMimelio(debtor)
-        Return contact
+        Return _regulationContactsBO.GetRegulationContactFromMimelio(debtor)
     End Function
 End Class
 End Namespace

@@ -124,8 +124,7 @@ Public Class ReportPreviewBridge
     Public Function GetReportPreviewOptions() As String Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.GetReportPreviewOptions
         ' The settings are built from the procedure stored by the last PreparePersonal call.
         Dim preview = GARTARO.ReportPreviewPersonal.Report.Helpers.ManagerReportSettingHelper.GetManagerReportSettings(_managerProcedure)
-        Dim json = Newtonsoft.Json.JsonConvert.SerializeObject(preview)
-        Return json
+        Return Newtonsoft.Json.JsonConvert.SerializeObject(preview)
     End Function
 
     Public Function PreparePersonal(report As OBVEVO.Domain.MassReport.Report) As OBVEVO.Domain.MassReport.GenerationReport Implements GARTARO.MassReport.Interfaces.IReportPreviewBridge.PreparePersonal

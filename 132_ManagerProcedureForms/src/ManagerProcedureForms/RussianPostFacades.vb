@@ -64,8 +64,7 @@ Public Class RussianPostBatchService
    Public Shared Function CheckinBatch(batchName As String) As CheckinResponse
       Try
          ' Returns the service answer as is. Only exceptions are wrapped.
-         Dim CheckinResponse = GetRussianPostService.BatchCheckin(batchName)
-         Return CheckinResponse
+         Return GetRussianPostService.BatchCheckin(batchName)
       Catch ex As Exception
          log.ErrorFormat("Ошибка при подготовке и отправке электронной формы Ф103: {0}", ex.Message)
          Throw New Exception("Ошибка при подготовке и отправке электронной формы Ф103")
@@ -206,8 +205,7 @@ Public Class RussianPostBatchService
    Public Shared Function GetUserShippingPoints2() As List(Of UserShippingPoint)
       Try
          Dim service = GetRussianPostService()
-         Dim lstUserShippingPoint = service.GetUserShippingPoints()
-         Return lstUserShippingPoint
+         Return service.GetUserShippingPoints()
       Catch ex As Exception
          log.ErrorFormat("Ошибка при получении списка отделений приёма: {0}", ex.Message)
          Throw New Exception("Ошибка при получении списка отделений приёма")
@@ -465,8 +463,7 @@ Public Class RussianPostHelper
    Public Shared Function CleanSenderNames(mailOutDS As MailOutDS) As List(Of CleanSenderNameResponse)
       ' There is no error handling here. Exceptions reach the caller unchanged.
       Dim DataString = JsonFunctions.WriteToString(GetCleanSenderNamesRequests(mailOutDS))
-      Dim logistresponse = GetRussianPostService().CleanSenderName(DataString)
-      Return logistresponse
+      Return GetRussianPostService().CleanSenderName(DataString)
    End Function
    ''' <summary>       
    ''' Подготавливает список адресов для Почта России

@@ -58,9 +58,7 @@ Public Class TaskFrontService
             _scheduler.Запланировать_фронт_задач(_tasks, _procedures)
 
             Dim m As New JavaScriptSerializer()
-            Dim toReturn As String = m.Serialize(_tasks)
-
-            Return toReturn
+            Return m.Serialize(_tasks)
         Catch oEx As Exception
             Alert.Error("Ошибка при получении задач", oEx, Nothing)
             _log.Error("Ошибка при получении задач " & oEx.Message)
@@ -82,9 +80,7 @@ Public Class TaskFrontService
             Dim m As New JavaScriptSerializer()
             _procedures = _activeCases.ВсеПроцедуры()
 
-            Dim toReturn As String = m.Serialize(_procedures)
-
-            Return toReturn
+            Return m.Serialize(_procedures)
         Catch oEx As Exception
             Alert.Error("Ошибка при получении списка процедур", oEx, Nothing)
             _log.Error("Ошибка при получении списка процедур " & oEx.Message)
@@ -95,9 +91,7 @@ Public Class TaskFrontService
 
     Function FindTaskById(taskId As String) As IЗадача
         Try
-            Dim found = _tasks.Where(Function(t) t.ЗадачаID = taskId).FirstOrDefault()
-
-            Return found
+            Return _tasks.Where(Function(t) t.ЗадачаID = taskId).FirstOrDefault()
         Catch oEx As Exception
             Alert.Error("Ошибка при получении информации о задаче ", oEx, Nothing)
             Return Nothing

@@ -51,8 +51,7 @@ Partial Public Class SroPropsForm
     End Sub
 
     Public Function GetViewContent() As String Implements ISROPropsExternal.GetViewContent
-        Dim response = JsonConvert.SerializeObject(_SroProps)
-        Return response
+        Return JsonConvert.SerializeObject(_SroProps)
     End Function
 
     ''' <summary>
