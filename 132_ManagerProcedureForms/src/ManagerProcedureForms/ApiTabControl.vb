@@ -47,7 +47,7 @@ Public Class ApiTabControl
     End Sub
 
     Public Function GetTrackingInfo(barcode As String) As LetterTracking Implements IApiTabBridge.GetTrackingInfo
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(512, Interop.Datamart.DMStatisticSections), Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CheckStatusMailOutRPSS, Nothing)
         Dim tracking As LetterTracking
         ' A new RPSSModule is created and disposed for each lookup.
         Using rpss As New RPSSModule()

@@ -183,7 +183,7 @@ Partial Public Class AssemblyController
 
                 ' Statistics are sent only for in-person meetings of the default meeting type.
                 ' Absentee and notification branches send none.
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(183, Interop.Datamart.DMStatisticSections), Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.GenerateCreditorMeetingsNotificationInMsWord, Nothing)
             End If
         End If
 

@@ -87,7 +87,7 @@ Namespace ManagerProcedureForms
       Dim amaController = CType(AMABaseController.Instance, MainController)
       ' Only creating a deal goes to the datamart statistics as well; the other deal events go to
       ' Google Analytics only.
-      amaController.DoSendStatisticToDatamart(CType(16, DMStatisticSections), Nothing)
+      amaController.DoSendStatisticToDatamart(DMStatisticSections.CreateDeal, Nothing)
       GoogleAnalytics.Instance().SendAction("Анализ сделок", "Сделки", "Добавление сделки")
     End Sub
 

@@ -230,7 +230,7 @@ Namespace ManagerProcedureForms
         Dim docForm As New ActionEditForm(AMAState.ManProcId, dgvr.action_id, dgvr.document_id, _framework, True, Nothing,
                                 Nothing, "")
         ' Sent when the form is opened, whether or not the user goes on to build the document.
-        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(92, DMStatisticSections), Nothing)
+        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenFictiousBankruptcyDoc, Nothing)
 
         Using docForm
           ' The analytics handler is attached only when there are deals, and it is removed in

@@ -289,9 +289,9 @@ Partial Public Class ManagerProcedureForm
         If IsFormValid() AndAlso ShouldRefreshOnLoad Then SaveProcedure(Me, Nothing)
 
         Dim controller As MainController = CType(AMABaseController.Instance, MainController)
-        controller.DoSendStatisticToDatamart(CType(17, DMStatisticSections), Nothing)
+        controller.DoSendStatisticToDatamart(DMStatisticSections.PacketRequest, Nothing)
         If IsExtendedStatistics Then
-            controller.DoSendStatisticToDatamart(CType(216, DMStatisticSections), Nothing)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.PacketRequestDebtorOD, Nothing)
         End If
 
         'если это физическое лицо - то мы должны сразу создать заявление

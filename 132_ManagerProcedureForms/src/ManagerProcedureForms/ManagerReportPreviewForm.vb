@@ -927,7 +927,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         Private Shared Function OpenDebtorAccountsForm(managerProcedureData As ManagerProcedureDS.ManagerProcedureRow, Optional reportDate As Date? = Nothing) As String
             Dim controller = DirectCast(AMABaseController.Instance, MainController)
-            controller.DoSendStatisticToDatamart(CType(361, DMStatisticSections), Nothing)
+            controller.DoSendStatisticToDatamart(DMStatisticSections.PreviewReportPersonalClickByDebtorAccountSection, Nothing)
 
             ' The period start falls back in this order: the saved start, then the procedure start
             ' resolution date, then the procedure start date.
@@ -954,7 +954,7 @@ Namespace ManagerProcedureForms
                     Return String.Empty
                 End If
 
-                controller.DoSendStatisticToDatamart(CType(362, DMStatisticSections), Nothing)
+                controller.DoSendStatisticToDatamart(DMStatisticSections.FormPeriodAnyButtonClick, Nothing)
             End Using
 
             ' The account editor opens whatever its result is, and the account data is always
@@ -1809,7 +1809,7 @@ Namespace ManagerProcedureForms
             Try
                 Dim exporter = New ManagerDocumentGenerator()
                 exporter.GenerateDocument(_manProcId, Now, _reportPath, _saveToDefault, reportId, False, "")
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(33, DMStatisticSections), Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord, Nothing)
             Catch ex As Exception
                 ' The error is shown to the user and then rethrown, so the command faults and the
                 ' page receives a fail callback.

@@ -451,7 +451,7 @@ Public Class ManagerReportPreviewForm2
                         args.Data = String.Empty
                         ' ExportReportToPdf handles its own errors, so this statistic is sent
                         ' whether or not a PDF was produced.
-                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(215, DMStatisticSections))
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ManagerReportPDF)
                 End Select
                 e.Result = args
             Catch ex As Exception
@@ -610,7 +610,7 @@ Public Class ManagerReportPreviewForm2
                                    Dim procedureStart As DateTime = baseManProc.procedure_start
                                    Dim dateForm As New EditReportDateForm(assignedDate, procedureStart)
                                    If dateForm.ShowDialog(Me) = DialogResult.OK Then
-                                       DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, CType(260, DMStatisticSections), Nothing)
+                                       DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, DMStatisticSections.FormEditDateReportSaveDate, Nothing)
                                        If Settings.Instance.ShowWarningAboutCheckingDataReport Then
                                            ' DateTime.Parse uses the current culture, so
                                            ' ReportDateText must be in the user's date format. The
@@ -622,7 +622,7 @@ Public Class ManagerReportPreviewForm2
                                                If warningForm.ShowDialog() = DialogResult.OK Then
                                                    Settings.Instance.ShowWarningAboutCheckingDataReport = Not warningForm.DontShowAgain
                                                End If
-                                               DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, CType(261, DMStatisticSections), Nothing)
+                                               DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, DMStatisticSections.FormManagerReportPreviewChangeDateNotificationOkClick, Nothing)
                                            End If
                                        End If
                                        ' The report is rebuilt for the chosen date, but
@@ -727,7 +727,7 @@ Public Class ManagerReportPreviewForm2
                                    ' The dialog is owned by the application's main form, not by
                                    ' this preview form.
                                    If DialogResult.OK = faForm.ShowDialog(DirectCast(AMABaseController.Instance, MainController).AMAState.MainForm) Then
-                                       DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, CType(245, DMStatisticSections), Nothing)
+                                       DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, main_doc_id, DMStatisticSections.FormResultsOfFASave, Nothing)
                                        faForm.SaveTo(faResults)
                                        reportResults = New РезультатыФинанализа()
                                        reportResults.Ходатайствовать = New GARTARO.ReportPreviewPersonal.Report.Models.Ходатайствовать()
@@ -1352,7 +1352,7 @@ Public Class ManagerReportPreviewForm2
             outputFile = reportCopying
             DrawMessageInProgressForm("Открываем файл с отчетом")
 
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(206, DMStatisticSections))
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord32700)
 
         Catch ex As Exception
             outputFile = String.Empty
@@ -1524,7 +1524,7 @@ Public Class ManagerReportPreviewForm2
                 Directory.Delete(tempPathFileWithNameAndFolder, True)
             End If
 
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(206, DMStatisticSections))
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReportPreviewOpenMSWord32700)
 
         Catch ex As Exception
             ShowProgressError(Me, ex.Message, ex)

@@ -56,7 +56,7 @@ Namespace ManagerProcedureForms
         Function SentReportByRSEM(ByVal model As CreditorSentModel) As String Implements GARTARO.MassReport.Interfaces.ReportSentCreditors.IReportSentCreditortsBridge.SentReportByRSEM
 
             ' The statistic is recorded before sending, so failed sends are counted too.
-            SendStatistic(model.DebtorINN, CType(505, Interop.Datamart.DMStatisticSections))
+            SendStatistic(model.DebtorINN, Interop.Datamart.DMStatisticSections.SendReportToRSEM)
 
             Dim result As String
             ' Using disposes the module even when the send throws. The result text is returned

@@ -48,9 +48,9 @@ Public Class RevocationMarkForm
 
         ' A statistic is sent only for a response or objection, never for "not sent".
         If Me.rbFeedbackSent.Checked Then
-            DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(287, Interop.Datamart.DMStatisticSections), Nothing)
+            DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ReviewToCreditorsClaim, Nothing)
         ElseIf Me.rbAnObjectionHasBeenSent.Checked Then
-            DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(288, Interop.Datamart.DMStatisticSections), Nothing)
+            DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ObjectionsToCreditorsClaim, Nothing)
         End If
 
         ' OK tells the caller that RevocationMarkData now holds the saved record.

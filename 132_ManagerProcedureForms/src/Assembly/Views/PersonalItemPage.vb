@@ -135,7 +135,7 @@ Public Class PersonalItemPage
         _accountTransactionsSet = Nothing
 
         If item.IsExcluded Then
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(283, DMStatisticSections), Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ObjectIsExcludedFromKM, Nothing)
         End If
 
         ' ItemInfo is a JSON string. Receivables deserialize as DebtorsDebtItem and all other
@@ -205,7 +205,7 @@ Public Class PersonalItemPage
             End If
 
             If itemSale.OwnedByMortgagee Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(220, DMStatisticSections), Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsObjectLeftToMorgagee, Nothing)
             End If
         Else
             Dim debtItem = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(item.ItemInfo)
@@ -234,11 +234,11 @@ Public Class PersonalItemPage
             End If
 
             If debtItem.AccountsReceivableStatus = CType(4, AccountsReceivableStatuses) Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(221, DMStatisticSections), Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsDebtorDebtsObjectLeftToMortgageeStatus, Nothing)
             End If
 
             If debtItem.NotIncluded Then
-                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(285, DMStatisticSections), Nothing)
+                DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ObjectNotIncludedInKM, Nothing)
             End If
         End If
 
@@ -250,12 +250,12 @@ Public Class PersonalItemPage
 
     Private Sub SendStatisticForSaveItem(item As PersonalPropertyItem)
         Dim appController As MainController = CType(AMABaseController.Instance, MainController)
-        appController.DoSendStatisticToDatamart(CType(11, DMStatisticSections), Nothing)
+        appController.DoSendStatisticToDatamart(DMStatisticSections.CreatePersonalItem, Nothing)
 
         Dim dObj = JsonConvert.DeserializeObject(Of Dictionary(Of String, Object))(item.ItemInfo)
 
         If dObj.ContainsKey("mortgagee") AndAlso Not String.IsNullOrEmpty(JsonConvert.DeserializeObject(Of Mortgagee)(dObj("mortgagee").ToString()).ClaimId) Then
-            appController.DoSendStatisticToDatamart(CType(117, DMStatisticSections), Nothing)
+            appController.DoSendStatisticToDatamart(DMStatisticSections.CreatePersonalItemWithMortgagee, Nothing)
         End If
     End Sub
 
@@ -323,7 +323,7 @@ Public Class PersonalItemPage
 
             If itemSale.OwnedByMortgagee Then
                 Dim appController = DirectCast(AMABaseController.Instance, MainController)
-                appController.DoSendStatisticToDatamart(CType(220, DMStatisticSections), Nothing)
+                appController.DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsObjectLeftToMorgagee, Nothing)
             End If
         Else
 
@@ -331,7 +331,7 @@ Public Class PersonalItemPage
 
             If itemSale.AccountsReceivableStatus = CType(4, AccountsReceivableStatuses) Then
                 Dim appController = DirectCast(AMABaseController.Instance, MainController)
-                appController.DoSendStatisticToDatamart(CType(221, DMStatisticSections), Nothing)
+                appController.DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsDebtorDebtsObjectLeftToMortgageeStatus, Nothing)
             End If
 
         End If
@@ -348,7 +348,7 @@ Public Class PersonalItemPage
                 Dim sum As Double = Convert.ToDouble(nSumm)
                 If sum <> 0 Then
                     If Alert.YesNo(Nothing, "Зарегистрировать доход от продажи объекта?") Then
-                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(239, DMStatisticSections), Nothing)
+                        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.KMSoldCreateIncome, Nothing)
                         Dim helper As SaleObjectKMBridge = New SaleObjectKMBridge()
                         Dim mName As String = "Поступление от реализации имущества Должника"
                         Dim MArch As String = nParam3
@@ -500,7 +500,7 @@ Public Class PersonalItemPage
     End Sub
 
     Public Function OpenReasonForExcluded(reasonForExcluded As String) As String Implements IExternalPersonalItem.OpenReasonForExcluded
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(284, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.ReasonExcludedFromKM, Nothing)
         Dim formResonForExcluded = New FormReasonForObjectExclusion(reasonForExcluded, MyBase.AMAState.ManProcId)
         ' Cancelling the dialog returns the original reason unchanged.
         If formResonForExcluded.ShowDialog() = DialogResult.OK Then
@@ -913,7 +913,7 @@ Public Class PersonalItemPage
         Next
 
         Dim appController = DirectCast(AMABaseController.Instance, MainController)
-        appController.DoSendStatisticToDatamart(CType(116, DMStatisticSections), Nothing)
+        appController.DoSendStatisticToDatamart(DMStatisticSections.AttachFilePersonalProperty, Nothing)
 
         SendGoogleAnalyticPersonalItemAddFile()
 
