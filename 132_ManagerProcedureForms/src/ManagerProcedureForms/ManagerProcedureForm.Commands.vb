@@ -413,8 +413,8 @@ Namespace ManagerProcedureForms
             ifrm.Dispose()
             If res = Windows.Forms.DialogResult.OK Then
                 Dim isBuilderAfter As Boolean = BO.DeptorBO.IsBuilder(_deptorId)
-                If Not _procedureTypeId = DBCommon.GetGuid(CType(5, DBCommon.ManagerProcedureType)) AndAlso
-                    Not _procedureTypeId = DBCommon.GetGuid(CType(1, DBCommon.ManagerProcedureType)) AndAlso
+                If Not _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) AndAlso
+                    Not _procedureTypeId = DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation) AndAlso
                     Not manprocRow.Ispublication_dateNull Then
                     Dim pd As DateTime = manprocRow.publication_date
                     ' Goes further only for dates after 1900 and only when the builder status

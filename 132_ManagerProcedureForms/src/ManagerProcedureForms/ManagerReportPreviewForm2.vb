@@ -517,7 +517,7 @@ Public Class ManagerReportPreviewForm2
                        Select Case args.FormName
                            Case "OpenSubsidiaryForm"
                                Dim bridge As New SubsidiaryBridge()
-                               Using subsidiaryForm As New FormSubsidiaryMain(DB.g_Connection, main_doc_id, bridge, CType(0, SubsidiaryTabs))
+                               Using subsidiaryForm As New FormSubsidiaryMain(DB.g_Connection, main_doc_id, bridge, SubsidiaryTabs.ControlPerson)
                                    subsidiaryForm.ShowDialog(Me)
                                End Using
                                data = JsonConvert.SerializeObject(ManagerReportData.SubsidiaryDataCollect())
@@ -597,10 +597,10 @@ Public Class ManagerReportPreviewForm2
                            Case "OpenDateReport"
                                baseManProc = ManagerProcedureBO.GetByManProcId(main_doc_id).ManagerProcedure(0)
                                ' Only procedures whose own or parent type equals
-                               ' DBCommon.ManagerProcedureType value 10 get the date dialog. For
+                               ' ManagerProcedureType.PropertyRealization get the date dialog. For
                                ' the rest, the page receives empty data.
-                               If baseManProc.procedure_id.Equals(DBCommon.GetGuid(CType(10, DBCommon.ManagerProcedureType))) OrElse
-                                  baseManProc.p_parent_id.Equals(DBCommon.GetGuid(CType(10, DBCommon.ManagerProcedureType))) Then
+                               If baseManProc.procedure_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) OrElse
+                                  baseManProc.p_parent_id.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)) Then
                                    ' The resolution date, when present, takes priority over the
                                    ' assignment date passed to the dialog.
                                    Dim assignedDate As DateTime = baseManProc.assigned_manager_date
@@ -658,7 +658,7 @@ Public Class ManagerReportPreviewForm2
                                End If
 
                            Case "OpenContactForm"
-                               Dim lookupForm As New FormLookup(New LookupSettings("Все контрагенты", New LookupFilter() {LFilters.Contacts}, CType(0, TypeLookup)))
+                               Dim lookupForm As New FormLookup(New LookupSettings("Все контрагенты", New LookupFilter() {LFilters.Contacts}, TypeLookup.Lookup))
                                If lookupForm.ShowDialog() = DialogResult.OK AndAlso lookupForm.MyState.SelectItem IsNot Nothing Then
                                    Dim fullName As String = String.Empty
                                    Dim addressText As String = String.Empty

@@ -118,7 +118,7 @@ Namespace ManagerProcedureForms
       Dim _ReportDate = CType(generator.Params, InternalDS.PropsDataTable).FirstOrDefault(Function(row) row.dataname = "reportdate")
       If Not _ReportDate Is Nothing Then
         If generator.DocumentOnDate.HasValue Then
-          _ReportDate.value = Util.GetDate(generator.DocumentOnDate.Value, CType(1, Util.DateFormat))
+          _ReportDate.value = Util.GetDate(generator.DocumentOnDate.Value, Util.DateFormat.Long)
         End If
       End If
 #End Region
@@ -240,13 +240,13 @@ Namespace ManagerProcedureForms
       ' other document.
       Select Case documentId
         Case DBCommon.GetGuid(CType(0, DBCommon.TplDocumentID)), DBCommon.GetGuid(CType(1, DBCommon.TplDocumentID))
-          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(1), CType(0, DBCommon.DBTypeEnum))
+          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(1), DBCommon.DBTypeEnum.Integer)
         Case DBCommon.GetGuid(CType(2, DBCommon.TplDocumentID))
-          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(2), CType(0, DBCommon.DBTypeEnum))
+          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(2), DBCommon.DBTypeEnum.Integer)
         Case DBCommon.GetGuid(CType(3, DBCommon.TplDocumentID))
-          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(3), CType(0, DBCommon.DBTypeEnum))
+          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(3), DBCommon.DBTypeEnum.Integer)
         Case Else
-          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(0), CType(0, DBCommon.DBTypeEnum))
+          DBCommon.SetDbValue(mailOutRow, "type_request", CStr(0), DBCommon.DBTypeEnum.Integer)
       End Select
 
       mailOuts.MailOut.AddMailOutRow(mailOutRow)

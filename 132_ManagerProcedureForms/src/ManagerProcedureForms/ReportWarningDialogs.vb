@@ -10,7 +10,7 @@ Namespace ManagerProcedureForms
 
       Select Case ProcedureType
         ' Procedure type 3 and Discipline procedures never get the initial balance warning.
-        Case CType(3, DBCommon.ManagerProcedureType), DBCommon.ManagerProcedureType.ExternalManagementNew
+        Case DBCommon.ManagerProcedureType.ExternalManagement, DBCommon.ManagerProcedureType.ExternalManagementNew
           Return
 
         Case Else

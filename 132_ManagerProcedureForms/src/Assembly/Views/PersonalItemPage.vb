@@ -216,7 +216,7 @@ Public Class PersonalItemPage
 
             ' Only receivables with status 3 register income; the object name gets a fixed
             ' receivables prefix.
-            If debtItem.AccountsReceivableStatus = CType(3, AccountsReceivableStatuses) Then
+            If debtItem.AccountsReceivableStatus = AccountsReceivableStatuses.Sold Then
                 saleObjectName = "Дебиторская задолженность"
                 If Not String.IsNullOrEmpty(item.Name) Then
                     saleObjectName = saleObjectName & " " & item.Name
@@ -233,7 +233,7 @@ Public Class PersonalItemPage
                 CreateIncomeForIG(debtItem.SaleAmount, item.ItemId.ToString(), hasMortgagee, saleObjectName, saleDocument)
             End If
 
-            If debtItem.AccountsReceivableStatus = CType(4, AccountsReceivableStatuses) Then
+            If debtItem.AccountsReceivableStatus = AccountsReceivableStatuses.OwnedByMortgagee Then
                 DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsDebtorDebtsObjectLeftToMortgageeStatus, Nothing)
             End If
 
@@ -329,7 +329,7 @@ Public Class PersonalItemPage
 
             Dim itemSale = JsonConvert.DeserializeObject(Of DebtorsDebtItem)(updatedItem.ItemInfo)
 
-            If itemSale.AccountsReceivableStatus = CType(4, AccountsReceivableStatuses) Then
+            If itemSale.AccountsReceivableStatus = AccountsReceivableStatuses.OwnedByMortgagee Then
                 Dim appController = DirectCast(AMABaseController.Instance, MainController)
                 appController.DoSendStatisticToDatamart(DMStatisticSections.FormPersonalItemPropsDebtorDebtsObjectLeftToMortgageeStatus, Nothing)
             End If
@@ -401,9 +401,9 @@ Public Class PersonalItemPage
                 ' Result 2 cancels the deletion. Result 1 deletes every linked transaction before
                 ' the item goes. Any other result falls through and deletes only the item.
                 Select Case _formSearchSimple.CustomDialogResult
-                    Case CType(2, FormCustomDialog.CustomDialogResults)
+                    Case FormCustomDialog.CustomDialogResults.Cancel
                         Return False
-                    Case CType(1, FormCustomDialog.CustomDialogResults)
+                    Case FormCustomDialog.CustomDialogResults.SecondButton
                         '2-случай  удаляем объект и доход
                         Dim deleteTransactionsGuid As New List(Of Guid)
                         For Each data As AccountDS.AccountTransactionRow In _accountTransactionsSet.AccountTransaction
@@ -693,7 +693,7 @@ Public Class PersonalItemPage
 
     Public Function GetBanks() As String Implements IExternalPersonalItem.GetBanks
         Dim contacts = ContactBO.GetNotPhysical(Guid.Empty).Contact
-        Dim banks = contacts.Where(Function(c) c.type_id = DBCommon.GetGuid(CType(6, DBCommon.ContactType)))
+        Dim banks = contacts.Where(Function(c) c.type_id = DBCommon.GetGuid(DBCommon.ContactType.Bank))
         Dim result = banks.Select(Function(c) CreditorMapper.BuildBankSearchResult(c))
         Return JsonConvert.SerializeObject(result)
     End Function
