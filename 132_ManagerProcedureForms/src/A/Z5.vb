@@ -12,9 +12,9 @@ Namespace A
             Me.z_executeAction = action
         End Sub
 
-        Public Sub New(action As Action(Of Object), argument As Predicate(Of Object))
+        Public Sub New(action As Action(Of Object), canExecute As Predicate(Of Object))
             Me.New(action)
-            Me.z_canExecuteAction = argument
+            Me.z_canExecuteAction = canExecute
         End Sub
 
 #End Region
