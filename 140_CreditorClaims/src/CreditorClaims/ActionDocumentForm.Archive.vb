@@ -555,7 +555,7 @@ Partial Public Class ActionDocumentForm
             ' keeps the row's mail_id and the placeholder number.
             If documentCount = 1 Then
                 If maxperson <> Guid.Empty Then
-                    Dim dr As New MailRegistryForms.MailPropertiesForm(_managerProcedureId, maxperson, 4, Guid.Empty, False)
+                    Dim dr As New MailRegistryForms.MailPropertiesForm(_managerProcedureId, maxperson, DBCommon.MailTypeEnum.MailOrder, Guid.Empty, False)
                     If dr.ShowDialog(Me) = DialogResult.OK Then
                         maxid = New MailOutResult(pdrow.mail_id, dr.txtMailNumber.Text)
                     Else

@@ -98,23 +98,23 @@ Namespace CreditorClaims
                         Dim docum = DocumentBO.GetById(templateID).Document(0)
                         If Not docum.Ismail_typeNull Then
                             docTypeFrom = docum.mail_type
-                            If docTypeFrom = 0 Then docTypeFrom = 2
+                            If docTypeFrom = DBCommon.MailTypeEnum.Undefined Then docTypeFrom = DBCommon.MailTypeEnum.MailOut
                         End If
 
                         Select Case docTypeFrom
-                            Case 4
+                            Case DBCommon.MailTypeEnum.MailOrder
                                 Dim dsMailOrder = MailOrderBO.GetById(doc.MailOutId)
                                 Dim mailOrderRow = dsMailOrder.MailOrder.FindBymail_id(doc.MailOutId)
                                 Dim mailOrder = dsMailOrder.MailOrder
                                 SetDbValue(mailOrderRow, "original_document_id", FormatGuid(documentGuid), DBTypeEnum.Guid)
                                 MailOrderBO.Update(dsMailOrder)
-                            Case 2
+                            Case DBCommon.MailTypeEnum.MailOut
                                 Dim mailOut = MailOutBO.GetById(doc.MailOutId)
                                 Dim mailOutRow = mailOut.MailOut.FindBymail_id(doc.MailOutId)
                                 Dim mailOutTable = mailOut.MailOut
                                 SetDbValue(mailOutRow, "original_document_id", FormatGuid(documentGuid), DBTypeEnum.Guid)
                                 MailOutBO.Update(mailOut)
-                            Case 5
+                            Case DBCommon.MailTypeEnum.MailOther
                                 Dim dsMailOther = MailOtherBO.GetById(doc.MailOutId)
                                 Dim mailOtherRow = dsMailOther.MailOther.FindBymail_id(doc.MailOutId)
                                 Dim mailOther = dsMailOther.MailOther
@@ -300,22 +300,22 @@ Namespace CreditorClaims
                                 Dim docum = DocumentBO.GetById(templateID).Document(0)
                                 If Not docum.Ismail_typeNull Then
                                     docTypeFrom = docum.mail_type
-                                    If docTypeFrom = 0 Then docTypeFrom = 2
+                                    If docTypeFrom = DBCommon.MailTypeEnum.Undefined Then docTypeFrom = DBCommon.MailTypeEnum.MailOut
                                 End If
                                 Select Case docTypeFrom
-                                    Case 4
+                                    Case DBCommon.MailTypeEnum.MailOrder
                                         Dim mailOrder = MailOrderBO.GetById(planDocId.MailOutId)
                                         Dim mailOrderRow = mailOrder.MailOrder.FindBymail_id(planDocId.MailOutId)
                                         Dim mailOrderTable = mailOrder.MailOrder
                                         SetDbValue(mailOrderRow, "original_document_id", FormatGuid(FollowdocumentGuid), DBTypeEnum.Guid)
                                         MailOrderBO.Update(mailOrder)
-                                    Case 2
+                                    Case DBCommon.MailTypeEnum.MailOut
                                         Dim mailOut = MailOutBO.GetById(planDocId.MailOutId)
                                         Dim mailOutRow = mailOut.MailOut.FindBymail_id(planDocId.MailOutId)
                                         Dim mailOutTable = mailOut.MailOut
                                         SetDbValue(mailOutRow, "original_document_id", FormatGuid(FollowdocumentGuid), DBTypeEnum.Guid)
                                         MailOutBO.Update(mailOut)
-                                    Case 5
+                                    Case DBCommon.MailTypeEnum.MailOther
                                         Dim mailOther = MailOtherBO.GetById(planDocId.MailOutId)
                                         Dim mailOtherRow = mailOther.MailOther.FindBymail_id(planDocId.MailOutId)
                                         Dim mailOtherTable = mailOther.MailOther
@@ -396,15 +396,15 @@ Namespace CreditorClaims
 
         Private Sub SetOriginalDocumentId(ByVal docType As Integer, ByVal mailId As Guid, ByVal archiveId As Guid)
             Select Case docType
-                Case 4
+                Case DBCommon.MailTypeEnum.MailOrder
                     Dim mailOrder = MailOrderBO.GetById(mailId)
                     SetDbValue(mailOrder.MailOrder.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
                     MailOrderBO.Update(mailOrder)
-                Case 2
+                Case DBCommon.MailTypeEnum.MailOut
                     Dim mailOut = MailOutBO.GetById(mailId)
                     SetDbValue(mailOut.MailOut.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
                     MailOutBO.Update(mailOut)
-                Case 5
+                Case DBCommon.MailTypeEnum.MailOther
                     Dim mailOther = MailOtherBO.GetById(mailId)
                     SetDbValue(mailOther.MailOther.FindBymail_id(mailId), "original_document_id", FormatGuid(archiveId), DBTypeEnum.Guid)
                     MailOtherBO.Update(mailOther)

@@ -229,7 +229,7 @@ Public Class MailOrderController
             mailId = CType(AMAState.CurrentRow, MailOrderDS.MailOrderRow).mail_id
         End If
         ' MailOther passes 5 in the third argument; every other argument is the same.
-        Using dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, 4, WorkspaceState.CurrentUser.Id, False)
+        Using dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, DBCommon.MailTypeEnum.MailOrder, WorkspaceState.CurrentUser.Id, False)
             dlg.ShowDialog(AMAState.MainForm)
         End Using
         ' The list reloads whatever the dialog result, so added or edited entries appear.

@@ -226,7 +226,7 @@ Public Class MailOtherController
             mailId = CType(AMAState.CurrentRow, MailOtherDS.MailOtherRow).mail_id
         End If
         ' MailOrder passes 4 in the third argument; every other argument is the same.
-        Using dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, 5, WorkspaceState.CurrentUser.Id, False)
+        Using dlg As MailRegistryForms.MailPropertiesForm = New MailRegistryForms.MailPropertiesForm(AMAState.ManProcId, mailId, DBCommon.MailTypeEnum.MailOther, WorkspaceState.CurrentUser.Id, False)
             dlg.ShowDialog(AMAState.MainForm)
         End Using
         ' The list reloads whatever the dialog result.
