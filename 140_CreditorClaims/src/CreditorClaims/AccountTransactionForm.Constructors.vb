@@ -388,8 +388,8 @@ Partial Public Class AccountTransactionForm
             BindAccountComboBox(cmbDebtorAccountSource, DBCommon.AccountTypeEnum.All, True)
 
             If Settings.Instance.ASaveLog Then _logMessagePrefix = "Создана запись "
-            DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountSource, _manProcId, CType(-1, AccountingGroupsEnum))
-            DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, CType(-1, AccountingGroupsEnum))
+            DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountSource, _manProcId, AccountingGroupsEnum.NotDefined)
+            DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(cmbAccountTarget, _manProcId, AccountingGroupsEnum.NotDefined)
         Else                ' изменение проведенной транзакции
             ' The stored operation is read from the database only when the caller supplied no
             ' rows.

@@ -569,7 +569,7 @@ Namespace CreditorClaims
             'dpTransactionDate
             '
             Me.dpTransactionDate.Anchor = System.Windows.Forms.AnchorStyles.None
-            Me.dpTransactionDate.DateFormat = CType(0, OBVEVO.Common.Util.DateFormat)
+            Me.dpTransactionDate.DateFormat = OBVEVO.Common.Util.DateFormat.Short
             Me.dpTransactionDate.Location = New System.Drawing.Point(255, 32)
             Me.dpTransactionDate.Name = "dpTransactionDate"
             Me.dpTransactionDate.Size = New System.Drawing.Size(16, 16)
@@ -649,7 +649,7 @@ Namespace CreditorClaims
             'dpPaymentDate
             '
             Me.dpPaymentDate.Anchor = System.Windows.Forms.AnchorStyles.None
-            Me.dpPaymentDate.DateFormat = CType(0, OBVEVO.Common.Util.DateFormat)
+            Me.dpPaymentDate.DateFormat = OBVEVO.Common.Util.DateFormat.Short
             Me.dpPaymentDate.Location = New System.Drawing.Point(255, 113)
             Me.dpPaymentDate.Name = "dpPaymentDate"
             Me.dpPaymentDate.Size = New System.Drawing.Size(16, 16)

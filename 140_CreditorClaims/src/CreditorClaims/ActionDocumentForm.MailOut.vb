@@ -88,7 +88,7 @@ Namespace CreditorClaims
         End If
 
         ' Only the date part is kept, so the time of SendDate is dropped.
-        DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, CType(0, Util.DateFormat)), DBCommon.DBTypeEnum.[Date])
+        DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, Util.DateFormat.Short), DBCommon.DBTypeEnum.[Date])
         DBCommon.SetDbValue(dr, "mail_number", MailNumber, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "receipt_date", String.Empty, DBCommon.DBTypeEnum.String)
 
@@ -276,7 +276,7 @@ Namespace CreditorClaims
 
         DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(_managerProcedureId), DBCommon.DBTypeEnum.Guid)
         DBCommon.SetDbValue(dr, "document_name", DocumentName, DBCommon.DBTypeEnum.String)
-        DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, CType(0, Util.DateFormat)), DBCommon.DBTypeEnum.[Date])
+        DBCommon.SetDbValue(dr, "send_date", Util.GetDate(SendDate.Date, Util.DateFormat.Short), DBCommon.DBTypeEnum.[Date])
         DBCommon.SetDbValue(dr, "mail_number", MailNumber.ToString, DBCommon.DBTypeEnum.String)
         DBCommon.SetDbValue(dr, "original_document_id", Util.FormatGuid(originalDocumentId), DBCommon.DBTypeEnum.Guid)
         DBCommon.SetDbValue(dr, "document_type", CInt(DBCommon.OtherDocumentTypeEnum.Correspondence).ToString, DBCommon.DBTypeEnum.Integer)

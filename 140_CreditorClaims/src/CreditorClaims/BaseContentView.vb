@@ -151,7 +151,7 @@ Public MustInherit Class BaseContentView
 
     Private Sub pnlInstructionClick(ByVal sender As Object, ByVal e As SmartItemClickEventArgs) _
     Handles pnlInstruction.Click
-        DMStatisticSender.Instance.SendStatistic("", "", "", CType(280, DMStatisticSections))
+        DMStatisticSender.Instance.SendStatistic("", "", "", DMStatisticSections.InstructionSection)
         Me.Controller.DoCommand("ServiceInstruction")
     End Sub
 

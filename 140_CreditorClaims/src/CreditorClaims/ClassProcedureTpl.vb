@@ -182,7 +182,7 @@ ByVal dificationId As String) As Boolean
             ' The statistic is sent only when a new template is created, not when an existing one
             ' is edited.
             If Id = Guid.Empty Then
-                DoSendStatisticToDatamart(CType(424, Interop.Datamart.DMStatisticSections), Nothing)
+                DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.CreatingCustomProcedureTemplate, Nothing)
             End If
         End If
     End Sub
@@ -325,7 +325,7 @@ Public Class ViewDocumentsController
     End Property
     Public Overrides ReadOnly Property AMAFilterType() As AMAFilterTypes
         Get
-            Return CType(2, AMAFilterTypes)
+            Return AMAFilterTypes.AccountingOutcome
         End Get
     End Property
 End Class

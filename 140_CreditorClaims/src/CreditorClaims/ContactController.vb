@@ -305,9 +305,9 @@ Namespace CreditorClaims
 				' With 3 selected rows, indexes 0 to 2 are filled.
 				Dim array(Me.AMAState.SelectedRows.Count - 1) As GALRIRIX.PrintEnvelope.Data
 				Dim num As Integer = 0
-				' With EnvelopeFrom set to 4 or 5, the debtor's short name is used as the sender.
+				' With EnvelopeFrom set to ManagerDeptor2 or ManagerSRO, the debtor's short name is used as the sender.
 				' Any other value uses the full name.
-				Dim text As String = IIf(Settings.Instance.EnvelopeFrom = CType(4, Settings.EnvelopeFromEnum) OrElse Settings.Instance.EnvelopeFrom = CType(5, Settings.EnvelopeFromEnum), Me.AMAState.DebtorShortName, Me.AMAState.DebtorName).ToString()
+				Dim text As String = IIf(Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ManagerDeptor2 OrElse Settings.Instance.EnvelopeFrom = Settings.EnvelopeFromEnum.ManagerSRO, Me.AMAState.DebtorShortName, Me.AMAState.DebtorName).ToString()
 				For Each contactRow As ContactDS.ContactRow In Me.AMAState.SelectedRows
 					array(num) = EnvelopeBuilder.CreateFromContact(WorkspaceState.CurrentManagerId, Me.AMAState.ProcedureID, text, contactRow, addressKind, Me.AMAState.DebtorID)
 					num += 1

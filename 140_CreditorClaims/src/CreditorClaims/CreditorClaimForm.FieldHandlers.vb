@@ -40,7 +40,7 @@ Partial Public Class CreditorClaimForm
             ' The statistic is sent only if the returned message has a number, or a date other
             ' than Date.MinValue. Saving alone does not send it.
             If Not String.IsNullOrEmpty(result.MessageNumber) OrElse (result.MessageDate.HasValue AndAlso result.MessageDate <> Date.MinValue) Then
-                SendDatamartStatistic(If(isInclusion, CType(444, DMStatisticSections), CType(443, DMStatisticSections)))
+                SendDatamartStatistic(If(isInclusion, DMStatisticSections.FilingEfrsbMessageInclusionClaim, DMStatisticSections.FilingEfrsbMessageReceivingClaim))
             End If
         End If
     End Sub
@@ -515,8 +515,8 @@ Partial Public Class CreditorClaimForm
         End If
 
         Dim contact As ContactDS.ContactRow = ContactBO.GetById(ContactId, Nothing).Contact(0)
-        ' Contacts of type 1 are refused with the message that extracts are for companies only.
-        If contact.type_id = DBCommon.GetGuid(CType(1, DBCommon.ContactType)) Then
+        ' Person contacts are refused with the message that extracts are for companies only.
+        If contact.type_id = DBCommon.GetGuid(DBCommon.ContactType.Person) Then
             Alert.Info(Me, "Выписка из ЕГРЮЛ доступна только для предприятий")
             Return
         End If

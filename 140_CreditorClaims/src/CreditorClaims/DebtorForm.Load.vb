@@ -422,7 +422,7 @@ Partial Public Class DebtorForm
     End Sub
 
     Private Sub SendStatistic310()
-        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(310, DMStatisticSections), Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.SaveNameDeclension, Nothing)
     End Sub
 
     Private Sub ApplyAddressLabels()

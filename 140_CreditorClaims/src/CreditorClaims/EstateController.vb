@@ -490,7 +490,7 @@ Namespace CreditorClaims
 
             UiCommandHelper.ExportHtmlReportToPath(Global.GARTARO.Data.CS.DebitorDebt.Reports.DebtorDebtSummaryTableHtml.DocumentStyles, Global.GARTARO.Data.CS.DebitorDebt.Reports.DebtorDebtSummaryTableHtml.PrepareTable(dsDeptor, dsDeptorsDebt), GetSummaryTableFilename(dsDeptor))
             OBVEVO.Analytics.GoogleAnalytics.Instance.SendAction("Конкурсная масса", "Сводный анализ дебиторской задолженности", "Сводный анализ дебиторской задолженности")
-            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(106, Interop.Datamart.DMStatisticSections), Nothing)
+            CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.KMConsolidatedAnalysisReceiveables, Nothing)
         End Sub
 
         ''' <summary>
@@ -945,15 +945,15 @@ Namespace CreditorClaims
             Public Shared CloneItemToolbar As ActionToolbar = New ActionToolbar("CloneItem", "Клонировать", "TClone.png") With {.IsVisibleText = True}
             Public Shared SplitMassaAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("SplitMassa", "Выделить часть объекта", String.Empty)
             Public Shared ChangeGroupAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action("ChangeGroup", "Изменить группу", String.Empty)
-            Public Shared OtherMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, CType(4, OBVEVO.UIBase.ActionTypes), New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction}) With {.IsVisibleText = True}
+            Public Shared OtherMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction}) With {.IsVisibleText = True}
             Public Shared ImportObjectsAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaObject, "Импорт объектов КМ из MS Excel", String.Empty)
             Public Shared ImportVatAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaNDS, "Импорт НДС из MS Excel", String.Empty)
             Public Shared ImportCashAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaCash, "Импорт денежных средств из MS Excel", String.Empty)
             Public Shared ImportDebtAction As OBVEVO.UIBase.Action = New OBVEVO.UIBase.Action(Global.GARTARO.Common.CS.AppMenuCommands.Import.UniversalFromExcel.MassaDeptorsDebt, "Импорт дебиторской задолженности из MS Excel", String.Empty)
 
-            Public Shared DeleteMenuToolbar As ActionToolbar = New ActionToolbar("DeleteMenu", "Удалить", "TDelete.png", CType(4, OBVEVO.UIBase.ActionTypes), New OBVEVO.UIBase.Action() {DeleteCustomItemAction, DeleteCustomGroupAction}) With {.IsVisibleText = True}
+            Public Shared DeleteMenuToolbar As ActionToolbar = New ActionToolbar("DeleteMenu", "Удалить", "TDelete.png", OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {DeleteCustomItemAction, DeleteCustomGroupAction}) With {.IsVisibleText = True}
             Public Shared ExposureToolbar As ActionToolbar = New ActionToolbar("Exposure", "Подготовить к торгам") With {.IsAdd = True, .IsPrintPlus = False, .IsVisibleText = True, .ToolTipText = "Размещение данных на Витрине LORDATEC для подготовки КМ к торгам"}
-            Public Shared ImportMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, CType(4, OBVEVO.UIBase.ActionTypes), New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction, ImportObjectsAction, ImportVatAction, ImportCashAction, ImportDebtAction}) With {.IsVisibleText = True}
+            Public Shared ImportMenuToolbar As ActionToolbar = New ActionToolbar("OtherMenu", "Ещё", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, New OBVEVO.UIBase.Action() {SplitMassaAction, ChangeGroupAction, ImportObjectsAction, ImportVatAction, ImportCashAction, ImportDebtAction}) With {.IsVisibleText = True}
         End Class
 
     End Class

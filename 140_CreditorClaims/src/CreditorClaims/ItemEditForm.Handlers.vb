@@ -457,7 +457,7 @@ Partial Public Class ItemEditForm
     ''' </summary>
     Private Sub OnReasonForExclusionClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles linkReasonForExclusion.LinkClicked
         Dim reason As String = String.Empty
-        SendStatistic(CType(284, Interop.Datamart.DMStatisticSections))
+        SendStatistic(Interop.Datamart.DMStatisticSections.ReasonExcludedFromKM)
         ' The exclusion reason column may be null. Reading it without this check would throw, so
         ' the dialog starts empty in that case.
         If Not ItemListRow.Isreason_for_exclusionNull() Then
@@ -485,7 +485,7 @@ Partial Public Class ItemEditForm
     ''' The statistic is sent before the help page is opened.
     ''' </summary>
     Private Sub OnInstructionLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs) Handles lnkInstruction.LinkClicked
-        SendStatistic(CType(281, Interop.Datamart.DMStatisticSections))
+        SendStatistic(Interop.Datamart.DMStatisticSections.InstructionBidding)
         ' Process.Start with a URL hands it to the shell, which opens it in the default browser.
         Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(40))
 

@@ -59,31 +59,31 @@ Partial Public Class ManagerProcedureForm
         Dim str As String = "Сведения для отображения в отчете управляющего в разделе ""Иные сведения о "
 
         Select Case _procedureId
-            Case DBCommon.GetGuid(CType(2, DBCommon.ManagerProcedureType)), _
-                 DBCommon.GetGuid(CType(6, DBCommon.ManagerProcedureType)), _
-                 DBCommon.GetGuid(CType(4, DBCommon.ManagerProcedureType)), DBCommon.GetGuid(CType(8, DBCommon.ManagerProcedureType)) 'процедура конк. произ-ва
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedings), _
+                 DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew), _
+                 DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtor), DBCommon.GetGuid(DBCommon.ManagerProcedureType.AbsentDebtorNew) 'процедура конк. произ-ва
 
                 str += "ходе конкурсного производства"":"
 
-            Case DBCommon.GetGuid(CType(1, DBCommon.ManagerProcedureType)), DBCommon.GetGuid(CType(5, DBCommon.ManagerProcedureType)) 'процедура наблюдения
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.Observation), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ObservationNew) 'процедура наблюдения
 
                 str += "ходе процедуры наблюдения"":"
 
 
-            Case DBCommon.GetGuid(CType(3, DBCommon.ManagerProcedureType)), DBCommon.GetGuid(CType(7, DBCommon.ManagerProcedureType))
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement), DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)
 
 
                 str += "ходе внешнего управления"":"
 
-            Case DBCommon.GetGuid(CType(9, DBCommon.ManagerProcedureType))
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DebtRestructuring)
 
                 str += "ходе проведения процедуры реструктуризации долгов"":"
 
-            Case DBCommon.GetGuid(CType(10, DBCommon.ManagerProcedureType))
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
                 str += "ходе проведения процедуры реализации имущества должника"":"
 
-            Case DBCommon.GetGuid(CType(11, DBCommon.ManagerProcedureType))
+            Case DBCommon.GetGuid(DBCommon.ManagerProcedureType.DeceasedDebtor)
 
                 str += "ходе проведения процедуры реализации имущества должника"":"
         End Select

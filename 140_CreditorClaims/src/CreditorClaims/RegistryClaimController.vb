@@ -441,7 +441,7 @@ Namespace CreditorClaims
 
             ' Exact type comparison, so a row of a derived type matches no branch.
             If rowType Is GetType(CreditorRegistryDS.CreditorClaimRow) Then
-                nmf = nmf & "требования " & StringUtils.CreditorQueueName2(CByte(record.Item("_queue")), CByte(record.Item("_part")), False, CType(1, OBVEVO.Domain.Declension.Padezh))
+                nmf = nmf & "требования " & StringUtils.CreditorQueueName2(CByte(record.Item("_queue")), CByte(record.Item("_part")), False, OBVEVO.Domain.Declension.Padezh.Genitive)
                 If Not record.IsNull("claim_date") Then
                     ftq = String.Format("Требование кредитора {0}, дата возникновения: {1}, размер: {2}", record.Item("_name"), record.Item("claim_date").ToShortDateString(), record.Item("claim_sum"))
                 Else

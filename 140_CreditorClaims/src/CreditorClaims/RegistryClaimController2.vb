@@ -552,7 +552,7 @@ Namespace CreditorClaims
             Dim msg As String = "Удалена запись Требование " &
                                 StringUtils.CreditorQueueName2(ClaimRow._queue, ClaimRow._part,
                                                                AMAState.IsBuilderDeptor,
-                                                               CType(1, OBVEVO.Domain.Declension.Padezh))
+                                                               OBVEVO.Domain.Declension.Padezh.Genitive)
             ' Adds the part number after the queue name only when the row has a part.
             If ClaimRow.Is_partNull = False Then _
                 msg &= ClaimRow._part & " части"
@@ -797,9 +797,9 @@ Namespace CreditorClaims
             If Alert.YesNo(AMAState.MainForm, msg) Then
                 CreditorClaimBO.MoveToFirstQueue(ClaimRow)
                 GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
-                ' Statistic section 152 is sent once per move, regardless of how many co-creditor
+                ' The MoveCreditorClaimToAnotherQueueWithoutDocument statistic is sent once per move, regardless of how many co-creditor
                 ' rows follow.
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
                 If ClaimRow.Isclaim_group_idNull = False Then
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
@@ -831,7 +831,7 @@ Namespace CreditorClaims
             If Alert.YesNo(AMAState.MainForm, msg) Then
                 CreditorClaimBO.MoveToSecondQueue(ClaimRow)
                 GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
-                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
                 If ClaimRow.Isclaim_group_idNull = False Then
                     With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                         For Each associRow As CreditorClaimRow In .CreditorClaim
@@ -934,7 +934,7 @@ Namespace CreditorClaims
                                                              child_registry_number,
                                                              child_claim_id0)
                     GARTARO.AutomationEFRSB.Controllers.EfrsbDemandController.CreateEfrsbDemandIfNotExist(AMAState.ManProcId, AMAState.DebtorID, ClaimRow)
-                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(152, DMStatisticSections), Nothing)
+                    CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueueWithoutDocument, Nothing)
                     If ClaimRow.Isclaim_group_idNull = False Then
                         With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id, ClaimRow.claim_id)
                             ' By the time this is asked, the main row has already been moved.
@@ -1037,7 +1037,7 @@ Namespace CreditorClaims
                                                                                 frm0.MoveReason, frm0.IncludeDateReason, queue,
                                                                                 part, account_recording_id,
                                                                                 child_registry_number, child_claim_id0)
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(153, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.MoveCreditorClaimToAnotherQueue, Nothing)
                         If ClaimRow.Isclaim_group_idNull = False Then
                             With CreditorClaimBO.GetByClaimGroupIdWithoutCurrent(ClaimRow.claim_group_id,
                                                                                  ClaimRow.claim_id)
@@ -1144,17 +1144,17 @@ Namespace CreditorClaims
             Select Case columnName
                 Case "_inn"
                     ' Usage is reported only when a column that was hidden at load is saved as
-                    ' visible. All three columns report section 352.
+                    ' visible. All three columns report FormGridDebtorAdditionalInfoChecked.
                     If Not innColumnShown AndAlso visible Then
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormGridDebtorAdditionalInfoChecked, Nothing)
                     End If
                 Case "_ogrn"
                     If Not ogrnColumnShown AndAlso visible Then
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormGridDebtorAdditionalInfoChecked, Nothing)
                     End If
                 Case "_bank_details"
                     If Not bankDetailsColumnShown AndAlso visible Then
-                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(352, DMStatisticSections), Nothing)
+                        CType(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormGridDebtorAdditionalInfoChecked, Nothing)
                     End If
             End Select
         End Sub

@@ -317,7 +317,7 @@ Public Class TemplateController
             Me.ParentControl.Cursor = Cursors.Default
         End Try
         ' This runs after the Try, so the statistic is sent even when Explorer failed to start.
-        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId, CType(317, DMStatisticSections), Nothing)
+        DMStatisticSender.Instance.SendStatisticByManprocId(DB.g_Connection, DirectCast(AMABaseController.Instance, MainController).AMAState.ManProcId, DMStatisticSections.OpenUserTemplateFolder, Nothing)
     End Sub
 
     ''' <summary>
@@ -326,7 +326,7 @@ Public Class TemplateController
     Public Sub ShowTemplateEditor(ByVal request As DocumentTemplateForm.TemplateRequest)
         ' A statistic is sent only when creating a new template, and it is sent before the dialog
         ' is shown, even if the user then cancels.
-        If request.Mode = DocumentTemplateForm.TemplateMode.NewTemplate Then DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(CType(241, DMStatisticSections), Nothing)
+        If request.Mode = DocumentTemplateForm.TemplateMode.NewTemplate Then DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.FormActionTemplateCreateTemplate, Nothing)
         Dim dlg As New DocumentTemplateForm(request)
         If dlg.ShowDialog() = DialogResult.OK Then
             ' The list is reloaded before the record is read back for logging.

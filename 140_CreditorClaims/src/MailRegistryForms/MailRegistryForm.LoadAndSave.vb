@@ -674,13 +674,13 @@ Namespace MailRegistryForms
                 DBCommon.SetDbValue(_currentRegistryRow, "mail_count", CStr(mailCount.Count), DBCommon.DBTypeEnum.String)
                 DBCommon.SetDbValue(_currentRegistryRow, "type_notification", GetNoticeTypeValue())
                 DBCommon.SetDbValue(_currentRegistryRow, "type_payment", cmbTypePayment.SelectedValue.ToString)
-                DBCommon.SetDbValue(_currentRegistryRow, "no_return", CStr(CShort(GetNoReturnValue())), CType(11, DBCommon.DBTypeEnum))
+                DBCommon.SetDbValue(_currentRegistryRow, "no_return", CStr(CShort(GetNoReturnValue())), DBCommon.DBTypeEnum.SmallInt)
 
                 ' The payment type becomes the default for the next registry.
                 Settings.Instance.AMailRegistryTypePayment = _currentRegistryRow.type_payment
 
                 Dim mailType As PostalMailHelper.MailCategory = GetSelectedMailType()
-                DBCommon.SetDbValue(_currentRegistryRow, NameOf(_currentRegistryRow.mail_type), CStr(CShort(mailType)), CType(11, DBCommon.DBTypeEnum))
+                DBCommon.SetDbValue(_currentRegistryRow, NameOf(_currentRegistryRow.mail_type), CStr(CShort(mailType)), DBCommon.DBTypeEnum.SmallInt)
 
                 ' "MULTIPLE" stores a null envelope type and leaves the saved default unchanged.
                 If cmbTypeEnvelope.SelectedValue <> "MULTIPLE" Then
