@@ -90,10 +90,10 @@ Public Class AccountingController
 
 #Region "Commands"
 
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
         Dim CurrentProcSelected = Me.AMAState.IsProcedureSelected
 
-        Select Case dificationId
+        Select Case command
             Case "AccountTransactionProps"
                 Return CurrentProcSelected AndAlso Me.AMAState.IsSingle
             Case "AccountTransactionCopy"
@@ -125,18 +125,18 @@ Public Class AccountingController
                 ' The advance report is hidden in the Lite edition.
                 Return CurrentProcSelected AndAlso IsFullVersion()
             Case Else
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
     End Function
 
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
         ' Ids of the form "Account.<guid>" come from AccountActions. Such an item is checked when
         ' its GUID equals the current account filter.
-        If dificationId.IndexOf("Account.") = 0 Then
-            Return AccountingViewState.AccountingAccount = Util.ParseGuid(dificationId.Substring("Account.".Length))
+        If command.IndexOf("Account.") = 0 Then
+            Return AccountingViewState.AccountingAccount = Util.ParseGuid(command.Substring("Account.".Length))
         End If
 
-        Select Case dificationId
+        Select Case command
             Case "AccountingIncomeSection"
                 Return Me.AMAState.AccountingSummarySectionKey = "AccountingIncomeSection"
             Case "AccountingOutcomeSection"
@@ -149,28 +149,28 @@ Public Class AccountingController
                 ' "All accounts" means no filter, stored as Guid.Empty.
                 Return AccountingViewState.AccountingAccount = Guid.Empty
             Case Else
-                Return MyBase.CheckedCommand(dificationId)
+                Return MyBase.CheckedCommand(command)
         End Select
     End Function
 
     ''' <summary>
     ''' Выполнение команды
     ''' </summary>
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
+    Public Overrides Sub DoCommand(ByVal command As String)
         ' Disabled commands are ignored, and this includes "DClick" and "BEnter", whose state
         ' comes from the base class.
-        If EnabledCommand(dificationId) Then
+        If EnabledCommand(command) Then
             ' The wait cursor is reset in Finally, even on error. A nested DoCommand("Refresh")
             ' also resets it before the outer command finishes. Errors are shown, not rethrown.
             GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
                 ' Exit Sub still runs the Finally block.
-                If dificationId.IndexOf("Account.") = 0 Then
-                    DocCommandsAccountAll(Util.ParseGuid(dificationId.Substring("Account.".Length)))
+                If command.IndexOf("Account.") = 0 Then
+                    DocCommandsAccountAll(Util.ParseGuid(command.Substring("Account.".Length)))
                     Exit Sub
                 End If
 
-                Select Case dificationId
+                Select Case command
                     Case "ServiceInstruction"
                         System.Diagnostics.Process.Start(InstructionUrlHelper.GetUrl(InstructionUrlIds.DocCommandsAccountTransactionEdit))
                     Case "NewAccountTransactionPostOutcome"
@@ -227,7 +227,7 @@ Public Class AccountingController
                     Case "PrintConsentIssuanceFundsDebtorFromMainAccount"
                         DocCommandsPrintConsentIssuanceFundsDebtorFromMainAccount()
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)

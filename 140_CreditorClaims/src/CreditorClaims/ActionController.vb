@@ -68,9 +68,9 @@ Namespace CreditorClaims
         ''' IDs not listed here, including "BInsert", "DClick" and "BEnter", take their enablement
         ''' from the base class. DoCommand still handles them locally once the base enables them.
         ''' </summary>
-        Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+        Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
             Dim guARet As Boolean = True
-            Select dificationId
+            Select command
                 Case "NewAction"
                     guARet = AMAState.IsProcedureSelected
                 Case "DeleteAction"
@@ -98,23 +98,23 @@ Namespace CreditorClaims
                     ' rows without the custom flag never enable deletion.
                     guARet = CustomDocuments.Count > 0
                 Case Else
-                    Return MyBase.EnabledCommand(dificationId)
+                    Return MyBase.EnabledCommand(command)
             End Select
 
             Return guARet
         End Function
 
-        Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
-            Return MyBase.CheckedCommand(dificationId)
+        Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
+            Return MyBase.CheckedCommand(command)
         End Function
 
-        Public Overrides Sub DoCommand(ByVal dificationId As String)
+        Public Overrides Sub DoCommand(ByVal command As String)
             ' Every command is checked again here, so a disabled command is ignored even when it
             ' is invoked directly.
-            If EnabledCommand(dificationId) Then
+            If EnabledCommand(command) Then
                 OBVEVO.Common.GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
                 Try
-                    Select Case dificationId
+                    Select Case command
                         Case "ServiceInstruction"
                             ' Exit Sub still runs the Finally block, so the cursor is restored.
                             System.Diagnostics.Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.ЭтапProcessWork))
@@ -141,7 +141,7 @@ Namespace CreditorClaims
                         Case "PrintBuildingRegistry"
                             DoPrintBuildingRegistry()
                         Case Else
-                            MyBase.DoCommand(dificationId)
+                            MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex)

@@ -26,8 +26,8 @@ Public Class CardListController
         End Get
     End Property
 
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
-        Select Case dificationId
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
+        Select Case command
             ' Enabled either for a current card with no multi-selection, or for exactly one
             ' selected row.
             Case "CardProperties", "DClick", "BEnter" : Return ((MyState.CurrentCard IsNot Nothing) And (MyState.SelectedRows.Count = 0)) Or (MyState.SelectedRows.Count = 1)
@@ -38,17 +38,17 @@ Public Class CardListController
             ' The plural commands need more than one selected row; a single row uses the singular
             ' commands.
             Case "DeleteCards", "BlockCards" : Return (MyState.SelectedRows.Count > 1)
-            Case Else : Return MyBase.EnabledCommand(dificationId)
+            Case Else : Return MyBase.EnabledCommand(command)
         End Select
     End Function
 
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
+    Public Overrides Sub DoCommand(ByVal command As String)
         ' Commands not listed in EnabledCommand, such as NewCard, Refresh and Resize, run only if
         ' the base class enables them.
-        If EnabledCommand(dificationId) = True Then
+        If EnabledCommand(command) = True Then
             ParentControl.Cursor = Cursors.WaitCursor
             Try
-                Select Case dificationId
+                Select Case command
                     Case "NewCard", "BInsert" : CreateNewCard()
                     Case "CardProperties", "DClick", "BEnter" : EditCurrentCard()
                     Case "DeleteCard", "DeleteCards", "BDelete" : DeleteSelectedCards()
@@ -57,7 +57,7 @@ Public Class CardListController
                     Case "Refresh" : ParentControl.LoadCardData()
                     Case "PrintTransferCertificate" : DoPrintTransferCertificate()
                     Case "RClick" : Call New OBVEVO.UIBase.PopupMenuHelper(CommandActions, Me, New OBVEVO.UIBase.IconList().GetType()).ShowPopupMenu()
-                    Case Else : MyBase.DoCommand(dificationId)
+                    Case Else : MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 OBVEVO.Common.Alert.ShowErrorBox(ex)

@@ -80,9 +80,9 @@ Public Class ProcedureTemplateController2 : Inherits GridViewBase
         _ProcedureTplController = New ProcedureTemplateController2(ueInfoText)
     End Sub
     Public Overrides Function EnabledCommand( _
-ByVal dificationId As String) As Boolean
+ByVal command As String) As Boolean
         Dim result As Boolean = True
-        Select Case dificationId
+        Select Case command
             Case "EditTplProcedure", "DClick", "BEnter"
                 ' Editing needs exactly one selected row and the same IsCanDelProcTpl permission
                 ' as deleting.
@@ -92,23 +92,23 @@ ByVal dificationId As String) As Boolean
             Case Else
                 ' Unknown ids go to the base class, including "Refresh" when DoCommand is called
                 ' with it.
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
         Return result
     End Function
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
 
        
 
-        Return MyBase.CheckedCommand(dificationId)
+        Return MyBase.CheckedCommand(command)
     End Function
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
+    Public Overrides Sub DoCommand(ByVal command As String)
         ' A disabled command is dropped without any message.
-        If EnabledCommand(dificationId) Then
+        If EnabledCommand(command) Then
             OBVEVO.Common.GAppContext.Instance.MainForm.Cursor = System.Windows.Forms.Cursors.WaitCursor
             Try
 
-                Select Case dificationId
+                Select Case command
                     Case "EditTplProcedure", "DClick", "BEnter"
                         EditTemplateProcedure()
                     Case "DeleteTplProcedure", "BDelete"
@@ -119,7 +119,7 @@ ByVal dificationId As String) As Boolean
                     ' never reaches the base class.
                     Case "CreateSectionMenu"
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
 
             Catch e As Exception

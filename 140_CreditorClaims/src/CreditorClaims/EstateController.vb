@@ -60,9 +60,9 @@ Namespace CreditorClaims
         ''' base class, which does not apply that requirement here. The delete and print commands
         ''' test the current row in single mode and only "has a selection" in multi mode.
         ''' </summary>
-        Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+        Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
             Dim flg As Boolean = AMAState.IsProcedureSelected
-            Select Case dificationId
+            Select Case command
                 Case "ShowItemProps"
                     flg = flg AndAlso AMAState.IsSingle
                 Case "ShowGroupProps"
@@ -101,13 +101,13 @@ Namespace CreditorClaims
                         flg = flg AndAlso AMAState.IsHasSelection
                     End If
                 Case Else
-                    Return MyBase.EnabledCommand(dificationId)
+                    Return MyBase.EnabledCommand(command)
             End Select
             Return flg
         End Function
 
-        Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
-            Return MyBase.CheckedCommand(dificationId)
+        Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
+            Return MyBase.CheckedCommand(command)
         End Function
 
         ''' <summary>
@@ -115,11 +115,11 @@ Namespace CreditorClaims
         ''' shown to the user and swallowed, and the wait cursor is reset to Default even after a
         ''' failure.
         ''' </summary>
-        Public Overrides Sub DoCommand(ByVal dificationId As String)
-            If EnabledCommand(dificationId) Then
+        Public Overrides Sub DoCommand(ByVal command As String)
+            If EnabledCommand(command) Then
                 GAppContext.Instance.MainForm.Cursor = System.Windows.Forms.Cursors.WaitCursor
                 Try
-                    Select Case dificationId
+                    Select Case command
                         Case "ServiceInstruction"
                             Dim url = Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.МассаВсе)
                             Process.Start(url)
@@ -154,7 +154,7 @@ Namespace CreditorClaims
                         Case "CloneItem"
                             CloneItem()
                         Case Else
-                            MyBase.DoCommand(dificationId)
+                            MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex)
@@ -164,7 +164,7 @@ Namespace CreditorClaims
             Else
                 ' Print is the only disabled command that tells the user why; every other disabled
                 ' command is ignored silently.
-                If dificationId = "Print" Then
+                If command = "Print" Then
                     Alert.Warning(Nothing, "Выберите объекты для печати")
                 End If
             End If

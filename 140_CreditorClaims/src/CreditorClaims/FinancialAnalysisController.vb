@@ -49,32 +49,32 @@ Public Class FinancialAnalysisController
     ''' <summary>
     ''' Доступность команды
     ''' </summary>
-    ''' <param name="dificationId">Идентификан иция действия</param>
+    ''' <param name="command">Идентификан иция действия</param>
     ''' <returns>1 - Команда доступна, 0 - Команда не доступна</returns>
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
-        Select Case dificationId
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
+        Select Case command
             Case Else
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
     End Function
 
-    ''' <param name="dificationId">Идентификан иция действия</param>
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
-        Return MyBase.CheckedCommand(dificationId)
+    ''' <param name="command">Идентификан иция действия</param>
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
+        Return MyBase.CheckedCommand(command)
     End Function
 
-    ''' <param name="dificationId">Идентификан иция действия</param>
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
+    ''' <param name="command">Идентификан иция действия</param>
+    Public Overrides Sub DoCommand(ByVal command As String)
         ' EnabledCommand defers every id to the base class, so the base decides which commands are
         ' ignored here.
-        If Not EnabledCommand(dificationId) Then
+        If Not EnabledCommand(command) Then
             Return
         End If
         ' The Finally block always restores the cursor, even when a command throws. Exceptions end
         ' in an error box and are not rethrown.
         GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
         Try
-            Select Case dificationId
+            Select Case command
                 Case "ServiceInstruction"
                     System.Diagnostics.Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.ProcedureAction))
                 ' Several command ids lead to the same handler, so each alias must stay listed in
@@ -99,10 +99,10 @@ Public Class FinancialAnalysisController
                     If AMAState.IsPhysicalDeptor Then
                         MyBase.DoCommand("ActionSection")
                     Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                     End If
                 Case Else
-                    MyBase.DoCommand(dificationId)
+                    MyBase.DoCommand(command)
             End Select
         Catch ex As Exception
             Alert.ShowErrorBox(ex)

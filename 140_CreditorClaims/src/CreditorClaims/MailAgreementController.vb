@@ -51,9 +51,9 @@ Namespace CreditorClaims
         ''' Every command here needs a selected procedure. Unknown ids are decided by the base
         ''' class, not by this procedure check.
         ''' </summary>
-        Public Overrides Function EnabledCommand(dificationId As String) As Boolean
+        Public Overrides Function EnabledCommand(command As String) As Boolean
             Dim enabled As Boolean = AMAState.IsProcedureSelected
-            Select Case dificationId
+            Select Case command
                 Case MailCommands.NewMail, MailCommands.FilterMail
                     ' enabled
                 Case MailCommands.ShowMailProps
@@ -71,28 +71,28 @@ Namespace CreditorClaims
 
 
                 Case Else
-                    Return MyBase.EnabledCommand(dificationId)
+                    Return MyBase.EnabledCommand(command)
             End Select
             Return enabled
         End Function
 
-        Public Overrides Function CheckedCommand(dificationId As String) As Boolean
-            Select Case dificationId
+        Public Overrides Function CheckedCommand(command As String) As Boolean
+            Select Case command
                 Case Else
-                    Return MyBase.CheckedCommand(dificationId)
+                    Return MyBase.CheckedCommand(command)
             End Select
         End Function
 
-        Public Overrides Sub DoCommand(dificationId As String)
+        Public Overrides Sub DoCommand(command As String)
             ' A disabled command is ignored without a message. The Finally block restores the
             ' cursor even when the base handler throws, and errors are shown, not rethrown.
-            If EnabledCommand(dificationId) Then
+            If EnabledCommand(command) Then
                 AMAState.MainForm.Cursor = Cursors.WaitCursor
                 Try
-                    Select Case dificationId
+                    Select Case command
 
                         Case Else
-                            MyBase.DoCommand(dificationId)
+                            MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex)

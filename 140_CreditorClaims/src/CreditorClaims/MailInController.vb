@@ -144,9 +144,9 @@ Public Class MailInController
 
 #Region "Методы"
 
-    Public Overrides Function EnabledCommand(dificationId As String) As Boolean
+    Public Overrides Function EnabledCommand(command As String) As Boolean
         Dim flag As Boolean = AMAState.IsProcedureSelected
-        Select Case dificationId
+        Select Case command
             Case "NewMail" ' Зарегистрировать входящее
             Case "FilterMail" ' Фильтр
             Case "ShowMailProps" ' Просмотр / Изменение свойств
@@ -167,23 +167,23 @@ Public Class MailInController
             Case Else
                 ' Ids not listed here are decided by the base controller. Listed ids without extra
                 ' conditions need only a selected procedure.
-                EnabledCommand = MyBase.EnabledCommand(dificationId)
+                EnabledCommand = MyBase.EnabledCommand(command)
                 Exit Function
         End Select
         EnabledCommand = flag
     End Function
 
-    Public Overrides Sub DoCommand(dificationId As String)
-        If EnabledCommand(dificationId) Then
+    Public Overrides Sub DoCommand(command As String)
+        If EnabledCommand(command) Then
             GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
                 ' AddMark
-                If dificationId.StartsWith("AddMark") Then
-                    DoAddMark(dificationId.Replace("AddMark", String.Empty))
+                If command.StartsWith("AddMark") Then
+                    DoAddMark(command.Replace("AddMark", String.Empty))
                     ' Exit Sub inside Try still runs Finally, so the cursor is restored.
                     Exit Sub
                 End If
-                Select Case dificationId
+                Select Case command
                     Case "CopyMail" ' Добавить / Копия записи
                         DoCopyMail()
                     Case "ExportExcel"
@@ -193,7 +193,7 @@ Public Class MailInController
                     Case "EditMark"
                         DoEditMark()
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)

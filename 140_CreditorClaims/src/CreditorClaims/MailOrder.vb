@@ -153,9 +153,9 @@ Public Class MailOrderController
     ''' Every command listed here needs a selected procedure. Unlisted commands go to the base class
     ''' and skip this check.
     ''' </summary>
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
         Dim enabled As Boolean = AMAState.IsProcedureSelected
-        Select Case dificationId
+        Select Case command
             Case "NewMail", "FilterMail"
                 enabled = enabled
             Case "ShowMailProps"
@@ -169,14 +169,14 @@ Public Class MailOrderController
                 ' Building a mail registry is never offered for this register.
                 enabled = False
             Case Else
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
         Return enabled
     End Function
 
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
         Dim fasle As Boolean
-        fasle = MyBase.CheckedCommand(dificationId)
+        fasle = MyBase.CheckedCommand(command)
         Return fasle
     End Function
 
@@ -184,13 +184,13 @@ Public Class MailOrderController
     ''' Only enabled commands run, and every one is passed to the base. The Finally block resets the
     ''' wait cursor even when a command throws. Exceptions are shown to the user and not rethrown.
     ''' </summary>
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
-        If EnabledCommand(dificationId) Then
+    Public Overrides Sub DoCommand(ByVal command As String)
+        If EnabledCommand(command) Then
             GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
-                Select Case dificationId
+                Select Case command
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)

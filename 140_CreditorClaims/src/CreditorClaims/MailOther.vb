@@ -150,10 +150,10 @@ Public Class MailOtherController
     ''' Every command listed here needs a selected procedure. Unlisted commands are decided by the
     ''' base class alone.
     ''' </summary>
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
         Dim enabled As Boolean = AMAState.IsProcedureSelected
 
-        Select Case dificationId
+        Select Case command
             Case "NewMail", "FilterMail"
                 enabled = enabled
             Case "ShowMailProps"
@@ -167,14 +167,14 @@ Public Class MailOtherController
                 ' Building a mail registry is never offered for this register.
                 enabled = False
             Case Else
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
         Return enabled
     End Function
 
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
         Dim fasle As Boolean
-        fasle = MyBase.CheckedCommand(dificationId)
+        fasle = MyBase.CheckedCommand(command)
         Return fasle
     End Function
 
@@ -182,13 +182,13 @@ Public Class MailOtherController
     ''' The wait cursor is reset in Finally even on error. Exceptions end in an error box rather
     ''' than propagating.
     ''' </summary>
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
-        If EnabledCommand(dificationId) Then
+    Public Overrides Sub DoCommand(ByVal command As String)
+        If EnabledCommand(command) Then
             GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
             Try
-                Select Case dificationId
+                Select Case command
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)

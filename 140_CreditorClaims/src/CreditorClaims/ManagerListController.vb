@@ -44,20 +44,20 @@ Public Class ManagerListController
     ''' Delete and properties need a selected row. DoCommand checks this first, so with no selection
     ''' these commands are ignored.
     ''' </summary>
-    Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
-        Select Case dificationId
+    Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
+        Select Case command
             Case CommandNames.DeleteManagerCommand, "BDelete", CommandNames.ManagerPropertiesCommand
                 Return ManagerListState.IsSelected
             Case Else
-                Return MyBase.EnabledCommand(dificationId)
+                Return MyBase.EnabledCommand(command)
         End Select
     End Function
 
     ''' <summary>
     ''' "Group by SRO" shows as checked only when the first group template groups on "memberof".
     ''' </summary>
-    Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
-        Select Case dificationId
+    Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
+        Select Case command
             Case CommandNames.GroupBySroCommand
                 If ParentControl.ManagerList.Grid.GroupTemplates.Count = 0 Then
                     Return False
@@ -84,12 +84,12 @@ Public Class ManagerListController
     ''' The wait cursor is reset in Finally, so it comes back even after an error. Errors are shown
     ''' in an error box and not passed on to the caller.
     ''' </summary>
-    Public Overrides Sub DoCommand(ByVal dificationId As String)
-        _DificationId = dificationId
-        If EnabledCommand(dificationId) Then
+    Public Overrides Sub DoCommand(ByVal command As String)
+        _DificationId = command
+        If EnabledCommand(command) Then
             ParentControl.Cursor = Cursors.WaitCursor
             Try
-                Select Case dificationId
+                Select Case command
                     ' Double click, Enter and the properties command all open the selected
                     ' manager.
                     Case "DClick", "BEnter", CommandNames.ManagerPropertiesCommand
@@ -110,7 +110,7 @@ Public Class ManagerListController
                     Case "GridReport"
                         BuildReport()
                     Case Else
-                        MyBase.DoCommand(dificationId)
+                        MyBase.DoCommand(command)
                 End Select
             Catch ex As Exception
                 Alert.ShowErrorBox(ex)

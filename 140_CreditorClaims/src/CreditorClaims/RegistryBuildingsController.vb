@@ -44,15 +44,15 @@ Namespace CreditorClaims
         ''' Listed ids without a condition are enabled whenever IsBuilderDeptor holds. Other ids
         ''' skip that check.
         ''' </summary>
-        Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+        Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
             Dim enabled As Boolean = AMAState.IsBuilderDeptor
 
-            Select Case dificationId
+            Select Case command
                 Case "ShowArch" : enabled = enabled AndAlso Not Settings.Instance.ARegistryBShowArch
                 Case "HideArch" : enabled = enabled AndAlso Settings.Instance.ARegistryBShowArch
                 Case "PrintRegistryBuildings", "GridSettingsMenu", "ImportFromClipboard", "OpenImportTemplate"
                 Case Else
-                    Return MyBase.EnabledCommand(dificationId)
+                    Return MyBase.EnabledCommand(command)
             End Select
             Return enabled
         End Function
@@ -61,8 +61,8 @@ Namespace CreditorClaims
         ''' Only the section whose key equals AMAState.RegistryClaimBuildingsSectionKey is checked.
         ''' ShowArch and HideArch are always opposite.
         ''' </summary>
-        Public Overrides Function CheckedCommand(ByVal dificationId As String) As Boolean
-            Select Case dificationId
+        Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
+            Select Case command
                 Case "RegistryObjectBuildingsSection"
                     Return AMAState.RegistryClaimBuildingsSectionKey = "RegistryObjectBuildingsSection"
                 Case "RegistryClaimBuildingsSection"
@@ -74,7 +74,7 @@ Namespace CreditorClaims
                 Case "HideArch"
                     Return Not Settings.Instance.ARegistryBShowArch
                 Case Else
-                    Return MyBase.CheckedCommand(dificationId)
+                    Return MyBase.CheckedCommand(command)
             End Select
         End Function
 
@@ -82,12 +82,12 @@ Namespace CreditorClaims
         ''' The id is checked by the virtual EnabledCommand, so a derived override decides for ids
         ''' passed down from it.
         ''' </summary>
-        Public Overrides Sub DoCommand(ByVal dificationId As String)
-            If EnabledCommand(dificationId) Then
+        Public Overrides Sub DoCommand(ByVal command As String)
+            If EnabledCommand(command) Then
                 GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
 
                 Try
-                    Select Case dificationId
+                    Select Case command
                         Case "ServiceInstruction"
                             ' "ServiceInstruction" is not in this EnabledCommand list, so it runs
                             ' only when GridViewBase enables it. Process.Start opens the URL with
@@ -95,7 +95,7 @@ Namespace CreditorClaims
                             Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.Registry))
                         Case "PrintRegistryBuildings" : PrintDocument()
                         Case Else
-                            MyBase.DoCommand(dificationId)
+                            MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex)

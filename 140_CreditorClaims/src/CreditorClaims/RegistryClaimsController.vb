@@ -45,7 +45,7 @@ Public Class RegistryClaimsController
 		_controllerInstance = New RegistryClaimsController(ueInfoText)
 	End Sub
 
-	Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+	Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
 		Dim isBuilderDeptor As Boolean = AMAState.IsBuilderDeptor
 		Dim canSetGroup As Boolean = False
 		' Merging is tested only for a multi-row selection. Otherwise canSetGroup stays False.
@@ -68,7 +68,7 @@ Public Class RegistryClaimsController
 			End If
 		End If
 
-		Select Case dificationId
+		Select Case command
 			Case "NewClaim", "BInsert"
 
 			Case "ClaimProps", "BEnter"
@@ -104,18 +104,18 @@ Public Class RegistryClaimsController
 			Case Else
 				' Commands not handled here, such as "Refresh", fall through to the building
 				' registry rules.
-				Return MyBase.EnabledCommand(dificationId)
+				Return MyBase.EnabledCommand(command)
 		End Select
 		Return isBuilderDeptor
 	End Function
 
-	Public Overrides Sub DoCommand(ByVal dificationId As String)
+	Public Overrides Sub DoCommand(ByVal command As String)
 		' The availability check is repeated, so a command called directly still obeys
 		' EnabledCommand.
-		If EnabledCommand(dificationId) Then
+		If EnabledCommand(command) Then
 			GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
 			Try
-				Select Case dificationId
+				Select Case command
 					Case "NewClaim", "BInsert"
 
 						NewClaim()
@@ -173,7 +173,7 @@ Public Class RegistryClaimsController
 					Case "RepaymentClaimsByBuilding"
 						RepaymentClaimsByBuilding()
 					Case Else
-						MyBase.DoCommand(dificationId)
+						MyBase.DoCommand(command)
 				End Select
 			Catch ex As Exception
 				Alert.ShowErrorBox(ex)

@@ -34,10 +34,10 @@ Namespace CreditorClaims
         ''' Every id handled here needs AMAState.IsBuilderDeptor. Ids that fall to Case Else get no
         ''' such check here and are judged only by the base.
         ''' </summary>
-        Public Overrides Function EnabledCommand(ByVal dificationId As String) As Boolean
+        Public Overrides Function EnabledCommand(ByVal command As String) As Boolean
             Dim enabled As Boolean = AMAState.IsBuilderDeptor
 
-            Select Case dificationId
+            Select Case command
                 Case "CreditorProps", "CreditorCard", "BEnter"
                     ' Properties, card and Enter run only when AMAState.IsSingle holds.
                     enabled = enabled AndAlso AMAState.IsSingle
@@ -52,7 +52,7 @@ Namespace CreditorClaims
                 ' These are enabled on the builder-debtor check alone and never reach the base.
                 Case "NewClaim", "BInsert"
                 Case Else
-                    Return MyBase.EnabledCommand(dificationId)
+                    Return MyBase.EnabledCommand(command)
             End Select
             Return enabled
         End Function
@@ -61,12 +61,12 @@ Namespace CreditorClaims
         ''' A disabled id does nothing. Errors are shown in an error box and not rethrown. The
         ''' Finally block restores the cursor even after an error.
         ''' </summary>
-        Public Overrides Sub DoCommand(ByVal dificationId As String)
-            If EnabledCommand(dificationId) Then
+        Public Overrides Sub DoCommand(ByVal command As String)
+            If EnabledCommand(command) Then
                 GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
 
                 Try
-                    Select Case dificationId
+                    Select Case command
                         Case "ShowArch"
                             MyBase.ShowArchive()
                         Case "HideArch"
@@ -87,7 +87,7 @@ Namespace CreditorClaims
                         ' "BInsert" stops here and never reaches the base handler.
                         Case "BInsert"
                         Case Else
-                            MyBase.DoCommand(dificationId)
+                            MyBase.DoCommand(command)
                     End Select
                 Catch ex As Exception
                     Alert.ShowErrorBox(ex)
