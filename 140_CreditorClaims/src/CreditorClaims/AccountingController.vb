@@ -32,8 +32,8 @@ Public Class AccountingController
     ''' </summary>
     Private Shared _instance As AccountingController = Nothing
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         _instance = Me
     End Sub
 
@@ -69,8 +69,8 @@ Public Class AccountingController
 
 #Region " Methods "
 
-    Public Shared Sub CreateInstance(ByVal ueInfoText As IView)
-        _instance = New AccountingController(ueInfoText)
+    Public Shared Sub CreateInstance(ByVal view As IView)
+        _instance = New AccountingController(view)
     End Sub
 
     ''' <summary>

@@ -48,8 +48,8 @@ Public Class AnalyticsController
         Next
     End Sub
 
-    Public Sub New(ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(view As IView)
+        MyBase.New(view)
         ' Only one controller is kept at a time. The previous instance is disposed before this one
         ' attaches its handlers to the shared browser.
         If AnalyticsControllerInstance IsNot Nothing Then
@@ -137,8 +137,8 @@ Public Class AnalyticsController
         End Try
     End Sub
 
-    Public Shared Sub CreateInstance(ueInfoText As IView)
-        AnalyticsControllerInstance = New AnalyticsController(ueInfoText)
+    Public Shared Sub CreateInstance(view As IView)
+        AnalyticsControllerInstance = New AnalyticsController(view)
     End Sub
 
     Public Overrides Sub DoCommand(check As String)

@@ -27,11 +27,11 @@ Partial Public Class AssemblyController
 
 
     Private Shared Instance As AssemblyController = Nothing
-    Public Shared Sub Show(ByVal ueInfoText As IView)
+    Public Shared Sub Show(ByVal view As IView)
 
 
         Instance =
-            New AssemblyController(ueInfoText)
+            New AssemblyController(view)
     End Sub
 
 

@@ -10,8 +10,8 @@ Public Class BuildingsController
     Private m_canCRUD As Boolean
     Private Shared m_RegistryObjectBuildingsControllerInstance As BuildingsController = Nothing
 
-    Public Sub New(ByVal ueInfoText As UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As UIBase.IView)
+        MyBase.New(view)
         m_canCRUD = True
 
         ' The shared instance always points to the most recently constructed controller.
@@ -31,8 +31,8 @@ Public Class BuildingsController
         End Set
     End Property
 
-    Public Shared Sub CreateInstance(ByVal ueInfoText As UIBase.IView)
-        m_RegistryObjectBuildingsControllerInstance = New BuildingsController(ueInfoText)
+    Public Shared Sub CreateInstance(ByVal view As UIBase.IView)
+        m_RegistryObjectBuildingsControllerInstance = New BuildingsController(view)
     End Sub
 
     Public Overrides Function EnabledCommand(ByVal CommandName As String) As Boolean

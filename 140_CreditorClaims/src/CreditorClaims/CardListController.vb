@@ -8,8 +8,8 @@ Public Class CardListController
     Inherits AMABaseController
     Public CommandActions As Action()
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         ' The order of this array is the order of the right-click popup menu.
         CommandActions = New Action() {CardCommands.CardPropertiesAction, CardCommands.DeleteCardAction, CardCommands.BlockCardAction, CardCommands.DeleteCardsAction, CardCommands.BlockCardsAction}
     End Sub

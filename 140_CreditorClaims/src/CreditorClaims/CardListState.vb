@@ -17,8 +17,8 @@ Public Class CardListState
     Private _currentCardId As Guid
     Private _selectedRows As IList
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         _currentCard = Nothing
         _debtorId = Empty
         _procedureId = Empty

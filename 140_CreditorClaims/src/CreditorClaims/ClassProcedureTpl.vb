@@ -8,8 +8,8 @@ Public Class ProcedureGridController
     Inherits GridViewState
 #Region "Выборка таблици (Procedure)"
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
 
     Private _procedureData As ProcedureDS
@@ -61,8 +61,8 @@ Public Class ProcedureGridController
 End Class
 Public Class ProcedureTemplateController2 : Inherits GridViewBase
     Private Shared _ProcedureTplController As ProcedureTemplateController2 = Nothing
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
 
         ' Every new instance replaces the shared one, so ProcedureTplControllerInstance always
         ' points at the last controller built.
@@ -76,8 +76,8 @@ Public Class ProcedureTemplateController2 : Inherits GridViewBase
             _ProcedureTplController = value
         End Set
     End Property
-    Public Shared Sub CreateInstance(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        _ProcedureTplController = New ProcedureTemplateController2(ueInfoText)
+    Public Shared Sub CreateInstance(ByVal view As OBVEVO.UIBase.IView)
+        _ProcedureTplController = New ProcedureTemplateController2(view)
     End Sub
     Public Overrides Function EnabledCommand( _
 ByVal command As String) As Boolean
@@ -284,8 +284,8 @@ Public Class ViewDocumentsController
     ''' </summary>
     Private Shared dd_ss2 As ViewDocumentsDS.ViewDocumentsRow = Nothing
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
     Public Shared Property LastCurrentRow2() As ViewDocumentsDS.ViewDocumentsRow
         Get

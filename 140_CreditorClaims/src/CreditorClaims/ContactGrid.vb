@@ -18,8 +18,8 @@ Public Class ContactGrid
 #Region " Constructor "
     Private m_CalculateGroupTitle As Boolean
 
-    Public Sub New(ByVal ueInfoText As IView, ByVal cal_group_title As Boolean)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView, ByVal cal_group_title As Boolean)
+        MyBase.New(view)
         m_CalculateGroupTitle = cal_group_title
     End Sub
 #End Region

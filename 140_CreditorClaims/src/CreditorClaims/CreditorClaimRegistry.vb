@@ -24,8 +24,8 @@ Namespace CreditorClaims
 
 #Region " Constructor "
 
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
         End Sub
 
 #End Region
@@ -57,8 +57,8 @@ Namespace CreditorClaims
 
 #Region " Constructor "
 
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
         End Sub
 
 #End Region

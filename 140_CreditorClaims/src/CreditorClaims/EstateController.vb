@@ -28,8 +28,8 @@ Namespace CreditorClaims
         ''' </summary>
         Private Shared _massaAllControllerInstance As EstateController = Nothing
 
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
             _massaAllControllerInstance = Me
         End Sub
 
@@ -42,8 +42,8 @@ Namespace CreditorClaims
             End Set
         End Property
 
-        Public Shared Sub Initialize(ByVal ueInfoText As IView)
-            _massaAllControllerInstance = New EstateController(ueInfoText)
+        Public Shared Sub Initialize(ByVal view As IView)
+            _massaAllControllerInstance = New EstateController(view)
         End Sub
 
         ''' <summary>

@@ -28,8 +28,8 @@ Namespace CreditorClaims
 
         Private FDataSource As InternalDS
 
-        Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+            MyBase.New(view)
         End Sub
 
         Public Overrides ReadOnly Property DataSource() As System.Data.DataTable

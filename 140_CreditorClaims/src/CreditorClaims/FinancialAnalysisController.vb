@@ -27,8 +27,8 @@ Public Class FinancialAnalysisController
     ''' <summary>
     ''' Constructor
     ''' </summary>
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         ' Each new controller replaces the shared instance, so the most recently constructed one
         ' wins.
         FAControllerInstance = Me
@@ -37,8 +37,8 @@ Public Class FinancialAnalysisController
     ''' <summary>
     ''' Создание экземпляра класса
     ''' </summary>
-    Public Shared Sub CreateInstance(ByVal ueInfoText As IView)
-        FAControllerInstance = New FinancialAnalysisController(ueInfoText)
+    Public Shared Sub CreateInstance(ByVal view As IView)
+        FAControllerInstance = New FinancialAnalysisController(view)
     End Sub
 
     ''' <summary>

@@ -6,8 +6,8 @@ Namespace CreditorClaims
 Public Class ImageStatusGrid
     Inherits GridViewState
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property DataSource() As System.Data.DataTable

@@ -8,8 +8,8 @@ Namespace CreditorClaims
     Public Class InfoTextView
         Inherits AdapterDataView
 
-        Public Sub New(ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(view As IView)
+            MyBase.New(view)
         End Sub
     End Class
 End Namespace

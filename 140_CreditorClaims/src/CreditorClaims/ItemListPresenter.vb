@@ -10,8 +10,8 @@ Public Class ItemListPresenter
 
 #Region " Конструкторы "
 
-    Sub New(ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Sub New(view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
         MyBase.CurrentFilter = Me.CurrentFilter
     End Sub
 

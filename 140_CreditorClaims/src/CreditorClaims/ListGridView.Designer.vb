@@ -4,8 +4,8 @@ Namespace CreditorClaims
 Public Class ListGridView
     Inherits ItemListPresenter
 
-    Public Sub New(ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(view As IView)
+        MyBase.New(view)
     End Sub
 End Class
 End Namespace

@@ -33,15 +33,15 @@ Public Class MailInController
 #End Region
 
 #Region "Конструкторы"
-    Public Sub New(ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
         ' Every new instance replaces the shared one, so MailInControllerInstance returns the most
         ' recently created controller.
         _instance = Me
     End Sub
 
-    Public Shared Sub Initialize(ueInfoText As IView)
-        _instance = New MailInController(ueInfoText)
+    Public Shared Sub Initialize(view As IView)
+        _instance = New MailInController(view)
     End Sub
 
 #End Region

@@ -121,8 +121,8 @@ Public Class MailOrderController
     ''' Each construction overwrites the shared instance, so the controller created last is the one
     ''' the grid uses.
     ''' </summary>
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         s_MailOrderControllerInstance = Me
     End Sub
 
@@ -143,10 +143,10 @@ Public Class MailOrderController
         End Set
     End Property
 
-    Public Shared Sub Initialize(ByVal ueInfoText As IView)
+    Public Shared Sub Initialize(ByVal view As IView)
         ' The constructor has already stored this same object, so this assignment changes nothing
         ' further.
-        s_MailOrderControllerInstance = New MailOrderController(ueInfoText)
+        s_MailOrderControllerInstance = New MailOrderController(view)
     End Sub
 
     ''' <summary>
@@ -328,8 +328,8 @@ Public Class MailOrderState
 
     Private m_MailOrderDS As MailOrderDS
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property DataSource() As DataTable

@@ -120,8 +120,8 @@ Public Class MailOtherController
     ''' Each construction replaces the shared instance, so the controller created last is the one
     ''' the grid uses.
     ''' </summary>
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
         s_MailOtherControllerInstance = Me
     End Sub
 
@@ -142,8 +142,8 @@ Public Class MailOtherController
         End Set
     End Property
 
-    Public Shared Sub Initialize(ByVal ueInfoText As IView)
-        s_MailOtherControllerInstance = New MailOtherController(ueInfoText)
+    Public Shared Sub Initialize(ByVal view As IView)
+        s_MailOtherControllerInstance = New MailOtherController(view)
     End Sub
 
     ''' <summary>
@@ -319,8 +319,8 @@ Public Class MailOtherState
 
     Private m_MailOtherDS As MailOtherDS
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property DataSource() As DataTable

@@ -20,8 +20,8 @@ Public Class ManagerListController
 
 #Region " Constructor, Properties "
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
     End Sub
 
     Public ReadOnly Property ParentControl() As ManagerListForm

@@ -57,8 +57,8 @@ Public Class ManagerListViewState
         End Get
     End Property
 
-    Public Sub New(ByVal ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As IView)
+        MyBase.New(view)
     End Sub
 
     Private _foundRowsCount As Integer

@@ -49,12 +49,12 @@ Namespace CreditorClaims
         ''' <summary>
         ''' New already stores the instance. The assignment here stores the same object again.
         ''' </summary>
-        Public Shared Sub CreateInstance(ueInfoText As IView)
-            _instance = New PersonalItemController(ueInfoText)
+        Public Shared Sub CreateInstance(view As IView)
+            _instance = New PersonalItemController(view)
         End Sub
 
-        Public Sub New(ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(view As IView)
+            MyBase.New(view)
             _instance = Me
         End Sub
 
@@ -256,8 +256,8 @@ Namespace CreditorClaims
     Public Class ContentViewState2
         Inherits AdapterDataView
 
-        Public Sub New(ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(view As IView)
+            MyBase.New(view)
         End Sub
     End Class
 End Namespace

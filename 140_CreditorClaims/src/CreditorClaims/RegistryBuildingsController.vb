@@ -15,8 +15,8 @@ Namespace CreditorClaims
 
 #Region "Constructor"
         Private Shared _controller As RegistryBuildingsController = Nothing
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
             _controller = Me
         End Sub
 
@@ -33,8 +33,8 @@ Namespace CreditorClaims
             End Set
         End Property
 
-        Public Shared Sub CreateInstance(ByVal ueInfoText As IView)
-            _controller = New RegistryBuildingsController(ueInfoText)
+        Public Shared Sub CreateInstance(ByVal view As IView)
+            _controller = New RegistryBuildingsController(view)
         End Sub
 
 #End Region

@@ -16,8 +16,8 @@ Public Class RegistryClaimsController
 
 	Private Shared _controllerInstance As RegistryClaimsController = Nothing
 
-	Public Sub New(ByVal ueInfoText As UIBase.IView)
-		MyBase.New(ueInfoText)
+	Public Sub New(ByVal view As UIBase.IView)
+		MyBase.New(view)
 
 		_logger = log4net.LogManager.GetLogger(GetType(RegistryClaimsController))
 		' Every new controller replaces the shared instance, so the property returns the most
@@ -41,8 +41,8 @@ Public Class RegistryClaimsController
 		End Set
 	End Property
 
-	Public Shared Sub CreateInstance(ueInfoText As UIBase.IView)
-		_controllerInstance = New RegistryClaimsController(ueInfoText)
+	Public Shared Sub CreateInstance(view As UIBase.IView)
+		_controllerInstance = New RegistryClaimsController(view)
 	End Sub
 
 	Public Overrides Function EnabledCommand(ByVal command As String) As Boolean

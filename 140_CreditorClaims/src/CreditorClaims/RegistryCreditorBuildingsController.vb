@@ -23,8 +23,8 @@ Namespace CreditorClaims
         ''' same object.
         ''' </summary>
         Private Shared _controller As RegistryCreditorBuildingsController = Nothing
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
             _controller = Me
         End Sub
 #End Region
@@ -299,10 +299,10 @@ Namespace CreditorClaims
         '<remarks>
         'Для реализации Задачи: 9234
         '</remarks>
-        Public Shared Sub CreateInstance(ByVal ueInfoText As IView)
+        Public Shared Sub CreateInstance(ByVal view As IView)
             ' Replaces the shared instance. The base constructor also repoints the base class's
             ' shared field.
-            _controller = New RegistryCreditorBuildingsController(ueInfoText)
+            _controller = New RegistryCreditorBuildingsController(view)
         End Sub
 
 #End Region

@@ -5,8 +5,8 @@ Namespace CreditorClaims
 Public Class BuildingContentState
     Inherits GridViewState
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
 
     Public ReadOnly Overrides Property DataSource() As System.Data.DataTable
@@ -34,8 +34,8 @@ Public Class ClaimContentState
 
     Inherits GridViewState
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property DataSource() As System.Data.DataTable
@@ -70,8 +70,8 @@ End Class
 Public Class RegistryContentState
     Inherits GridViewState
 
-    Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property DataSource() As System.Data.DataTable

@@ -4,8 +4,8 @@ Namespace CreditorClaims
 Public Class ItemsActionsCompactView
     Inherits EstateController
 
-    Public Sub New(ueInfoText As IView)
-        MyBase.New(ueInfoText)
+    Public Sub New(view As IView)
+        MyBase.New(view)
     End Sub
 
     Public Overrides ReadOnly Property ToolbarActions() As Action()

@@ -67,8 +67,8 @@ Namespace CreditorClaims
         ''' The view passed in becomes View. MainForm casts it to MainForm2, so MainForm works only
         ''' with that form type.
         ''' </summary>
-        Public Sub New(ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(view As IView)
+            MyBase.New(view)
         End Sub
 
         Public ReadOnly Property MainForm() As MainForm2

@@ -34,8 +34,8 @@ Namespace OBVEVO.ServiceAdmin
 
 #Region "Constructor"
 
-        Public Sub New(ByVal ueInfoText As IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As IView)
+            MyBase.New(view)
         End Sub
 #End Region
 

@@ -13,8 +13,8 @@ Namespace OBVEVO.ServiceAdmin
         Public ExitAppOnClose As Boolean = True
 
 #Region " Init "
-        Public Sub New(ByVal ueInfoText As OBVEVO.UIBase.IView)
-            MyBase.New(ueInfoText)
+        Public Sub New(ByVal view As OBVEVO.UIBase.IView)
+            MyBase.New(view)
         End Sub
 #End Region
 
