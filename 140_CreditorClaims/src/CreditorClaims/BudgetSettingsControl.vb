@@ -139,14 +139,14 @@ Public Class BudgetSettingsControl
         Next
     End Sub
 
-    Private Sub SelectedRowChanged(ByVal Sum As Object, ByVal e As EventArgs)
+    Private Sub SelectedRowChanged(ByVal sender As Object, ByVal e As EventArgs)
         If BudgetSettingsList.Grid.CurrentRow Is Nothing Then
             _state.CurrentRow = Nothing
         Else
             _state.CurrentRow = DirectCast(BudgetSettingsList.Grid.CurrentRow, Xceed.Grid.DataRow)
         End If
     End Sub
-    Private Sub AddingPlusCellHandlers(ByVal Sum As Object, ByVal e As AddingDataRowEventArgs)
+    Private Sub AddingPlusCellHandlers(ByVal sender As Object, ByVal e As AddingDataRowEventArgs)
         ' The grid row index is used as the table index, so the grid must list rows in table
         ' order.
         Dim dsRow As BudgetSettingsDS.BudgetSettingsRow = Me.BudgetData.BudgetSettings(e.DataRow.Index)
@@ -166,8 +166,8 @@ Public Class BudgetSettingsControl
     ''' PLUS and DELETE texts are drawn underlined and blue to look like links. Any other value,
     ''' including null, is drawn regular and black.
     ''' </summary>
-    Private Sub ListPlusCell_ValueChanged(ByVal Sum As Object, ByVal e As EventArgs)
-        Dim cell As Cell = CType(Sum, Cell)
+    Private Sub ListPlusCell_ValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Dim cell As Cell = CType(sender, Cell)
         If Not IsDBNull(cell.Value) AndAlso Not cell.Value Is Nothing AndAlso _
         ((CType(cell.Value, String) = PLUS OrElse CType(cell.Value, String) = DELETE)) Then
             cell.Font = New Drawing.Font("Segoe UI", 10.25!, Drawing.FontStyle.Underline, Drawing.GraphicsUnit.Point, CType(204, Byte))
@@ -179,8 +179,8 @@ Public Class BudgetSettingsControl
         End If
     End Sub
 
-    Private Sub ListPlusCell_Click(ByVal Sum As Object, ByVal e As EventArgs)
-        If CType(DirectCast(Sum, DataCell).Value, String) = PLUS Then
+    Private Sub ListPlusCell_Click(ByVal sender As Object, ByVal e As EventArgs)
+        If CType(DirectCast(sender, DataCell).Value, String) = PLUS Then
             ' "I" selects income categories. Any other value, including Nothing, selects expense
             ' categories.
             Dim filter As UIBase.Lookup.LookupFilter = CType(IIf(Me.AccountCategory = "I", UIBase.Lookup.LFilters.CategoriesIncomes, UIBase.Lookup.LFilters.CategoriesExpences), UIBase.Lookup.LookupFilter)

@@ -343,7 +343,7 @@ Public Class CalendarActionHandler
         End If
     End Sub
 
-    Private Shared Sub sendstatdocforanalyzedeal(Sum As Object, e As EventArgs)
+    Private Shared Sub sendstatdocforanalyzedeal(sender As Object, e As EventArgs)
         Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
         ' Nothing is sent when no procedure is selected, because the procedure name cannot be
         ' resolved from an empty id.

@@ -72,7 +72,7 @@ Public Class DebtorAccountPropsForm
 
     '#Region " Grid Events "
 
-    Private Sub debtorAccountsGrid_AddingDataRow(Sum As Object, e As Xceed.Grid.AddingDataRowEventArgs)
+    Private Sub debtorAccountsGrid_AddingDataRow(sender As Object, e As Xceed.Grid.AddingDataRowEventArgs)
         Dim dataRowCells As Xceed.Grid.CellCollection = (CType(e.DataRow, Xceed.Grid.CellRow)).Cells
         ' "Note" must match the field name given to MakeColumn.
         dataRowCells("Note").ForeColor = System.Drawing.Color.FromArgb(&H0, &H0, &HFF)

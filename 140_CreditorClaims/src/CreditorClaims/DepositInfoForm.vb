@@ -80,7 +80,7 @@ Public Class DepositInfoForm
         Return context.Validated
     End Function
 
-    Private Sub btnSave_Click(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         _depositInfo.TransferredToDeposit = CDbl(tbOnDeposit.Text)
         ' A zero transfer wipes every receipt field. TransferInFavorOfAU keeps its previous value
         ' in this branch.
@@ -108,7 +108,7 @@ Public Class DepositInfoForm
         Close()
     End Sub
 
-    Private Sub chbTransferInFavorOfAU_CheckedChanged(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles chbTransferInFavorOfAU.CheckedChanged
+    Private Sub chbTransferInFavorOfAU_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chbTransferInFavorOfAU.CheckedChanged
         chbReceived.Enabled = chbTransferInFavorOfAU.Checked
         ' Clearing the favour-of-AU flag also unchecks chbReceived. Its handler then resets the
         ' sum to "0,00" and empties the date.
@@ -118,21 +118,21 @@ Public Class DepositInfoForm
         btnOpenDoc.Enabled = chbTransferInFavorOfAU.Checked
     End Sub
 
-    Private Sub tbOnDeposit_MouseDown(ByVal Sum As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbOnDeposit.MouseDown
+    Private Sub tbOnDeposit_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbOnDeposit.MouseDown
         If Not String.IsNullOrEmpty(tbOnDeposit.Text) Then
             tbOnDeposit.SelectionStart = 0
             tbOnDeposit.SelectionLength = tbOnDeposit.Text.Length
         End If
     End Sub
 
-    Private Sub tbReceived_MouseDown(ByVal Sum As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbReceived.MouseDown
+    Private Sub tbReceived_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tbReceived.MouseDown
         If Not String.IsNullOrEmpty(tbReceived.Text) Then
             tbReceived.SelectionStart = 0
             tbReceived.SelectionLength = tbReceived.Text.Length
         End If
     End Sub
 
-    Private Sub chbReceived_CheckedChanged(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles chbReceived.CheckedChanged
+    Private Sub chbReceived_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chbReceived.CheckedChanged
         tbReceived.ReadOnly = Not chbReceived.Checked
         tbReceived.Enabled = chbReceived.Checked
         If Not chbReceived.Checked Then
@@ -150,23 +150,23 @@ Public Class DepositInfoForm
         btnSave.Enabled = Validate()
     End Sub
 
-    Private Sub tbOnDeposit_TextChanged(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles tbOnDeposit.TextChanged
+    Private Sub tbOnDeposit_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbOnDeposit.TextChanged
         ' "\s" turns any whitespace, such as tabs or non-breaking spaces, into a plain space.
         tbOnDeposit.Text = Regex.Replace(tbOnDeposit.Text, "\s", " ")
         tbExpected.Text = tbOnDeposit.Text
         btnSave.Enabled = Validate()
     End Sub
 
-    Private Sub tbReceived_TextChanged(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles tbReceived.TextChanged
+    Private Sub tbReceived_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbReceived.TextChanged
         tbReceived.Text = Regex.Replace(tbReceived.Text, "\s", " ")
         btnSave.Enabled = Validate()
     End Sub
 
-    Private Sub mtbReceiveDate_TextChanged(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles mtbReceiveDate.TextChanged
+    Private Sub mtbReceiveDate_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mtbReceiveDate.TextChanged
         btnSave.Enabled = Validate()
     End Sub
 
-    Private Sub btnOpenDoc_Click(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles btnOpenDoc.Click
+    Private Sub btnOpenDoc_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpenDoc.Click
 
         If Not Validate() Then Return
         toolTipForBtnDoc.Active = False
@@ -209,11 +209,11 @@ Public Class DepositInfoForm
 
     End Sub
 
-    Private Sub linkInstruction_LinkClicked(ByVal Sum As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkInstruction.LinkClicked
+    Private Sub linkInstruction_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles linkInstruction.LinkClicked
         Process.Start(Interop.Instruction.InstructionUrlHelper.GetUrl(Interop.Instruction.InstructionUrlIds.Info_about_deposit))
     End Sub
 
-    Private Sub btnOpenDoc_MouseMove(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles btnOpenDoc.MouseMove
+    Private Sub btnOpenDoc_MouseMove(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpenDoc.MouseMove
         toolTipForBtnDoc.SetToolTip(btnOpenDoc, "Ходатайство о выплате вознаграждения и расходов с депозита арбитражного суда")
         toolTipForBtnDoc.Active = True
         Me.DoubleBuffered = True

@@ -64,7 +64,7 @@ Public Class ItemOwnedByMortgageeEditor
 
 #Region "Form validation"
 
-    Private Sub Content_Changed(ByVal Sum As Object, ByVal e As System.EventArgs) _
+    Private Sub Content_Changed(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles MyBase.VisibleChanged, _
             txtPriceOwned.TextChanged, _
             txtPriceOwned.EnabledChanged, _
@@ -89,7 +89,7 @@ Public Class ItemOwnedByMortgageeEditor
         End If
     End Sub
 
-    Private Sub txtPriceOwned_Click(Sum As Object, e As EventArgs) Handles txtPriceOwned.Click
+    Private Sub txtPriceOwned_Click(sender As Object, e As EventArgs) Handles txtPriceOwned.Click
         txtPriceOwned.SelectAll()
     End Sub
 

@@ -24,14 +24,14 @@ Public Class LivingWageItemForm
         Return str
     End Function
 
-    Private Sub OK_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles btnOK.Click
+    Private Sub OK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
         ' btnOK sets no DialogResult in the designer, so ShowDialog returns OK only through this
         ' line.
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
 
-    Private Sub Cancel_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+    Private Sub Cancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub

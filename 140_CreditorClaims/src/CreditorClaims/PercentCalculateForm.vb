@@ -32,7 +32,7 @@ Public Class PercentCalculateForm
     ''' <summary>
     ''' Any edit to these fields re-validates. OK is enabled only when every check passes.
     ''' </summary>
-    Private Sub ValidateControls_SumOrPercentOrPeriod(ByVal Sum As Object, ByVal e As System.EventArgs) Handles txtClaim.TextChanged, txtPercRate.TextChanged, _
+    Private Sub ValidateControls_SumOrPercentOrPeriod(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtClaim.TextChanged, txtPercRate.TextChanged, _
        txtDateBeginPeriod.TextChanged, txtDateEndPeriod.TextChanged
         Try
             btnOK.Enabled = ValidateControls_SumOrPercentOrPeriod()
@@ -136,12 +136,12 @@ Public Class PercentCalculateForm
     End Function
 
 
-    Private Sub PercentCalculateForm_Load(ByVal Sum As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub PercentCalculateForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' FillTextBox has already warned the user when it returns False, so the form just closes.
         If Not FillTextBox() Then Me.Close()
     End Sub
 
-    Private Sub btnOK_Click(ByVal Sum As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         Dim date_start As Date = Date.Parse(txtDateBeginPeriod.Text)
         Dim date_end As Date = Date.Parse(txtDateEndPeriod.Text)

@@ -90,14 +90,14 @@ Public Class PreviousFioPanel
 		' IIf evaluates both arguments, so GetBadValueColor is called even for valid fields.
 		ueInfoText.BackColor = IIf(Sum, Color.White, ValidationContext.GetBadValueColor)
 	End Sub
-	Private Sub FIOChange(ByVal Sum As Object, ByVal e As System.EventArgs) Handles _
+	Private Sub FIOChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
 			txtPLastName.TextChanged, txtPName.TextChanged, txtPMiddleName.TextChanged
 		RaiseEvent FIOChanged(Me, e)
 	End Sub
 	Private Sub ReadOnly_EnabledChanged(ByVal newEnabledText As PlaceHolderTextBox)
 		newEnabledText.Enabled = False
 	End Sub
-	Private Sub lnkDeleteFIO_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles lnkDeleteFIO.Click
+	Private Sub lnkDeleteFIO_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkDeleteFIO.Click
 		' Each assignment goes through TextChanged, so FIOChanged can be raised once per cleared
 		' field.
 		PLastName = String.Empty
@@ -105,7 +105,7 @@ Public Class PreviousFioPanel
 		PMiddleName = String.Empty
 	End Sub
 
-	Private Sub lnkPastePreviousFIO_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles lnkPastePreviousFIO.Click
+	Private Sub lnkPastePreviousFIO_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPastePreviousFIO.Click
 		RaiseEvent PasteButtonClicked(Me, EventArgs.Empty)
 	End Sub
 

@@ -72,7 +72,7 @@ Public Class RealEstateForm
     End Sub
 
 #Region " Кнопки "
-    Private Sub btnToNext_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles btnToNext.Click
+    Private Sub btnToNext_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnToNext.Click
         ' Physical-person debtors are stored through PersonalPropertyController as immovable
         ' items. Every other debtor gets a row in the estate item list. Only the first procedure
         ' row and its first debtor row are examined.
@@ -119,7 +119,7 @@ Public Class RealEstateForm
     ''' Physical debtors are saved, and the app then moves to the personal item list. Otherwise the
     ''' estate row is written and opened in the item editor.
     ''' </summary>
-    Private Sub btnAdd_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles btnAddObject.Click
+    Private Sub btnAdd_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnAddObject.Click
         If DeptorBO.IsPhysical(DeptorBO.GetById(ManagerProcedureBO.GetByManProcId(main_Group_ID).ManagerProcedure(0).deptor_id).Deptor(0)) Then
             Dim propertyItem As ImmovableItem = GetMovableObject()
             Dim personalPropertyController As IPersonalPropertyController = New PersonalPropertyController(DB.g_Connection, Nothing)
@@ -310,7 +310,7 @@ Public Class RealEstateForm
         Return movableObject
     End Function
 
-    Private Sub btnCancel_Click(ByVal Sum As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
+    Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Close()
     End Sub
 
@@ -367,7 +367,7 @@ Public Class RealEstateForm
     ''' px inside a 45 px row. A length of exactly 90 falls in the two-line band, because that
     ''' branch is tested first.
     ''' </summary>
-    Private Sub comboAppointmentObject_DrawItem(ByVal Sum As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles comboAppointmentObject.DrawItem
+    Private Sub comboAppointmentObject_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles comboAppointmentObject.DrawItem
         ' An index of -1 is raised for the empty edit area and has no item to draw.
         If e.Index > -1 Then
             Dim str As String = comboAppointmentObject.Items(e.Index).ToString()
@@ -396,7 +396,7 @@ Public Class RealEstateForm
     ''' Row heights by text length are: up to 50 characters 15 px, 51-90 30 px, 91-149 45 px, longer
     ''' 60 px. These bands must stay in step with the ones in comboAppointmentObject_DrawItem.
     ''' </summary>
-    Private Sub comboAppointmentObject_MeasureItem(ByVal Sum As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles comboAppointmentObject.MeasureItem
+    Private Sub comboAppointmentObject_MeasureItem(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles comboAppointmentObject.MeasureItem
         Dim str As String = comboAppointmentObject.Items(e.Index).ToString()
         If (str.Length <= 50) Then
             e.ItemHeight = 15
@@ -410,7 +410,7 @@ Public Class RealEstateForm
     End Sub
 
 
-    Private Sub comboNameObject_SelectedIndexChanged(ByVal Sum As Object, ByVal e As System.EventArgs) Handles comboNameObject.SelectedIndexChanged
+    Private Sub comboNameObject_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboNameObject.SelectedIndexChanged
         ' The draw mode is set before the items are replaced. OwnerDrawVariable makes MeasureItem
         ' run for each new item, so long purposes get taller rows.
         comboAppointmentObject.DrawMode = DrawMode.OwnerDrawVariable
@@ -649,7 +649,7 @@ Public Class RealEstateForm
     ''' never turn it off.
     ''' </summary>
     Private main_first_view As Boolean = True
-    Private Sub txtNameNewObject_KeyDown(ByVal Sum As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtNameNewObject.KeyDown
+    Private Sub txtNameNewObject_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtNameNewObject.KeyDown
         ' Key codes 48-57 are Keys.D0-D9 and 65-90 are Keys.A-Z. Numpad digits, space,
         ' punctuation, Delete, Backspace and mouse paste leave auto-composition on.
         If e.KeyCode >= 48 AndAlso e.KeyCode <= 57 Then
@@ -666,7 +666,7 @@ Public Class RealEstateForm
     ''' находящаяся по адресу: ул. Лесная". The purpose takes precedence over the kind as the
     ''' leading word.
     ''' </summary>
-    Private Sub UpdateObjectName(ByVal Sum As Object, ByVal e As System.EventArgs) Handles comboNameObject.SelectedValueChanged, txtAddress.TextChanged, comboAppointmentObject.SelectedValueChanged, txtKadastrNumber.TextChanged, txtSquareObject.TextChanged
+    Private Sub UpdateObjectName(ByVal sender As Object, ByVal e As System.EventArgs) Handles comboNameObject.SelectedValueChanged, txtAddress.TextChanged, comboAppointmentObject.SelectedValueChanged, txtKadastrNumber.TextChanged, txtSquareObject.TextChanged
         Dim temp As String = ""
         Dim name As String
         If (Me.main_first_view = True) Then

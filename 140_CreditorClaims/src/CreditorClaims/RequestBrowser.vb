@@ -18,10 +18,10 @@ Public Class RequestBrowser
         AddHandler Browser.ProgressChanged, AddressOf Me.Open_ProgressChanged
     End Sub
 
-    Private Sub Open_ProgressChanged(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.WebBrowserProgressChangedEventArgs)
+    Private Sub Open_ProgressChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserProgressChangedEventArgs)
         ' Buttons are looked up only once loading reaches its maximum, because before that the
         ' page elements may not exist yet.
-        If cal_group_title.CurrentProgress = cal_group_title.MaximumProgress Then
+        If e.CurrentProgress = e.MaximumProgress Then
             AttachButtonHandlers()
         End If
     End Sub
@@ -62,9 +62,9 @@ Public Class RequestBrowser
         End If
     End Sub
 
-    Private Sub CloseButton_Click(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.HtmlElementEventArgs)
+    Private Sub CloseButton_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.HtmlElementEventArgs)
         ' Setting ReturnValue to False cancels the page's own default action for the click.
-        cal_group_title.ReturnValue = False
+        e.ReturnValue = False
 
         ' Stays 0 when the page has no code element; value text that is not numeric makes
         ' Convert.ToInt32 throw.
@@ -77,8 +77,8 @@ Public Class RequestBrowser
         RaiseEvent RequestHasBeenSent(Me, requestId)
     End Sub
 
-    Private Sub OpenButton_Click(ByVal Sum As Object, ByVal cal_group_title As System.Windows.Forms.HtmlElementEventArgs)
-        cal_group_title.ReturnValue = False
+    Private Sub OpenButton_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.HtmlElementEventArgs)
+        e.ReturnValue = False
 
         RaiseEvent OpenDocument(Me)
     End Sub

@@ -137,22 +137,22 @@ Public Class SumBreakdownPanel
     ''' Raised after every clipboard write, whether one sum or the full summary was copied.
     ''' </summary>
     Public Event SumCopied As System.Action
-    Private Sub iconCopyTotalSum_Click(Sum As Object, e As EventArgs) Handles iconCopyTotalSum.Click
+    Private Sub iconCopyTotalSum_Click(sender As Object, e As EventArgs) Handles iconCopyTotalSum.Click
         CopySum(TotalSum)
     End Sub
-    Private Sub iconCopyConfirmedPayedSum_Click(Sum As Object, e As EventArgs) Handles iconCopyConfirmedPayedSum.Click
+    Private Sub iconCopyConfirmedPayedSum_Click(sender As Object, e As EventArgs) Handles iconCopyConfirmedPayedSum.Click
         CopySum(ConfirmPayedSum)
     End Sub
-    Private Sub iconCopyConfirmedNotPayedSum_Click(Sum As Object, e As EventArgs) Handles iconCopyConfirmedNotPayedSum.Click
+    Private Sub iconCopyConfirmedNotPayedSum_Click(sender As Object, e As EventArgs) Handles iconCopyConfirmedNotPayedSum.Click
         CopySum(ConfirmNotPayedSum)
     End Sub
-    Private Sub iconCopyNotConfirmedPayedSum_Click(Sum As Object, e As EventArgs) Handles iconCopyNotConfirmedPayedSum.Click
+    Private Sub iconCopyNotConfirmedPayedSum_Click(sender As Object, e As EventArgs) Handles iconCopyNotConfirmedPayedSum.Click
         CopySum(NotConfirmPayedSum)
     End Sub
-    Private Sub iconCopyNotConfirmedNotPayedSum_Click(Sum As Object, e As EventArgs) Handles iconCopyNotConfirmedNotPayedSum.Click
+    Private Sub iconCopyNotConfirmedNotPayedSum_Click(sender As Object, e As EventArgs) Handles iconCopyNotConfirmedNotPayedSum.Click
         CopySum(NotConfirmNotPayedSum)
     End Sub
-    Private Sub linkCopyAll_LinkClicked(Sum As Object, e As LinkLabelLinkClickedEventArgs) Handles linkCopyAll.LinkClicked
+    Private Sub linkCopyAll_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles linkCopyAll.LinkClicked
         CopyAll()
     End Sub
 
