@@ -76,7 +76,7 @@ Public Class ManagerListController
 
 #Region " DoCommand "
 
-    Dim _DificationId As String
+    Dim _currentCommand As String
     Public _toolbarActions As Action() = New Action() {ToolbarActions.NewManagerAction, ToolbarActions.ManagerPropertiesAction, ToolbarActions.DeleteManagerAction, ActionCatalog.ActionDefinitions.EmptyAction, GridViewBase.ActionDefinitions.GridReportAction, ActionCatalog.ActionDefinitions.EmptyAction, ActionCatalog.ActionDefinitions.EmptyAction, ToolbarActions.GroupByAction}
     Public _popupActions As Action() = New Action() {ToolbarActions.NewManagerAction, ToolbarActions.ManagerPropertiesAction, ToolbarActions.DeleteManagerAction}
 
@@ -85,7 +85,7 @@ Public Class ManagerListController
     ''' in an error box and not passed on to the caller.
     ''' </summary>
     Public Overrides Sub DoCommand(ByVal command As String)
-        _DificationId = command
+        _currentCommand = command
         If EnabledCommand(command) Then
             ParentControl.Cursor = Cursors.WaitCursor
             Try
@@ -161,14 +161,14 @@ Public Class ManagerListController
     ''' dialog returns. An existing manager is reselected and the list refreshed only when the
     ''' dialog returns OK.
     ''' </summary>
-    Private Sub ManagerDetails(ByVal dificationId As Guid)
-        If dificationId = Guid.Empty Then
+    Private Sub ManagerDetails(ByVal managerId As Guid)
+        If managerId = Guid.Empty Then
             Using newManager As New ManagerSearchForm2(ManagerSearchForm2.StartMode.AdditionManager, False)
                 newManager.ShowDialog(ParentControl)
             End Using
             ParentControl.RefreshManagers()
         Else
-            Using managerDetail As New FormManagerProps(dificationId, False)
+            Using managerDetail As New FormManagerProps(managerId, False)
                 If managerDetail.ShowDialog(ParentControl) = DialogResult.OK Then
                     ManagerListState.SelectedManagerId = managerDetail.ManagerId
                     ParentControl.RefreshManagers()
