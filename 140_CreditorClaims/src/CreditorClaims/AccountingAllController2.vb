@@ -619,7 +619,7 @@ Public Class AccountingAllController2
                 If exportForm.exportExcelModel.ExportType = "0" Then
                     MyBase.DoCommand("GridReport")
                 Else
-                    CType(CObj(OBVEVO.UIBase.AMABaseController.Instance), MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.messages_income_expenses_where_child, Nothing)
+                    CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.messages_income_expenses_where_child, Nothing)
                     Dim excelTable As GARTARO.Data.CS.Documents.ExportExcel.TransactionExcelTable = New GARTARO.Data.CS.Documents.ExportExcel.TransactionExcelTable(WorkspaceState.CurrentManagerId, exportForm.exportExcelModel)
                     Dim exportController As GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController = New GARTARO.Data.CS.Documents.ExportExcel.ExportExcelController(Me.AMAState.MainForm, excelTable)
                     Dim progressForm As New OBVEVO.Common.FormProgress("Генерация документа", exportController)

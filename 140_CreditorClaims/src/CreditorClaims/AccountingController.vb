@@ -1026,7 +1026,7 @@ Public Class AccountingController
         'Удаляем операции по счетам
         BO.AccountTransactionBO.Delete(ListDeletedTransactions.ToArray, Nothing)
         ' Отправляем статистику по удалению
-        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.DeleteAccountTransactions, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.DeleteAccountTransactions, Nothing)
 
         'Обновление дебиторской задолженности
         If DebtorSummDSOrigin.HasChanges Then
@@ -1154,7 +1154,7 @@ Public Class AccountingController
 
     Private Sub DocCommandsBudget()
         ' The statistic is sent on opening, whether or not the budget is saved.
-        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenBudgetForm, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.OpenBudgetForm, Nothing)
 
         Using frm As New BudgetForm(Me.AMAState.ManProcId)
             If frm.ShowDialog(Me.AMAState.MainForm) = Windows.Forms.DialogResult.OK Then
@@ -1211,7 +1211,7 @@ Public Class AccountingController
         End If
 
         ' The statistic is sent once outcomes are found, before the user confirms the form.
-        DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(DMStatisticSections.AdvanceReport, Nothing)
+        DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(DMStatisticSections.AdvanceReport, Nothing)
 
         Dim frm As New FormAdvanceReport(rows)
 

@@ -17,7 +17,7 @@ Namespace ManagerProcedureForms
         Public Sub ProcessFirstMeeting()
             ' The meeting is marked as first before the statistic is sent.
             AssemblyBO.UpdateIsFirstMeeting(AMAState.ManProcId)
-            DirectCast(CObj(OBVEVO.UIBase.AMABaseController.Instance), MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SetCheckboxOnTakeIntoAccountAsFirstSK, Nothing)
+            DirectCast(OBVEVO.UIBase.AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.SetCheckboxOnTakeIntoAccountAsFirstSK, Nothing)
         End Sub
 
         ''' <summary>

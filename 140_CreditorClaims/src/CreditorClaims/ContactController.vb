@@ -338,7 +338,7 @@ Namespace CreditorClaims
 				' All selected contacts are linked in one insert. Statistics are sent and the list
 				' is refreshed only after the dialog returns OK.
 				OBVEVO.Data.BO.DeptorContactsBO.Insert(deptorRow.deptor_id, arrayList)
-				DirectCast(CObj(AMABaseController.Instance), MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProjectContacts, Nothing)
+				DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Interop.Datamart.DMStatisticSections.ProjectContacts, Nothing)
 				Me.DoCommand("Refresh")
 			End If
 		End Sub

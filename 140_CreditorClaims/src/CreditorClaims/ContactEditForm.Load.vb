@@ -15,7 +15,7 @@ Partial Public Class ContactEditForm
         Get
             ' The controller singleton must implement MainController; otherwise CType throws
             ' InvalidCastException.
-            Return CType(CObj(AMABaseController.Instance), MainController).AMAState
+            Return CType(AMABaseController.Instance, MainController).AMAState
         End Get
     End Property
 
