@@ -195,7 +195,7 @@ Public Class DeptorAccountForm
     ''' Its CheckedChanged runs the validation again, so the OK state reflects the updated checkbox.
     ''' </summary>
     Private Sub txtClose_date_TextChanged(sender As Object, e As EventArgs) Handles txtClose_date.TextChanged
-        If Not CStr(txtClose_date.Text).Equals(String.Empty) Then
+        If Not txtClose_date.Text.Equals(String.Empty) Then
             Me.chIs_close.Checked = True
         Else
             Me.chIs_close.Checked = False
