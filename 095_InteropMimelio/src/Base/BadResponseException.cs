@@ -6,12 +6,12 @@ namespace Interop.Mimelio.Base
   public class BadResponseException : Exception
   {
     public BadResponseException(HttpStatusCode statusCode, string responseText)
-      : this((string) null, (Exception) null, statusCode, responseText)
+      : this(null, null, statusCode, responseText)
     {
     }
 
     public BadResponseException(string message, HttpStatusCode statusCode, string responseText)
-      : this(message, (Exception) null, statusCode, responseText)
+      : this(message, null, statusCode, responseText)
     {
     }
 

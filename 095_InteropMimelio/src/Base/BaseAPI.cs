@@ -37,7 +37,7 @@ namespace Interop.Mimelio.Base
     protected virtual string GetUrl()
     {
       // Builds from Server, so a server passed to the constructor is used.
-      return string.Format("{0}/", (object) this.Server);
+      return string.Format("{0}/", this.Server);
     }
 
     protected virtual string SendRequest(string url, string query)
@@ -52,16 +52,16 @@ namespace Interop.Mimelio.Base
         }
         catch (WebException ex)
         {
-          this.Logger.ErrorFormat("Ошибка при отправке запроса на mimelio. {0}", (object) this.GetWebExceptionText(ex));
+          this.Logger.ErrorFormat("Ошибка при отправке запроса на mimelio. {0}", this.GetWebExceptionText(ex));
           // The URL is logged at debug level only, after the error line.
-          this.Logger.DebugFormat("Сформирован запрос: {0}", (object) (url + query));
+          this.Logger.DebugFormat("Сформирован запрос: {0}", url + query);
           // Rethrowing with "throw ex" resets the stack trace to this method.
           throw ex;
         }
         catch (Exception ex)
         {
-          this.Logger.DebugFormat("Сформирован запрос: {0}", (object) (url + query));
-          this.Logger.ErrorFormat("Ошибка при отправке запроса: {0}", (object) ex.Message);
+          this.Logger.DebugFormat("Сформирован запрос: {0}", url + query);
+          this.Logger.ErrorFormat("Ошибка при отправке запроса: {0}", ex.Message);
           throw ex;
         }
       }
@@ -82,14 +82,14 @@ namespace Interop.Mimelio.Base
         catch (WebException ex)
         {
           // Passes the posted data so it appears in the logged details.
-          this.Logger.ErrorFormat("Ошибка при отправке запроса на mimelio. {0}", (object) this.GetWebExceptionText(ex, data));
-          this.Logger.DebugFormat("Сформирован запрос: {0}", (object) (url + query));
+          this.Logger.ErrorFormat("Ошибка при отправке запроса на mimelio. {0}", this.GetWebExceptionText(ex, data));
+          this.Logger.DebugFormat("Сформирован запрос: {0}", url + query);
           throw ex;
         }
         catch (Exception ex)
         {
-          this.Logger.DebugFormat("Сформирован запрос: {0}", (object) (url + query));
-          this.Logger.ErrorFormat("Ошибка при отправке запроса: {0}", (object) ex.Message);
+          this.Logger.DebugFormat("Сформирован запрос: {0}", url + query);
+          this.Logger.ErrorFormat("Ошибка при отправке запроса: {0}", ex.Message);
           throw ex;
         }
       }
@@ -111,7 +111,7 @@ namespace Interop.Mimelio.Base
       {
         string str = ex.Response.ResponseUri.ToString();
         HttpStatusCode statusCode = default (HttpStatusCode);
-        string text = (string) null;
+        string text = null;
         if (ex.Response is HttpWebResponse)
         {
           HttpWebResponse response = (HttpWebResponse) ex.Response;
@@ -119,16 +119,16 @@ namespace Interop.Mimelio.Base
           text = this.ReadResponseText(response);
         }
         StringBuilder stringBuilder = new StringBuilder();
-        stringBuilder.AppendFormat("Адрес: {0}", (object) str);
+        stringBuilder.AppendFormat("Адрес: {0}", str);
         if (!string.IsNullOrEmpty(data))
-          stringBuilder.AppendFormat(", Входные данные: {0}", (object) data);
+          stringBuilder.AppendFormat(", Входные данные: {0}", data);
         // The status is shown only when the response is HTTP; the default value means none was
         // read.
         if (statusCode != default (HttpStatusCode))
         {
-          stringBuilder.AppendFormat(", Код ответа: {0} {1}", (object) (int) statusCode, (object) statusCode);
+          stringBuilder.AppendFormat(", Код ответа: {0} {1}", (int) statusCode, statusCode);
           if (!string.IsNullOrEmpty(text))
-            stringBuilder.AppendFormat(", Текст ответа: {0}", (object) text);
+            stringBuilder.AppendFormat(", Текст ответа: {0}", text);
         }
         return stringBuilder.ToString();
       }
