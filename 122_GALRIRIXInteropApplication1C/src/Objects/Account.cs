@@ -20,13 +20,13 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		public string Code 
 		{
 			get { return (string)GetProperty("Code"); }
-			set { SetProperty("Code", (object)value); }
+			set { SetProperty("Code", value); }
 		}
 
 		public string Description
 		{
 			get { return (string)GetProperty("Description"); }
-			set { SetProperty("Description", (object)value); }
+			set { SetProperty("Description", value); }
 		}
 
 		/// <summary>
@@ -36,7 +36,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		public bool IsCurrency
 		{
 			get { return TypesUtils.DoubleToBool(GetProperty("IsCurrency")); }
-			set { SetProperty("IsCurrency", (object)TypesUtils.BoolToDouble(value)); }
+			set { SetProperty("IsCurrency", TypesUtils.BoolToDouble(value)); }
 		}
 
 		public bool IsAmount
@@ -47,7 +47,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 			}
 			set
 			{
-				SetProperty("IsAmount", (object)TypesUtils.BoolToDouble(value));
+				SetProperty("IsAmount", TypesUtils.BoolToDouble(value));
 			}
 		}
 
@@ -59,7 +59,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 			}
 			set
 			{
-				SetProperty("IsSingle", (object)TypesUtils.BoolToDouble(value));
+				SetProperty("IsSingle", TypesUtils.BoolToDouble(value));
 			}
 		}
 
@@ -71,7 +71,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 			}
 			set
 			{
-				SetProperty("IsActive", (object)TypesUtils.BoolToDouble(value));
+				SetProperty("IsActive", TypesUtils.BoolToDouble(value));
 			}
 		}
 		#endregion
