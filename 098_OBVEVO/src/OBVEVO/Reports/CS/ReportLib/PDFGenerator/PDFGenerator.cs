@@ -57,8 +57,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 if (application != null && document != null)
                 {
                     application.Quit();
-                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
-                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject(document)) Marshal.ReleaseComObject(document);
+                    if (Marshal.IsComObject(application)) Marshal.ReleaseComObject(application);
                 }
 
                 document = null;
@@ -107,7 +107,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject(document)) Marshal.ReleaseComObject(document);
                 }
             }
         }
@@ -171,7 +171,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 {
                     // The shared Word is always quit here, even after cancel or a failure.
                     application.Quit();
-                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject(application)) Marshal.ReleaseComObject(application);
                 }
                 application = null;
             }
@@ -210,7 +210,7 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
             {
                 if (document != null)
                 {
-                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
+                    if (Marshal.IsComObject(document)) Marshal.ReleaseComObject(document);
                 }
 
                 document = null;

@@ -111,8 +111,8 @@ namespace OBVEVO.Reports.CS.ReportLib.PDFGenerator
                 if (application != null && document != null)
                 {
                     application.Quit();
-                    if (Marshal.IsComObject((object)document)) Marshal.ReleaseComObject((object)document);
-                    if (Marshal.IsComObject((object)application)) Marshal.ReleaseComObject((object)application);
+                    if (Marshal.IsComObject(document)) Marshal.ReleaseComObject(document);
+                    if (Marshal.IsComObject(application)) Marshal.ReleaseComObject(application);
                 }
 
                 application = null;
