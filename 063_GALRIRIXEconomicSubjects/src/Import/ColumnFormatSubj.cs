@@ -788,8 +788,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 		/// </summary>
 		public PanelItem SelectPanel(Type type)
 		{
-			var first = Panels.First();
-			return first;
+			return Panels.First();
 		}
 
 		#endregion

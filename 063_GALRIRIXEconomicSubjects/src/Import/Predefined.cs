@@ -78,8 +78,7 @@ namespace GALRIRIX.Economic.Subjects.Import {
 		/// </summary>
 		public static ICellParser StaticFindParserById(char id) {
 			if(id == 'G') {
-				CustomFieldFormat f = new CustomFieldFormat();
-				return f;
+				return new CustomFieldFormat();
 			} else {
 				return (ICellParser)_parsers_by_Ids[id];
 			}
