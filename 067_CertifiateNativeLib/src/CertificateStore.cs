@@ -49,8 +49,7 @@ namespace CertifiateNativeLib
 
         private X509Certificate2Collection GetCertificatesFromStore()
         {
-            var certCollection = _x509Store.Certificates;
-            return certCollection;
+            return _x509Store.Certificates;
         }
     }
 }
