@@ -67,8 +67,7 @@ namespace OBVEVO.Search
             {
                 try
                 {
-                    var guid = new Guid(_Id);
-                    return guid;
+                    return new Guid(_Id);
                 }
                 catch
                 {
