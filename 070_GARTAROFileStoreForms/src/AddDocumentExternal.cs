@@ -131,8 +131,7 @@ namespace GARTARO.FileStore.Forms
             {
                 // Unlike the dialogs above, this controller call runs on the worker thread, not
                 // through owner.Invoke.
-                var result = _controller.SaveDocument(document, owner);
-                return result;
+                return _controller.SaveDocument(document, owner);
             });
             task.ContinueWith(
                 t => {
