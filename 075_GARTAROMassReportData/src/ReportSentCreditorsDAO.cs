@@ -118,8 +118,7 @@ namespace GARTARO.MassReport.Data
         {
             using (var conn = DbConnectionUtils.GetAndOpenConnectionByConfig())
             {
-                var result = GetManagerInfo(conn, manProcId);
-                return result;
+                return GetManagerInfo(conn, manProcId);
             }
         }
 
@@ -198,8 +197,7 @@ namespace GARTARO.MassReport.Data
         {
             using (var conn = DbConnectionUtils.GetAndOpenConnectionByConfig())
             {
-                var result = GetMessageModel(conn, manProcId);
-                return result;
+                return GetMessageModel(conn, manProcId);
             }
         }
 
