@@ -52,8 +52,7 @@ namespace SELRERA.BLL.Repositories
             var whereEqualOr = ExpressionBuilder.GetEqualOrExpression<DebtorDbModel>(
                 dm => dm.DebtorId, guidsArr);
 
-            var debtors = _conn.Select(whereEqualOr);
-            return debtors;
+            return _conn.Select(whereEqualOr);
         }
 
         /// <inheritdoc />

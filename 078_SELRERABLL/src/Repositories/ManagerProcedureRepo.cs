@@ -37,8 +37,7 @@ namespace SELRERA.BLL.Repositories
             var whereEqualOr = ExpressionBuilder.GetEqualOrExpression<ManagerProcedureDbModel>(
                 t => t.ManProcId, guidsArr);
 
-            var procedures = _conn.Select(whereEqualOr);
-            return procedures;
+            return _conn.Select(whereEqualOr);
         }
 
         ///<inheritdoc />
