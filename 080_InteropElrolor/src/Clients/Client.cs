@@ -143,8 +143,7 @@ namespace Interop.Elrolor.Clients
                 row.Add(ValidId(запрос.ОГРН, 13, 15));
                 list.Add(row);
             }
-            var json = jsSerializer.Serialize(list);
-            return json;
+            return jsSerializer.Serialize(list);
         }
 
         /// <summary>

@@ -50,8 +50,7 @@ namespace Interop.Elrolor.Controller.MessageActions
         #region CreateReceivingClaimAcceptedMessages
         public static List<Declension.Helpers.DebtInfo> GetReceivingClaims(ElrolorActionController controller)
         {
-            List<Declension.Helpers.DebtInfo> result = JsonConvert.DeserializeObject<List<Declension.Helpers.DebtInfo>>(controller.ParamsVault.GetDataByParamName("Claims"));
-            return result;
+            return JsonConvert.DeserializeObject<List<Declension.Helpers.DebtInfo>>(controller.ParamsVault.GetDataByParamName("Claims"));
         }
         #endregion
 
@@ -83,8 +82,7 @@ namespace Interop.Elrolor.Controller.MessageActions
         }
         public static ArbitralDecreeMessageModel GetArbitralDecreeMessageModel(ElrolorActionController controller)
         {
-            ArbitralDecreeMessageModel result = JsonConvert.DeserializeObject<ArbitralDecreeMessageModel>(controller.ParamsVault.GetDataByParamName("ArbitralDecreeModel"));
-            return result;
+            return JsonConvert.DeserializeObject<ArbitralDecreeMessageModel>(controller.ParamsVault.GetDataByParamName("ArbitralDecreeModel"));
         }
 
 
