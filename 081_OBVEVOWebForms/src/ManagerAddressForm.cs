@@ -121,8 +121,7 @@ namespace OBVEVO.WebForms
             model.Add("isModelWithId", true);
             model.Add("isTextareaMode", false);
 
-            var obj = _serializer.Serialize(model);
-            return obj;
+            return _serializer.Serialize(model);
         }
         #endregion
 

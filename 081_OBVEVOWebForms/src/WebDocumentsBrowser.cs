@@ -83,8 +83,7 @@ namespace OBVEVO.WebForms
         {
             IContentCollector contentCollector = new ContentCollector(_managerProcedureID);
             var m = new { document = _content, сommon = contentCollector.GetContent()};
-            string json = JsonConvert.SerializeObject(m);
-            return json;
+            return JsonConvert.SerializeObject(m);
         }
 
 
@@ -109,8 +108,7 @@ namespace OBVEVO.WebForms
                 case "voteList":
                     break;
             }
-            string json = JsonConvert.SerializeObject(new { document = (contentCollector != null ? contentCollector.GetContent() : new object()) });
-            return json;
+            return JsonConvert.SerializeObject(new { document = (contentCollector != null ? contentCollector.GetContent() : new object()) });
         }
 
         public string SelectWithLookup()
