@@ -74,8 +74,7 @@ namespace valvinia.mod.soldebex
     {
       // The procedure's manager ИНН goes into the query string unescaped; the page always opens in
       // test mode.
-      var url = base_url + "ui.php?test-mode=true&manager=" + процедура.АУ.ИНН + "&isamascreen=1";
-      return url;
+      return base_url + "ui.php?test-mode=true&manager=" + процедура.АУ.ИНН + "&isamascreen=1";
     }
 
     Страница_в_браузере_для_процедуры m_cтраница_в_браузере_для_процедуры;
