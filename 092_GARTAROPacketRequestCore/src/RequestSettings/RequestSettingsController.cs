@@ -58,8 +58,7 @@ namespace GARTARO.PacketRequest.Core.RequestSettings
 
 
             // Sorted by display name, so order follows the Russian text rather than the enum.
-            var content = filledContent.OrderBy(s => s.DocumentName).ToList();
-            return content;
+            return filledContent.OrderBy(s => s.DocumentName).ToList();
         }
 
         /// <summary>
