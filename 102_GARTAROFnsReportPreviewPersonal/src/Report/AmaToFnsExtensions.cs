@@ -989,8 +989,7 @@ namespace GARTARO.FnsReportPreviewPersonal.Report
             if (srcMas.Length != 0) surnameVal = srcMas[0];//присвоение фамилии
             if (srcMas.Length > 1) nameVal = srcMas[1];//присвоение имени
             if (srcMas.Length > 2) patronymicVal = srcMas[2];//присвоение отчества
-            ФИОТип fnsFIO = new ФИОТип(surnameVal != null ? surnameVal : "", nameVal != null ? nameVal : "", patronymicVal != null ? patronymicVal : "");
-            return fnsFIO;
+            return new ФИОТип(surnameVal != null ? surnameVal : "", nameVal != null ? nameVal : "", patronymicVal != null ? patronymicVal : "");
         }
 
 
