@@ -33,8 +33,7 @@ namespace GARTARO.Documents.Utils
     */
     internal static string GetFileName(this RegulationOrgType regulationOrgType, string postfix = "")
     {
-      var fileName = GetFileNameInternal(regulationOrgType, postfix);
-      return fileName;
+      return GetFileNameInternal(regulationOrgType, postfix);
     }
 
     internal static string GetFileName(this BankRequestType bankRequestType, string postfix = "")
