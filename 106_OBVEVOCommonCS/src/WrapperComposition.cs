@@ -33,8 +33,7 @@ namespace OBVEVO.Common.CS
             if (w1 != null)
                 if (w2 != null)
                 {
-                    IWrapper w3 = new WrapperComposition(w1, w2);
-                    return w3;
+                    return new WrapperComposition(w1, w2);
                 }
                 else
                     return w1;

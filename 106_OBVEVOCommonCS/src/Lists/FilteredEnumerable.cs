@@ -316,8 +316,7 @@ namespace OBVEVO.Common.CS.Lists
         {
             if (w != null)
             {
-                System.Collections.IEnumerable l_e = new WrappedEnumerable(e, w);
-                return l_e;
+                return new WrappedEnumerable(e, w);
             }
             else
             {
