@@ -207,8 +207,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Controllers
       int mailOutCount = _dao.GetMailOutCount(manProcId);
       // The number shown is the current count plus one, the same value SaveMailOut stores; a
       // record added between the two calls makes them differ.
-      string msg = $"В реестр исходящей корреспондеции будет добавлена 1 запись под номером {mailOutCount + 1}. Продолжить?";
-      return msg;
+      return $"В реестр исходящей корреспондеции будет добавлена 1 запись под номером {mailOutCount + 1}. Продолжить?";
     }
 
     // сохранение исходящей корреспонденции
@@ -233,8 +232,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Controllers
     // получить сообщение по умолчанию
     public string GetDefaultMessage(ProcedureInfo procedure)
     {
-      string message = _kommersantMessageProvider.FormulateDefaultMessage(procedure.ManprocId, procedure.ProcedureTypeId);
-      return message;
+      return _kommersantMessageProvider.FormulateDefaultMessage(procedure.ManprocId, procedure.ProcedureTypeId);
     }
 
     //  получить путь по умолчанию к объявлениям

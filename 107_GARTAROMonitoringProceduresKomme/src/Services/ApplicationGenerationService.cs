@@ -79,8 +79,7 @@ namespace GARTARO.MonitoringProcedures.KommersantMessages.Services
                 // For organisations, guillemets and straight double quotes are stripped and spaces
                 // become underscores, so the name can be used as a single token.
                 string shortDebtorName = procedure.DebtorName.Replace("«", "").Replace("»", "").Replace("\"", "").Trim();
-                string formattedDebtorName = shortDebtorName.Replace(" ", "_");
-                return formattedDebtorName;
+                return shortDebtorName.Replace(" ", "_");
             }
         }
 
