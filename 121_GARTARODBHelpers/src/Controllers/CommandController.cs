@@ -208,8 +208,7 @@ namespace GARTARO.DBHelpers.Controllers
         {
             // An empty ignore list means every column not being edited is copied.
             IEnumerable<String> ignoreColumns = new string[] { };
-            var cmd = GetInsertFromSelectCommand(conn, tableName, columns, editingColumnsParamsValues, whereParams, ignoreColumns);
-            return cmd;
+            return GetInsertFromSelectCommand(conn, tableName, columns, editingColumnsParamsValues, whereParams, ignoreColumns);
         }
 
         public static IDbCommand GetInsertFromSelectCommand(IDbConnection conn,
