@@ -113,8 +113,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 			Check();
 			// Exceptions raised by the target reach the caller wrapped in
 			// TargetInvocationException.
-			object retValue = m_Type.InvokeMember(key, BindingFlags.InvokeMethod, null, m_Value, args);
-			return retValue;
+			return m_Type.InvokeMember(key, BindingFlags.InvokeMethod, null, m_Value, args);
 		}
 
 		public object GetProperty (string key)
