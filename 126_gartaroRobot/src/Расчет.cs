@@ -9,8 +9,7 @@ namespace GARTARO.Robot
         /// </summary>
         public decimal ТекущееСальдо(IДела дела, string manproc_id, Учётная_группа учетнаяГруппа)
         {
-            decimal текущее_сальдо = учетнаяГруппа.Начальное_сальдо;
-            return текущее_сальдо;
+            return учетнаяГруппа.Начальное_сальдо;
         }
     }
 }

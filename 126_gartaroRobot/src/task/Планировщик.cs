@@ -172,8 +172,7 @@ namespace GARTARO.Robot.task
 					fronM_задач.Remove(задача);
 				}
 			}
-			List<IЗадача> front_задач = fronM_задач;
-			return front_задач;
+			return fronM_задач;
 		}
 		/// <summary>
 		/// One failing procedure does not stop the rest. Its error becomes a Сбой task, and any
@@ -681,8 +680,7 @@ namespace GARTARO.Robot.task
 			timeline_entries.Sort((a, b) => a.date.CompareTo(b.date));
 
 			// Lines are joined with CRLF and there is no trailing newline.
-			var результат = string.Join("\r\n", timeline_entries.Select(t => t.ToString()).ToArray());
-			return результат;
+			return string.Join("\r\n", timeline_entries.Select(t => t.ToString()).ToArray());
 		}
 
 		private Efrsb_message_record GetCreditorNameinEFRSBMsg(List<Efrsb_message_record> messages, string creditorName)
