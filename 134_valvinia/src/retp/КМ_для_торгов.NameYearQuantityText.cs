@@ -44,8 +44,7 @@ namespace valvinia.retp
                     }
                 }                
             }
-            string result = name.ToString() + продан_ли_объект(itemListRow) + оставлен_ли_за_залоговым_кредитором(itemListRow);
-            return result;
+            return name.ToString() + продан_ли_объект(itemListRow) + оставлен_ли_за_залоговым_кредитором(itemListRow);
         }
     }
 }
