@@ -62,8 +62,7 @@ namespace GALRIRIX.Economic.Subjects.Import
       {
         try
         {
-          string num = ParseNumberWithE(s);
-          return num;
+          return ParseNumberWithE(s);
         }
         catch (ArgumentException)
         {
@@ -78,8 +77,7 @@ namespace GALRIRIX.Economic.Subjects.Import
       double dsl;
       NumberStyles style = NumberStyles.Any;
       CultureInfo culture = CultureInfo.InvariantCulture;
-      bool isNum = Double.TryParse(s, style, culture, out dsl);
-      return isNum;
+      return Double.TryParse(s, style, culture, out dsl);
     }
 
     private bool IsNumberWithE(string s)

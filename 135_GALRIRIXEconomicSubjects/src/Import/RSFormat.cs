@@ -55,8 +55,7 @@ namespace GALRIRIX.Economic.Subjects.Import
 			if (ContainsE (txt))
 			{
 				try{
-					string es = GetRS (txt);
-					return es;
+					return GetRS (txt);
 				}
 				catch(ArgumentException)
 				{ return txt; }
