@@ -719,8 +719,7 @@ namespace GARTARO.Subsidiary.Forms
                                 "|\\sавтономный округ|\\sа\\.окр\\." +
                                 "|\\sкрай|\\sкр.|город\\s|гор\\.\\s|г\\.?\\s|г\\.ф\\.з\\.\\s)";
 
-            string rName = Regex.Replace(regionName, pattern, string.Empty);
-            return rName;
+            return Regex.Replace(regionName, pattern, string.Empty);
         }
 
         /// <summary>

@@ -311,8 +311,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             try
             {
                 IList<ControlPerson> controlPersonList = this._controlPersonBO.GetWithoutProsecution();
-                var json = JsonConvert.SerializeObject(controlPersonList);
-                return json;
+                return JsonConvert.SerializeObject(controlPersonList);
             }
             catch (Exception exc)
             {
@@ -327,8 +326,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             try
             {
                 IDictionary<int, string> controlPersonNames = this._controlPersonBO.GetAllNamesByManprocId();
-                var json = JsonConvert.SerializeObject(controlPersonNames);
-                return json;
+                return JsonConvert.SerializeObject(controlPersonNames);
             }
             catch (Exception exc)
             {

@@ -135,8 +135,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             try
             {
                 IList<ViolationType> violationTypeList = _violationBO.GetAllViolationTypes();
-                string json = JsonConvert.SerializeObject(violationTypeList);
-                return json;
+                return JsonConvert.SerializeObject(violationTypeList);
             }
             catch (Exception exc)
             {
@@ -151,8 +150,7 @@ namespace GARTARO.Subsidiary.Forms.Controllers
             try
             {
                 IList<Violation> violations = _violationBO.GetAllViolations();
-                string json = JsonConvert.SerializeObject(violations);
-                return json;
+                return JsonConvert.SerializeObject(violations);
             }
             catch (Exception exc)
             {

@@ -328,8 +328,7 @@ namespace GARTARO.Subsidiary.Forms.Helpers
             // Loads the whole short list of control persons on each call.
             var controlPersonsList = _controlPersonBO.GetAllControlPersonsShort();
 
-            var list = FindContactNotInControlPerson(listOfContacts, controlPersonsList);
-            return list;
+            return FindContactNotInControlPerson(listOfContacts, controlPersonsList);
         }
 
         /// <summary>
