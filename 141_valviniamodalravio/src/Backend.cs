@@ -33,38 +33,32 @@ namespace valvinia.mod.alravio
 
         public valvinia.mod.alravio.manager.info manager_info(Args_ИНН args)
         {
-            var info = m_external_methods.получить_информацию_об_АУ(args.ИНН);
-            return info;
+            return m_external_methods.получить_информацию_об_АУ(args.ИНН);
         }
 
         public valvinia.mod.alravio.debtor.info debtor_info(Args_ИНН args)
         {
-            var info = m_external_methods.получить_информацию_о_должнике(args.ИНН);
-            return info;
+            return m_external_methods.получить_информацию_о_должнике(args.ИНН);
         }
 
         public valvinia.mod.alravio.debtor.Bank_account[] debtor_bank_accounts(Args_ИНН args)
         {
-            var info = m_external_methods.получить_информацию_о_банковских_счетах_должника(args.ИНН);
-            return info;
+            return m_external_methods.получить_информацию_о_банковских_счетах_должника(args.ИНН);
         }
 
         public valvinia.mod.alravio.debtor.КМ.Учётная_единица[] debtor_bankrupt_objects(Args_get_bankrupt_objects args)
         {
-            var info = m_external_methods.получить_учётные_еденицы_КМ(args.ИНН, args.gartaro_ids);
-            return info;
+            return m_external_methods.получить_учётные_еденицы_КМ(args.ИНН, args.gartaro_ids);
         }
 
         public valvinia.mod.alravio.debtor.КМ.select2.Results find_debtor_bankrupt_objects(Args_find_bankrupt_objects args)
         {
-            var info = m_external_methods.найти_учётные_еденицы_КМ(args.ИНН, args.поисковая_строка);
-            return info;
+            return m_external_methods.найти_учётные_еденицы_КМ(args.ИНН, args.поисковая_строка);
         }
 
         public valvinia.mod.alravio.procedure.info procedure_info(Args_ИНН_должника_ИНН_АУ args)
         {
-            var info = m_external_methods.получить_информацию_о_процедуре(args.ИНН_должника, args.ИНН_АУ);
-            return info;
+            return m_external_methods.получить_информацию_о_процедуре(args.ИНН_должника, args.ИНН_АУ);
         }
 
         public void document_save(Args_document post_data)
@@ -74,8 +68,7 @@ namespace valvinia.mod.alravio
 
         public string public_message_efrsb(Args_send_efrsb_message args)
         {
-            var message_number = m_external_methods.Разместить_черновик_объявления_о_торгах_на_ЕФРСБ(args.публикация);
-            return message_number;
+            return m_external_methods.Разместить_черновик_объявления_о_торгах_на_ЕФРСБ(args.публикация);
         }
 
         public void open_etp_trade(Arg_URL args)

@@ -70,8 +70,7 @@ namespace valvinia.mod.alravio
                 post_data = post_data
             };
             // Throws a NullReferenceException if the host link was never set or was set to null.
-            object result = Execute_ajax_action(method_parameters);
-            return result;
+            return Execute_ajax_action(method_parameters);
         }
 
         public string browser_window_URL(valvinia.mod.IПроцедура процедура)
