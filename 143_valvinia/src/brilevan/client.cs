@@ -182,8 +182,7 @@ namespace valvinia.brilevan
             try
             {
                 prepare_headers(messageId);
-                var y  = f(); 
-                return y;
+                return f();
             }
             finally
             {
@@ -244,8 +243,7 @@ namespace valvinia.brilevan
             return UsingAccessToken(() => {
                 var url = $@"{base_url}arbitration/orderStatements/{id}";
                 регистрация?.Invoke(mod.rmyf.Событие_для_статистического_учёта.Получить_выписку_запрос_далее);
-                var response = HttpGet_BaseProcessXmlResponse<О_выписке>(url, get_response_type_variants);
-                return response;
+                return HttpGet_BaseProcessXmlResponse<О_выписке>(url, get_response_type_variants);
             });
         }
 
@@ -260,8 +258,7 @@ namespace valvinia.brilevan
                 // Confirmation uses the same URL as fetching but with DELETE; Method is set on the
                 // client and not reset here.
                 Method = $"DELETE";
-                var response = HttpGet_BaseProcessXmlResponse<На_получение>(url, got_response_type_variants);
-                return response;
+                return HttpGet_BaseProcessXmlResponse<На_получение>(url, got_response_type_variants);
             });
         }
 
@@ -331,8 +328,7 @@ namespace valvinia.brilevan
             // Any status other than 200 fails before parsing, even when the body holds a valid
             // error response.
             if (status!=HttpStatusCode.OK) throw logged(new HttpStatusCode_not_OK_Exception(url, status, response_body));
-            var response=DeserializeXmlResponse<T>(url,status,response_body,response_variants);
-            return response;
+            return DeserializeXmlResponse<T>(url,status,response_body,response_variants);
         }
 
         private static log4net.ILog log = log4net.LogManager.GetLogger(typeof(Client));
