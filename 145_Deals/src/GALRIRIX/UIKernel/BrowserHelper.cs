@@ -58,8 +58,7 @@ namespace GALRIRIX.UIKernel
         public static object GetJSField(object js_res, string field_name)
         {
             // Gets a property by reflection.
-            object o = js_res.GetType().InvokeMember(field_name, BindingFlags.GetProperty, null, js_res, new object[] { });
-            return o;
+            return js_res.GetType().InvokeMember(field_name, BindingFlags.GetProperty, null, js_res, new object[] { });
         }
 
         public static void SendPriceRequest(HtmlDocument doc) 
