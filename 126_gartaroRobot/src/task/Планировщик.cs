@@ -152,9 +152,9 @@ namespace GARTARO.Robot.task
 		/// </summary>
 		public List<IЗадача> Запланировать_фронт_задач(List<IЗадача> managerList, Процедура proc)
 		{
-			List<IЗадача> fronM_задач = managerList;
+			List<IЗадача> front_задач = managerList;
 			List<IЗадача> пропущенныеЗадачи = new List<IЗадача>();
-			Запланировать_процедуру(proc, fronM_задач);
+			Запланировать_процедуру(proc, front_задач);
 
 			// Missed tasks are removed only after planning, so they come out of the finished
 			// front.
@@ -165,14 +165,14 @@ namespace GARTARO.Robot.task
 				// ToLongDateString follows the current culture. The culture must match the one
 				// used when it was stored, or nothing is removed. Only the first match per missed
 				// entry is removed.
-				var задача = fronM_задач.FirstOrDefault(t => $"{t.Формулировка} до {t.К_сроку.ToLongDateString()}" == пропущеннаяЗадача.Формулировка
+				var задача = front_задач.FirstOrDefault(t => $"{t.Формулировка} до {t.К_сроку.ToLongDateString()}" == пропущеннаяЗадача.Формулировка
 				&& t.ПроцедураID == пропущеннаяЗадача.ПроцедураID);
 				if (задача != null)
 				{
-					fronM_задач.Remove(задача);
+					front_задач.Remove(задача);
 				}
 			}
-			return fronM_задач;
+			return front_задач;
 		}
 		/// <summary>
 		/// One failing procedure does not stop the rest. Its error becomes a Сбой task, and any
