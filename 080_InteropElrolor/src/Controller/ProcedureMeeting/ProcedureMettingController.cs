@@ -723,7 +723,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             // The hour is written unpadded and the minute padded to two digits. 9:05 becomes "9
             // часов 05 минут".
             message.Append("Собрание кредиторов состоится " + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов " +
-                           MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + address);
+                           MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + address);
 
             // The repeat notice sits between the address and the initiators text, so it relies on
             // the ". " prefix chosen above for its closing punctuation.
@@ -753,7 +753,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             message.Append(GetAgendaText(meeting));
             message.Append(Environment.NewLine);
             message.AppendFormat("Начало регистрации участников собрания кредиторов: {0} г. в {1} часов {2} минут по местному времени.", MeetingExtensions.GetAssemblyRegBegin(assemblyRow).ToShortDateString(), MeetingExtensions.GetAssemblyRegBegin(assemblyRow).Hour.ToString(), MeetingExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'));
-            message.AppendFormat(" Окончание регистрации участников собрания кредиторов: {0} г. в {1} часов {2} минут ", MeetingExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString(), MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString(), MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'));
+            message.AppendFormat(" Окончание регистрации участников собрания кредиторов: {0} г. в {1} часов {2} минут ", MeetingExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString(), MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString(), MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'));
             message.Append("по местному времени. Для участия в собрании необходимо иметь при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную доверенность либо иной документ, подтверждающий полномочия на участие в собрании кредиторов, а также надлежащим образом заверенные копии указанных документов. Просьба иметь при себе пишущее средство (гелевую, шариковую или капиллярную ручку).");
             message.Append(Environment.NewLine + Environment.NewLine);
 
@@ -761,9 +761,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             MeetingExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString(),
             MeetingExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString),
             MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString(),
-            MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+            MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'),
             MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString(),
-            MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+            MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'),
             strTelephone
             );
 
@@ -827,16 +827,16 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             shortMessage.AppendFormat("{0} заполненные бюллетени для голосования с приложением копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, надлежаще оформленной доверенности (в случае подписания представителем) или иных документов, подтверждающих полномочия на участие в собрании кредиторов. Дата и время окончания приема бюллетеней: {1} г. в {2} часов {3} минут по местному времени.",
                                       MeetingExtensions.GetMeetingAddress(meeting).AddressString, MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString(),
                                       MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString(),
-                                      MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'));
+                                      MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0'));
 
             shortMessage.Append(Environment.NewLine);
 
             shortMessage.AppendFormat("С документами, представляемыми при подготовке к проведению собрания кредиторов, можно ознакомиться, начиная с {0} г. и до даты приёма бюллетеней, по адресу {1}, с {2} часов {3} минут до {4} часов {5} минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав время с {6} по телефону: {7}",
                                       MeetingExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString(), meeting.AcquaintanceAddress.AddressString,
                                       MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString(),
-                                      MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+                                      MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'),
                                       MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString(),
-                                      MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'), title, strTelephone);
+                                      MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'), title, strTelephone);
 
             shortMessage.Append(Environment.NewLine);
 
@@ -846,9 +846,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                                       MeetingExtensions.GetDate(absenteeMeetingResult).ToShortDateString(),
                                       MeetingExtensions.GetAddress(absenteeMeetingResult).AddressString, 
                                       MeetingExtensions.GetBegin(absenteeMeetingResult).Hour.ToString(),
-                                      MeetingExtensions.GetBegin(absenteeMeetingResult).Minute.ToString().ToString().PadLeft(2, '0'),
+                                      MeetingExtensions.GetBegin(absenteeMeetingResult).Minute.ToString().PadLeft(2, '0'),
                                       MeetingExtensions.GetEnd(absenteeMeetingResult).Hour.ToString(),
-                                      MeetingExtensions.GetEnd(absenteeMeetingResult).Minute.ToString().ToString().PadLeft(2, '0'), 
+                                      MeetingExtensions.GetEnd(absenteeMeetingResult).Minute.ToString().PadLeft(2, '0'), 
                                       title, strTelephone).AppendLine();
 
             shortMessage.Append("Ссылка на страницу сайта в сети \"Интернет\", на котором размещена информация о проводимом собрании кредиторов: https://bankrot.fedresurs.ru/.");
@@ -908,10 +908,10 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             message.Append("Для участия в голосовании по вопросам повестки необходимо заполнить приложенные к настоящему уведомлению бюллетени для голосования по правилам, описанным в заполняемом бюллетене, и направить по адресу: ");
             message.Append(MeetingExtensions.GetMeetingAddress(meeting).AddressString);
             message.Append(" заполненные бюллетени для голосования с приложением надлежащим образом заверенных копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, надлежаще оформленной доверенности (в случае подписания представителем) или иных документов, подтверждающих полномочия на участие в собрании кредиторов. ");
-            message.Append("Дата и время окончания приема бюллетеней: " + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени.");
+            message.Append("Дата и время окончания приема бюллетеней: " + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени.");
             message.Append(Environment.NewLine);
-            message.Append("С документами, представляемыми при подготовке к проведению собрания кредиторов, можно ознакомиться, начиная с " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. и до даты окончания приема бюллетеней, по адресу " + meeting.AcquaintanceAddress.AddressString + ", с " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону: " + strTelephone + ".");
-            message.Append(Environment.NewLine + "С решениями принятыми на собрании кредиторов в форме заочного голосования можно будет ознакомиться с " + MeetingExtensions.GetDate(absenteeMeetingResult).ToShortDateString() + " по адресу " + MeetingExtensions.GetAddress(absenteeMeetingResult).AddressString + " с " + MeetingExtensions.GetBegin(absenteeMeetingResult).Hour.ToString() + " часов " + MeetingExtensions.GetBegin(absenteeMeetingResult).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " + MeetingExtensions.GetEnd(absenteeMeetingResult).Hour.ToString() + " часов " + MeetingExtensions.GetEnd(absenteeMeetingResult).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону " + strTelephone + ".").AppendLine();
+            message.Append("С документами, представляемыми при подготовке к проведению собрания кредиторов, можно ознакомиться, начиная с " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. и до даты окончания приема бюллетеней, по адресу " + meeting.AcquaintanceAddress.AddressString + ", с " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут до " + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону: " + strTelephone + ".");
+            message.Append(Environment.NewLine + "С решениями принятыми на собрании кредиторов в форме заочного голосования можно будет ознакомиться с " + MeetingExtensions.GetDate(absenteeMeetingResult).ToShortDateString() + " по адресу " + MeetingExtensions.GetAddress(absenteeMeetingResult).AddressString + " с " + MeetingExtensions.GetBegin(absenteeMeetingResult).Hour.ToString() + " часов " + MeetingExtensions.GetBegin(absenteeMeetingResult).Minute.ToString().PadLeft(2, '0') + " минут до " + MeetingExtensions.GetEnd(absenteeMeetingResult).Hour.ToString() + " часов " + MeetingExtensions.GetEnd(absenteeMeetingResult).Minute.ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону " + strTelephone + ".").AppendLine();
             message.Append("Ссылка на страницу сайта в сети \"Интернет\", на котором размещена информация о проводимом собрании кредиторов: https://bankrot.fedresurs.ru/.");
 
             //Дата и время следующего судебного заседания Если ОусловиеОтображенияСледСудЗаседания = Истина
@@ -1233,7 +1233,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             message.Append("Заседание комитета кредиторов состоится "
                            + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в "
                            + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов "
-                           + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                           + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0')
                            + " минут по местному времени по адресу: "
                            + MeetingExtensions.StripPostalCodes(MeetingExtensions.GetMeetingAddress(meeting).AddressString)
                            + ", со следующей повесткой дня: " + Environment.NewLine
@@ -1262,10 +1262,10 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 + MeetingExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString)
                 + ", с "
                 + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов "
-                + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0')
                 + " минут до "
                 + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов "
-                + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0')
                 + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней),"
                 + " предварительно согласовав время с "
                 + managerHimUs + "  по телефону: "
@@ -1386,7 +1386,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 				+ " Дата и время окончания приёма бюллетеней: " + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString()
                 + " г. в "
                 + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + "."
-                + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " по местному времени.");
+                + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " по местному времени.");
 
             //< Дата и время следующего судебного заседания Если ОусловиеОтображенияСледСудЗаседания = Истина;
             if (messageSettings.ShowDateNextCourtHearing)
@@ -1437,7 +1437,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                            + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в "
                            + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString()
                            + "."
-                           + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                           + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0')
                            + " (здесь и далее по тексту – время местное) по адресу: "
                            + MeetingExtensions.StripPostalCodes(MeetingExtensions.GetMeetingAddress(meeting).AddressString)
                            + ", со следующей повесткой дня: " + Environment.NewLine);
@@ -1450,7 +1450,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 + MeetingExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0')
                 + " до " + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString()
                 + "."
-                + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + "."
+                + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') + "."
                 + " Для участия в собрании необходимо иметь при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную доверенность (в случае участия представителя), иные документы, подтверждающие полномочия на участие в собрании работников, бывших работников " + shortDeptorName +" (при наличии), а также надлежащим образом заверенные копии указанных документов. Просьба иметь при себе пишущее средство (гелевую, шариковую или капиллярную ручку).");
 
             //< Дата и время следующего судебного заседания Если ОусловиеОтображенияСледСудЗаседания = Истина;
@@ -1729,7 +1729,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
 
             message.Append("Собрание участников строительства состоится " + MeetingExtensions.GetAssemblyDate(assemblyRow).ToShortDateString()
                            + " г. в " + MeetingExtensions.GetAssemblyDate(assemblyRow).Hour.ToString()
-                           + " часов " + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                           + " часов " + MeetingExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0')
                            + " минут по местному времени по адресу: "
                            + MeetingExtensions.StripPostalCodes(MeetingExtensions.GetMeetingAddress(meeting).AddressString)
                            + ", со следующей повесткой дня: " + Environment.NewLine);
@@ -1752,7 +1752,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                            + MeetingExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени. "
                            + "Окончание регистрации участников собрания: " + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString()
                            + " г. в " + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString() + " часов "
-                           + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут "
+                           + MeetingExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут "
                            + "по местному времени. Для участия в собрании участников строительства необходимо иметь "
                            + "при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную "
                            + "доверенность либо иной документ, подтверждающий полномочия на участие в собрании участников "
@@ -1762,9 +1762,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                            + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. и до даты проведения собрания участников строительтсва включительно, по"
                            + " адресу: " + MeetingExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString)
                            + ", с " + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов "
-                           + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                           + MeetingExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0')
                            + " минут до " + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов "
-                           + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0')
+                           + MeetingExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0')
                            + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно "
                            + "согласовав дату и время ознакомления по телефону: " + strTelephone + ". ");
 
