@@ -589,7 +589,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 GetInitiatorsText2(managerProc.procedure_id, manager, deptor, RegistryExtensions.GetInitiatorsInfo(assemblyRow)) : ". " + GetInitiatorsText(managerProc.procedure_id, manager, deptor, RegistryExtensions.GetInitiatorsInfo(assemblyRow));
             // Hours are printed without padding and minutes are padded to two digits. For example,
             // 9:05 becomes "9 часов 05 минут".
-            text.Append("Собрание кредиторов состоится " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов " + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + astr);
+            text.Append("Собрание кредиторов состоится " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов " + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + astr);
             if (assemblyRow.is_repeated)
             {
                 text.Append(". Собрание кредиторов созывается повторно"); 
@@ -617,7 +617,7 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             text.AppendFormat("Начало регистрации участников собрания кредиторов: {0} г. в {1} часов {2} минут по местному времени.", 
                 RegistryExtensions.GetAssemblyRegBegin(assemblyRow).ToShortDateString(), RegistryExtensions.GetAssemblyRegBegin(assemblyRow).Hour.ToString(), RegistryExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'));
             text.AppendFormat(" Окончание регистрации участников собрания кредиторов: {0} г. в {1} часов {2} минут ",
-                RegistryExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString(), RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString(), RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'));
+                RegistryExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString(), RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString(), RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'));
             text.Append("по местному времени. Для участия в собрании необходимо иметь при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную доверенность либо иной документ, подтверждающий полномочия на участие в собрании кредиторов, а также надлежащим образом заверенные копии указанных документов. Просьба иметь при себе пишущее средство (гелевую, шариковую или капиллярную ручку).");
             text.Append(Environment.NewLine + Environment.NewLine);
             // Postal codes are stripped from the review address, as they are from the meeting
@@ -626,9 +626,9 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
                 RegistryExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString(),
                 RegistryExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString),
                 RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString(),
-                RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+                RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'),
                 RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString(),
-                RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+                RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'),
                 phone);
 
             if (settings.ShowDateNextCourtHearing)
@@ -673,24 +673,24 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             text.Append(GetAgendaText(meeting));
             text.Append("Для участия в голосовании необходимо заполнить приложенные к настоящему уведомлению бюллетени для голосования по правилам, описанным в заполняемом бюллетене, и направить по адресу: ");
             text.AppendFormat("{0} заполненные бюллетени для голосования с приложением копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, надлежаще оформленной доверенности (в случае подписания представителем) или иных документов, подтверждающих полномочия на участие в собрании кредиторов. Дата и время окончания приема бюллетеней: {1} г. в {2} часов {3} минут по местному времени.", 
-                RegistryExtensions.GetMeetingAddress(meeting).AddressString, RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString(), RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString(), RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'));
+                RegistryExtensions.GetMeetingAddress(meeting).AddressString, RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString(), RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString(), RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0'));
             text.Append(Environment.NewLine);
             text.AppendFormat("С документами, представляемыми при подготовке к проведению собрания кредиторов, можно ознакомиться, начиная с {0} г. и до даты приёма бюллетеней, по адресу {1}, с {2} часов {3} минут до {4} часов {5} минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав время с {6} по телефону: {7}",
                 RegistryExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString(), 
                 meeting.AcquaintanceAddress.AddressString,
                 RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString(), 
-                RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'),
+                RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0'),
                 RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString(),
-                RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0'), 
+                RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0'), 
                 Title, phone);
             text.Append(Environment.NewLine);
             text.AppendFormat("С решениями принятыми на собрании кредиторов в форме заочного голосования можно будет ознакомиться с {0} по адресу {1} с {2} часов {3} минут до {4} часов {5} минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав время с {6} по телефону {7}.",
                 RegistryExtensions.GetAbsenteeDate(absent).ToShortDateString(), 
                 RegistryExtensions.GetAbsenteeAddress(absent).AddressString,
                 RegistryExtensions.GetAbsenteeBegin(absent).Hour.ToString(),
-                RegistryExtensions.GetAbsenteeBegin(absent).Minute.ToString().ToString().PadLeft(2, '0'),
+                RegistryExtensions.GetAbsenteeBegin(absent).Minute.ToString().PadLeft(2, '0'),
                 RegistryExtensions.GetAbsenteeEnd(absent).Hour.ToString(),
-                RegistryExtensions.GetAbsenteeEnd(absent).Minute.ToString().ToString().PadLeft(2, '0'),
+                RegistryExtensions.GetAbsenteeEnd(absent).Minute.ToString().PadLeft(2, '0'),
                 Title, phone)
             .AppendLine();
             text.Append("Ссылка на страницу сайта в сети \"Интернет\", на котором размещена информация о проводимом собрании кредиторов: https://bankrot.fedresurs.ru/.");
@@ -742,17 +742,17 @@ namespace Interop.Elrolor.Controller.ProcedureMeeting
             text.Append(RegistryExtensions.GetMeetingAddress(meeting).AddressString);
             text.Append(" заполненные бюллетени для голосования с приложением надлежащим образом заверенных копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, надлежаще оформленной доверенности (в случае подписания представителем) или иных документов, подтверждающих полномочия на участие в собрании кредиторов. ");
             text.Append("Дата и время окончания приема бюллетеней: " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов "
-                                                                     + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени.");
+                                                                     + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени.");
             text.Append(Environment.NewLine);
             text.Append("С документами, представляемыми при подготовке к проведению собрания кредиторов, можно ознакомиться, начиная с "
                         + RegistryExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. и до даты окончания приема бюллетеней, по адресу "
                         + meeting.AcquaintanceAddress.AddressString + ", с " + RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов " +
-RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " +
-RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " + RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону: " + phone + "." + Environment.NewLine);
+RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут до " +
+RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " + RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону: " + phone + "." + Environment.NewLine);
             text.Append("С решениями принятыми на собрании кредиторов в форме заочного голосования можно будет ознакомиться с " + RegistryExtensions.GetAbsenteeDate(absent).ToShortDateString()
                         + " по адресу " + RegistryExtensions.GetAbsenteeAddress(absent).AddressString + " с " + RegistryExtensions.GetAbsenteeBegin(absent).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAbsenteeBegin(absent).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " +
-                        RegistryExtensions.GetAbsenteeEnd(absent).Hour.ToString() + " часов " + RegistryExtensions.GetAbsenteeEnd(absent).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону " + phone + ".").AppendLine();
+                        RegistryExtensions.GetAbsenteeBegin(absent).Minute.ToString().PadLeft(2, '0') + " минут до " +
+                        RegistryExtensions.GetAbsenteeEnd(absent).Hour.ToString() + " часов " + RegistryExtensions.GetAbsenteeEnd(absent).Minute.ToString().PadLeft(2, '0') + " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону " + phone + ".").AppendLine();
             text.Append("Ссылка на страницу сайта в сети \"Интернет\", на котором размещена информация о проводимом собрании кредиторов: https://bankrot.fedresurs.ru/.");
 
             if (settings.ShowDateNextCourtHearing)
@@ -1012,7 +1012,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         procTitle + " уведомляет о проведении заседания комитета кредиторов " + deptorName +
                         ". ");
             text.Append("Заседание комитета кредиторов состоится " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов "
-                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + RegistryExtensions.StripPostalCodes(RegistryExtensions.GetMeetingAddress(meeting).AddressString) +
+                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " + RegistryExtensions.StripPostalCodes(RegistryExtensions.GetMeetingAddress(meeting).AddressString) +
                         ", со следующей повесткой дня: " + Environment.NewLine);
 
             string phone = "________";
@@ -1035,9 +1035,9 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         " С документами, представляемыми к заседанию комитета кредиторов, можно ознакомиться, начиная c " +
                         RegistryExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. до даты проведения  заседания комитета кредиторов, по адресу: " +
                         RegistryExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString) + ", с " + RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " +
+                        RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут до " +
                         RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') +
+                        RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') +
                         " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав время с " +
                         title + "  по телефону: " + phone + ". ");
             if (settings.ShowDateNextCourtHearing)
@@ -1145,7 +1145,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
             text.Append(RegistryExtensions.StripPostalCodes(RegistryExtensions.GetMeetingAddress(meeting).AddressString) + " заполненные бюллетени для голосования с приложением надлежащим образом заверенных копий следующих документов: паспорта или иного документа, удостоверяющего личность лица, подписавшего бюллетень, надлежащим образом оформленной доверенности (в случае подписания представителем), иных документов, подтверждающих полномочия на участие в собрании работников, бывших работников " +
                         nameText + " (при наличии). Дата и время окончания приёма бюллетеней: " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " +
                         RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + "." +
-                        RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " по местному времени.");
+                        RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " по местному времени.");
             if (settings.ShowDateNextCourtHearing)
             {
                 text.AppendLine().AppendLine();
@@ -1183,7 +1183,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         procTitle + " уведомляет о проведении собрания работников, бывших работников " +
                         nameText + ". ");
             text.Append("Собрание состоится " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + "."
-                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " (здесь и далее по тексту – время местное) по адресу: " +
+                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " (здесь и далее по тексту – время местное) по адресу: " +
                         RegistryExtensions.StripPostalCodes(RegistryExtensions.GetMeetingAddress(meeting).AddressString) + ", со следующей повесткой дня: " + Environment.NewLine);
 
             text.Append(GetAgendaText(meeting)
@@ -1192,7 +1192,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         " г. с " + RegistryExtensions.GetAssemblyRegBegin(assemblyRow).Hour.ToString() + "." +
                         RegistryExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " до " +
                         RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString() + "." +
-                        RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') +
+                        RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') +
                         ". Для участия в собрании необходимо иметь при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную доверенность (в случае участия представителя), иные документы, подтверждающие полномочия на участие в собрании работников, бывших работников " +
                         nameText + " (при наличии), а также надлежащим образом заверенные копии указанных документов. Просьба иметь при себе пишущее средство (гелевую, шариковую или капиллярную ручку).");
             if (settings.ShowDateNextCourtHearing)
@@ -1525,7 +1525,7 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         "Настоящим " + procTitle + " уведомляет о проведении собрания участников строительства " + nameText +
                         ". ");
             text.Append("Собрание участников строительства состоится " + RegistryExtensions.GetAssemblyDate(assemblyRow).ToShortDateString() + " г. в " + RegistryExtensions.GetAssemblyDate(assemblyRow).Hour.ToString() + " часов "
-                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " +
+                        + RegistryExtensions.GetAssemblyDate(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени по адресу: " +
                         RegistryExtensions.StripPostalCodes(RegistryExtensions.GetMeetingAddress(meeting).AddressString) + ", со следующей повесткой дня: " + Environment.NewLine);
 
             string phone = "________";
@@ -1547,14 +1547,14 @@ RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов
                         RegistryExtensions.GetAssemblyRegBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут по местному времени. Окончание регистрации участников собрания: " +
                         RegistryExtensions.GetAssemblyRegEnd(assemblyRow).ToShortDateString() + " г. в " +
                         RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') +
+                        RegistryExtensions.GetAssemblyRegEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') +
                         " минут по местному времени. Для участия в собрании участников строительства необходимо иметь при себе паспорт или иной документ, удостоверяющий личность, надлежащим образом оформленную доверенность либо иной документ, подтверждающий полномочия на участие в собрании участников строительства, а также надлежащим образом заверенные копии указанных документов. Просьба иметь при себе пишущее средство (гелевую, шариковую или капиллярную ручку)." +
                         Environment.NewLine + Environment.NewLine + "С документами, представляемыми к собранию участников строительства, можно ознакомиться, начиная c " +
                         RegistryExtensions.GetAssemblyDocBegin(assemblyRow).ToShortDateString() + " г. и до даты проведения собрания участников строительтсва включительно, по адресу: " +
                         RegistryExtensions.StripPostalCodes(meeting.AcquaintanceAddress.AddressString) + ", с " + RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') + " минут до " +
+                        RegistryExtensions.GetAssemblyDocBegin(assemblyRow).Minute.ToString().PadLeft(2, '0') + " минут до " +
                         RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Hour.ToString() + " часов " +
-                        RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().ToString().PadLeft(2, '0') +
+                        RegistryExtensions.GetAssemblyDocEnd(assemblyRow).Minute.ToString().PadLeft(2, '0') +
                         " минут по местному времени (кроме субботы, воскресенья и нерабочих праздничных дней), предварительно согласовав дату и время ознакомления по телефону: " + phone + ". ");
 
             if (settings.ShowDateNextCourtHearing)
