@@ -88,7 +88,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             LoadDoc(dstname, false);
             // The template must hold a bookmark named BODY; without it the content is not inserted
             // and no error is raised.
-            InsertFileContent((object)"BODY", content);
+            InsertFileContent("BODY", content);
             _wordDoc.ActiveWindow.View.Type = Wrd.WdViewType.wdNormalView;
             _wordDoc.ActiveWindow.Caption = caption;
             _log.Debug("Document openned OK");
@@ -363,7 +363,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                                 PasteLogo((Bitmap)Value, fld);
                             else if (Value is HtmlTable)
                             {
-                                HtmlTable tableValue = (HtmlTable)((HtmlTable)Value);
+                                HtmlTable tableValue = (HtmlTable)Value;
                                 object start = fld.Result.Start;
                                 object end = fld.Result.End;
                                 // Result is reassigned to a fresh range covering the same start
@@ -373,7 +373,7 @@ namespace OBVEVO.Reports.CS.ReportLib
                             }
                             else if (Value is TempHtmlData)
                             {
-                                TempHtmlData tableValue = (TempHtmlData)((TempHtmlData)Value);
+                                TempHtmlData tableValue = (TempHtmlData)Value;
                                 object start = fld.Result.Start;
                                 object end = fld.Result.End;
                                 Wrd.Range range = _wordDoc.Range(ref start, ref end);
@@ -863,7 +863,7 @@ namespace OBVEVO.Reports.CS.ReportLib
             object place = fld.Code.Start - 1;
             object dot = _wordDoc.Range(ref place, ref place);
             _wordDoc.Bookmarks.Add("FILE", ref dot);
-            InsertFileContent((object)"FILE", fileName);
+            InsertFileContent("FILE", fileName);
         }
 
         internal void FillSimpleTable(IGenerationController controller, object fieldName, IElement elem)

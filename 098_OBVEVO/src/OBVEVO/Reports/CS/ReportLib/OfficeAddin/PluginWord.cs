@@ -30,7 +30,7 @@ namespace OBVEVO.Reports.CS.ReportLib.OfficeAddin
             APPToolBar = ToolBarHelper.FindBar(cbBars);
             if (APPToolBar == null)
             {
-                APPToolBar = (CommandBar) cbBars.Add(PluginConfig.TheInstance.BarKey, MsoBarPosition.msoBarTop, Missing.Value, Missing.Value);
+                APPToolBar = cbBars.Add(PluginConfig.TheInstance.BarKey, MsoBarPosition.msoBarTop, Missing.Value, Missing.Value);
                 APPToolBar.Name = PluginConfig.TheInstance.BarName;
                 APPToolBar.Visible = true;
             }
