@@ -234,7 +234,7 @@ namespace GARTARO.Filters.Core.Controls
 					// DateTime.MinValue stands for "no date" and is shown as an empty box.
 					txtDate1.Text = (EditFilterItem.Date1 == DateTime.MinValue) ? "" : OBVEVO.Common.CS.StringUtil.FormatDate(EditFilterItem.Date1);
 					txtDate2.Text = (EditFilterItem.Date2 == DateTime.MinValue) ? "" : OBVEVO.Common.CS.StringUtil.FormatDate(EditFilterItem.Date2);
-					bool TwoDateVarianIsCurrentChecked = ((CompareDateVariants)EditFilterItem.CompareDateVariant == CompareDateVariants.Interval);
+					bool TwoDateVarianIsCurrentChecked = (EditFilterItem.CompareDateVariant == CompareDateVariants.Interval);
 					txtDate2.Visible = TwoDateVarianIsCurrentChecked;
 					pkrDate2.Visible = TwoDateVarianIsCurrentChecked;
 					checkBoxDate2Current.Visible = TwoDateVarianIsCurrentChecked;
