@@ -80,7 +80,7 @@ namespace valvinia.mod.rmyf
         protected virtual void On_unregister_host_sponsor() { }
         protected void Register_host_sponsor()
         {
-            MarshalByRefObject obj = (m_bind_host == null) ? null : (MarshalByRefObject)m_bind_host;
+            MarshalByRefObject obj = (m_bind_host == null) ? null : m_bind_host;
             if (obj != null)
             {
                 On_register_host_sponsor();
@@ -95,7 +95,7 @@ namespace valvinia.mod.rmyf
         }
         protected void Unregister_host_sponsor()
         {
-            MarshalByRefObject obj = (m_bind_host == null) ? null : (MarshalByRefObject)m_bind_host;
+            MarshalByRefObject obj = (m_bind_host == null) ? null : m_bind_host;
             if (obj != null)
             {
                 ILease lease = RemotingServices.GetLifetimeService(obj) as ILease;
