@@ -48,13 +48,13 @@ public class PacketRequestPagesTests
         {
             var controller = PacketRequestFactory.CoreFactory.BuildUnionPacketRequestController(debtors, managers, procedures, spouses, null,
                 Mock.Of<IRelativePersonDAO<ChildInfo>>(), null, bridge.Object);
-            external = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(controller, (IPacketRequestContentCollector<UnionPacketRequestInfo>)controller);
+            external = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(controller, controller);
         }
         else
         {
             var controller = PacketRequestFactory.CoreFactory.BuildBankPacketRequestController(debtors, managers, procedures, spouses, null,
                 Mock.Of<IDebtorAccountDAO<AccountRequisitesInfo>>(), null, bridge.Object);
-            external = PacketRequestFactory.ExternalFactory.BuildBankPacketRequestExternal(controller, (IPacketRequestContentCollector<BankPacketRequestInfo>)controller);
+            external = PacketRequestFactory.ExternalFactory.BuildBankPacketRequestExternal(controller, controller);
         }
 
         using (var page = new PageScript(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "html", "Forms", file), external, true))
@@ -95,7 +95,7 @@ public class PacketRequestPagesTests
             Mock.Of<IManagerDAO<ManagerInfo>>(d => d.GetManagerById(It.IsAny<Guid>()) == new ManagerInfo()),
             Mock.Of<IManagerProcedureDAO<ManagerProcedureInfo>>(d => d.GetManagerProcedureById(It.IsAny<Guid>()) == procedure && d.GetMailOutMask(It.IsAny<Guid>()) == "Р-"),
             Mock.Of<ISpouseDAO<SpouseInfo>>(), null, Mock.Of<IRelativePersonDAO<ChildInfo>>(), Mock.Of<IRequestSettingsDAO<RequestSetting>>(), bridge.Object);
-        var external = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(controller, (IPacketRequestContentCollector<UnionPacketRequestInfo>)controller);
+        var external = PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(controller, controller);
         var answers = new BlockingCollection<string>();
         var view = new Mock<IWebForm>();
         view.Setup(v => v.InvokeSuccess(It.IsAny<Guid>(), It.IsAny<object>()))
