@@ -45,9 +45,9 @@ Namespace CreditorClaims
             Return String.Empty
         End Function
 
-        Public Function OpenDebtorProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
+        Public Function OpenDebtorProps(manProcId As Guid, tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenDebtorProps
             Try
-                Dim frmDebtorProps As DebtorForm = New DebtorForm(manProcId, cal_group_title)
+                Dim frmDebtorProps As DebtorForm = New DebtorForm(manProcId, tabName)
                 If (frmDebtorProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0).procedure_id, Nothing))
                     Dim debtorJson As String = Newtonsoft.Json.JsonConvert.SerializeObject(New With {.debtor = ConvertDebtorInfoTexttoDebtor(frmDebtorProps.DebtorRow, id)})
@@ -63,51 +63,51 @@ Namespace CreditorClaims
         ''' This builds the debtor part of the message from the edited row. Fields whose columns are
         ''' null keep empty strings or model defaults.
         ''' </summary>
-        Private Function ConvertDebtorInfoTexttoDebtor(ueInfoText As DeptorDS.DeptorRow, dificationId As String) As Debtor
+        Private Function ConvertDebtorInfoTexttoDebtor(deptorRow As DeptorDS.DeptorRow, procedureCode As String) As Debtor
             Dim debtorModel = New Debtor()
             ' The declension data is fetched for every code but used only for "РД".
-            Dim fioDeclension = BO.DebtorDeclension.GetNameDeclension(ueInfoText)
+            Dim fioDeclension = BO.DebtorDeclension.GetNameDeclension(deptorRow)
 
-            If (Not ueInfoText.IsogrnNull) Then
-                debtorModel.Ogrn = ueInfoText.ogrn
+            If (Not deptorRow.IsogrnNull) Then
+                debtorModel.Ogrn = deptorRow.ogrn
             End If
-            If (Not ueInfoText.IsinnNull()) Then
-                debtorModel.Inn = ueInfoText.inn
+            If (Not deptorRow.IsinnNull()) Then
+                debtorModel.Inn = deptorRow.inn
             End If
-            If (Not ueInfoText.IssnilsNull()) Then
-                debtorModel.Snils = ueInfoText.snils
+            If (Not deptorRow.IssnilsNull()) Then
+                debtorModel.Snils = deptorRow.snils
             End If
 
             Dim postIndex As String = String.Empty
             Dim region As String = String.Empty
             Dim city As String = String.Empty
             Dim streetAddress As String = String.Empty
-            If (Not ueInfoText.Ispost_indexNull()) Then
-                postIndex = ueInfoText.post_index
+            If (Not deptorRow.Ispost_indexNull()) Then
+                postIndex = deptorRow.post_index
             End If
-            If (Not ueInfoText.Isregion1Null) Then
-                region = ueInfoText.region1
+            If (Not deptorRow.Isregion1Null) Then
+                region = deptorRow.region1
             End If
-            If (Not ueInfoText.IscityNull) Then
-                city = ueInfoText.city
+            If (Not deptorRow.IscityNull) Then
+                city = deptorRow.city
             End If
-            If (Not ueInfoText.Isa_addressNull) Then
-                streetAddress = ueInfoText.a_address
+            If (Not deptorRow.Isa_addressNull) Then
+                streetAddress = deptorRow.a_address
             End If
 
             ' The short procedure code drives every branch below. "РД" and "РИ" take last, first
             ' and middle names, birth data and previous names. Other codes use the single name
             ' field.
-            Select Case dificationId
+            Select Case procedureCode
                 Case "РД", "РИ"
                     ' The fallback applies only when all four address parts are empty. Then
                     ' region2 alone becomes the address and IsAddressFact is True. If any part is
                     ' present, the full address is built and IsAddressFact is False.
                     If (String.IsNullOrEmpty(postIndex) And String.IsNullOrEmpty(region) And String.IsNullOrEmpty(city) And String.IsNullOrEmpty(streetAddress)) Then
-                        If (ueInfoText.Isregion2Null()) Then
+                        If (deptorRow.Isregion2Null()) Then
                             debtorModel.Address = String.Empty
                         Else
-                            debtorModel.Address = ueInfoText.region2
+                            debtorModel.Address = deptorRow.region2
                         End If
                         debtorModel.IsAddressFact = True
                     Else
@@ -120,19 +120,19 @@ Namespace CreditorClaims
                     debtorModel.Address = GetFullAddress(postIndex, region, city, streetAddress)
             End Select
 
-            Select Case dificationId
+            Select Case procedureCode
                 Case "РД", "РИ"
                     Dim lastName = String.Empty
                     Dim firstName = String.Empty
                     Dim middleName = String.Empty
-                    If (Not ueInfoText.Islast_nameNull()) Then
-                        lastName = ueInfoText.last_name
+                    If (Not deptorRow.Islast_nameNull()) Then
+                        lastName = deptorRow.last_name
                     End If
-                    If (Not ueInfoText.Isfirst_nameNull()) Then
-                        firstName = ueInfoText.first_name
+                    If (Not deptorRow.Isfirst_nameNull()) Then
+                        firstName = deptorRow.first_name
                     End If
-                    If (Not ueInfoText.Ismiddle_nameNull()) Then
-                        middleName = ueInfoText.middle_name
+                    If (Not deptorRow.Ismiddle_nameNull()) Then
+                        middleName = deptorRow.middle_name
                     End If
                     debtorModel.Title = FullName(firstName, middleName, lastName)
                 ' This empty title is a placeholder for the other codes. The case block below
@@ -144,7 +144,7 @@ Namespace CreditorClaims
 
 
             'Название(в родительном Падеже)
-            Select Case dificationId
+            Select Case procedureCode
                 Case "РД"
                     If (String.IsNullOrEmpty(debtorModel.Title)) Then
                         debtorModel.TitleRodPadezh = String.Empty
@@ -160,25 +160,25 @@ Namespace CreditorClaims
                         debtorModel.TitleRodPadezh = debtorModel.Title
                     End If
                 Case Else
-                    If (ueInfoText.IsnameNull()) Then
+                    If (deptorRow.IsnameNull()) Then
                         debtorModel.Title = String.Empty
                         debtorModel.TitleRodPadezh = String.Empty
                     Else
-                        debtorModel.Title = DeclensionUtils.GetTextToPadezh(ueInfoText.name, Padezh.Genitive)
-                        debtorModel.TitleRodPadezh = DeclensionUtils.GetTextToPadezh(ueInfoText.name, Padezh.Genitive)
+                        debtorModel.Title = DeclensionUtils.GetTextToPadezh(deptorRow.name, Padezh.Genitive)
+                        debtorModel.TitleRodPadezh = DeclensionUtils.GetTextToPadezh(deptorRow.name, Padezh.Genitive)
                     End If
             End Select
 
             'Прежние наименования или ФИО
             debtorModel.PreviousNames = String.Empty
-            Select Case dificationId
+            Select Case procedureCode
                 Case "РД", "РИ"
                     ' The formulation is built only for a non-empty previous name list. A
                     ' non-empty result is kept; otherwise PreviousNames stays as the empty string
                     ' set just above.
-                    If (Not ueInfoText.Isprevious_fio_listNull) Then
-                        If (Not String.IsNullOrEmpty(ueInfoText.previous_fio_list)) Then
-                            Dim prevFioListText = Deptor.PreviousFIOFormulation.GetFullFormulation(ueInfoText, True)
+                    If (Not deptorRow.Isprevious_fio_listNull) Then
+                        If (Not String.IsNullOrEmpty(deptorRow.previous_fio_list)) Then
+                            Dim prevFioListText = Deptor.PreviousFIOFormulation.GetFullFormulation(deptorRow, True)
                             If (Not String.IsNullOrEmpty(prevFioListText)) Then
                                 debtorModel.PreviousNames = prevFioListText
                             End If
@@ -187,15 +187,15 @@ Namespace CreditorClaims
             End Select
 
             'Дата и место рождения
-            Select Case dificationId
+            Select Case procedureCode
                 Case "РД", "РИ"
                     ' Null birth date or place leaves the model defaults for "РД" and "РИ". Other
                     ' codes get explicit empty strings.
-                    If (Not ueInfoText.Isdate_birthNull()) Then
-                        debtorModel.BirthDate = ueInfoText.date_birth.ToShortDateString
+                    If (Not deptorRow.Isdate_birthNull()) Then
+                        debtorModel.BirthDate = deptorRow.date_birth.ToShortDateString
                     End If
-                    If (Not ueInfoText.Isplace_birthNull) Then
-                        debtorModel.BirthPlace = ueInfoText.place_birth
+                    If (Not deptorRow.Isplace_birthNull) Then
+                        debtorModel.BirthPlace = deptorRow.place_birth
                     End If
                 Case Else
                     debtorModel.BirthDate = String.Empty
@@ -203,7 +203,7 @@ Namespace CreditorClaims
             End Select
 
             'Текст начала процедуры
-            Select Case dificationId
+            Select Case procedureCode
                 ' Only "Н", "КП", "РД" and "РИ" get a start text. Any other code leaves
                 ' ProcBeginText at its model default.
                 Case "Н", "КП"
@@ -212,7 +212,7 @@ Namespace CreditorClaims
                     debtorModel.ProcBeginText = "признан несостоятельным "
                     ' When sex is False the feminine wording replaces the default. Both texts end
                     ' with a space so following text can be appended directly.
-                    If (Not ueInfoText.sex) Then
+                    If (Not deptorRow.sex) Then
                         debtorModel.ProcBeginText = "признана несостоятельной "
                     End If
             End Select
@@ -224,7 +224,7 @@ Namespace CreditorClaims
             Try
                 Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
                 Dim manId As Guid = manProc.manager_id
-                ' This overload passes False instead of a group title and shows no e-mail warning.
+                ' This overload passes False instead of a tab name and shows no e-mail warning.
                 Dim frmManagerProps As FormManagerProps = New FormManagerProps(manId, False)
                 If (frmManagerProps.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     Dim id As String = DBCommon.GetShortCurrentProcedureName(GetProcedureType(manProc.procedure_id, Nothing))
@@ -241,11 +241,11 @@ Namespace CreditorClaims
             Return String.Empty
         End Function
 
-        Public Function OpenManagerProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
+        Public Function OpenManagerProps(manProcId As Guid, tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProps
             Try
                 Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
                 Dim manId As Guid = manProc.manager_id
-                Dim frmManagerProps As FormManagerProps = New FormManagerProps(manId, cal_group_title)
+                Dim frmManagerProps As FormManagerProps = New FormManagerProps(manId, tabName)
                 ' The warning is shown only when the procedure itself holds a non-empty e-mail.
                 frmManagerProps.ShowEmailWarningText = (Not manProc.Ismanager_emailNull() AndAlso Not String.IsNullOrEmpty(manProc.manager_email))
                 If (frmManagerProps.ShowEmailWarningText) Then
@@ -268,29 +268,29 @@ Namespace CreditorClaims
         ''' This builds the manager part, including the role wording chosen by procedure code and
         ''' sex.
         ''' </summary>
-        Private Function ConvertManagerInfoTexttoManager(ueInfoText As ManagerDS.ManagerRow, dificationId As String) As Manager
+        Private Function ConvertManagerInfoTexttoManager(managerRow As ManagerDS.ManagerRow, procedureCode As String) As Manager
             Dim managerModel = New Manager()
             Dim lastName = String.Empty
             Dim firstName = String.Empty
             Dim middleName = String.Empty
 
-            If (Not ueInfoText.IslastnameNull()) Then
-                lastName = ueInfoText.lastname
+            If (Not managerRow.IslastnameNull()) Then
+                lastName = managerRow.lastname
             End If
-            If (Not ueInfoText.IsfirstnameNull()) Then
-                firstName = ueInfoText.firstname
+            If (Not managerRow.IsfirstnameNull()) Then
+                firstName = managerRow.firstname
             End If
-            If (Not ueInfoText.IsmiddlenameNull()) Then
-                middleName = ueInfoText.middlename
+            If (Not managerRow.IsmiddlenameNull()) Then
+                middleName = managerRow.middlename
             End If
             managerModel.FullName = FullName(firstName, middleName, lastName)
-            If (Not ueInfoText.IsinnNull()) Then
-                managerModel.Inn = ueInfoText.inn
+            If (Not managerRow.IsinnNull()) Then
+                managerModel.Inn = managerRow.inn
             End If
             ' A null SNILS becomes an empty string; otherwise FormatSnils formats the value.
-            managerModel.Snils = If(ueInfoText.IssnilsNull(), String.Empty, FormatSnils(ueInfoText.snils))
+            managerModel.Snils = If(managerRow.IssnilsNull(), String.Empty, FormatSnils(managerRow.snils))
             'Должность
-            Select Case dificationId
+            Select Case procedureCode
                 Case "Н"
                     managerModel.Role = "Временным управляющим утвержден"
                 Case "ВУ"
@@ -308,17 +308,17 @@ Namespace CreditorClaims
             End Select
             ' The suffix completes the verb for sex: False gives "...утверждена " and True gives
             ' "...утвержден ". Either way the role ends with a space.
-            If (Not ueInfoText.sex) Then
+            If (Not managerRow.sex) Then
                 managerModel.Role += "а "
             Else
                 managerModel.Role += " "
             End If
 
             'Адрес для почтовой корреспонденции
-            If (ueInfoText.Isc_addressNull()) Then
-                managerModel.PostAddress = GetFullAddress(ueInfoText.a_index, ueInfoText.a_region, ueInfoText.a_city, ueInfoText.a_address)
+            If (managerRow.Isc_addressNull()) Then
+                managerModel.PostAddress = GetFullAddress(managerRow.a_index, managerRow.a_region, managerRow.a_city, managerRow.a_address)
             Else
-                managerModel.PostAddress = ueInfoText.c_address
+                managerModel.PostAddress = managerRow.c_address
             End If
 
             Return managerModel
@@ -327,31 +327,31 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Missing SRO INN, OGRN and address become empty strings rather than nulls.
         ''' </summary>
-        Private Function ConvertManagerTextToManagerSRO(ueInfoText As ManagerDS.ManagerRow, dificationId As String) As ManagerSRO
+        Private Function ConvertManagerTextToManagerSRO(managerRow As ManagerDS.ManagerRow, procedureCode As String) As ManagerSRO
             Dim manSRO = New ManagerSRO()
             'cокращенное наименование организации саморегулируемой организации арбитражных управляющих,
             'членом которой является арбитражный управляющий (в именительном падеже).
-            If (Not ueInfoText.IsshortsroNull()) Then
-                manSRO.Title = DeclensionUtils.GetTextToPadezh(ueInfoText("shortsro").ToString(), Padezh.Genitive)
+            If (Not managerRow.IsshortsroNull()) Then
+                manSRO.Title = DeclensionUtils.GetTextToPadezh(managerRow("shortsro").ToString(), Padezh.Genitive)
             Else
-                manSRO.Title = ManagerBO.GetSroNameToPadezh(ueInfoText("memberof").ToString(), Padezh.Genitive)
+                manSRO.Title = ManagerBO.GetSroNameToPadezh(managerRow("memberof").ToString(), Padezh.Genitive)
             End If
 
             'ИНН СРО
-            If (Not ueInfoText.Issro_innNull()) Then
-                manSRO.Inn = ueInfoText.sro_inn
+            If (Not managerRow.Issro_innNull()) Then
+                manSRO.Inn = managerRow.sro_inn
             Else
                 manSRO.Inn = String.Empty
             End If
             'ОГРН СРО
-            If (Not ueInfoText.Issro_ogrnNull()) Then
-                manSRO.Ogrn = ueInfoText.sro_ogrn
+            If (Not managerRow.Issro_ogrnNull()) Then
+                manSRO.Ogrn = managerRow.sro_ogrn
             Else
                 manSRO.Ogrn = String.Empty
             End If
             'Адрес СРО
-            If (Not ueInfoText.Issro_addressNull()) Then
-                manSRO.Address = ueInfoText.sro_address
+            If (Not managerRow.Issro_addressNull()) Then
+                manSRO.Address = managerRow.sro_address
             Else
                 manSRO.Address = String.Empty
             End If
@@ -363,13 +363,13 @@ Namespace CreditorClaims
         ''' The JSON holds message, procedure, case number, court, foundations, registry close and
         ''' next session in one object.
         ''' </summary>
-        Public Function OpenManagerProcedureProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
+        Public Function OpenManagerProcedureProps(manProcId As Guid, tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenManagerProcedureProps
             Try
                 ' The flag tells the procedure form which screen opened it.
                 Dim fedresursMessagesOpenLoginSettings = New ManagerProcedureForm.SettingFlagsState()
                 fedresursMessagesOpenLoginSettings.AddSettingFlag(ManagerProcedureForm.FormOpenFlags.OpenFromFormFedresursMessagePrepare)
 
-                Dim frmProcedure = New ManagerProcedureForm(manProcId, cal_group_title, fedresursMessagesOpenLoginSettings)
+                Dim frmProcedure = New ManagerProcedureForm(manProcId, tabName, fedresursMessagesOpenLoginSettings)
                 If (frmProcedure.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     ' All conversions below read the row returned by the form, so they carry the
                     ' values as edited in the dialog.
@@ -400,45 +400,45 @@ Namespace CreditorClaims
             Return String.Empty
         End Function
 
-        Private Function ConvertMessageTexttoMassege(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Message
+        Private Function ConvertMessageTexttoMassege(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Message
             Dim messageModel As Message = New Message
 
-            messageModel.MessageNumber = ueInfoText.fedresurs_number
+            messageModel.MessageNumber = procedureRow.fedresurs_number
             messageModel.EditedText = String.Empty
             ' The flag is derived only from the message number; no other field is checked.
             messageModel.IsPublished = String.IsNullOrEmpty(messageModel.MessageNumber)
             messageModel.MessageType = "arbitralDecree"
-            If (ueInfoText.Isfedresurs_dateNull) Then
+            If (procedureRow.Isfedresurs_dateNull) Then
                 messageModel.PublishDate = String.Empty
             Else
                 ' ToShortDateString follows the current culture, so the date text in the JSON
                 ' depends on the machine's regional settings. The same holds for every date in
                 ' this class.
-                messageModel.PublishDate = ueInfoText.fedresurs_date.ToShortDateString
+                messageModel.PublishDate = procedureRow.fedresurs_date.ToShortDateString
             End If
             Return messageModel
         End Function
 
-        Private Function ConvertProcicedureTextToProcedure(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Procedure
+        Private Function ConvertProcicedureTextToProcedure(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Procedure
             Dim manProcedure As Procedure = New Procedure
 
             ' This uses the same short-code lookup as the debtor and manager conversions, so the
             ' codes match across the JSON documents.
-            Dim dificationId As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(ueInfoText.procedure_id, Nothing))
-            manProcedure.ProcedureType = dificationId
+            Dim procedureCode As String = DBCommon.GetShortCurrentProcedureName(DBCommon.GetProcedureType(procedureRow.procedure_id, Nothing))
+            manProcedure.ProcedureType = procedureCode
             Return manProcedure
         End Function
 
-        Private Function ConvertCourtCaseNumberToProsidureData(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As String
+        Private Function ConvertCourtCaseNumberToProsidureData(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As String
             ' The case number is passed through unchanged.
-            Return ueInfoText.verdict_def_id
+            Return procedureRow.verdict_def_id
         End Function
 
-        Private Function ConvertCourtInfoTextToCourt(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As Court
+        Private Function ConvertCourtInfoTextToCourt(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As Court
             Dim courtModel As Court = New Court
             ' This needs contact_id set on the row. Contact(0) throws when no contact is found,
             ' and the caller's catch then turns that into an empty result.
-            Dim contact = ContactBO.GetById(ueInfoText.contact_id, Nothing).Contact(0)
+            Dim contact = ContactBO.GetById(procedureRow.contact_id, Nothing).Contact(0)
 
             If (Not contact.IslastnameNull) Then
                 courtModel.Title = contact.lastname
@@ -454,42 +454,42 @@ Namespace CreditorClaims
             Return courtModel
         End Function
 
-        Private Function ConvertBeginFoundationTextToBeginFoundation(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As BeginFoundation
+        Private Function ConvertBeginFoundationTextToBeginFoundation(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As BeginFoundation
             ' The foundation type is copied as stored. Only the two dates get null handling.
-            Dim beginFoundationModel As BeginFoundation = New BeginFoundation With {.FoundationType = ueInfoText.beginFoundation}
-            If (ueInfoText.Isprocedure_startNull) Then
+            Dim beginFoundationModel As BeginFoundation = New BeginFoundation With {.FoundationType = procedureRow.beginFoundation}
+            If (procedureRow.Isprocedure_startNull) Then
                 beginFoundationModel.DocDate = String.Empty
             Else
-                beginFoundationModel.DocDate = ueInfoText.procedure_start.ToShortDateString
+                beginFoundationModel.DocDate = procedureRow.procedure_start.ToShortDateString
             End If
-            If (ueInfoText.Isproc_start_resoluteNull) Then
+            If (procedureRow.Isproc_start_resoluteNull) Then
                 beginFoundationModel.ResoluteDate = String.Empty
             Else
-                beginFoundationModel.ResoluteDate = ueInfoText.proc_start_resolute.ToShortDateString
+                beginFoundationModel.ResoluteDate = procedureRow.proc_start_resolute.ToShortDateString
             End If
             Return beginFoundationModel
         End Function
 
-        Private Function ConvertAssignFoundationTextToAssignFoundation(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As AssignFoundation
-            Dim assignFoundationModel As AssignFoundation = New AssignFoundation With {.FoundationType = ueInfoText.appointFoundation}
-            If (ueInfoText.Isassigned_manager_dateNull) Then
+        Private Function ConvertAssignFoundationTextToAssignFoundation(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As AssignFoundation
+            Dim assignFoundationModel As AssignFoundation = New AssignFoundation With {.FoundationType = procedureRow.appointFoundation}
+            If (procedureRow.Isassigned_manager_dateNull) Then
                 assignFoundationModel.DocDate = String.Empty
             Else
-                assignFoundationModel.DocDate = ueInfoText.assigned_manager_date.ToShortDateString
+                assignFoundationModel.DocDate = procedureRow.assigned_manager_date.ToShortDateString
             End If
-            If (ueInfoText.Isassigned_manager_resoluteNull) Then
+            If (procedureRow.Isassigned_manager_resoluteNull) Then
                 assignFoundationModel.ResoluteDate = String.Empty
             Else
-                assignFoundationModel.ResoluteDate = ueInfoText.assigned_manager_resolute.ToShortDateString
+                assignFoundationModel.ResoluteDate = procedureRow.assigned_manager_resolute.ToShortDateString
             End If
             Return assignFoundationModel
         End Function
 
-        Private Function ConvertRegistryCloseTextToRegistryClose(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As RegistryClose
+        Private Function ConvertRegistryCloseTextToRegistryClose(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As RegistryClose
             Dim registryCloseModel As RegistryClose = New RegistryClose
 
-            If (Not ueInfoText.Isregistryclose_dateNull) Then
-                registryCloseModel.Date = ueInfoText.registryclose_date.ToShortDateString
+            If (Not procedureRow.Isregistryclose_dateNull) Then
+                registryCloseModel.Date = procedureRow.registryclose_date.ToShortDateString
             Else
                 registryCloseModel.Date = String.Empty
             End If
@@ -497,13 +497,13 @@ Namespace CreditorClaims
             Return registryCloseModel
         End Function
 
-        Private Function ConvertNextSessionTextToNextSession(ueInfoText As ManagerProcedureDS.ManagerProcedureRow) As NextSession
+        Private Function ConvertNextSessionTextToNextSession(procedureRow As ManagerProcedureDS.ManagerProcedureRow) As NextSession
             Dim nextSessionModel As NextSession = New NextSession
 
-            If (Not ueInfoText.Isnext_session_dateNull) Then
-                nextSessionModel.Date = ueInfoText.next_session_date.ToShortDateString
-                nextSessionModel.Hours = ueInfoText.next_session_date.Hour.ToString
-                nextSessionModel.Min = ueInfoText.next_session_date.Minute.ToString
+            If (Not procedureRow.Isnext_session_dateNull) Then
+                nextSessionModel.Date = procedureRow.next_session_date.ToShortDateString
+                nextSessionModel.Hours = procedureRow.next_session_date.Hour.ToString
+                nextSessionModel.Min = procedureRow.next_session_date.Minute.ToString
                 ' The hour and minute are padded to two digits, so 9:05 gives "09" and "05". When
                 ' next_session_date is null, Date, Hours and Min keep the model defaults.
                 If (nextSessionModel.Hours.Length = 1) Then
@@ -521,7 +521,7 @@ Namespace CreditorClaims
         ''' This edits the court contact linked to the procedure and returns the court data read
         ''' after the edit.
         ''' </summary>
-        Public Function OpenCourtContactProps(manProcId As Guid, cal_group_title As String) As String Implements IFedresursMessagePrepareBridge.OpenCourtContactProps
+        Public Function OpenCourtContactProps(manProcId As Guid, tabName As String) As String Implements IFedresursMessagePrepareBridge.OpenCourtContactProps
             Try
                 Dim manProc = ManagerProcedureBO.GetByManProcId(manProcId).ManagerProcedure(0)
                 ' Without a court contact id the dialog is never opened. The call logs the
@@ -530,7 +530,7 @@ Namespace CreditorClaims
                     Log.ErrorFormat("Не указан идентификатор контрагента суда в процедуре, идентификатор: {0}", manProcId)
                     Return String.Empty
                 End If
-                Dim frmContact = New ContactEditForm(manProc.contact_id, cal_group_title)
+                Dim frmContact = New ContactEditForm(manProc.contact_id, tabName)
                 If (frmContact.ShowDialog() = Windows.Forms.DialogResult.OK) Then
                     ' The court contact is read again by id after the dialog closes. The procedure
                     ' row loaded before the dialog only supplies contact_id.
@@ -543,10 +543,10 @@ Namespace CreditorClaims
             Return String.Empty
         End Function
 
-        Public Sub SendDatamartStatistic(Sum As DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
+        Public Sub SendDatamartStatistic(section As DMStatisticSections) Implements IFedresursMessagePrepareBridge.SendDatamartStatistic
             ' This call is outside any Try, so an InvalidCastException from DirectCast reaches the
             ' caller. That happens when the controller instance is not a MainController.
-            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(Sum, Nothing)
+            DirectCast(AMABaseController.Instance, MainController).DoSendStatisticToDatamart(section, Nothing)
         End Sub
     End Class
 
