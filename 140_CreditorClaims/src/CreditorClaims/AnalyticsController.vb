@@ -214,15 +214,15 @@ Public Class AnalyticsController
         Return queryView
     End Function
 
-    Public Function HasCachedFile(ueInfoText As AnalyticsQueryDS.AnalyticsQueryRow) As Boolean
-        If ueInfoText IsNot Nothing Then
-            Return IO.File.Exists(IO.Path.Combine(AnalyticsFM.GetCacheFolder(ueInfoText.access, ueInfoText.user_email), ueInfoText.cache_file))
+    Public Function HasCachedFile(query As AnalyticsQueryDS.AnalyticsQueryRow) As Boolean
+        If query IsNot Nothing Then
+            Return IO.File.Exists(IO.Path.Combine(AnalyticsFM.GetCacheFolder(query.access, query.user_email), query.cache_file))
         End If
         Return False
     End Function
 
-    Public Sub OpenAnalyticsQuery(ueInfoText As DataRow)
-        Dim queryRow As AnalyticsQueryDS.AnalyticsQueryRow = DirectCast(ueInfoText, AnalyticsQueryDS.AnalyticsQueryRow)
+    Public Sub OpenAnalyticsQuery(selectedRow As DataRow)
+        Dim queryRow As AnalyticsQueryDS.AnalyticsQueryRow = DirectCast(selectedRow, AnalyticsQueryDS.AnalyticsQueryRow)
         ' Status 2 and status 3 stop here with a warning. Every other status goes on to open the
         ' result.
         If queryRow.status = 2 Then
@@ -392,7 +392,7 @@ Public Class AnalyticsController
         End Try
     End Sub
 
-    Public Sub ShowContactCard(ueInfoText As ContactDS.ContactRow, eventArgsUeEfrsb As Boolean)
+    Public Sub ShowContactCard(contactRow As ContactDS.ContactRow, eventArgsUeEfrsb As Boolean)
         Dim urlResult As String = String.Empty
         If Not eventArgsUeEfrsb Then
             Dim currentSection As String = AMAState.CurrentSection
@@ -400,18 +400,18 @@ Public Class AnalyticsController
                 urlResult = APIStorageLinks.ServerAddressPlusCustomPath("/request/?request_ac=1")
             End If
 
-            If Not ueInfoText Is Nothing Then
-                If Not String.IsNullOrEmpty(ueInfoText.inn) Then
+            If Not contactRow Is Nothing Then
+                If Not String.IsNullOrEmpty(contactRow.inn) Then
                     ' inn takes precedence over ogrn, and ogrn is used only when inn is empty.
-                    urlResult = urlResult & "&inn=" & ueInfoText.inn
+                    urlResult = urlResult & "&inn=" & contactRow.inn
                 Else
-                    urlResult = urlResult & "&ogrn=" & ueInfoText.ogrn
+                    urlResult = urlResult & "&ogrn=" & contactRow.ogrn
                 End If
             End If
         Else
-            ' This branch uses ueInfoText without a Nothing check, so a contact row is required.
-            urlResult = APIStorageLinks.GetLinkToLinkCardIndex(Browser.GetInHtmlSpecial(ueInfoText.inn), Browser.GetInHtmlSpecial(ueInfoText.ContactFullName), Browser.GetInHtmlSpecial(ueInfoText.director), Browser.GetInHtmlSpecial(
-                                                      StringUtils.Address(ueInfoText.post_index, ueInfoText.region1, ueInfoText.city, ueInfoText.a_address, StringUtils.AddressForm.Full)))
+            ' This branch uses contactRow without a Nothing check, so a contact row is required.
+            urlResult = APIStorageLinks.GetLinkToLinkCardIndex(Browser.GetInHtmlSpecial(contactRow.inn), Browser.GetInHtmlSpecial(contactRow.ContactFullName), Browser.GetInHtmlSpecial(contactRow.director), Browser.GetInHtmlSpecial(
+                                                      StringUtils.Address(contactRow.post_index, contactRow.region1, contactRow.city, contactRow.a_address, StringUtils.AddressForm.Full)))
 
         End If
         Dim AQ As RequestBrowser = CreateAnalyticsView(urlResult)
@@ -469,22 +469,22 @@ Public Class AnalyticsController
             NewCol.Title = col.Title
             GridControl.Columns.Add(NewCol)
         Next
-        For Each ueInfoText As Xceed.Grid.DataRow In AMAState.GridContentView.ContentViewGrid.Grid.DataRows
+        For Each gridRow As Xceed.Grid.DataRow In AMAState.GridContentView.ContentViewGrid.Grid.DataRows
             ' ci counts target columns separately from i because image_status is skipped in both
             ' loops. This keeps cell positions aligned with the columns added above, provided the
             ' source cells follow the same field order as the columns.
             Dim EFRSBRow As Xceed.Grid.DataRow = GridControl.DataRows.AddNew
             Dim ci As Int32 = 0
-            For i As Integer = 0 To ueInfoText.Cells.Count - 1
-                If ueInfoText.Cells(i).FieldName = "image_status" Then Continue For
-                If ueInfoText.Cells(i).FieldName = "status" Then
+            For i As Integer = 0 To gridRow.Cells.Count - 1
+                If gridRow.Cells(i).FieldName = "image_status" Then Continue For
+                If gridRow.Cells(i).FieldName = "status" Then
                     ' Status and type codes are exported as their descriptions, not as raw codes.
                     ' Every other value is exported as text.
-                    EFRSBRow.Cells(ci).Value = CodeAndDescriptionAttribute.GetDescriptionByCode(ueInfoText.Cells(i).Value.ToString, GetType(StatusRequest))
-                ElseIf ueInfoText.Cells(i).FieldName = "type" Then
-                    EFRSBRow.Cells(ci).Value = CodeAndDescriptionAttribute.GetDescriptionByCode(ueInfoText.Cells(i).Value.ToString, GetType(TypeRequest))
+                    EFRSBRow.Cells(ci).Value = CodeAndDescriptionAttribute.GetDescriptionByCode(gridRow.Cells(i).Value.ToString, GetType(StatusRequest))
+                ElseIf gridRow.Cells(i).FieldName = "type" Then
+                    EFRSBRow.Cells(ci).Value = CodeAndDescriptionAttribute.GetDescriptionByCode(gridRow.Cells(i).Value.ToString, GetType(TypeRequest))
                 Else
-                    EFRSBRow.Cells(ci).Value = ueInfoText.Cells(i).Value.ToString
+                    EFRSBRow.Cells(ci).Value = gridRow.Cells(i).Value.ToString
                 End If
                 ci += 1
             Next
