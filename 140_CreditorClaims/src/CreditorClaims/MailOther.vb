@@ -46,8 +46,8 @@ Public Class MailOtherGrid
         Get
             Return MailOtherController.MailOtherControllerInstance
         End Get
-        Set(ByVal dificationId As IController)
-            MyBase.Controller = dificationId
+        Set(ByVal value As IController)
+            MyBase.Controller = value
         End Set
     End Property
 
@@ -92,8 +92,8 @@ Public Class MailOtherGrid
     ''' The base load runs before the column lookup. If has_pinned_file is absent, no file icon
     ''' viewer is attached.
     ''' </summary>
-    Public Overrides Sub LoadInterface(ByVal dificationId As Boolean)
-        MyBase.LoadInterface(dificationId)
+    Public Overrides Sub LoadInterface(ByVal keepIdentification As Boolean)
+        MyBase.LoadInterface(keepIdentification)
         If Not ContentViewGrid.Grid.Columns("has_pinned_file") Is Nothing Then
             ContentViewGrid.Grid.Columns("has_pinned_file").CellViewer = New AttachedFileCellViewer
         End If
@@ -137,8 +137,8 @@ Public Class MailOtherController
         Get
             Return s_MailOtherControllerInstance
         End Get
-        Set(ByVal dificationId As MailOtherController)
-            s_MailOtherControllerInstance = dificationId
+        Set(ByVal value As MailOtherController)
+            s_MailOtherControllerInstance = value
         End Set
     End Property
 
@@ -173,9 +173,9 @@ Public Class MailOtherController
     End Function
 
     Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
-        Dim fasle As Boolean
-        fasle = MyBase.CheckedCommand(command)
-        Return fasle
+        Dim isChecked As Boolean
+        isChecked = MyBase.CheckedCommand(command)
+        Return isChecked
     End Function
 
     ''' <summary>
@@ -202,9 +202,9 @@ Public Class MailOtherController
     ''' True creates a new entry and needs the Create permission. False opens the current row
     ''' without a permission check.
     ''' </summary>
-    Protected Overrides Sub DoMailProps(ByVal ueInfoText As Boolean)
+    Protected Overrides Sub DoMailProps(ByVal isNew As Boolean)
         Dim mailId As Guid
-        If ueInfoText Then
+        If isNew Then
             Try
                 ' Permission is checked only in enterprise mode. If the check throws, the error is
                 ' logged and treated as a denial.
@@ -346,8 +346,8 @@ Public Class MailOtherState
             End If
             Return m_MailOtherDS
         End Get
-        Set(ByVal dificationId As MailOtherDS)
-            m_MailOtherDS = dificationId
+        Set(ByVal value As MailOtherDS)
+            m_MailOtherDS = value
         End Set
     End Property
 
