@@ -52,7 +52,7 @@ Partial Public Class AssemblyController
 
 
 
-    Public Function UpdateCreditorRepresentative(ByVal Sum As String) As Boolean
+    Public Function UpdateCreditorRepresentative(ByVal representativeJson As String) As Boolean
 
         ' The statistic is sent before parsing, so it is recorded even when the update fails or
         ' throws.
@@ -60,7 +60,7 @@ Partial Public Class AssemblyController
 
         Dim repController As New CreditorRepresentativeController(g_Connection)
 
-        Dim rep As CreditorRepresentative = JsonConvert.DeserializeObject(Of CreditorRepresentative)(Sum)
+        Dim rep As CreditorRepresentative = JsonConvert.DeserializeObject(Of CreditorRepresentative)(representativeJson)
 
         Return CType(repController, ICreditorRepresentativeController).UpdateRepresentative(rep)
 
@@ -72,11 +72,11 @@ Partial Public Class AssemblyController
     ''' Only a regular Assembly in an sam_extend, liquidation or imcomplite procedure can be
     ''' flagged. Everything else is forced to False.
     ''' </summary>
-    Private Sub ApplyManagerReportFlag(eEfrsbSetting As Meeting, troller As AssemblyAdapter)
+    Private Sub ApplyManagerReportFlag(meetingData As Meeting, adapter As AssemblyAdapter)
         Dim activeSamId = ProcedureBO.GetSystemProcedureIdById(AMAState.ProcedureID)
 
         If Not IsManagerReportProcedure(activeSamId) Then
-            troller.ShowInManagerReport = False
+            adapter.ShowInManagerReport = False
             Return
         End If
 
@@ -85,18 +85,18 @@ Partial Public Class AssemblyController
         Dim imcomplete As Guid = DBCommon.GetGuid(DBCommon.ManagerProcedureType.PropertyRealization)
 
         Dim essentialQuestions As IEnumerable(Of String) =
-            eEfrsbSetting.Questions.MainQuestions.Select(Function(el) el.Title)
+            meetingData.Questions.MainQuestions.Select(Function(el) el.Title)
 
         ' sam_extend uses restructuring questions, and the other two procedure types use
         ' property-sale questions.
         If activeSamId = extend Then
             Dim strings = GetRestructuringQuestions()
-            troller.ShowInManagerReport = StartsWithAnyPrefix(essentialQuestions, strings)
+            adapter.ShowInManagerReport = StartsWithAnyPrefix(essentialQuestions, strings)
 
         Else
 
             Dim strings = GetPropertySaleQuestions()
-            troller.ShowInManagerReport = StartsWithAnyPrefix(essentialQuestions, strings)
+            adapter.ShowInManagerReport = StartsWithAnyPrefix(essentialQuestions, strings)
 
         End If
 
@@ -116,11 +116,11 @@ Partial Public Class AssemblyController
     ''' реструктуризации долгов гражданина" matches. Empty input on either side gives False.
     ''' StartsWith(String) compares using the current culture.
     ''' </summary>
-    Private Function StartsWithAnyPrefix(troller As IEnumerable(Of String), dificationId As String()) As Boolean
+    Private Function StartsWithAnyPrefix(texts As IEnumerable(Of String), prefixes As String()) As Boolean
 
-        For Each s As String In troller
+        For Each s As String In texts
 
-            For Each ss As String In dificationId
+            For Each ss As String In prefixes
                 If s.StartsWith(ss) Then
                     Return True
                 End If
@@ -131,7 +131,7 @@ Partial Public Class AssemblyController
     End Function
 
     ''' <summary>
-    ''' troller is a JSON array of agenda question texts and dificationId is the assembly id. The
+    ''' questionsJson is a JSON array of agenda question texts and assemblyId is the assembly id. The
     ''' flag is only ever switched on here, never off.
     ''' </summary>
 
@@ -141,13 +141,13 @@ Partial Public Class AssemblyController
     ''' from GetDone. An unparseable title leaves date_from at Date.MinValue, giving False. No done
     ''' assemblies also gives False.
     ''' </summary>
-    Public Function IsBeforeLastDoneAssembly(ByVal cal_group_title As String) As Boolean
+    Public Function IsBeforeLastDoneAssembly(ByVal groupTitle As String) As Boolean
         Dim lastAssemblyDate = New Date()
         lastAssemblyDate = Nothing
 
         Dim date_from As New Date
         date_from = Nothing
-        Date.TryParse(cal_group_title, date_from)
+        Date.TryParse(groupTitle, date_from)
 
         Dim AssemblyDS As AssemblyDS = AssemblyBO.GetDone(AMAState.ManProcId)
 
