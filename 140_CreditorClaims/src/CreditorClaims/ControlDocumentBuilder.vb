@@ -14,8 +14,8 @@ Public Class ControlDocumentBuilder
     ''' actId is looked up as a manager-procedure id by both helpers. Every parameter reads
     ''' ControlPersons(0), hence the check for exactly one control person.
     ''' </summary>
-    Public Sub GenerateControlDocument(ByVal actId As Guid, ByVal Sum As GARTARO.Subsidiary.Data.ProsecutionFull, ByVal required_notice As Boolean, ByVal troller As IWin32Window)
-        If Sum.ControlPersons.Count <> 1 Then
+    Public Sub GenerateControlDocument(ByVal actId As Guid, ByVal prosecution As GARTARO.Subsidiary.Data.ProsecutionFull, ByVal required_notice As Boolean, ByVal owner As IWin32Window)
+        If prosecution.ControlPersons.Count <> 1 Then
             Throw New ArgumentException("Привлечение должно быть связано с одним КДЛ, для формирования документа.")
         End If
 
@@ -26,13 +26,13 @@ Public Class ControlDocumentBuilder
         ' silently.
         Dim prp As OBVEVO.Data.InternalDS.PropsRow = System.Linq.Enumerable.FirstOrDefault(docGen.Params, Function(p) p.param_id = ContactNameParamId)
         If prp IsNot Nothing Then
-            prp.value = Sum.ControlPersons(0).Contact.FullName
+            prp.value = prosecution.ControlPersons(0).Contact.FullName
         End If
 
         Dim AddressParamId As Guid = New Guid("000002e0-0000-0000-0000-000000000000")
         Dim prpe As OBVEVO.Data.InternalDS.PropsRow = System.Linq.Enumerable.FirstOrDefault(docGen.Params, Function(p) p.param_id = AddressParamId)
         If prpe IsNot Nothing Then
-            Dim s As String = Sum.ControlPersons(0).Contact.AddressPostal.FullAddress
+            Dim s As String = prosecution.ControlPersons(0).Contact.AddressPostal.FullAddress
             ' An empty postal address is written as "-". AddressPostal itself must not be Nothing.
             If String.IsNullOrEmpty(s) Then
                 s = "-"
@@ -43,14 +43,14 @@ Public Class ControlDocumentBuilder
         Dim ControlXmlParamId As Guid = New Guid("000002e2-0000-0000-0000-000000000000")
         Dim prpn As OBVEVO.Data.InternalDS.PropsRow = System.Linq.Enumerable.FirstOrDefault(docGen.Params, Function(p) p.param_id = ControlXmlParamId)
         If prpn IsNot Nothing Then
-            prpn.value = GetCommentViolationTable(Sum, actId)
+            prpn.value = GetCommentViolationTable(prosecution, actId)
         End If
 
         ' Marks the edited parameter rows as unchanged before they are passed to GenerateDocument.
         docGen.Params.AcceptChanges()
 
         ' Spaces become underscores, e.g. "A B C" gives "A_B_C", for the document name argument.
-        Dim dogovName As String = Sum.ControlPersons(0).Contact.FullName.Replace(" ", "_")
+        Dim dogovName As String = prosecution.ControlPersons(0).Contact.FullName.Replace(" ", "_")
 
         Dim res As Guid = OBVEVO.Reports.BO.GenerationBO.GenerateDocument(docGen.ActionID, docGen.DocumentID, docGen, DateTime.Now, docGen.Params, required_notice, docGen.AuthorID, dogovName, False, "").Value
 
@@ -89,7 +89,7 @@ Public Class ControlDocumentBuilder
                 Dim cpt As OBVEVO.Data.DBCommon.ManagerProcedureType = OBVEVO.Data.DBCommon.GetProcedureType(.procedure_id, Nothing)
 
                 Dim ProcedureId As Guid = OBVEVO.Data.DBCommon.GetGuid(cpt)
-                Dim actions As IEnumerable(Of OBVEVO.Data.ActionDocumentDS.ActionDocumentRow) = OBVEVO.Data.BO.ActionDocumentBO.GetByDocumentAndProcedure(ProcedureId, docID).ActionDocument.Where(Function(dificationId) dificationId.procedure_id = ProcedureId AndAlso dificationId.custom = False)
+                Dim actions As IEnumerable(Of OBVEVO.Data.ActionDocumentDS.ActionDocumentRow) = OBVEVO.Data.BO.ActionDocumentBO.GetByDocumentAndProcedure(ProcedureId, docID).ActionDocument.Where(Function(actionDoc) actionDoc.procedure_id = ProcedureId AndAlso actionDoc.custom = False)
                 ' actions is a deferred query, so Count and First each run the Where again.
                 If actions.Count >= 1 Then
                     act_id = actions.First.action_id
@@ -115,7 +115,7 @@ Public Class ControlDocumentBuilder
     ''' Builds the XML fragment for the control parameter. It holds the name forms, INN, gender,
     ''' control period and history, then one item per violation.
     ''' </summary>
-    Private Function GetCommentViolationTable(Sum As GARTARO.Subsidiary.Data.ProsecutionFull, ByVal man_proc_id As Guid) As String
+    Private Function GetCommentViolationTable(prosecution As GARTARO.Subsidiary.Data.ProsecutionFull, ByVal man_proc_id As Guid) As String
         Dim sb As New System.Text.StringBuilder
         Dim deptor As String = ""
         Dim judgeName As String = ""
@@ -130,8 +130,8 @@ Public Class ControlDocumentBuilder
             judgeName = dt.ManagerProcedure(0).judge_name
         End If
 
-        Dim contactFullName As String = Sum.ControlPersons(0).Contact.FullName
-        Dim ContactInfos As GARTARO.Subsidiary.Data.ControlPerson = Sum.ControlPersons(0)
+        Dim contactFullName As String = prosecution.ControlPersons(0).Contact.FullName
+        Dim ContactInfos As GARTARO.Subsidiary.Data.ControlPerson = prosecution.ControlPersons(0)
 
 
         ' Declined once and reused in the header and in every item.
@@ -173,7 +173,7 @@ Public Class ControlDocumentBuilder
 
         ' isShowText is True only for the first violation whose TypeId is not 1. Example: types 1,
         ' 2, 3 give False, True, False.
-        For Each vio In Sum.Violations
+        For Each vio In prosecution.Violations
             If vio.TypeId = 1 Then
                 isShowText = False
             ElseIf vio.TypeId <> 1 AndAlso is143 Then
