@@ -171,14 +171,14 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Сохраняет новое значение даты принятия заявления
         ''' </summary>
-        ''' <param name="dificationId">Дата принятия заявления</param>
+        ''' <param name="dateTimeAcceptance">Дата принятия заявления</param>
         ''' <remarks></remarks>
-        Public Sub SaveDateAcceptanceApp(ByVal dificationId As String) Implements IManagerTaskPropsExternal.SaveDateAcceptanceApp
+        Public Sub SaveDateAcceptanceApp(ByVal dateTimeAcceptance As String) Implements IManagerTaskPropsExternal.SaveDateAcceptanceApp
             Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(managProcId)
 
             Dim manItem = manproc.ManagerProcedure(0)
             ' The value is parsed as a date and written to declaration_date.
-            DBCommon.SetDbValue(manItem, "declaration_date", dificationId, DBCommon.DBTypeEnum.Date)
+            DBCommon.SetDbValue(manItem, "declaration_date", dateTimeAcceptance, DBCommon.DBTypeEnum.Date)
 
             ManagerProcedureBO.Update(manproc, Nothing)
 
@@ -773,18 +773,18 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Получить шаблон информации о запросе для логирования
         ''' </summary>
-        Public Function DescribeMailOutRow(ByVal ueInfoText As MailOutDS.MailOutRow) As String
+        Public Function DescribeMailOutRow(ByVal mailRow As MailOutDS.MailOutRow) As String
 
             ' Example result: "Номер исх. 14, Запрос в ИФНС, получатель <sender>, дата отправки
             ' <short date>". The report wording is appended only when include_report is set.
             Dim text As String = String.Empty
-            text += "Номер исх. " + ueInfoText.mail_number
-            text += ", " + ueInfoText.document_name
-            text += ", получатель " + ueInfoText.sender
-            text += ", дата отправки " & ueInfoText.send_date.ToShortDateString
-            If ueInfoText.include_report Then
+            text += "Номер исх. " + mailRow.mail_number
+            text += ", " + mailRow.document_name
+            text += ", получатель " + mailRow.sender
+            text += ", дата отправки " & mailRow.send_date.ToShortDateString
+            If mailRow.include_report Then
                 text += ", установлен признак отображения в отчёте"
-                text += ", формулировка для отчёта: """ + ueInfoText.report_string + """"
+                text += ", формулировка для отчёта: """ + mailRow.report_string + """"
             End If
             Return text
         End Function
