@@ -132,8 +132,8 @@ Namespace CreditorClaims
             End Set
         End Property
 
-        Private Function HasAccounts(ByVal dificationId As Guid, ByVal cal_group_title As AccountingTypeEnum) As Boolean
-            Return DeptorAccountBO.GetByDeptorIdAndAccountType(dificationId, CInt(cal_group_title)).DeptorAccount.Count > 0
+        Private Function HasAccounts(ByVal deptorId As Guid, ByVal accountType As AccountingTypeEnum) As Boolean
+            Return DeptorAccountBO.GetByDeptorIdAndAccountType(deptorId, CInt(accountType)).DeptorAccount.Count > 0
         End Function
 
 
@@ -240,11 +240,11 @@ Namespace CreditorClaims
                     ' count, so each sum is a running balance at PeriodEnd.
                     Dim filteredSumms = _Summs.Where(Function(item) item._transactionDate <= PeriodEnd)
 
-                    For Each Sum As SummaryTransaction In filteredSumms
-                        AddSumToDic(accountsSumm, Sum)
+                    For Each transaction As SummaryTransaction In filteredSumms
+                        AddSumToDic(accountsSumm, transaction)
 
-                        If Sum.IsConfirmed Then
-                            AddSumToDic(accountsSummConf, Sum)
+                        If transaction.IsConfirmed Then
+                            AddSumToDic(accountsSummConf, transaction)
                         End If
                     Next
 
@@ -278,12 +278,12 @@ Namespace CreditorClaims
         ''' <summary>
         ''' A new account starts at zero before its first amount is added.
         ''' </summary>
-        Private Sub AddSumToDic(ByVal accountsSumm As Dictionary(Of Guid, Decimal), Sum As SummaryTransaction)
-            If Not accountsSumm.ContainsKey(Sum._accountId) Then
-                accountsSumm.Add(Sum._accountId, 0)
+        Private Sub AddSumToDic(ByVal accountsSumm As Dictionary(Of Guid, Decimal), transaction As SummaryTransaction)
+            If Not accountsSumm.ContainsKey(transaction._accountId) Then
+                accountsSumm.Add(transaction._accountId, 0)
             End If
 
-            accountsSumm(Sum._accountId) += Sum._amount
+            accountsSumm(transaction._accountId) += transaction._amount
         End Sub
 
         Public Property DS_AccountingSummary() As InternalDS
