@@ -678,16 +678,16 @@ Public Class ProcedureRegistrar
     ''' <summary>
     ''' Nothing gives an empty address. Parts that are not found become empty strings, and
     ''' RegionCode is never Nothing. The readable string is built only when all four parts were
-    ''' found; otherwise the raw title is kept.
+    ''' found; otherwise the raw text is kept.
     ''' </summary>
-    Private Function ExtractAddress(cal_group_title As String) As OBVEVO.Domain.Address.Address
-        If cal_group_title Is Nothing Then
+    Private Function ExtractAddress(addressText As String) As OBVEVO.Domain.Address.Address
+        If addressText Is Nothing Then
             Return New OBVEVO.Domain.Address.Address
         End If
-        Dim postIndex As String = Parser.GetPostIndex(cal_group_title)
-        Dim region As String = Parser.GetRegion(cal_group_title)
-        Dim city As String = Parser.GetCity(cal_group_title)
-        Dim street As String = Parser.GetAddress(cal_group_title)
+        Dim postIndex As String = Parser.GetPostIndex(addressText)
+        Dim region As String = Parser.GetRegion(addressText)
+        Dim city As String = Parser.GetCity(addressText)
+        Dim street As String = Parser.GetAddress(addressText)
         Dim currentAddress As New OBVEVO.Domain.Address.Address
         currentAddress.PostIndex = If(Not String.IsNullOrEmpty(postIndex), postIndex.Trim(), String.Empty)
         currentAddress.Subject = If(Not String.IsNullOrEmpty(region), region.Trim(), String.Empty)
@@ -702,7 +702,7 @@ Public Class ProcedureRegistrar
            Not String.IsNullOrEmpty(currentAddress.City) AndAlso Not String.IsNullOrEmpty(currentAddress.Street) Then
             currentAddress.AddressString = currentAddress.ToReadblestring()
         Else
-            currentAddress.AddressString = cal_group_title
+            currentAddress.AddressString = addressText
         End If
 
         Return currentAddress
