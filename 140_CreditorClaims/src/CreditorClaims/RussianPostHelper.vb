@@ -133,9 +133,9 @@ Public Class RussianPostHelper
         Return result
     End Function
 
-    Public Shared Function GetAddressTypeDescription(ByVal dificationId As String) As String
+    Public Shared Function GetAddressTypeDescription(ByVal qualityCode As String) As String
         Dim description As String
-        Dim code As String = dificationId
+        Dim code As String = qualityCode
         Select Case code
             Case "GOOD" : description = "Пригоден для почтовой рассылки"
             Case "ON_DEMAND" : description = "До востребования"
@@ -148,16 +148,16 @@ Public Class RussianPostHelper
             Case "UNDEF_06" : description = "Не определен"
             Case "UNDEF_07" : description = "Иностранный адрес"
             ' Unknown codes are returned as they are, so new service codes still show something.
-            Case Else : description = dificationId
+            Case Else : description = qualityCode
         End Select
         Return description
     End Function
 
-    Public Shared Function GetAddressValidationDescription(ByVal dificationId As String) As String
+    Public Shared Function GetAddressValidationDescription(ByVal validationCode As String) As String
 
         Dim description As String
 
-        Dim code As String = dificationId
+        Dim code As String = validationCode
         Select Case code
             Case "CONFIRMED_MANUALLY" : description = "Подтверждено контролером"
             Case "VALIDATED" : description = "Уверенное распознавание"
@@ -175,7 +175,7 @@ Public Class RussianPostHelper
             Case "NOT_VALIDATED_INCORRECT_HOUSE_EXTENSION" : description = "На проверку, некорректное расширение дома"
             Case "NOT_VALIDATED_FOREIGN" : description = "Иностранный адрес"
             Case "NOT_VALIDATED_DICTIONARY" : description = "На проверку, не по справочнику"
-            Case Else : Return dificationId
+            Case Else : Return validationCode
         End Select
         Return description
     End Function
