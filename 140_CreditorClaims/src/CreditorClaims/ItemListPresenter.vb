@@ -166,7 +166,7 @@ Public Class ItemListPresenter
         End If
     End Sub
 
-    Private Sub AddNewRow(categoryId As ItemListDS.ItemListDataTable, Sum As ItemGroupDS.ItemGroupRow)
+    Private Sub AddNewRow(categoryId As ItemListDS.ItemListDataTable, groupRow As ItemGroupDS.ItemGroupRow)
         Dim item As ItemListDS.ItemListRow
 
 
@@ -177,15 +177,15 @@ Public Class ItemListPresenter
         ' the "add object" prompt.
         item.item_id = Guid.Empty
         item.manproc_id = Me.AMAState.ManProcId
-        item.group_id = Sum.group_id
+        item.group_id = groupRow.group_id
         item.name = "Добавить объект"
-        item.g_name = Sum.name
-        item.g_iscustom = Sum.iscustom
+        item.g_name = groupRow.name
+        item.g_iscustom = groupRow.iscustom
         categoryId.Rows.Add(item)
     End Sub
 
-    Private Sub addNewRowWithSum(categoryId As ItemListDS.ItemListDataTable, Sum As ItemGroupDS.ItemGroupRow)
-        Dim idgroup As Guid = Sum.group_id
+    Private Sub addNewRowWithSum(categoryId As ItemListDS.ItemListDataTable, groupRow As ItemGroupDS.ItemGroupRow)
+        Dim idgroup As Guid = groupRow.group_id
         ' The count covers every row of the group. For example, 3 rows in "Земля" each get the
         ' name "Земля – 3".
         Dim lgsum = System.Linq.Enumerable.LongCount(System.Linq.Enumerable.ToList(categoryId), Function(item As ItemListDS.ItemListRow) item.group_id = idgroup)
