@@ -16,7 +16,7 @@ Public Class PropertyMeasureForm
     ''' comboBoxVidMeasure, which the designer creates. An unknown procedure type leaves the list
     ''' empty, so a kind can never be chosen and OK stays disabled.
     ''' </summary>
-    Public Sub New(ByVal procedureRegionID As Guid, Optional ByVal ueInfoText As Boolean = False, Optional ByVal eEfrsbSetting As MeasureInfo = Nothing)
+    Public Sub New(ByVal procedureRegionID As Guid, Optional ByVal showInfoText As Boolean = False, Optional ByVal existingMeasure As MeasureInfo = Nothing)
         MyBase.New()
 
         'Этот вызов является обязательным для конструктора форм Windows Forms.
@@ -27,12 +27,12 @@ Public Class PropertyMeasureForm
 
         ' A blank MeasureInfo is substituted so LoadForm and Save can read and write its fields
         ' without null checks.
-        If eEfrsbSetting Is Nothing Then
-            eEfrsbSetting = New MeasureInfo
+        If existingMeasure Is Nothing Then
+            existingMeasure = New MeasureInfo
         End If
 
-        _showInfoText = ueInfoText
-        _measureInfo = eEfrsbSetting
+        _showInfoText = showInfoText
+        _measureInfo = existingMeasure
         ' This must come after InitializeComponent, because Me.Text is the title the designer
         ' sets.
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
