@@ -29,8 +29,8 @@ Partial Public Class DocumentLookupForm
 
     Private mActionID As Guid = Guid.Empty
     Private mDocumentID As Guid = Guid.Empty
-    Public Shared Function GetFormSize(ByVal dificationId As TemplateListControl.DocumentMode) As Size
-        If dificationId = TemplateListControl.DocumentMode.DocumentAdd OrElse dificationId = TemplateListControl.DocumentMode.DocumentOpenBuilder Then
+    Public Shared Function GetFormSize(ByVal mode As TemplateListControl.DocumentMode) As Size
+        If mode = TemplateListControl.DocumentMode.DocumentAdd OrElse mode = TemplateListControl.DocumentMode.DocumentOpenBuilder Then
             ' Example: a 1920x1040 working area gives 960x936 here and 960x312 otherwise.
             Return New System.Drawing.Size(System.Convert.ToInt32(50 * SystemInformation.WorkingArea.Width / 100), System.Convert.ToInt32(90 * SystemInformation.WorkingArea.Height / 100))
         Else
@@ -38,11 +38,11 @@ Partial Public Class DocumentLookupForm
         End If
     End Function
 
-    Public Sub New(ByVal actionID As System.Guid, ByVal eEfrsbSetting As Control, Optional ByVal dificationId As TemplateListControl.DocumentMode = TemplateListControl.DocumentMode.DocumentAdd)
+    Public Sub New(ByVal actionID As System.Guid, ByVal anchorControl As Control, Optional ByVal mode As TemplateListControl.DocumentMode = TemplateListControl.DocumentMode.DocumentAdd)
         Me.New()
         mParentActionID = actionID
-        mDesignationId = dificationId
-        mEfrsbSetting = eEfrsbSetting
+        mDesignationId = mode
+        mEfrsbSetting = anchorControl
     End Sub
 
     Private mParentActionID As System.Guid
