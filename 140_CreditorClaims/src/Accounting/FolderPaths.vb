@@ -21,7 +21,7 @@ Public Class FolderPaths
         End Select
     End Function
 
-    Public Shared Function GetOrCreateDocumentFolder(ByVal ID As Guid, ByVal dificationId As Guid, ByVal accountingType As DBCommon.AccountingTypeEnum, ByVal createIfMissing As Boolean) As String
+    Public Shared Function GetOrCreateDocumentFolder(ByVal ID As Guid, ByVal documentId As Guid, ByVal accountingType As DBCommon.AccountingTypeEnum, ByVal createIfMissing As Boolean) As String
         Dim docFolder = GetAccountingFolder(ID, accountingType)
         Dim dtFolder As New System.IO.DirectoryInfo(docFolder)
 
@@ -31,16 +31,16 @@ Public Class FolderPaths
         End If
 
         '- Поиск папки по Код-у документа (документ может быть переименован на предыдущих этапах, но Код не изменится)
-        Dim subFolders = dtFolder.GetDirectories(dificationId.ToString())
+        Dim subFolders = dtFolder.GetDirectories(documentId.ToString())
 
         ' The search pattern may match regardless of case; this keeps only a folder whose name
         ' equals the ID exactly, case-sensitive.
-        Dim _directory = subFolders.FirstOrDefault(Function(f) f.Name = dificationId.ToString())
+        Dim _directory = subFolders.FirstOrDefault(Function(f) f.Name = documentId.ToString())
 
         If _directory Is Nothing Then
             If createIfMissing Then
-                dtFolder.CreateSubdirectory(dificationId.ToString())
-                Return System.IO.Path.Combine(docFolder, dificationId.ToString())
+                dtFolder.CreateSubdirectory(documentId.ToString())
+                Return System.IO.Path.Combine(docFolder, documentId.ToString())
             Else
                 ' Without createIfMissing a missing folder returns an empty string, not Nothing.
                 Return String.Empty
