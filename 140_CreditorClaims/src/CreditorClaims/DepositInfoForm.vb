@@ -14,13 +14,13 @@ Public Class DepositInfoForm
     Public _depositInfoId As Guid = Guid.Empty
     Public _documentTypeId As Guid = Guid.Empty
     Dim _owner As IWin32Window
-    Public Sub New(Sum As InfoAboutDeposit, id As Guid, dificationId As Guid, troller As IWin32Window)
+    Public Sub New(depositInfo As InfoAboutDeposit, id As Guid, procedureId As Guid, ownerWindow As IWin32Window)
         InitializeComponent()
-        _depositInfo = Sum
+        _depositInfo = depositInfo
 
         _depositInfoId = id
-        _documentTypeId = dificationId
-        _owner = troller
+        _documentTypeId = procedureId
+        _owner = ownerWindow
         ' A stored sum of zero or less shows 25000 instead, formatted by Util.FormatCurrency. So a
         ' new record opens with 25000 on deposit, not 0.
         tbOnDeposit.Text = If(_depositInfo.TransferredToDeposit > 0, _
