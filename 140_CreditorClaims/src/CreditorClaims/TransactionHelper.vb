@@ -228,7 +228,7 @@ Public Class TransactionHelper
     ''' </summary>
     Public Shared Function CreatePaymentTransactions(ByVal _row As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow, _
                               ByVal _creditorRegistryDS As OBVEVO.Data.CreditorRegistryDS, _
-                              ByVal Sum As Decimal, _
+                              ByVal paymentSum As Decimal, _
                               ByVal paymentDate As Date) As OBVEVO.Data.AccountDS
 
         ' The procedure start falls back to procedure_start when proc_start_resolute is null.
@@ -247,9 +247,9 @@ Public Class TransactionHelper
         account_transaction_row.account_id = If(_debetAccount Is Nothing, Guid.Empty, _debetAccount.account_id)
         account_transaction_row.deptor_account_id = If(_debetDeptorAccount Is Nothing, Guid.Empty, _debetDeptorAccount.deptor_account_id)
         account_transaction_row.transaction_type = 2
-        ' The amount is always stored as negative, whatever sign Sum has. Both 500 and -500 give
+        ' The amount is always stored as negative, whatever sign paymentSum has. Both 500 and -500 give
         ' -500.
-        account_transaction_row.amount = (-1) * Math.Abs(Sum)
+        account_transaction_row.amount = (-1) * Math.Abs(paymentSum)
         account_transaction_row.transaction_date = paymentDate
         account_transaction_row.payment_date = paymentDate
         account_transaction_row.category = _creditorClaimRow.commitment
