@@ -35,10 +35,10 @@ Namespace CreditorClaims
 
         ''' <summary> Печать Реестра требований </summary>
         ''' <param name="idBankruptcy">ID дела о банкротстве в БД АУ</param>
-        ''' <param name="dificationId">ID должника</param>
+        ''' <param name="idManager">ID управляющего</param>
         ''' <param name="idDebtor">ID должника</param>
         ''' <param name="parent">Окно диалога</param>
-        Public Shared Sub PrintRegistryBuilding(ByVal idBankruptcy As Guid, ByVal dificationId As Guid, ByVal idDebtor As Guid, ByVal idSroMember As Guid, Optional ByVal parent As IWin32Window = Nothing)
+        Public Shared Sub PrintRegistryBuilding(ByVal idBankruptcy As Guid, ByVal idManager As Guid, ByVal idDebtor As Guid, ByVal idSroMember As Guid, Optional ByVal parent As IWin32Window = Nothing)
 
             ' Nothing is printed unless the dialog closes with OK.
             Dim vForm As New RegistryBuildingsParamsDialog(idBankruptcy)
@@ -78,7 +78,7 @@ Namespace CreditorClaims
                         ' The random suffix keeps repeated prints from reusing a name.
                         ' GetRandomFileName returns an 8.3 name such as "k3j2m1q0.x7z", so the
                         ' name becomes "<name>_k3j2m1q0.x7z".
-                        If OBVEVO.FM.CommonFM.SelectFileName(dificationId, idBankruptcy, idDebtor, idSroMember, vFileName & "_" & System.IO.Path.GetRandomFileName(), vPath, String.Empty, "doc") Then
+                        If OBVEVO.FM.CommonFM.SelectFileName(idManager, idBankruptcy, idDebtor, idSroMember, vFileName & "_" & System.IO.Path.GetRandomFileName(), vPath, String.Empty, "doc") Then
                             ' Only ApplicationException is shown to the user and logged. Any other
                             ' exception goes to the caller.
                             Try
