@@ -37,9 +37,9 @@ Public Class ExtBrowserControl
         End Get
     End Property
 
-    Public Sub OpenCustomUrl(eEfrsbSetting As String) Implements OBVEVO.WebForms.Interfaces.IAnalyticsExternal.OpenCustomUrl
-        If (Not String.IsNullOrEmpty(eEfrsbSetting)) AndAlso eEfrsbSetting.StartsWith("https://") Then
-            Diagnostics.Process.Start(eEfrsbSetting)
+    Public Sub OpenCustomUrl(customUrl As String) Implements OBVEVO.WebForms.Interfaces.IAnalyticsExternal.OpenCustomUrl
+        If (Not String.IsNullOrEmpty(customUrl)) AndAlso customUrl.StartsWith("https://") Then
+            Diagnostics.Process.Start(customUrl)
         End If
     End Sub
 
