@@ -14,9 +14,9 @@ Public Class TransferWarningForm
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal Type As ReportWarningDialogs.WarningKind, Optional ByVal eEfrsbSetting As Boolean = True)
+    Public Sub New(ByVal Type As ReportWarningDialogs.WarningKind, Optional ByVal showSettingsLink As Boolean = True)
         Me._Type = Type
-        Me._eEfrsbSetting = eEfrsbSetting
+        Me._eEfrsbSetting = showSettingsLink
         InitializeComponent()
     End Sub
     Private Sub ShowMessage()
