@@ -44,8 +44,8 @@ Public Class SpouseSelectForm
         End If
     End Sub
 
-    Private Shared Function GetDataField(ueInfoText As DeptorDS.DeptorRow, propertyInfoText As String) As String
-        Return CStr(IIf(IsDBNull(ueInfoText(propertyInfoText)), String.Empty, ueInfoText(propertyInfoText)))
+    Private Shared Function GetDataField(deptorRow As DeptorDS.DeptorRow, propertyInfoText As String) As String
+        Return CStr(IIf(IsDBNull(deptorRow(propertyInfoText)), String.Empty, deptorRow(propertyInfoText)))
     End Function
 
     Private Sub btnSelectSpouse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSelectSpouse.Click
