@@ -41,9 +41,9 @@ Public Class ManagerLookupForm
     ''' Load positions the form against this control, so the dialog must be built through this
     ''' constructor.
     ''' </summary>
-    Public Sub New(ByVal eEfrsbSetting As Control)
+    Public Sub New(ByVal anchorControl As Control)
         Me.New()
-        _anchorControl = eEfrsbSetting
+        _anchorControl = anchorControl
     End Sub
 
     Public Property Controller() As OBVEVO.UIBase.IController Implements OBVEVO.UIBase.IView.Controller
