@@ -31,9 +31,9 @@ Public Partial Class FinReportDocGenForm
 #Region " Конструктор "
 
     ' CMCP-747
-    Public Sub New(ByVal projectProPersonId As Guid, dificationId As Guid, Optional ByVal showManagerView As Boolean = False)
+    Public Sub New(ByVal projectProPersonId As Guid, userId As Guid, Optional ByVal showManagerView As Boolean = False)
         Me.processId = projectProPersonId
-        Me._generator = New ManagerProcedureForms.ProcedureDocumentCoordinator(projectProPersonId, dificationId, Me)
+        Me._generator = New ManagerProcedureForms.ProcedureDocumentCoordinator(projectProPersonId, userId, Me)
         Me.InitializeComponent()
 
         Me.InitializeForm()
