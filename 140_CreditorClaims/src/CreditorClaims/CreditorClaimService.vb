@@ -69,7 +69,7 @@ Namespace CreditorClaims
                                                       by_CreditorReg As OBVEVO.Data.CreditorRegistryDS,
                                                       Optional byDebtorId As Guid = Nothing,
                                                       Optional listSelection As List(Of BankruptcyEstate.SelectionCollateralProperty.SelectionInfo) = Nothing,
-                                                      Optional dificationId As Guid = Nothing,
+                                                      Optional linkedTransactionId As Guid = Nothing,
                                                       Optional ctx As ClaimEditForm.FormSettingsHolder = Nothing,
                                                       Optional parent As IWin32Window = Nothing) As CurrentCreditorClaimModel
             ' Returns Nothing without showing the dialog when there is no dataset or it has no
@@ -77,7 +77,7 @@ Namespace CreditorClaims
             If (by_CreditorReg Is Nothing OrElse Not by_CreditorReg.CreditorClaim.Any) Then
                 Return Nothing
             End If
-            Using dlg As New ClaimEditForm(by_CreditorID, by_CreditorReg, byDebtorId, listSelection, False, False, dificationId)
+            Using dlg As New ClaimEditForm(by_CreditorID, by_CreditorReg, byDebtorId, listSelection, False, False, linkedTransactionId)
                 ' Without ctx the form keeps its own default settings.
                 If ctx IsNot Nothing Then
                     dlg.FormSettings = ctx
