@@ -2,9 +2,9 @@ Namespace CreditorClaims
 
     Public Class ClaimHistoryHelper
 
-        Public Shared Function SelectHistoryRow(ByVal dsCreditorReg As OBVEVO.Data.CreditorRegistryDS, ByVal idCreditor As Guid, Optional dificationId As Guid = Nothing, Optional owner As IWin32Window = Nothing) As ClaimHistoryState
+        Public Shared Function SelectHistoryRow(ByVal dsCreditorReg As OBVEVO.Data.CreditorRegistryDS, ByVal idCreditor As Guid, Optional histId As Guid = Nothing, Optional owner As IWin32Window = Nothing) As ClaimHistoryState
             ' Returns Nothing when the user cancels, so callers must check before using HistRow.
-            Using vForm As New PaymentHistoryForm(dsCreditorReg, idCreditor, dificationId)
+            Using vForm As New PaymentHistoryForm(dsCreditorReg, idCreditor, histId)
                 If vForm.ShowDialog(owner) = Windows.Forms.DialogResult.OK Then
                     Return New ClaimHistoryState With {
                         .HistRow = vForm.HistRow,
