@@ -4,11 +4,11 @@ Namespace CreditorClaims
 Partial Public Class AccountTransactionImportForm
     Private _dificationId As Guid
 
-    Public Sub New(ByVal dificationId As Guid)
+    Public Sub New(ByVal manProcId As Guid)
         ' Этот вызов является обязательным для конструктора форм Windows Form.
         InitializeComponent()
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        _dificationId = dificationId
+        _dificationId = manProcId
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub
 
