@@ -133,12 +133,12 @@ Public Class CalendarActionHandler
     ''' Returns True when the work id was handled here and a dialog or preview was shown, and False
     ''' when the caller must handle it. The checks run in order and the first match wins.
     ''' </summary>
-    Public Shared Function DispatchCalendarAction(workId As Long, cal_group_title As WorkspaceState) As Boolean
+    Public Shared Function DispatchCalendarAction(workId As Long, state As WorkspaceState) As Boolean
         If WorkersForAnalyzeNoCovered.Contains(workId) Then
             ' For ZPPBP and VZ procedures, control falls through to the checks below. None of
             ' these ids appears in the other lists, so the call then returns False.
-            If Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) AndAlso Not cal_group_title.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
-                Dim frmAccounts As New DebtorForm(cal_group_title.ManProcId)
+            If Not state.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagementNew)) AndAlso Not state.ProcedureID.Equals(DBCommon.GetGuid(DBCommon.ManagerProcedureType.ExternalManagement)) Then
+                Dim frmAccounts As New DebtorForm(state.ManProcId)
                 frmAccounts.tabProps.SelectedTab = frmAccounts.tabAccount
                 ' The hint is raised from Shown so that it appears over the visible accounts form
                 ' rather than before it opens.
@@ -146,22 +146,22 @@ Public Class CalendarActionHandler
                     Sub(sender As Object, e As EventArgs)
                         Alert.Info(frmAccounts, "Добавьте в LORDATEC все известные вам счета должника и нажмите кнопку ""Сформировать документы""")
                     End Sub
-                frmAccounts.ShowDialog(cal_group_title.MainForm)
+                frmAccounts.ShowDialog(state.MainForm)
                 Return True
             End If
         End If
         If Operations.ContainsKey(workId) Then
             ' The older single-party form is used when the setting asks for it or the procedure is
             ' not for a physical person. Otherwise the union form is built.
-            If Settings.Instance.UseOldPacketRequest OrElse Not DBCommon.ProcedureForPhysical(cal_group_title.ProcedureID) Then
-                Dim formPacketRequest = New PacketRequestForm(cal_group_title.ManProcId, PartyKind.Debtor, CType(Operations(workId), DBCommon.RequestTypeEnum()))
-                formPacketRequest.ShowDialog(cal_group_title.MainForm)
+            If Settings.Instance.UseOldPacketRequest OrElse Not DBCommon.ProcedureForPhysical(state.ProcedureID) Then
+                Dim formPacketRequest = New PacketRequestForm(state.ManProcId, PartyKind.Debtor, CType(Operations(workId), DBCommon.RequestTypeEnum()))
+                formPacketRequest.ShowDialog(state.MainForm)
             Else
                 Dim guiExternal = New PacketRequestBridge(WorkspaceState.CurrentManagerId,
-                                                     cal_group_title.DebtorID,
-                                                     cal_group_title.ManProcId,
-                                                     cal_group_title.ProcedureID,
-                                                     cal_group_title.MainForm)
+                                                     state.DebtorID,
+                                                     state.ManProcId,
+                                                     state.ProcedureID,
+                                                     state.MainForm)
                 Dim packetRequestFormExternal = GARTARO.PacketRequest.Factory.PacketRequestFactory.ExternalFactory.BuildUnionPacketRequestExternal(DB.g_Connection,
                                                                                                                                     guiExternal,
                                                                                                                                     Operations(workId),
@@ -174,19 +174,19 @@ Public Class CalendarActionHandler
                     ' The owner is set before ShowDialog so that windows raised through the host
                     ' are parented to this dialog.
                     guiExternal.SetOwnerWindow(formPacketRequest)
-                    formPacketRequest.ShowDialog(cal_group_title.MainForm)
+                    formPacketRequest.ShowDialog(state.MainForm)
                 End Using
             End If
             Return True
         ElseIf NotifyLettersDebtorAndCreditor.ContainsKey(workId) Then
 
             'Уведомления кредиторов
-            Dim formPacketRequest = New CreditorsNotificationForm(cal_group_title.ManProcId,
+            Dim formPacketRequest = New CreditorsNotificationForm(state.ManProcId,
                                                                   WorkspaceState.CurrentManagerId,
-                                                                  cal_group_title.DebtorID,
-                                                                  cal_group_title.ProcedureID)
+                                                                  state.DebtorID,
+                                                                  state.ProcedureID)
             formPacketRequest.Text = NotifyLettersDebtorAndCreditor(workId)
-            formPacketRequest.ShowDialog(cal_group_title.MainForm)
+            formPacketRequest.ShowDialog(state.MainForm)
             Return True
         ElseIf WorkersForAnalyzeDeals.Contains(workId) Then
             'Определяем тип анализа в зависимости от Id работы
@@ -197,20 +197,20 @@ Public Class CalendarActionHandler
             If index > 1 Then
                 typeAnalyze = If(index = 2, TypeWorkerPacketRequest.T8, TypeWorkerPacketRequest.T8a)
             End If
-            Dim dealsFrm = New WorkerPacketRequestForm(cal_group_title.DebtorID, cal_group_title.ManProcId, typeAnalyze)
-            dealsFrm.ShowDialog(cal_group_title.MainForm)
+            Dim dealsFrm = New WorkerPacketRequestForm(state.DebtorID, state.ManProcId, typeAnalyze)
+            dealsFrm.ShowDialog(state.MainForm)
             Return True
         ElseIf workId = NewOperId Then
-            PrepareEfrsbNewOperIsSet(cal_group_title)
+            PrepareEfrsbNewOperIsSet(state)
             Return True
-        ElseIf Not DBCommon.IsUserProcedureType(cal_group_title.ProcedureID) AndAlso NotifyLettersProcedure.Contains(workId) Then
-            Dim man_proc_type As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(cal_group_title.ProcedureID, Nothing)
+        ElseIf Not DBCommon.IsUserProcedureType(state.ProcedureID) AndAlso NotifyLettersProcedure.Contains(workId) Then
+            Dim man_proc_type As DBCommon.ManagerProcedureType = DBCommon.GetProcedureType(state.ProcedureID, Nothing)
             ' RDG, RIG and ZPPSDFL get the mass report preview. All other procedure types get the
             ' single report preview.
             If (man_proc_type = DBCommon.ManagerProcedureType.DebtRestructuring) OrElse (man_proc_type = DBCommon.ManagerProcedureType.PropertyRealization) OrElse (man_proc_type = DBCommon.ManagerProcedureType.DeceasedDebtor) Then
-                ReportLauncher.ShowMassReportDialog(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm, False)
+                ReportLauncher.ShowMassReportDialog(state.ManProcId, state.ProcedureID, state.MainForm, False)
             Else
-                ReportLauncher.ShowSectionDialog(cal_group_title.ManProcId, cal_group_title.ProcedureID, cal_group_title.MainForm)
+                ReportLauncher.ShowSectionDialog(state.ManProcId, state.ProcedureID, state.MainForm)
             End If
             Return True
         Else
@@ -268,27 +268,27 @@ Public Class CalendarActionHandler
     ''' Only documents whose id, converted to a Long, is in SELLCreateDocList are handled. For all
     ''' other documents this returns False and does nothing.
     ''' </summary>
-    Public Shared Function TryHandleReportDocument(ueInfoText As ViewDocumentsDS.ViewDocumentsRow, cal_group_title As WorkspaceState) As Boolean
-        Dim nDocumentId As Long = Util.ConvertGuidToLong(ueInfoText.dd_document_id)
+    Public Shared Function TryHandleReportDocument(row As ViewDocumentsDS.ViewDocumentsRow, state As WorkspaceState) As Boolean
+        Dim nDocumentId As Long = Util.ConvertGuidToLong(row.dd_document_id)
 
         If SELLCreateDocList.Contains(nDocumentId) Then
-            CreateDocGenerateDocFromAssignment(ueInfoText, cal_group_title)
+            CreateDocGenerateDocFromAssignment(row, state)
             Return True
         End If
 
         Return False
     End Function
 
-    Private Shared Sub CreateDocGenerateDocFromAssignment(ueInfoText As ViewDocumentsDS.ViewDocumentsRow, cal_group_title As WorkspaceState)
-        CreateDocGenerateDocFromAssignment(ueInfoText.dd_document_id, ueInfoText.action_id, cal_group_title)
+    Private Shared Sub CreateDocGenerateDocFromAssignment(row As ViewDocumentsDS.ViewDocumentsRow, state As WorkspaceState)
+        CreateDocGenerateDocFromAssignment(row.dd_document_id, row.action_id, state)
 
     End Sub
 
 
-    Private Shared Sub CreateDocGenerateDocFromAssignment(docId As Guid, dificationId As Guid, cal_group_title As WorkspaceState)
+    Private Shared Sub CreateDocGenerateDocFromAssignment(docId As Guid, actionId As Guid, state As WorkspaceState)
         ' Before generating, the deals data is checked. An empty deals list lets the user choose
         ' between filling it in and generating without it.
-        If GetDealsCount(cal_group_title.ManProcId) = 0 Then
+        If GetDealsCount(state.ManProcId) = 0 Then
             Dim sb As New Text.StringBuilder()
             sb.Append("Данные по сделкам не заполнены, ")
             sb.AppendLine("чтобы заполнить данные, перейдите в раздел Анализ сделок.")
@@ -297,12 +297,12 @@ Public Class CalendarActionHandler
 
             Using dlg As New FormCustomDialog(Application.ProductName, sb.ToString(), "Перейти", "Сформировать без сделок",
                     SystemIcons.Question, 481, 171, False, True)
-                dlg.ShowDialog(cal_group_title.MainForm)
+                dlg.ShowDialog(state.MainForm)
                 ' Result1 only opens the deals browser and no document is generated. Closing the
                 ' dialog any other way does nothing.
                 Select Case dlg.CustomDialogResult
                     Case FormCustomDialog.CustomDialogResults.Result1
-                        ShowDeals(cal_group_title.MainForm)
+                        ShowDeals(state.MainForm)
                     Case FormCustomDialog.CustomDialogResults.Result2
 
                         Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
@@ -310,9 +310,9 @@ Public Class CalendarActionHandler
                         ' The statistic is sent before the document form opens, so it is recorded
                         ' even if that form is cancelled.
                         baseController.DoSendStatisticToDatamart(DMStatisticSections.ViewDocumentsEditor, Nothing)
-                        Using frmDoc = New ActionDocumentForm(cal_group_title.ManProcId, dificationId,
-                                       docId, cal_group_title.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
-                            Dim res = frmDoc.ShowDialog(cal_group_title.MainForm)
+                        Using frmDoc = New ActionDocumentForm(state.ManProcId, actionId,
+                                       docId, state.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
+                            Dim res = frmDoc.ShowDialog(state.MainForm)
                             If res = DialogResult.OK Then
                                 ' The workspace is refreshed only when the document form returns
                                 ' OK.
@@ -324,15 +324,15 @@ Public Class CalendarActionHandler
         Else
             Dim baseController As MainController = DirectCast(AMABaseController.Instance, MainController)
             baseController.DoSendStatisticToDatamart(DMStatisticSections.ViewDocumentsEditor, Nothing)
-            Using frmDoc = New ActionDocumentForm(cal_group_title.ManProcId, dificationId,
-                        docId, cal_group_title.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
+            Using frmDoc = New ActionDocumentForm(state.ManProcId, actionId,
+                        docId, state.MainForm, True, WorkspaceState.CurrentUser.Id, Nothing, "")
                 Dim dr As DialogResult = DialogResult.None
                 Try
                     ' The Open button handler records analytics only on the path where deals
                     ' exist. Removing it in Finally detaches the shared handler even if ShowDialog
                     ' throws.
                     AddHandler frmDoc.btnOpen.Click, AddressOf sendstatdocforanalyzedeal
-                    dr = frmDoc.ShowDialog(cal_group_title.MainForm)
+                    dr = frmDoc.ShowDialog(state.MainForm)
                 Finally
                     RemoveHandler frmDoc.btnOpen.Click, AddressOf sendstatdocforanalyzedeal
                 End Try
