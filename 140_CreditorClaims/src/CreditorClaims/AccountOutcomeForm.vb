@@ -152,7 +152,7 @@ Public Class AccountOutcomeForm
     End Function
 
 
-    Public Function CreateOutcome(ByVal Sum As String) As Boolean Implements IAccountTransactionOutcome.CreateOutcome
+    Public Function CreateOutcome(ByVal outcomeJson As String) As Boolean Implements IAccountTransactionOutcome.CreateOutcome
 
         Try
             ' Permissions are checked only in the enterprise edition: Create for a new expense,
@@ -187,7 +187,7 @@ Public Class AccountOutcomeForm
 
         ' The JSON must contain "outcome", "payment" and "commission" objects, and payment must
         ' contain "claimQueue". A missing key makes the dictionary indexer throw.
-        Dim outcome As IDictionary(Of String, Object) = New JavaScriptSerializer().DeserializeObject(Sum)
+        Dim outcome As IDictionary(Of String, Object) = New JavaScriptSerializer().DeserializeObject(outcomeJson)
         Dim dsOutcome As IDictionary(Of String, Object) = outcome("outcome")
 
         '=================================================================
@@ -403,7 +403,7 @@ Public Class AccountOutcomeForm
                 Case "в 5-ю очередь"
                     que = 15
             End Select
-            ' The queue code is passed as text in the Sum parameter. claimId is the same value
+            ' The queue code is passed as text in the queueCode parameter. claimId is the same value
             ' written to cur_claim_id above, so the saved transaction points to the claim created
             ' there.
             If _claimId.Equals(Guid.Empty) Then
@@ -447,14 +447,14 @@ Public Class AccountOutcomeForm
     ''' Builds the same JSON shape the page edits, so a saved expense can be reloaded. The fee block
     ''' is always empty because the fee is stored as its own row.
     ''' </summary>
-    Public Function BuildOutcomeModel(ByVal ueInfoText As AccountDS.AccountTransactionRow) As String
+    Public Function BuildOutcomeModel(ByVal transaction As AccountDS.AccountTransactionRow) As String
 
         Dim queue As String = "не добавлять"
 
         ' With no claim, or a claim id that finds no row, the queue text stays "не добавлять".
         Dim q As Integer = 1
-        If Not ueInfoText.Iscur_claim_idNull Then
-            Dim claimRow As CreditorRegistryDS.CreditorClaimRow = CreditorClaimBO.GetById(ueInfoText.cur_claim_id)
+        If Not transaction.Iscur_claim_idNull Then
+            Dim claimRow As CreditorRegistryDS.CreditorClaimRow = CreditorClaimBO.GetById(transaction.cur_claim_id)
             If claimRow Is Nothing Then
             Else
                 Dim vQueue As Integer = claimRow._queue
@@ -503,8 +503,8 @@ Public Class AccountOutcomeForm
         Dim bankName As String = String.Empty
         Dim bankAccount As String = String.Empty
 
-        If Not ueInfoText.Isdeptor_account_idNull Then
-            deptorAccount = DeptorAccountBO.GetById(ueInfoText.deptor_account_id)
+        If Not transaction.Isdeptor_account_idNull Then
+            deptorAccount = DeptorAccountBO.GetById(transaction.deptor_account_id)
             bankName = deptorAccount.DeptorAccount(0).bank_fullname
             bankAccount = deptorAccount.DeptorAccount(0).account
         End If
@@ -515,13 +515,13 @@ Public Class AccountOutcomeForm
         Dim result As Object = New With {
             .payment = New With {
                 .thereIs = True,
-                .sum = Math.Abs(ueInfoText.amount),
+                .sum = Math.Abs(transaction.amount),
                 .doc = New With {
-                    .name = IIf(IsDBNull(ueInfoText("doctype")), "", ueInfoText("doctype")),
-                    .num = IIf(IsDBNull(ueInfoText("docnum")), "", ueInfoText("docnum")),
-                    .[date] = IIf(IsDBNull(ueInfoText("docdate")), "", ueInfoText("docdate"))
+                    .name = IIf(IsDBNull(transaction("doctype")), "", transaction("doctype")),
+                    .num = IIf(IsDBNull(transaction("docnum")), "", transaction("docnum")),
+                    .[date] = IIf(IsDBNull(transaction("docdate")), "", transaction("docdate"))
                 },
-                .isProcExpense = IIf(IsDBNull(ueInfoText("is_outcome_on_procedure")), True, ueInfoText("is_outcome_on_procedure")),
+                .isProcExpense = IIf(IsDBNull(transaction("is_outcome_on_procedure")), True, transaction("is_outcome_on_procedure")),
                 .queue = New With {
                     .name = queue,
                     .id = q,
@@ -542,24 +542,24 @@ Public Class AccountOutcomeForm
             .outcome = New With {
                 .name = "",
                 .accountGroup = New With {
-                    .name = AccountBO.GetById(ueInfoText.account_id).Account(0).account_name,
-                    .id = ueInfoText.account_id
+                    .name = AccountBO.GetById(transaction.account_id).Account(0).account_name,
+                    .id = transaction.account_id
                 },
                 .bankAccount = New With {
                     .name = bankName,
                     .number = bankAccount,
-                    .id = If(ueInfoText.Isdeptor_account_idNull, Guid.Empty, ueInfoText.deptor_account_id)
+                    .id = If(transaction.Isdeptor_account_idNull, Guid.Empty, transaction.deptor_account_id)
                 },
-                .type = IIf(IsDBNull(ueInfoText("category")), "", ueInfoText("category")),
-                .purpose = IIf(IsDBNull(ueInfoText("subcategory")), "", ueInfoText("subcategory")),
-                .reason = IIf(IsDBNull(ueInfoText("notes")), "", ueInfoText("notes"))
+                .type = IIf(IsDBNull(transaction("category")), "", transaction("category")),
+                .purpose = IIf(IsDBNull(transaction("subcategory")), "", transaction("subcategory")),
+                .reason = IIf(IsDBNull(transaction("notes")), "", transaction("notes"))
             }
         }
         Return js.Serialize(result)
 
     End Function
 
-    Private Sub LoadStepsCreateClaimCur(ByVal Sum As String, ByVal claimId As System.Guid, ByVal transId As System.Guid, ByVal outcome As IDictionary(Of String, Object))
+    Private Sub LoadStepsCreateClaimCur(ByVal queueCode As String, ByVal claimId As System.Guid, ByVal transId As System.Guid, ByVal outcome As IDictionary(Of String, Object))
         If _creditorRegistry Is Nothing Then
             _creditorRegistry = New CreditorRegistryDS
         End If
@@ -568,7 +568,7 @@ Public Class AccountOutcomeForm
         creditorClaim.transaction_id = transId
 
 
-        Dim cal_group_title As String = String.Empty
+        Dim claimText As String = String.Empty
 
         Dim dsOutcome As IDictionary(Of String, Object) = outcome("outcome")
 
@@ -576,7 +576,7 @@ Public Class AccountOutcomeForm
         Dim bankAccount As IDictionary(Of String, Object) = dsOutcome("bankAccount")
         Dim payment As IDictionary(Of String, Object) = outcome("payment")
         If dsOutcome.ContainsKey("reason") Then
-            cal_group_title = dsOutcome("reason")
+            claimText = dsOutcome("reason")
         End If
 
 
@@ -592,9 +592,9 @@ Public Class AccountOutcomeForm
                 _contact_id = accountCR.Contact(0).contact_id
                 ContactController.AddLogsForDataSet(accountCR, "Создана запись ", _manProcId, Nothing)
             End If
-            DBCommon.SetDbValue(creditorClaim, "claim", cal_group_title & ", оплата за счет средств АУ", DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorClaim, "claim", claimText & ", оплата за счет средств АУ", DBCommon.DBTypeEnum.String)
         Else
-            DBCommon.SetDbValue(creditorClaim, "claim", cal_group_title, DBCommon.DBTypeEnum.String)
+            DBCommon.SetDbValue(creditorClaim, "claim", claimText, DBCommon.DBTypeEnum.String)
         End If
 
 
@@ -618,12 +618,12 @@ Public Class AccountOutcomeForm
             End If
         End If
 
-        LoadStepsCreateClaimCurContinue(creditorClaim, _contact_id, CInt(Sum), cal_creditor_title)
+        LoadStepsCreateClaimCurContinue(creditorClaim, _contact_id, CInt(queueCode), cal_creditor_title)
         UserProcedureBO.CheckUserProcedure(WorkspaceState.CurrentUser.Id, _manProcId)
 
         creditorClaim.include = True
         ' The queue code, 11–15 or 0, fits in a Byte.
-        creditorClaim.number_line = CreditorClaimBO.GetNextNumberLine(_manProcId, CByte(Sum), CByte(0))
+        creditorClaim.number_line = CreditorClaimBO.GetNextNumberLine(_manProcId, CByte(queueCode), CByte(0))
         DBCommon.SetDbValue(creditorClaim, "claim_date", cal_creditor_title, DBCommon.DBTypeEnum.DateTime)
         DBCommon.SetDbValue(creditorClaim, "claim_sum", payment("sum"), DBCommon.DBTypeEnum.Decimal)
 
@@ -668,40 +668,40 @@ Public Class AccountOutcomeForm
     ''' is none. An existing entry keeps the earliest date_in: an earlier claim date moves it back,
     ''' and a later one leaves it. A missing creditor number or line number is filled in.
     ''' </summary>
-    Private Sub LoadStepsCreateClaimCurContinue(ByVal ueInfoText As CreditorRegistryDS.CreditorClaimRow, ByVal contact_id As System.Guid, ByVal Sum As Integer, ByVal cal_group_title As String)
-        CreditorRegistryBO.GetByCreditor(_manProcId, CByte(Sum), 0, contact_id, _creditorRegistry)
+    Private Sub LoadStepsCreateClaimCurContinue(ByVal claim As CreditorRegistryDS.CreditorClaimRow, ByVal contact_id As System.Guid, ByVal queueCode As Integer, ByVal claimDate As String)
+        CreditorRegistryBO.GetByCreditor(_manProcId, CByte(queueCode), 0, contact_id, _creditorRegistry)
         If _creditorRegistry.CreditorRegistry.Count = 0 Then
             Dim reg As CreditorRegistryDS.CreditorRegistryRow = CreditorRegistryBO.NewCreditorRegistryRow(_creditorRegistry)
-            reg.number_line = CreditorRegistryBO.GetNextNumberLine(_manProcId, CByte(Sum), CByte(0))
-            DBCommon.SetDbValue(reg, "date_in", cal_group_title, DBCommon.DBTypeEnum.DateTime)
+            reg.number_line = CreditorRegistryBO.GetNextNumberLine(_manProcId, CByte(queueCode), CByte(0))
+            DBCommon.SetDbValue(reg, "date_in", claimDate, DBCommon.DBTypeEnum.DateTime)
             reg.contact_id = contact_id
-            reg.queue = CByte(Sum)
+            reg.queue = CByte(queueCode)
             reg.part = 0
             reg.creditor_no = CreditorRegistryBO.GetNextCreditorNumber(_manProcId)
             reg.manproc_id = _manProcId
             _creditorRegistry.CreditorRegistry.AddCreditorRegistryRow(reg)
-            ueInfoText.registry_id = reg.registry_id
+            claim.registry_id = reg.registry_id
 
         Else
-            ueInfoText.registry_id = _creditorRegistry.CreditorRegistry(0).registry_id
+            claim.registry_id = _creditorRegistry.CreditorRegistry(0).registry_id
             Dim creditorRegistry As CreditorRegistryDS.CreditorRegistryRow = _creditorRegistry.CreditorRegistry(0)
             If creditorRegistry.Isdate_inNull Then
-                DBCommon.SetDbValue(creditorRegistry, "date_in", cal_group_title, DBCommon.DBTypeEnum.DateTime)
+                DBCommon.SetDbValue(creditorRegistry, "date_in", claimDate, DBCommon.DBTypeEnum.DateTime)
             Else
-                If ParseDate(cal_group_title) < creditorRegistry.date_in Then
-                    DBCommon.SetDbValue(creditorRegistry, "date_in", cal_group_title, DBCommon.DBTypeEnum.DateTime)
+                If ParseDate(claimDate) < creditorRegistry.date_in Then
+                    DBCommon.SetDbValue(creditorRegistry, "date_in", claimDate, DBCommon.DBTypeEnum.DateTime)
                 End If
             End If
             If creditorRegistry.Iscreditor_noNull OrElse String.IsNullOrEmpty(creditorRegistry.creditor_no) Then
                 creditorRegistry.creditor_no = CreditorRegistryBO.GetNextCreditorNumber(_manProcId, contact_id)
             End If
             If creditorRegistry.Isnumber_lineNull OrElse String.IsNullOrEmpty(creditorRegistry.number_line) Then
-                creditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_manProcId, CByte(Sum), CByte(0))
+                creditorRegistry.number_line = CreditorRegistryBO.GetNextNumberLine(_manProcId, CByte(queueCode), CByte(0))
             End If
         End If
         ' The claim's queue is taken from the registry entry found or created above.
-        ueInfoText._queue = _creditorRegistry.CreditorRegistry(0).queue
-        ueInfoText.Setclaim_ref_idNull()
+        claim._queue = _creditorRegistry.CreditorRegistry(0).queue
+        claim.Setclaim_ref_idNull()
     End Sub
 
 #Region "Добавление нового счета"
