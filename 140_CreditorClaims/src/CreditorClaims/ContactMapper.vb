@@ -64,16 +64,16 @@ Namespace CreditorClaims
             End Get
         End Property
 
-        Public Shared Function GetCategoryValue(dificationId As Guid) As String
+        Public Shared Function GetCategoryValue(categoryId As Guid) As String
             Dim passportCategory = PassportCategories.FirstOrDefault(
-                Function(n As KeyValue) n.Key = dificationId)
+                Function(n As KeyValue) n.Key = categoryId)
             ' Returns Nothing when the id is not among the passport categories.
             Return CStr(If(passportCategory Is Nothing, Nothing, CObj(passportCategory.Value)))
         End Function
 
-        Private Shared Function GetCategoryKey(cal_group_title As String) As Guid
+        Private Shared Function GetCategoryKey(categoryValue As String) As Guid
             Dim passportCategory = PassportCategories.FirstOrDefault(
-                Function(n As KeyValue) n.Value = cal_group_title)
+                Function(n As KeyValue) n.Value = categoryValue)
             Dim Id As Object = If(passportCategory Is Nothing, Nothing, CObj(passportCategory.Key))
             If (Id Is Nothing) Then
                 ' Nothing in a Guid-returning function yields Guid.Empty. UpdateNaturalContact
@@ -84,7 +84,7 @@ Namespace CreditorClaims
             Return CType(Id, Guid)
         End Function
 
-        Private Shared Function CreateNaturalCreditor(организация As ContactRow, Optional ArbitrationMode As Boolean = False, Optional troller As Boolean = False) As КредиторФЛ
+        Private Shared Function CreateNaturalCreditor(организация As ContactRow, Optional ArbitrationMode As Boolean = False, Optional withBank As Boolean = False) As КредиторФЛ
             Dim creditor = New КредиторФЛ() With {.ContactId = организация.contact_id,
                                                   .КонтактныеТелефоны = организация.phone,
                                                   .ЭлектроннаяПочта = организация.email,
@@ -105,7 +105,7 @@ Namespace CreditorClaims
                 creditor.Адрес = New АдресКредитора() With {.Фактический = CreateAddress(организация, False),
                                                             .Почтовый = CreateAddress(организация, True)}
             End If
-            If troller Then
+            If withBank Then
                 creditor.БанковскиеАтрибуты = CreateContactBankAccount(организация, True)
             End If
 
@@ -152,7 +152,7 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Private Shared Function CreateLegalCreditor(ContactRowОбраза As ContactRow, Optional ArbitrationMode As Boolean = False, Optional troller As Boolean = False) As КредиторЮЛ
+        Private Shared Function CreateLegalCreditor(ContactRowОбраза As ContactRow, Optional ArbitrationMode As Boolean = False, Optional withBank As Boolean = False) As КредиторЮЛ
 
             Dim space_pattern = New Regex("\s")
             ' Regex.Split with a count of 3 gives at most three parts, and the third keeps the
@@ -189,7 +189,7 @@ Namespace CreditorClaims
                 creditor.Адрес = New АдресКредитора() With {.Фактический = CreateAddress(ContactRowОбраза, False),
                                                             .Почтовый = CreateAddress(ContactRowОбраза, True)}
             End If
-            If troller Then
+            If withBank Then
                 creditor.БанковскиеАтрибуты = CreateContactBankAccount(ContactRowОбраза, True)
             End If
             Return creditor
@@ -219,7 +219,7 @@ Namespace CreditorClaims
             End If
         End Function
 
-        Public Shared Function CreateContactSearchResult(организация As ContactRow, Optional eEfrsbSetting As Boolean = False)
+        Public Shared Function CreateContactSearchResult(организация As ContactRow, Optional extended As Boolean = False)
             Dim AddressF = StringUtils.Address(организация.post_index,
                                                организация.region1,
                                                организация.city,
@@ -592,8 +592,8 @@ Namespace CreditorClaims
             If (Not String.IsNullOrEmpty(кредитор.СокращенноеНаименование)) Then организация.shortname = кредитор.СокращенноеНаименование
         End Sub
 
-        Private Shared Function GetContactTypeId(cal_group_title As String) As Guid
-            Select Case (cal_group_title)
+        Private Shared Function GetContactTypeId(typeName As String) As Guid
+            Select Case (typeName)
                 Case "court"
                     Return DbCommon.GetGuid(DbCommon.ContactType.court)
                 Case "company"
@@ -636,15 +636,15 @@ Namespace CreditorClaims
             End If
         End Sub
 
-        Public Shared Function FindBankJson(querystring As String, Optional Sum As String = Nothing) As String
+        Public Shared Function FindBankJson(querystring As String, Optional bankInn As String = Nothing) As String
 
             Dim ds As ContactDS = Nothing
 
-            ' With Sum given, the branch search is used, otherwise the plain bank search.
-            If String.IsNullOrEmpty(Sum) Then
+            ' With bankInn given, the branch search is used, otherwise the plain bank search.
+            If String.IsNullOrEmpty(bankInn) Then
                 ds = BO.ContactBO.FindBankByString(querystring, False)
             Else
-                ds = BO.ContactBO.FindBankBranch(querystring, Sum, Nothing)
+                ds = BO.ContactBO.FindBankBranch(querystring, bankInn, Nothing)
             End If
 
             ' Select is lazy. The rows are mapped while JsonConvert serialises the sequence.
@@ -653,8 +653,8 @@ Namespace CreditorClaims
             Return JsonConvert.SerializeObject(s)
         End Function
 
-        Public Shared Function FindContactJson(querystring As String, Sum As Boolean) As String
-            Dim ds = ContactBO.FindContactByString(querystring, Sum)
+        Public Shared Function FindContactJson(querystring As String, onlyCompanies As Boolean) As String
+            Dim ds = ContactBO.FindContactByString(querystring, onlyCompanies)
             Return SerializeContacts(ds)
         End Function
 
