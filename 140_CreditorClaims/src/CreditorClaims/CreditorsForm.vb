@@ -229,8 +229,8 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
     ''' any dialog is shown. Returns Nothing if the company cannot be resolved or the user cancels
     ''' the edit dialog, and the caller cannot tell these two cases apart.
     ''' </summary>
-    Public Overrides Function CreateDialogNewObjectOfAnalytics(contactItem As ContactLite, eEfrsbSetting As Boolean,
-                                                        Optional troller As Boolean = True) As DataRow
+    Public Overrides Function CreateDialogNewObjectOfAnalytics(contactItem As ContactLite, showForms As Boolean,
+                                                        Optional forcedShowForms As Boolean = True) As DataRow
         Dim contactData = ResolveContact(contactItem)
         ' If ResolveContact gives Nothing, no row is created and nothing is logged.
         If Not IsNothing(contactData) Then
@@ -257,9 +257,9 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             Dim st = If(String.IsNullOrEmpty(contactData.stitle), contactData.title, contactData.stitle)
             row.lastname = st
             row.ContactFullName = st
-            ' eEfrsbSetting is passed ByVal, so raising it here only affects this call and never
+            ' showForms is passed ByVal, so raising it here only affects this call and never
             ' the caller's value.
-            If String.IsNullOrEmpty(row.lastname) Then eEfrsbSetting = True
+            If String.IsNullOrEmpty(row.lastname) Then showForms = True
             ExtractAddresses(contactData, row.post_index, row.region1, row.city, row.a_address, row.post_index2, row.region2, row.city2, row.a_address2)
             row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Company)
 
@@ -270,12 +270,12 @@ Public Class ProcedureCreditorsGrid : Inherits ContactFilterBase
             ' The creation log takes the procedure id from the shared controller state, while the
             ' deletion log below uses this grid's ManProcId.
             ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
-            ' eEfrsb ends up equal to eEfrsbSetting: true if the caller asked for the dialog or
+            ' eEfrsb ends up equal to showForms: true if the caller asked for the dialog or
             ' the name came out empty.
-            If eEfrsbSetting Then eEfrsb = eEfrsbSetting
-            ' With troller set to False the dialog is never shown, even when the name is missing,
+            If showForms Then eEfrsb = showForms
+            ' With forcedShowForms set to False the dialog is never shown, even when the name is missing,
             ' and the row is returned as saved.
-            If troller AndAlso eEfrsb Then
+            If forcedShowForms AndAlso eEfrsb Then
                 Using dialog As New ContactEditForm(
                     True, row.contact_id, Me.ManProcId, False, False)
 
@@ -341,8 +341,8 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
     ''' Same flow as in ProcedureCreditorsGrid, except the contact type comes from the constructor
     ''' and the required-name rule depends on that type.
     ''' </summary>
-    Public Overrides Function CreateDialogNewObjectOfAnalytics(contactItem As ContactLite, eEfrsbSetting As Boolean,
-                                                        Optional troller As Boolean = True) As DataRow
+    Public Overrides Function CreateDialogNewObjectOfAnalytics(contactItem As ContactLite, showForms As Boolean,
+                                                        Optional forcedShowForms As Boolean = True) As DataRow
         Dim contactData = ResolveContact(contactItem)
         If Not IsNothing(contactData) Then
             Dim eEfrsb = False
@@ -372,16 +372,16 @@ Public Class RepresentativeCreditorsGrid : Inherits ContactFilterBase
             If row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Person) OrElse
                 row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.Tax) OrElse
                 row.type_id = Data.DBCommon.GetGuid(Data.DBCommon.ContactType.SelfRegulatoryOrganization) Then
-                If String.IsNullOrEmpty(row.lastname) OrElse String.IsNullOrEmpty(row.firstname) Then eEfrsbSetting = True
+                If String.IsNullOrEmpty(row.lastname) OrElse String.IsNullOrEmpty(row.firstname) Then showForms = True
             Else
-                If String.IsNullOrEmpty(row.lastname) Then eEfrsbSetting = True
+                If String.IsNullOrEmpty(row.lastname) Then showForms = True
             End If
             ds.Contact.AddContactRow(row)
             Data.BO.ContactBO.Create(ds, Nothing)
             ContactController.AddLogsForDataSet(ds, "Создана запись ", CType(OBVEVO.UIBase.AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
-            ' eEfrsb ends up equal to eEfrsbSetting after the name checks above.
-            If eEfrsbSetting Then eEfrsb = eEfrsbSetting
-            If troller AndAlso eEfrsb Then
+            ' eEfrsb ends up equal to showForms after the name checks above.
+            If showForms Then eEfrsb = showForms
+            If forcedShowForms AndAlso eEfrsb Then
                 Dim dialog As New ContactEditForm(
                     True, row.contact_id, Me.ManProcId, False, False)
 
