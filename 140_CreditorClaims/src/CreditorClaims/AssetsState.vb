@@ -156,10 +156,10 @@ Public Class AssetsState
         s.Append("</tr>")
     End Sub
 
-    'Sum - сумма, BGColor - Цвет фона строки, ItogItem - итоговая строка, TextFrom - Text до суммы, TextTd - класс ячейки, TextTo - класс ячеек сумм
+    'totals - сумма, BGColor - Цвет фона строки, ItogItem - итоговая строка, TextFrom - Text до суммы, TextTd - класс ячейки, TextTo - класс ячеек сумм
     'IsTitle - ячейки заголовков, IsHideChilren - выделение строки цветом
     Private Sub AddMassaSum(ByVal s As StringBuilder,
-                         ByVal Sum As AssetsTotals,
+                         ByVal totals As AssetsTotals,
                          ByVal BGColor As String,
                          Optional ItogItem As Boolean = False,
                          Optional MaxProcent As Integer = 0,
@@ -189,13 +189,13 @@ Public Class AssetsState
         Next
 
         If CalcProcent Then
-            s.AppendFormat("<a href='{0}' style='color: {1}'>", Sum.grpId, IIf(IsTitle, "black", "blue"))
+            s.AppendFormat("<a href='{0}' style='color: {1}'>", totals.grpId, IIf(IsTitle, "black", "blue"))
         End If
 
         If IsHideChilren Then
-            s.AppendFormat("<font color='blue'>{0}{1}</font>", TextFrom, Sum.grpName)
+            s.AppendFormat("<font color='blue'>{0}{1}</font>", TextFrom, totals.grpName)
         Else
-            s.AppendFormat("{0}{1}", TextFrom, Sum.grpName)
+            s.AppendFormat("{0}{1}", TextFrom, totals.grpName)
         End If
 
         If CalcProcent Then
@@ -208,7 +208,7 @@ Public Class AssetsState
 
         s.Append("</td>")
 
-        s.Append(BuildRowCells(Sum, TextTo))
+        s.Append(BuildRowCells(totals, TextTo))
 
         s.Append("</tr>")
     End Sub
@@ -217,24 +217,24 @@ Public Class AssetsState
     ''' Writes five included-property cells (count, units, residual, market, sale) and four
     ''' excluded-property cells without the sale price.
     ''' </summary>
-    Public Function BuildRowCells(ByVal Sum As AssetsTotals, Optional add As String = "") As String
+    Public Function BuildRowCells(ByVal totals As AssetsTotals, Optional add As String = "") As String
         Dim s As StringBuilder = New StringBuilder
 
         Dim td_s As String = BuildCellOpenTag(False, add)
         Dim td_s_sum As String = BuildCellOpenTag(True, add)
 
-        s.AppendFormat("{0}{1}</td>", td_s, Sum.ItogCountInc)
+        s.AppendFormat("{0}{1}</td>", td_s, totals.ItogCountInc)
         ' The "##0.000" format always shows three decimals, so 1.5 becomes "1.500". With
         ' "#,##0.00", 1234567.8 becomes 1,234,567.80 using the current culture's separators.
-        s.AppendFormat("{0}{1:##0.000}</td>", td_s_sum, Sum.ItogUnitInc)
-        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, Sum.ItogBalancedInc)
-        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, Sum.ItogEstimatedInc)
-        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, Sum.ItogSoldInc)
+        s.AppendFormat("{0}{1:##0.000}</td>", td_s_sum, totals.ItogUnitInc)
+        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, totals.ItogBalancedInc)
+        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, totals.ItogEstimatedInc)
+        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, totals.ItogSoldInc)
 
-        s.AppendFormat("{0}{1}</td>", td_s, Sum.ItogCountExc)
-        s.AppendFormat("{0}{1:##0.000}</td>", td_s_sum, Sum.ItogUnitExc)
-        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, Sum.ItogBalancedExc)
-        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, Sum.ItogEstimatedExc)
+        s.AppendFormat("{0}{1}</td>", td_s, totals.ItogCountExc)
+        s.AppendFormat("{0}{1:##0.000}</td>", td_s_sum, totals.ItogUnitExc)
+        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, totals.ItogBalancedExc)
+        s.AppendFormat("{0}{1:#,##0.00}</td>", td_s_sum, totals.ItogEstimatedExc)
 
         Return s.ToString
     End Function
@@ -243,7 +243,7 @@ Public Class AssetsState
     ''' For example, (True, "x") gives &lt;td class='x'  align="right"  nowrap="nowrap" &gt;. Only
     ''' sum cells get nowrap, so count cells may wrap.
     ''' </summary>
-    Public Shared Function BuildCellOpenTag(Sum As Boolean, Optional data As String = "") As String
+    Public Shared Function BuildCellOpenTag(noWrap As Boolean, Optional data As String = "") As String
         Dim s As String = "<td "
 
         If data.Length > 0 Then
@@ -252,7 +252,7 @@ Public Class AssetsState
 
         s &= " align=""right"" "
 
-        If Sum Then
+        If noWrap Then
             s &= " nowrap=""nowrap"" "
         End If
         s &= ">"
