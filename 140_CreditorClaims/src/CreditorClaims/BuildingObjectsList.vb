@@ -138,8 +138,8 @@ Namespace CreditorClaims
         ''' dialog opens, so a cancelled dialog has to delete it again.
         ''' </summary>
         Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal analyticCreditor As ContactLite,
-                                                                   ByVal eEfrsbSetting As Boolean,
-                                                                   Optional ByVal troller As Boolean = True) As System.Data.DataRow
+                                                                   ByVal showForms As Boolean,
+                                                                   Optional ByVal forcedShowForms As Boolean = True) As System.Data.DataRow
             Dim nomanTest = ResolveContact(analyticCreditor)
             If Not IsNothing(nomanTest) Then
                 Dim creditorDs As New ContactDS()
@@ -191,7 +191,7 @@ Namespace CreditorClaims
 
                 ' The user check runs only when both flags are set. Otherwise the stored row is
                 ' returned unchecked.
-                If troller AndAlso eEfrsbSetting Then
+                If forcedShowForms AndAlso showForms Then
                     Using forms_test As New ContactEditForm(True, draft_test.contact_id, ManProcId, False, False)
                     If forms_test.ShowDialog() <> DialogResult.OK Then
                         ' Cancelling removes the contact saved above and logs the removal, so no
@@ -252,8 +252,8 @@ Namespace CreditorClaims
         ''' names are not cut to 255 characters, and a missing name or BIK forces the edit dialog.
         ''' </summary>
         Public Overrides Function CreateDialogNewObjectOfAnalytics(ByVal analyticCreditor As ContactLite,
-                                                                   ByVal eEfrsbSetting As Boolean,
-                                                                   Optional ByVal troller As Boolean = True) As System.Data.DataRow
+                                                                   ByVal showForms As Boolean,
+                                                                   Optional ByVal forcedShowForms As Boolean = True) As System.Data.DataRow
             Dim nomanTest = ResolveContact(analyticCreditor)
             If Not IsNothing(nomanTest) Then
                 Dim nameIsEmpty = False
@@ -295,9 +295,9 @@ Namespace CreditorClaims
                 'Если название банка или его бик не указаны, значит аналитика не без дефектов и нужно вывести предупреждение 
                 If String.IsNullOrEmpty(creditor.lastname) OrElse
                    String.IsNullOrEmpty(creditor.firstname) Then
-                    ' This overrides the caller's value, so with troller set such a bank always
+                    ' This overrides the caller's value, so with forcedShowForms set such a bank always
                     ' goes through the dialog.
-                    eEfrsbSetting = True
+                    showForms = True
                 End If
                 creditorDs.Contact.AddContactRow(creditor)
                 ContactBO.Create(creditorDs, Nothing)
@@ -306,15 +306,15 @@ Namespace CreditorClaims
                                                 CType(AMABaseController.Instance, MainController).AMAState.ManProcId, Nothing)
 
 
-                ' From here on, nameIsEmpty equals eEfrsbSetting. It is true if the caller asked
+                ' From here on, nameIsEmpty equals showForms. It is true if the caller asked
                 ' for the check or if the name or BIK is missing.
-                If eEfrsbSetting Then
-                    nameIsEmpty = eEfrsbSetting
+                If showForms Then
+                    nameIsEmpty = showForms
                 End If
 
-                ' With troller False no dialog is shown, even for a bank without a name or BIK,
+                ' With forcedShowForms False no dialog is shown, even for a bank without a name or BIK,
                 ' and the stored row is returned.
-                If troller Then
+                If forcedShowForms Then
 
                     If nameIsEmpty Then
                         Using forms_test As New ContactEditForm(True, creditor.contact_id, ManProcId, False, False)
