@@ -56,13 +56,13 @@ Namespace CreditorClaims
 
         Private _sum As String
 
-        Public Sub New(manProcId As Guid, managerId As Guid, debtorId As Guid, dificationId As Guid, forComparison As Boolean, Sum As String, Optional owner As IWin32Window = Nothing)
+        Public Sub New(manProcId As Guid, managerId As Guid, debtorId As Guid, userId As Guid, forComparison As Boolean, paramsJson As String, Optional owner As IWin32Window = Nothing)
             _manProcId = manProcId
             _managerId = managerId
             _debtorId = debtorId
-            _dificationId = dificationId
+            _dificationId = userId
             _forComparison = forComparison
-            _sum = Sum
+            _sum = paramsJson
             _owner = owner
         End Sub
 
@@ -184,7 +184,7 @@ Namespace CreditorClaims
             Return creditorsListConfirmed
         End Function
 
-        Public Function BuildCreditorClaims(creditorsListRow As List(Of CreditorRegistryDS.CreditorClaimRow), dictionaryOutcomesByHistories As Dictionary(Of Guid, Boolean), Optional ByVal dificationId As Boolean = False) As List(Of CreditorClaimFaFLModel)
+        Public Function BuildCreditorClaims(creditorsListRow As List(Of CreditorRegistryDS.CreditorClaimRow), dictionaryOutcomesByHistories As Dictionary(Of Guid, Boolean), Optional ByVal notInRegister As Boolean = False) As List(Of CreditorClaimFaFLModel)
             Dim creditorsListConfirmed As New List(Of CreditorClaimFaFLModel)
             Dim newClaimDss As New CreditorRegistryDS()
             Dim claimGroupsId As List(Of Guid) = New List(Of Guid)
@@ -217,7 +217,7 @@ Namespace CreditorClaims
                 End If
                 creditor.ClaimSum = If(row.Isclaim_sumNull = True, Decimal.Zero, row.claim_sum)
                 creditor.SumPaid = If(row.Is_sum_restNull = True, Decimal.Zero, row._sum_rest)
-                If dificationId = True Then
+                If notInRegister = True Then
                     creditor.Part = 0
                     creditor.Queue = 0
                 Else
@@ -635,11 +635,11 @@ Namespace CreditorClaims
         End Sub
 
 
-        Public Sub OpenFinancialForm(Sum As String)
+        Public Sub OpenFinancialForm(results As String)
 
             Dim managerProcedureRow As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
 
-            Dim newRes As Результаты = Результаты.FromJSON(Sum)
+            Dim newRes As Результаты = Результаты.FromJSON(results)
             Dim res As InfoAboutFADebtorPhysicalModel = GetInfoByManProcOrDefault(_manProcId)
             If Not CheckRes(newRes, res) Then
                 SetResToModel(newRes, res)
@@ -697,7 +697,7 @@ Namespace CreditorClaims
             Return flag
         End Function
 
-        Public Sub GenerateReport(customization As String, Sum As String) Implements IFinan.GenerateReport
+        Public Sub GenerateReport(customization As String, results As String) Implements IFinan.GenerateReport
             _browser.Dispose()
             Dim reportModel As HtmlReportExporter = New HtmlReportExporter()
             reportModel.Export("", _diagramImages, customization)
@@ -785,7 +785,7 @@ Namespace CreditorClaims
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при создании документа {0}", ex.Message)
             End Try
-            OpenFinancialForm(Sum)
+            OpenFinancialForm(results)
             Dispose()
 
         End Sub
