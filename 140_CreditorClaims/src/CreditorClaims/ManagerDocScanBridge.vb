@@ -16,7 +16,7 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' <summary>
   ''' Сохраняет список сканов в БД
   ''' </summary>
-  Public Sub SaveManagerDocumentScanList(dificationId As Guid, documentScanList As DocumentScanList) Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SaveManagerDocumentScanList
+  Public Sub SaveManagerDocumentScanList(managerId As Guid, documentScanList As DocumentScanList) Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.SaveManagerDocumentScanList
     ' Any failure in serializing or saving is logged and then passed on to the caller, so the
     ' caller learns that the list was not stored.
     Try
@@ -27,9 +27,9 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
       End If
 
       ' A null list is not serialized; Nothing is passed on as the JSON string instead.
-      OBVEVO.Data.BO.ManagerBO.SaveAddedDocumentsJSON(currentListJSON, dificationId, Nothing, Nothing)
+      OBVEVO.Data.BO.ManagerBO.SaveAddedDocumentsJSON(currentListJSON, managerId, Nothing, Nothing)
     Catch ex As Exception
-      logger.Error(String.Format("Произошла ошибка при сохранении списка документов АУ (ИД: {0}).", dificationId), ex)
+      logger.Error(String.Format("Произошла ошибка при сохранении списка документов АУ (ИД: {0}).", managerId), ex)
       Throw
     End Try
   End Sub
@@ -37,22 +37,22 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
   ''' <summary>
   ''' Получает путь к папке сканов документов даной заявки
   ''' </summary>
-  Public Function GetManagerFolderPath(dificationId As Guid) As String Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.GetManagerFolderPath
+  Public Function GetManagerFolderPath(managerId As Guid) As String Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.GetManagerFolderPath
     ' Unlike loading, this has no try block, so exceptions reach the caller.
-    Return OBVEVO.Data.BO.FileStorageBO.GetManagerDocumentsFolderPath(dificationId, Nothing)
+    Return OBVEVO.Data.BO.FileStorageBO.GetManagerDocumentsFolderPath(managerId, Nothing)
   End Function
 
   ''' <summary>
   ''' Возвращает список сканов для данного заявки
   ''' </summary>
-  Public Function GetManagerDocumentScanList(dificationId As Guid) As DocumentScanList Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.GetManagerDocumentScanList
+  Public Function GetManagerDocumentScanList(managerId As Guid) As DocumentScanList Implements GARTARO.FileStore.Core.Interfaces.IManagerDocScanBridge.GetManagerDocumentScanList
     Try
-      Dim savedListJSON As String = OBVEVO.Data.BO.ManagerBO.GetAddedDocumentsJSON(dificationId, Nothing, Nothing)
+      Dim savedListJSON As String = OBVEVO.Data.BO.ManagerBO.GetAddedDocumentsJSON(managerId, Nothing, Nothing)
       If Not String.IsNullOrEmpty(savedListJSON) Then
         Return Newtonsoft.Json.JsonConvert.DeserializeObject(Of DocumentScanList)(savedListJSON)
       End If
     Catch ex As Exception
-      logger.Error(String.Format("Произошла ошибка при загрузке данных о сканах документов АУ (ИД: {0}).", dificationId), ex)
+      logger.Error(String.Format("Произошла ошибка при загрузке данных о сканах документов АУ (ИД: {0}).", managerId), ex)
     End Try
 
     ' Reached when nothing is stored or when loading or parsing failed, so callers get an empty
@@ -88,16 +88,13 @@ Public Class ManagerDocScanBridge : Implements GARTARO.FileStore.Core.Interfaces
     AddStatistic(Interop.Datamart.DMStatisticSections.ManagerDocumentsAddSNILS)
   End Sub
 
-  ''' <summary>
-  ''' Despite its name, the parameter is a statistics section, not a scan ID.
-  ''' </summary>
-  Private Sub AddStatistic(dificationId As Interop.Datamart.DMStatisticSections)
+  Private Sub AddStatistic(section As Interop.Datamart.DMStatisticSections)
     Dim controller = TryCast(AMABaseController.Instance, MainController)
 
     ' When the current controller does not implement MainController, the statistic is skipped
     ' without any log entry.
     If controller IsNot Nothing Then
-      controller.DoSendStatisticToDatamart(dificationId, Nothing)
+      controller.DoSendStatisticToDatamart(section, Nothing)
     End If
   End Sub
 
