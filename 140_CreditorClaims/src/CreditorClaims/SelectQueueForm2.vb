@@ -21,7 +21,7 @@ Public Class SelectQueueForm2
         End Get
     End Property
 
-    Public Sub New(eEfrsbSetting As Byte, claimKind As Byte, showFourthQueue As Boolean, isDrafts As Boolean)
+    Public Sub New(queue As Byte, claimKind As Byte, showFourthQueue As Boolean, isDrafts As Boolean)
         InitializeComponent()
         SuspendLayout()
         pnlFourthQueue.SuspendLayout()
@@ -53,7 +53,7 @@ Public Class SelectQueueForm2
             pnlFourthQueue.Enabled = True
         End If
 
-        Select Case eEfrsbSetting
+        Select Case queue
             ' Codes match btnOk_Click output: the queue digit, plus 40 out of register, or 50 for
             ' the prior liquidation quota. claimKind 1, 2 and 4 match the tag's second digit.
             Case 1, 41
@@ -81,9 +81,9 @@ Public Class SelectQueueForm2
         End Select
 
         ' 41–44 are out-of-register codes and 50 is the prior liquidation quota.
-        If eEfrsbSetting >= 41 AndAlso eEfrsbSetting <= 44 Then
+        If queue >= 41 AndAlso queue <= 44 Then
             cmbRegistryType.SelectedIndex = 1
-        ElseIf eEfrsbSetting = 50 Then
+        ElseIf queue = 50 Then
             cmbRegistryType.SelectedIndex = 2
         End If
 
@@ -153,18 +153,18 @@ Public Class SelectQueueForm2
     Private Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOk.Click
         ' Tag holds two digits: queue, then claim kind. With tag "32" out of register gives queue
         ' 43 and kind 2; under the prior liquidation quota the queue is always 50.
-        Dim eEfrsbSetting = Byte.Parse(SelectedTag.Substring(0, 1))
+        Dim queue = Byte.Parse(SelectedTag.Substring(0, 1))
 
         Select Case GetRegistryLocationType()
             Case RegistryType.OutOfRegister
-                eEfrsbSetting = CByte(eEfrsbSetting + 40)
+                queue = CByte(queue + 40)
 
             Case RegistryType.PriorLiquidationQuota
-                eEfrsbSetting = 50
+                queue = 50
 
         End Select
 
-        ResultQueue = eEfrsbSetting
+        ResultQueue = queue
         ResultKind = CByte(SelectedTag.Substring(1, 1))
 
         DialogResult = DialogResult.OK
