@@ -62,23 +62,23 @@ Public Class DistributionForm
     ''' <summary>
     ''' Переназначенный конструктор
     ''' </summary>
-    ''' <param name="troller"></param>
-    ''' <param name="Sum"></param>
+    ''' <param name="claims"></param>
+    ''' <param name="totalRestSum"></param>
     ''' <param name="mBoolean"></param>
     ''' <param name="create"></param>
     ''' <param name="manProcId"></param>
     ''' <param name="tt"></param>
     ''' <param name="cr"></param>
     ''' <remarks></remarks>
-	Public Sub New(ByRef troller As List(Of ClaimInfo), ByRef Sum As DECIMAL, ByRef mBoolean As Boolean, ByVal create As Byte, ByVal id As Byte, ByVal manProcId As System.Guid, ByVal tt As OBVEVO.Data.AccountDS, ByVal cr As OBVEVO.Data.CreditorRegistryDS)
+	Public Sub New(ByRef claims As List(Of ClaimInfo), ByRef totalRestSum As DECIMAL, ByRef mBoolean As Boolean, ByVal create As Byte, ByVal id As Byte, ByVal manProcId As System.Guid, ByVal tt As OBVEVO.Data.AccountDS, ByVal cr As OBVEVO.Data.CreditorRegistryDS)
         Me.New()
 
         Me.queried = create
         Me.EFRSBtype = id
-        Me.allowedClaims = troller
+        Me.allowedClaims = claims
         ' The queue's claim total is kept as Double, and UpdatePreview overwrites it with the
         ' total eligible on the payment date.
-        Me._sum = Convert.ToDouble(Sum)
+        Me._sum = Convert.ToDouble(totalRestSum)
         Me.reestrClass = mBoolean
         Me.id1 = manProcId
         Me.ManagerProcedureDS = tt
