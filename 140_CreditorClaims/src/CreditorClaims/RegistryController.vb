@@ -98,17 +98,17 @@ Namespace CreditorClaims
 		''' captioned "1-я очередь" to "4-я очередь". Every index below 4 must fit in the array, so
 		''' the flag needs at least five names.
 		''' </summary>
-		Public Shared Function CreateQueueActions(Optional ByVal eEfrsbSetting As Boolean = False) As OBVEVO.UIBase.Action()
+		Public Shared Function CreateQueueActions(Optional ByVal forPhysicalPerson As Boolean = False) As OBVEVO.UIBase.Action()
 			Dim count As Integer = MenuKeys.DistributeClaimNames.Count()
 			Dim actions As OBVEVO.UIBase.Action()
-			If eEfrsbSetting Then
+			If forPhysicalPerson Then
 				actions = New OBVEVO.UIBase.Action(count - 2) {}
 			Else
 				actions = New OBVEVO.UIBase.Action(count - 1) {}
 			End If
 
 			For i As Integer = 0 To count - 1
-				If (eEfrsbSetting AndAlso i < 4) OrElse Not eEfrsbSetting Then
+				If (forPhysicalPerson AndAlso i < 4) OrElse Not forPhysicalPerson Then
 					actions(i) = New OBVEVO.UIBase.Action(MenuKeys.DistributeClaimNames(i), String.Format("{0}-я очередь", i + 1))
 				End If
 			Next i
@@ -452,17 +452,17 @@ Namespace CreditorClaims
 			End Function
 
 
-			Public Shared Function DistributeMoney(ByVal eEfrsbSetting As Boolean) As OBVEVO.UIBase.Action
-				Return New OBVEVO.UIBase.ActionToolbar("DistrributeMoney", "Распределить сумму", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, CreateQueueActions(eEfrsbSetting))
+			Public Shared Function DistributeMoney(ByVal forPhysicalPerson As Boolean) As OBVEVO.UIBase.Action
+				Return New OBVEVO.UIBase.ActionToolbar("DistrributeMoney", "Распределить сумму", String.Empty, OBVEVO.UIBase.ActionTypes.Menu, CreateQueueActions(forPhysicalPerson))
 			End Function
 
 
 			''' <summary>
 			''' When the flag is set, the fifth queue is left out, matching CreateQueueActions.
 			''' </summary>
-			Public Shared Function MoveToOtherQueueMenu(ByVal eEfrsbSetting As Boolean) As OBVEVO.UIBase.Action
+			Public Shared Function MoveToOtherQueueMenu(ByVal forPhysicalPerson As Boolean) As OBVEVO.UIBase.Action
 				Dim items As OBVEVO.UIBase.Action()
-				If eEfrsbSetting Then
+				If forPhysicalPerson Then
 					items = New OBVEVO.UIBase.Action() {MoveToFirstQueue, MoveToSecondQueue, MoveToThirdQueue, MoveToFourthQueue}
 				Else
 					items = New OBVEVO.UIBase.Action() {MoveToFirstQueue, MoveToSecondQueue, MoveToThirdQueue, MoveToFourthQueue, MoveToFifthQueue}
