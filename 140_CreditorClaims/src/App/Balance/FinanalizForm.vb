@@ -134,10 +134,10 @@ Namespace App.Balance
         ''' passed only to the 1C import. Otherwise values always show two decimals. _projectGroup
         ''' is loaded only in enterprise mode, the only mode in which the permission checks read it.
         ''' </summary>
-        Public Sub New(ByVal dificationId As Guid, ByVal useThousands As Boolean, ByVal sourceManProcId As Guid)
+        Public Sub New(ByVal finanalizId As Guid, ByVal useThousands As Boolean, ByVal sourceManProcId As Guid)
             Me.New()
 
-            _finanalizId = dificationId
+            _finanalizId = finanalizId
             If useThousands Then
                 _numberFormat = "#,###,###,###,##0.##"
                 _decimalScale = 1000
@@ -715,13 +715,13 @@ Namespace App.Balance
         End Sub
 
         ''' <summary>
-        ''' The sign of dificationId decides the row kind. Positive gives an editable row. Negative
+        ''' The sign of rowCode decides the row kind. Positive gives an editable row. Negative
         ''' gives a computed row, drawn bold and locked while autocompute is on. Zero gives a header
         ''' row without a code. The code is the absolute value formatted with at least three digits,
         ''' so -1200 becomes "1200". The lease and cr90 rows are always editable and get an empty
         ''' code.
         ''' </summary>
-        Private Sub InsertRecord(ByVal level As Int32, ByVal name As String, Optional ByVal dificationId As Integer = 0,
+        Private Sub InsertRecord(ByVal level As Int32, ByVal name As String, Optional ByVal rowCode As Integer = 0,
                                  Optional ByVal field As String = Nothing)
             Dim row As InternalDS.MngFinanalizDataRow = DirectCast(Me._workingDataSet.MngFinanalizData.NewRow(), InternalDS.MngFinanalizDataRow)
             ' Indents deeper rows by four spaces per level beyond 2, so a level 3 name gets four
@@ -732,9 +732,9 @@ Namespace App.Balance
 
             row.name = name
             row.level = level
-            If dificationId <> 0 Then
-                row.editable = dificationId > 0
-                row.code = Math.Abs(dificationId).ToString("000")
+            If rowCode <> 0 Then
+                row.editable = rowCode > 0
+                row.code = Math.Abs(rowCode).ToString("000")
             Else
                 row.editable = False
             End If
