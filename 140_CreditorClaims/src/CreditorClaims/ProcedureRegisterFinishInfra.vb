@@ -18,8 +18,8 @@ Public Class ProcedureInfrastructure
 
     Private ReadOnly g_TempRecordsContainer As TempRecordsContainer
 
-    Public Sub New(troller As TempRecordsContainer)
-        Me.g_TempRecordsContainer = troller
+    Public Sub New(container As TempRecordsContainer)
+        Me.g_TempRecordsContainer = container
     End Sub
 
     ''' <summary>
@@ -114,7 +114,7 @@ Public Class ProcedureInfrastructure
                                          group_title As Byte,
                                          magaerProcedure As ManagerProcedureDS.ManagerProcedureRow,
                                          monthDate As Date,
-                                         Sum As Double,
+                                         claimSum As Double,
                                          dateEnd As Date)
         Dim tr As IDbTransaction = DB.g_Connection.BeginTransaction(IsolationLevel.ReadCommitted)
         Dim creditorRegistryDs = New CreditorRegistryDS()
@@ -131,7 +131,7 @@ Public Class ProcedureInfrastructure
 
         creditorClaimRow.include = True
         creditorClaimRow.manproc_id = magaerProcedure.manproc_id
-        creditorClaimRow.claim_sum = CDec(Sum)
+        creditorClaimRow.claim_sum = CDec(claimSum)
         creditorClaimRow._part = part
         creditorClaimRow._name = contact.ContactFullName
         creditorClaimRow.number_line = CreditorClaimBO.GetNextNumberLine(magaerProcedure.manproc_id, group_title, part, Guid.Empty, tr)
