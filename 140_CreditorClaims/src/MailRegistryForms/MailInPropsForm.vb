@@ -62,7 +62,7 @@ Public Class MailInPropsForm
     Private ReadOnly _isNew As Boolean
 
     ''' <summary>
-    ''' For a new record this becomes the generated row id in Load. On the eEfrsbSetting path it
+    ''' For a new record this becomes the generated row id in Load. On the fromEfrsb path it
     ''' keeps the passed id, used to read files, until OK switches it to the new row's id.
     ''' </summary>
     Private _mailId As Guid
@@ -245,18 +245,18 @@ Public Class MailInPropsForm
     End Sub
 
     ''' <summary>
-    ''' mailId of Guid.Empty opens a new record. eEfrsbSetting also creates a new row, but first
+    ''' mailId of Guid.Empty opens a new record. fromEfrsb also creates a new row, but first
     ''' lists the files found under the passed mailId. replyId preselects the outgoing being
     ''' answered.
     ''' </summary>
-    Public Sub New(manProcId As Guid, mailId As Guid, relatedId As Guid, Optional replyId As Guid = Nothing, Optional eEfrsbSetting As Boolean = False)
+    Public Sub New(manProcId As Guid, mailId As Guid, relatedId As Guid, Optional replyId As Guid = Nothing, Optional fromEfrsb As Boolean = False)
         Me.New()
         _manProcId = manProcId
         _mailId = mailId
         _relatedId = relatedId
         _replyId = replyId
         _isNew = mailId = Guid.Empty
-        _fromEfrsb = eEfrsbSetting
+        _fromEfrsb = fromEfrsb
         If Settings.Instance.ASaveLog Then
             If _isNew Then
                 _logAction = "Создана запись "
