@@ -46,13 +46,13 @@ Public Class CreditorRegistryForm
 
     Private _projGroup As GARTARO.Domain.ProjectGroup
 
-    Public Sub New(ByVal manproc_contact_id As Guid, ByVal Sum As Byte, ByVal [by] As Byte, ByVal manprocId As Guid, Optional ByVal cal_group_title As String = "")
+    Public Sub New(ByVal manproc_contact_id As Guid, ByVal queue As Byte, ByVal [by] As Byte, ByVal manprocId As Guid, Optional ByVal numberLine As String = "")
         MyBase.New()
 
         _manprocContactID = manproc_contact_id
-        _SumID = Sum
+        _SumID = queue
         _ByID = [by]
-        _cal_group_title = cal_group_title
+        _cal_group_title = numberLine
 
 
         ' Assumes the procedure exists. An empty result fails here, before InitializeComponent.
