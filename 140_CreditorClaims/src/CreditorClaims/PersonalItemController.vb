@@ -113,15 +113,15 @@ Namespace CreditorClaims
             End If
         End Sub
         ''' <inheritdoc/>
-        Public Overrides Sub DoCommand(actionId As String, troller As Object)
+        Public Overrides Sub DoCommand(actionId As String, params As Object)
             If EnabledCommand(actionId) Then
                 GAppContext.Instance.MainForm.Cursor = Cursors.WaitCursor
                 Try
                     Select Case actionId
                         Case "LClick"
-                            ' If troller is not a DataCell, the cast throws and the error box
+                            ' If params is not a DataCell, the cast throws and the error box
                             ' below reports it.
-                            Dim TD As DataCell = CType(troller, DataCell)
+                            Dim TD As DataCell = CType(params, DataCell)
 
                         Case Else
                             MyBase.DoCommand(actionId)
