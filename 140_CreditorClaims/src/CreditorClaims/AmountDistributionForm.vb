@@ -46,12 +46,12 @@ Public Class AmountDistributionForm
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub
-    Sub New(ByRef claims As List(Of OBVEVO.Data.ClaimInfo), ByRef Sum As Decimal, ByRef accountTakeState As Boolean, ByVal creditorType As Byte, ByVal debtorType As Byte, ByVal DebtorAccountDS As AccountDS, ByVal CreditorRegistryDS As OBVEVO.Data.CreditorRegistryDS, ByVal managerProcId As Guid)
+    Sub New(ByRef claims As List(Of OBVEVO.Data.ClaimInfo), ByRef totalRestSum As Decimal, ByRef accountTakeState As Boolean, ByVal creditorType As Byte, ByVal debtorType As Byte, ByVal DebtorAccountDS As AccountDS, ByVal CreditorRegistryDS As OBVEVO.Data.CreditorRegistryDS, ByVal managerProcId As Guid)
         Me.New()
         _creditorType = creditorType
         _debtorType = debtorType
         _allClaims = claims
-        _limitClientSum = Convert.ToDouble(Sum)
+        _limitClientSum = Convert.ToDouble(totalRestSum)
         _accountTakeState = accountTakeState
         Me.DebtorAccountDS = DebtorAccountDS
         Me.CreditorRegistryDS = CreditorRegistryDS
