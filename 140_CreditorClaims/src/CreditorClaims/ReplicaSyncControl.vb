@@ -93,8 +93,8 @@ Public Class ReplicaSyncControl
         lblPercent.Text = String.Format("{0}%", e.ProgressPercentage.ToString)
     End Sub
 
-    Public Sub AppendLog(ueInfoText As String)
-        txtLog.AppendText(ueInfoText)
+    Public Sub AppendLog(message As String)
+        txtLog.AppendText(message)
         txtLog.AppendText(Environment.NewLine)
     End Sub
 
