@@ -22,11 +22,11 @@ Public Class NewVehicleDialog
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal dificationId As Guid)
+    Public Sub New(ByVal manProcId As Guid)
         Me.New()
         AutoScaleDimensions = New SizeF(96.0!, 96.0!)
         AutoScaleMode = Windows.Forms.AutoScaleMode.Dpi
-        controlDificationId = dificationId
+        controlDificationId = manProcId
     End Sub
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
