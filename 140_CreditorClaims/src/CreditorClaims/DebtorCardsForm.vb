@@ -15,7 +15,7 @@ Public Class DebtorCardsForm
 #Region " Конструктор "
 
 
-    Public Sub New(ByVal dificationId As System.Guid, ByVal procedureId As System.Guid, ByVal manProcId As System.Guid)
+    Public Sub New(ByVal debtorId As System.Guid, ByVal procedureId As System.Guid, ByVal manProcId As System.Guid)
         MyBase.New()
 
         'Этот вызов является обязательным для конструктора форм Windows.
@@ -25,7 +25,7 @@ Public Class DebtorCardsForm
         ' Debtor, procedure and case ids must be set before Load, which reads them to fetch cards
         ' and the procedure type.
         m_State = New CardListState(Me)
-        CType(m_State, CardListState).DebtorID = dificationId
+        CType(m_State, CardListState).DebtorID = debtorId
         CType(m_State, CardListState).ProcedureID = procedureId
         CType(m_State, CardListState).ManProcID = manProcId
         m_Controller = New CardListController(Me)
