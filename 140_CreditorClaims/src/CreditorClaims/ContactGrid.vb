@@ -18,9 +18,9 @@ Public Class ContactGrid
 #Region " Constructor "
     Private m_CalculateGroupTitle As Boolean
 
-    Public Sub New(ByVal view As IView, ByVal cal_group_title As Boolean)
+    Public Sub New(ByVal view As IView, ByVal calculateGroupTitle As Boolean)
         MyBase.New(view)
-        m_CalculateGroupTitle = cal_group_title
+        m_CalculateGroupTitle = calculateGroupTitle
     End Sub
 #End Region
 
