@@ -218,25 +218,25 @@ Module EnvelopeBuilder
             am.корпус,
             am.квартира}
 
-        Dim troller = {" "c, ","c}
+        Dim trimChars = {" "c, ","c}
 
         If Not String.IsNullOrEmpty(am.улица.text) Then sb.Append(am.улица.text)
 
-        AppendToString(sb, troller, am.дом)
-        AppendToString(sb, troller, am.корпус)
-        AppendToString(sb, troller, am.квартира)
+        AppendToString(sb, trimChars, am.дом)
+        AppendToString(sb, trimChars, am.корпус)
+        AppendToString(sb, trimChars, am.квартира)
 
-        Return sb.ToString().Trim(troller)
+        Return sb.ToString().Trim(trimChars)
     End Function
 
 
     ''' <summary>
-    ''' Skips values that are empty or consist only of troller characters. The separator is added
+    ''' Skips values that are empty or consist only of trimChars characters. The separator is added
     ''' only when something precedes the value.
     ''' </summary>
-    Private Sub AppendToString(sb As System.Text.StringBuilder, ByVal troller() As Char, ByVal DeptorInfo As String)
+    Private Sub AppendToString(sb As System.Text.StringBuilder, ByVal trimChars() As Char, ByVal DeptorInfo As String)
         If Not String.IsNullOrEmpty(DeptorInfo) Then
-            Dim value As String = DeptorInfo.Trim(troller)
+            Dim value As String = DeptorInfo.Trim(trimChars)
 
             If Not String.IsNullOrEmpty(value) Then
                 If sb.Length > 0 Then sb.Append(", ")
@@ -250,14 +250,14 @@ Module EnvelopeBuilder
     ''' is more than the street text. An edited c_address therefore falls back to free text. A null
     ''' c_address counts as empty.
     ''' </summary>
-    Private Function useCorrespAddressJson(ByVal Sum As OBVEVO.Data.ManagerDS.ManagerRow) As Boolean
-        If Not Sum.Iscorresp_address_jsonNull() _
-            AndAlso Not String.IsNullOrEmpty(Sum.corresp_address_json) Then
+    Private Function useCorrespAddressJson(ByVal manager As OBVEVO.Data.ManagerDS.ManagerRow) As Boolean
+        If Not manager.Iscorresp_address_jsonNull() _
+            AndAlso Not String.IsNullOrEmpty(manager.corresp_address_json) Then
 
-            Dim am As New OBVEVO.Domain.Address.AddressModel(Sum.corresp_address_json)
+            Dim am As New OBVEVO.Domain.Address.AddressModel(manager.corresp_address_json)
             Dim c_address As String = String.Empty
-            If Not Sum.Isc_addressNull() Then
-                c_address = Sum.c_address
+            If Not manager.Isc_addressNull() Then
+                c_address = manager.c_address
             End If
 
             If c_address.Trim() = am.полныйАдрес.Trim() _
@@ -272,28 +272,28 @@ Module EnvelopeBuilder
     End Function
 
     ''' <summary>
-    ''' The old form orders the parts as Sum, region, cal_group_title, then ueInfoText on a new line
-    ''' after ", ". The new form reverses this: ueInfoText, a line break, then cal_group_title,
-    ''' region and Sum. In VB, &lt;&gt; String.Empty also treats Nothing as empty.
+    ''' The old form orders the parts as federalSubject, region, city, then street on a new line
+    ''' after ", ". The new form reverses this: street, a line break, then city,
+    ''' region and federalSubject. In VB, &lt;&gt; String.Empty also treats Nothing as empty.
     ''' </summary>
-    Public Function JoinAddress(ByVal Sum As String, ByVal region As String, ByVal cal_group_title As String, ByVal ueInfoText As String) As String
+    Public Function JoinAddress(ByVal federalSubject As String, ByVal region As String, ByVal city As String, ByVal street As String) As String
         Dim sb As New System.Text.StringBuilder
 
         If Not OBVEVO.Common.Settings.Instance.ANewPostAddressForm Then
 
-            If Sum <> String.Empty Then
-                ' Sum starting with "город " is dropped when cal_group_title already contains it.
+            If federalSubject <> String.Empty Then
+                ' federalSubject starting with "город " is dropped when city already contains it.
                 ' For example, "город Москва" is not repeated after "город Москва".
-                If Not Sum.ToLower.StartsWith("город ") Then
+                If Not federalSubject.ToLower.StartsWith("город ") Then
                     If sb.Length > 0 Then
                         sb.Append(", ")
                     End If
-                    sb.Append(Sum)
-                ElseIf String.IsNullOrEmpty(cal_group_title) OrElse Not cal_group_title.ToLower.Contains(Sum.ToLower.Trim()) Then
+                    sb.Append(federalSubject)
+                ElseIf String.IsNullOrEmpty(city) OrElse Not city.ToLower.Contains(federalSubject.ToLower.Trim()) Then
                     If sb.Length > 0 Then
                         sb.Append(", ")
                     End If
-                    sb.Append(Sum)
+                    sb.Append(federalSubject)
                 End If
             End If
 
@@ -304,13 +304,13 @@ Module EnvelopeBuilder
                 sb.Append(region)
             End If
 
-            If cal_group_title <> String.Empty Then
+            If city <> String.Empty Then
                 If sb.Length > 0 Then
                     sb.Append(", ")
                 End If
-                sb.Append(cal_group_title)
+                sb.Append(city)
             End If
-            If ueInfoText <> String.Empty Then
+            If street <> String.Empty Then
                 If sb.Length > 0 Then
                     sb.Append(", ")
                 End If
@@ -318,22 +318,22 @@ Module EnvelopeBuilder
                 If sb.Length > 0 Then
                     sb.Append(vbCrLf)
                 End If
-                sb.Append(ueInfoText)
+                sb.Append(street)
             End If
 
         Else
 
-            If ueInfoText <> String.Empty Then
+            If street <> String.Empty Then
                 If sb.Length > 0 Then
                     sb.Append(", ")
                 End If
-                sb.Append(ueInfoText)
+                sb.Append(street)
             End If
-            If cal_group_title <> String.Empty Then
+            If city <> String.Empty Then
                 If sb.Length > 0 Then
                     sb.Append(vbCrLf)
                 End If
-                sb.Append(cal_group_title)
+                sb.Append(city)
             End If
 
             If Not String.IsNullOrEmpty(region) Then
@@ -343,17 +343,17 @@ Module EnvelopeBuilder
                 sb.Append(region)
             End If
 
-            If Sum <> String.Empty Then
-                If Not Sum.ToLower.StartsWith("город ") Then
+            If federalSubject <> String.Empty Then
+                If Not federalSubject.ToLower.StartsWith("город ") Then
                     If sb.Length > 0 Then
                         sb.Append(", ")
                     End If
-                    sb.Append((Sum))
-                ElseIf String.IsNullOrEmpty(cal_group_title) OrElse Not cal_group_title.ToLower.Contains(Sum.ToLower.Trim()) Then
+                    sb.Append((federalSubject))
+                ElseIf String.IsNullOrEmpty(city) OrElse Not city.ToLower.Contains(federalSubject.ToLower.Trim()) Then
                     If sb.Length > 0 Then
                         sb.Append(", ")
                     End If
-                    sb.Append(Sum)
+                    sb.Append(federalSubject)
                 End If
             End If
 
@@ -367,7 +367,7 @@ Module EnvelopeBuilder
     ''' types use shortname, or lastname when shortname is missing, without declension.
     ''' </summary>
     Public Function CreateFromContact(ByVal operatorID As Guid, ByVal managerProcedureType As Guid,
-                                   ByVal cal_group_title As String, ByVal ueInfoText As OBVEVO.Data.ContactDS.ContactRow,
+                                   ByVal debtorName As String, ByVal contact As OBVEVO.Data.ContactDS.ContactRow,
                                    ByVal fromAddr As AddressKind, ByVal deptorId As Guid) As GALRIRIX.PrintEnvelope.Data
         Dim res As New GALRIRIX.PrintEnvelope.Data
 
@@ -375,29 +375,29 @@ Module EnvelopeBuilder
 
         Dim Deptor As OBVEVO.Data.DeptorDS.DeptorRow
 
-        If ueInfoText.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company) Then
-            Dim fio = ueInfoText.lastname & " " & ueInfoText.firstname & " " & ueInfoText.middlename
+        If contact.type_id = OBVEVO.Data.DBCommon.GetGuid(OBVEVO.Data.DBCommon.ContactType.Company) Then
+            Dim fio = contact.lastname & " " & contact.firstname & " " & contact.middlename
 
             res.ToName = ConvertName(fio)
         Else
-            If ueInfoText.IsshortnameNull() OrElse String.IsNullOrEmpty(ueInfoText.shortname) Then
-                res.ToName = ueInfoText.lastname
+            If contact.IsshortnameNull() OrElse String.IsNullOrEmpty(contact.shortname) Then
+                res.ToName = contact.lastname
             Else
-                res.ToName = ueInfoText.shortname
+                res.ToName = contact.shortname
             End If
         End If
 
-        res.ToAddr = JoinAddress(ueInfoText.region1, String.Empty, ueInfoText.city, ueInfoText.a_address)
-        res.ToIndex = ueInfoText.post_index
+        res.ToAddr = JoinAddress(contact.region1, String.Empty, contact.city, contact.a_address)
+        res.ToIndex = contact.post_index
 
         ' The second address wins as soon as any of its four fields is filled. Its index is taken
         ' as stored, not through getIndex.
-        If String.IsNullOrEmpty(ueInfoText.post_index2) AndAlso String.IsNullOrEmpty(ueInfoText.region2) AndAlso String.IsNullOrEmpty(ueInfoText.city2) AndAlso String.IsNullOrEmpty(ueInfoText.a_address2) Then
-            res.ToAddr = JoinAddress(ueInfoText.region1, String.Empty, ueInfoText.city, ueInfoText.a_address)
-            res.ToIndex = ueInfoText.post_index
+        If String.IsNullOrEmpty(contact.post_index2) AndAlso String.IsNullOrEmpty(contact.region2) AndAlso String.IsNullOrEmpty(contact.city2) AndAlso String.IsNullOrEmpty(contact.a_address2) Then
+            res.ToAddr = JoinAddress(contact.region1, String.Empty, contact.city, contact.a_address)
+            res.ToIndex = contact.post_index
         Else
-            res.ToAddr = JoinAddress(ueInfoText.region2, String.Empty, ueInfoText.city2, ueInfoText.a_address2)
-            res.ToIndex = ueInfoText.post_index2
+            res.ToAddr = JoinAddress(contact.region2, String.Empty, contact.city2, contact.a_address2)
+            res.ToIndex = contact.post_index2
         End If
 
         ' deptorId must match a debtor; Deptor(0) is read without a check.
@@ -409,12 +409,12 @@ Module EnvelopeBuilder
     End Function
 
     Public Function CreateFromRepresentative(ByVal operatorID As Guid, ByVal managerProcedureType As Guid,
-                             ByVal cal_group_title As String, ByVal ueInfoText As OBVEVO.Data.AssemblyRepresentativeDS.AssemblyRepresentativeRow,
+                             ByVal debtorName As String, ByVal representative As OBVEVO.Data.AssemblyRepresentativeDS.AssemblyRepresentativeRow,
                              ByVal fromAddr As AddressKind, ByVal deptorId As Guid) As GALRIRIX.PrintEnvelope.Data
         Dim res As New GALRIRIX.PrintEnvelope.Data
         ' The address is taken verbatim and ToIndex is left unset.
-        res.ToName = ConvertName(ueInfoText.name)
-        res.ToAddr = ueInfoText.address
+        res.ToName = ConvertName(representative.name)
+        res.ToAddr = representative.address
         Dim Deptor As OBVEVO.Data.DeptorDS.DeptorRow
         Deptor = OBVEVO.Data.BO.DeptorBO.GetById(deptorId).Deptor(0)
         FillFromAddress(res, operatorID, managerProcedureType, fromAddr, Deptor)
@@ -422,7 +422,7 @@ Module EnvelopeBuilder
     End Function
 
     Public Function CreateFromRawAddress(ByVal operatorID As Guid, ByVal managerProcedureType As Guid,
-                                           ByVal cal_group_title As String, ByVal fio As String, ByVal address As String,
+                                           ByVal debtorName As String, ByVal fio As String, ByVal address As String,
                                            ByVal fromAddr As AddressKind, ByVal deptorId As Guid) As GALRIRIX.PrintEnvelope.Data
         Dim res As New GALRIRIX.PrintEnvelope.Data
         res.ToName = ConvertName(fio)
