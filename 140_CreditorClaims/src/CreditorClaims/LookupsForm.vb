@@ -257,22 +257,22 @@ Public Class LookupsForm
     ''' The list is rebuilt from scratch. Each item's Tag holds the category Guid that edit and
     ''' delete read back.
     ''' </summary>
-    Private Sub RefreshListView(ByVal ueInfoText As ListView, ByVal ds As OBVEVO.Data.AccountDS)
-        ueInfoText.Items.Clear()
+    Private Sub RefreshListView(ByVal lookupList As ListView, ByVal ds As OBVEVO.Data.AccountDS)
+        lookupList.Items.Clear()
 
         For Each acl As OBVEVO.Data.AccountDS.AccountCategoryRow In ds.AccountCategory
-            ueInfoText.Items.Add(acl.category_name).Tag = acl.category_id
+            lookupList.Items.Add(acl.category_name).Tag = acl.category_id
         Next
     End Sub
 
     ''' <summary>
     ''' Same as above for property groups, where Tag holds group_id.
     ''' </summary>
-    Private Sub RefreshListView(ByVal ueInfoText As ListView, ByVal itemGroupDS As OBVEVO.Data.ItemGroupDS)
-        ueInfoText.Items.Clear()
+    Private Sub RefreshListView(ByVal lookupList As ListView, ByVal itemGroupDS As OBVEVO.Data.ItemGroupDS)
+        lookupList.Items.Clear()
 
         For Each itemgroup As OBVEVO.Data.ItemGroupDS.ItemGroupRow In itemGroupDS.ItemGroup
-            ueInfoText.Items.Add(itemgroup.name).Tag = itemgroup.group_id
+            lookupList.Items.Add(itemgroup.name).Tag = itemgroup.group_id
         Next
     End Sub
 
@@ -305,7 +305,7 @@ Public Class LookupsForm
     ''' Deletes the selected row of the list on the current tab. It checks the Delete permission
     ''' again, so the check holds whichever caller reaches it.
     ''' </summary>
-    Private Sub DeleteAccount(ByVal ueInfoText As ListView, ByVal et As String)
+    Private Sub DeleteAccount(ByVal lookupList As ListView, ByVal et As String)
 
         Try
             If Common.g_IsEnterprise Then
@@ -324,11 +324,11 @@ Public Class LookupsForm
 
         Dim isSuggestion As Boolean = et = "Suggestion"
 
-        If ueInfoText.SelectedItems.Count <> 0 Then
+        If lookupList.SelectedItems.Count <> 0 Then
             If isSuggestion Then
                 ' System suggestions cannot be deleted. Tag holds the row's Guid, as set when the
                 ' list was filled.
-                If Not OBVEVO.Data.SuggestionBO.IsCustom(CType(ueInfoText.SelectedItems(0).Tag, System.Guid)) Then
+                If Not OBVEVO.Data.SuggestionBO.IsCustom(CType(lookupList.SelectedItems(0).Tag, System.Guid)) Then
                     Alert.Warning(Me, "Системные предложения не полежат удалению или редактированию.")
                     Exit Sub
                 End If
@@ -336,22 +336,22 @@ Public Class LookupsForm
             End If
         End If
 
-        If ueInfoText.SelectedItems.Count <> 0 AndAlso Alert.YesNo(Me, "Вы действительно хотите удалить выбранную запись?") Then
+        If lookupList.SelectedItems.Count <> 0 AndAlso Alert.YesNo(Me, "Вы действительно хотите удалить выбранную запись?") Then
             If isSuggestion Then
-                OBVEVO.Data.SuggestionBO.Delete(CType(ueInfoText.SelectedItems(0).Tag, System.Guid), Nothing)
+                OBVEVO.Data.SuggestionBO.Delete(CType(lookupList.SelectedItems(0).Tag, System.Guid), Nothing)
                 RefreshSuggestionsView()
             Else
                 If et = "C" Then
-                    OBVEVO.Data.BO.CommitmentBO.Delete(CType(ueInfoText.SelectedItems(0).Tag, System.Guid))
+                    OBVEVO.Data.BO.CommitmentBO.Delete(CType(lookupList.SelectedItems(0).Tag, System.Guid))
                     RefreshView()
                 Else
                     ' An expense type that is linked to budget items is kept. The warning lists
                     ' those items, with CRLF line breaks.
                     If lvExpenses.Visible Then
                         Dim bssds As OBVEVO.Data.BudgetSettingsDS
-                        bssds = OBVEVO.Data.BO.BudgetSettingsBO.GetByCategoryID(CType(ueInfoText.SelectedItems(0).Tag, System.Guid))
+                        bssds = OBVEVO.Data.BO.BudgetSettingsBO.GetByCategoryID(CType(lookupList.SelectedItems(0).Tag, System.Guid))
                         If bssds.BudgetSettings.Count > 0 Then
-                            Alert.Warning(Me, "Вид расходов '" & ueInfoText.SelectedItems(0).Text & "' не может быть удален, т.к." & Chr(13) & Chr(10) _
+                            Alert.Warning(Me, "Вид расходов '" & lookupList.SelectedItems(0).Text & "' не может быть удален, т.к." & Chr(13) & Chr(10) _
                                 & "привязан к следующим статьям бюджета:" & Chr(13) & Chr(10) & Chr(13) & Chr(10) & OBVEVO.Data.BO.BudgetSettingsBO.GetMessageForDel(bssds))
                             Exit Sub
                         End If
@@ -359,24 +359,24 @@ Public Class LookupsForm
 
                     If lvCustomGroupName.Visible Then
                         Dim itemlistds As OBVEVO.Data.ItemListDS
-                        itemlistds = OBVEVO.Data.BO.ItemListBO.GetAllByGroup(CType(ueInfoText.SelectedItems(0).Tag, System.Guid))
+                        itemlistds = OBVEVO.Data.BO.ItemListBO.GetAllByGroup(CType(lookupList.SelectedItems(0).Tag, System.Guid))
                         ' A group is kept while any procedure still has property items registered
                         ' in it.
                         If itemlistds.ItemList.Count > 0 Then
-                            Alert.Warning(Me, "Группа '" & ueInfoText.SelectedItems(0).Text & "' не может быть удалена." _
+                            Alert.Warning(Me, "Группа '" & lookupList.SelectedItems(0).Text & "' не может быть удалена." _
                                 & " В одной из процедур зарегистрированы объекты имущества принадлежащие этой группе.")
                             Exit Sub
                         Else
-                            OBVEVO.Data.BO.ItemGroupBO.Delete(CType(ueInfoText.SelectedItems(0).Tag, System.Guid))
-                            RefreshListView(ueInfoText, OBVEVO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList)
+                            OBVEVO.Data.BO.ItemGroupBO.Delete(CType(lookupList.SelectedItems(0).Tag, System.Guid))
+                            RefreshListView(lookupList, OBVEVO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList)
                         End If
                     End If
 
                     ' Groups were handled above, so only account categories are deleted here, and
                     ' the list is reloaded by the same type code.
                     If Not lvCustomGroupName.Visible Then
-                        OBVEVO.Data.BO.AccountCategoryBO.Delete(CType(ueInfoText.SelectedItems(0).Tag, Global.System.Guid))
-                        RefreshListView(ueInfoText, OBVEVO.Data.BO.AccountCategoryBO.GetByType(et))
+                        OBVEVO.Data.BO.AccountCategoryBO.Delete(CType(lookupList.SelectedItems(0).Tag, Global.System.Guid))
+                        RefreshListView(lookupList, OBVEVO.Data.BO.AccountCategoryBO.GetByType(et))
                     End If
                 End If
             End If
@@ -390,8 +390,8 @@ Public Class LookupsForm
     ''' only for obligation types ("C"). It tells the prompt to show the non-voting flag and routes
     ''' saving to CommitmentBO.
     ''' </summary>
-    Private Sub ChangeAccount(ByVal ueInfoText As ListView, ByVal et As String, ByVal IsNew As Boolean)
-        If Not (ueInfoText.SelectedItems.Count = 0 AndAlso Not IsNew) Then
+    Private Sub ChangeAccount(ByVal lookupList As ListView, ByVal et As String, ByVal IsNew As Boolean)
+        If Not (lookupList.SelectedItems.Count = 0 AndAlso Not IsNew) Then
             Dim name As String = String.Empty
             Dim newname As String = String.Empty
             Dim is_nonvoting As Boolean = et = "C"
@@ -401,7 +401,7 @@ Public Class LookupsForm
 
             If Not IsNew Then
                 If isSuggestion Then
-                    If Not OBVEVO.Data.SuggestionBO.IsCustom(CType(ueInfoText.SelectedItems(0).Tag, System.Guid)) Then
+                    If Not OBVEVO.Data.SuggestionBO.IsCustom(CType(lookupList.SelectedItems(0).Tag, System.Guid)) Then
                         Alert.Warning(Me, "Системные предложения не полежат удалению или редактированию.")
                         Exit Sub
                     End If
@@ -414,7 +414,7 @@ Public Class LookupsForm
                     If is_nonvoting Then
                         ' When editing an obligation type, the prompt starts from the stored
                         ' non-voting flag. A new one starts from False.
-                        NonVoting = (OBVEVO.Data.BO.CommitmentBO.IsNonVoting(CType(ueInfoText.SelectedItems(0).Tag, System.Guid)))
+                        NonVoting = (OBVEVO.Data.BO.CommitmentBO.IsNonVoting(CType(lookupList.SelectedItems(0).Tag, System.Guid)))
                     Else
                         NonVoting = False
                     End If
@@ -429,7 +429,7 @@ Public Class LookupsForm
 
                 End If
 
-                newname = ueInfoText.SelectedItems(0).Text
+                newname = lookupList.SelectedItems(0).Text
             Else
 
                 If isSuggestion Then
@@ -457,7 +457,7 @@ Public Class LookupsForm
             ' These are the names of all rows in this list, which the prompt uses to refuse
             ' duplicates.
             Dim ItemsArray As New System.Collections.Generic.List(Of String)
-            For Each item As ListViewItem In ueInfoText.Items
+            For Each item As ListViewItem In lookupList.Items
                 ItemsArray.Add(item.Text)
             Next
 
@@ -519,7 +519,7 @@ Public Class LookupsForm
 
                 Else
                     If isSuggestion Then
-                        obj = ueInfoText.SelectedItems(0).Tag
+                        obj = lookupList.SelectedItems(0).Tag
                         ' The suggestion is reloaded by id and its first row is changed. custom is
                         ' set to True again before the update.
                         Dim ds As OBVEVO.Data.SuggestionDS = OBVEVO.Data.SuggestionBO.GetById(CType(obj, System.Guid))
@@ -529,7 +529,7 @@ Public Class LookupsForm
                         OBVEVO.Data.DBCommon.SetDbValue(row, "custom", True, OBVEVO.Data.DBCommon.DBTypeEnum.Boolean)
                         OBVEVO.Data.SuggestionBO.Update(ds, Nothing)
                     ElseIf is_nonvoting Then
-                        obj = ueInfoText.SelectedItems(0).Tag
+                        obj = lookupList.SelectedItems(0).Tag
                         Dim ds As OBVEVO.Data.CommitmentDS = OBVEVO.Data.BO.CommitmentBO.GetById(CType(obj, System.Guid))
                         Dim row As OBVEVO.Data.CommitmentDS.CommitmentRow = ds.Commitment(0)
 
@@ -539,7 +539,7 @@ Public Class LookupsForm
                     Else
                         If et = "G" Then
                             Dim group_id As Guid
-                            group_id = CType(ueInfoText.SelectedItems(0).Tag, Global.System.Guid)
+                            group_id = CType(lookupList.SelectedItems(0).Tag, Global.System.Guid)
                             ' Renaming a group goes through PersonalPropertyController, not
                             ' ItemGroupBO. Only Title changes, and the group's other fields are
                             ' left as loaded.
@@ -548,7 +548,7 @@ Public Class LookupsForm
                             group.Title = newname
                             itemGroupController.UpdatePersonalPropertyGroup(group)
                         Else
-                            OBVEVO.Data.BO.AccountCategoryBO.Update(CType(ueInfoText.SelectedItems(0).Tag, Global.System.Guid), newname)
+                            OBVEVO.Data.BO.AccountCategoryBO.Update(CType(lookupList.SelectedItems(0).Tag, Global.System.Guid), newname)
                         End If
 
                     End If
@@ -569,9 +569,9 @@ Public Class LookupsForm
                 Exit Sub
             End If
             If et = "G" Then
-                RefreshListView(ueInfoText, OBVEVO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList)
+                RefreshListView(lookupList, OBVEVO.Data.BO.ItemGroupBO.GetCustomGroupForPhysicList)
             Else
-                RefreshListView(ueInfoText, OBVEVO.Data.BO.AccountCategoryBO.GetByType(et))
+                RefreshListView(lookupList, OBVEVO.Data.BO.AccountCategoryBO.GetByType(et))
             End If
         End If
     End Sub
