@@ -65,7 +65,7 @@ Namespace CreditorClaims
             _manager = manager
         End Sub
 
-        Protected Function GetContactFromRowColumn(contactRow As DataRow, cal_group_title As String) As ManProcContact
+        Protected Function GetContactFromRowColumn(contactRow As DataRow, columnName As String) As ManProcContact
             Dim result As New ManProcContact
             If contactRow Is Nothing Then
                 Return result
@@ -74,8 +74,8 @@ Namespace CreditorClaims
             ' Null or Guid.Empty in the column gives an empty contact. If the read or cast throws
             ' here, the method goes on to the next block.
             Try
-                If contactRow.IsNull(cal_group_title) OrElse
-                   CType(contactRow(cal_group_title), Guid) = Guid.Empty Then
+                If contactRow.IsNull(columnName) OrElse
+                   CType(contactRow(columnName), Guid) = Guid.Empty Then
 
                     Return result
                 End If
@@ -86,7 +86,7 @@ Namespace CreditorClaims
             ' A failed cast, a missing column or no contact with this id all end in the catch, so
             ' the caller still gets a ManProcContact, possibly empty.
             Try
-                Dim id As Guid = CType(contactRow(cal_group_title), Guid)
+                Dim id As Guid = CType(contactRow(columnName), Guid)
                 Dim contactDS As ContactDS = BO.ContactBO.GetById(id, Nothing)
                 Dim contact As ContactDS.ContactRow = contactDS.Contact.FirstOrDefault
                 result.ContactId = contact.contact_id
@@ -118,16 +118,16 @@ Namespace CreditorClaims
             Return result
         End Function
 
-        Protected Function GetShortDateString(contactRow As DataRow, cal_group_title As String) As String
+        Protected Function GetShortDateString(contactRow As DataRow, columnName As String) As String
             If contactRow Is Nothing Then
                 Return String.Empty
             End If
 
             Try
-                If Not contactRow.IsNull(cal_group_title) AndAlso
-                   contactRow(cal_group_title) <> Util.MinDate Then
+                If Not contactRow.IsNull(columnName) AndAlso
+                   contactRow(columnName) <> Util.MinDate Then
 
-                    Return contactRow(cal_group_title).ToShortDateString
+                    Return contactRow(columnName).ToShortDateString
                 End If
             Catch ex As Exception
 
@@ -135,16 +135,16 @@ Namespace CreditorClaims
             Return String.Empty
         End Function
 
-        Protected Function GetTimeString(contactRow As DataRow, cal_group_title As String) As String
+        Protected Function GetTimeString(contactRow As DataRow, columnName As String) As String
             If contactRow Is Nothing Then
                 Return String.Empty
             End If
 
             Try
-                If Not contactRow.IsNull(cal_group_title) AndAlso
-                   contactRow(cal_group_title) <> Util.MinDate Then
+                If Not contactRow.IsNull(columnName) AndAlso
+                   contactRow(columnName) <> Util.MinDate Then
 
-                    Return Format(contactRow(cal_group_title), "HH:mm")
+                    Return Format(contactRow(columnName), "HH:mm")
                 End If
             Catch ex As Exception
 
@@ -156,13 +156,13 @@ Namespace CreditorClaims
         ''' There is no Try here, unlike the date helpers. A column name the row does not have makes
         ''' IsNull throw to the caller.
         ''' </summary>
-        Protected Function GetStringValue(contactRow As DataRow, cal_group_title As String) As String
+        Protected Function GetStringValue(contactRow As DataRow, columnName As String) As String
             If contactRow Is Nothing Then
                 Return String.Empty
             End If
 
-            If Not contactRow.IsNull(cal_group_title) Then
-                Return contactRow(cal_group_title)
+            If Not contactRow.IsNull(columnName) Then
+                Return contactRow(columnName)
             End If
             Return String.Empty
         End Function
@@ -171,16 +171,16 @@ Namespace CreditorClaims
         ''' An empty column name or a null value gives False. Any other value goes through
         ''' late-bound conversion to Boolean.
         ''' </summary>
-        Protected Function GetBoolValue(contactRow As DataRow, cal_group_title As String) As Boolean
-            If contactRow Is Nothing OrElse cal_group_title Is Nothing OrElse cal_group_title = String.Empty Then
+        Protected Function GetBoolValue(contactRow As DataRow, columnName As String) As Boolean
+            If contactRow Is Nothing OrElse columnName Is Nothing OrElse columnName = String.Empty Then
                 Return False
             End If
 
-            If contactRow.IsNull(cal_group_title) Then
+            If contactRow.IsNull(columnName) Then
                 Return False
             End If
 
-            Return contactRow(cal_group_title)
+            Return contactRow(columnName)
         End Function
 
         ''' <summary>
@@ -337,8 +337,8 @@ Namespace CreditorClaims
             Return formId.ToString
         End Function
 
-        Public Sub OpenKadArbitrCase(Sum As String) Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).OpenKadArbitrCase
-            Parent.OpenKadArbitr(Sum)
+        Public Sub OpenKadArbitrCase(caseNumber As String) Implements IManagerProcedurePropsMainTabExternal(Of ManProcGeneralTab).OpenKadArbitrCase
+            Parent.OpenKadArbitr(caseNumber)
         End Sub
 
         ''' <summary>
