@@ -21,7 +21,7 @@ Public Class DocumentGenerator2
     ''' <param name="ods">Объект данных</param>
     ''' <param name="contr">Объект монитора</param>
     ''' <param name="additionalText">Дополнительный текст на лицевой стороне</param>
-    Public Shared Sub GenerateAndOpenDocument(ByVal Rep As GenerationContext, ByVal Sum As BaseGenerator,
+    Public Shared Sub GenerateAndOpenDocument(ByVal Rep As GenerationContext, ByVal generator As BaseGenerator,
                                         ByVal manProcId As Guid, ByVal procedureId As Guid, ByVal deptorId As Guid,
                                         ByVal managerId As Guid, ByVal documentBornDept As Guid, ByVal genContact As Guid,
             ByVal procedureKind As [Enum], ByVal efrsbSettings As String,
@@ -41,15 +41,15 @@ Public Class DocumentGenerator2
         ' The mail-out request is made before the document exists; when sending is off documentDB
         ' stays Nothing, so no archive link is made below.
         If efrsbSended Then
-            documentDB = DocumentGenerationHelper.PacketRequest(Rep, Sum, setDateSendEfrsb, documentRow, manProcId, contr, ownerWindow)
+            documentDB = DocumentGenerationHelper.PacketRequest(Rep, generator, setDateSendEfrsb, documentRow, manProcId, contr, ownerWindow)
         End If
 
         DocumentGenerationHelper.FillInternalDs(Rep, ods, isLoadAnswer, Nothing)
 
-        DocumentGenerationHelper.PrepareGenerator(Rep, Sum, manProcId, documentId, procedureId, procedureKind, efrsbSettings,
+        DocumentGenerationHelper.PrepareGenerator(Rep, generator, manProcId, documentId, procedureId, procedureKind, efrsbSettings,
                             additionalText)
 
-        Dim resultPath As String = GenerationBO.GenerateDocument2(documentRow, Sum, Rep.paramCache.Props, "", "")
+        Dim resultPath As String = GenerationBO.GenerateDocument2(documentRow, generator, Rep.paramCache.Props, "", "")
 
 
         ' The generator is released before the empty-path check, so this runs even when no file
@@ -67,7 +67,7 @@ Public Class DocumentGenerator2
         End If
 
         If Settings.Instance.SaveDocumentInDocumentArchive Then
-            Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(Sum, documentRow, documentBornDept, resultPath,
+            Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(generator, documentRow, documentBornDept, resultPath,
                                                        ownerWindow)
 
             ' A link needs both a mail-out and a non-empty archive id; either one alone is left
@@ -95,7 +95,7 @@ Public Class DocumentGenerator2
     ''' <param name="isLoadAnswer">строится ли анкета – вопросник</param>
     ''' <param name="ods">Объект данных</param>
     ''' <param name="contr">Объект монитора</param>
-    Public Shared Sub GenerateDocumentsForContacts(ByVal Rep As GenerationContext, ByVal Sum As BaseGenerator,
+    Public Shared Sub GenerateDocumentsForContacts(ByVal Rep As GenerationContext, ByVal generator As BaseGenerator,
                                         ByVal manProcId As Guid, ByVal documentBornDept As Guid,
             ByVal isLoadAnswer As Boolean,
             ByVal insertInDB As Boolean,
@@ -111,26 +111,26 @@ Public Class DocumentGenerator2
 
         DocumentGenerationHelper.FillInternalDs(Rep, ods, isLoadAnswer, replaceInFolder)
 
-        DocumentGenerationHelper.PrepareGenerator(Rep, Sum, manProcId, documentId, "")
+        DocumentGenerationHelper.PrepareGenerator(Rep, generator, manProcId, documentId, "")
 
         Dim resultsData As IEnumerable(Of ActionDocumentForm.MailOutResult) = Nothing
 
         If efrsbSended Then
             ' Requests are made for the contacts before their files are generated; the results are
             ' later matched to the files by position.
-            resultsData = DocumentGenerationHelper.PacketRequest(Rep, Sum, clearHash, replaceInFolder, contr, documentRow,
+            resultsData = DocumentGenerationHelper.PacketRequest(Rep, generator, clearHash, replaceInFolder, contr, documentRow,
                                         resultPath, setDateSendEfrsb, groupByAdress, mergeDocuments, numerateDoc,
                                         ownerWindow)
         End If
 
-        Dim listPath As IList(Of String) = GenerationBO.GenerateDocumentForListContact2(documentRow, Sum,
+        Dim listPath As IList(Of String) = GenerationBO.GenerateDocumentForListContact2(documentRow, generator,
             resultPath, replaceInFolder)
 
         ' A Nothing or empty list ends the call before archiving, merging or opening.
         If listPath Is Nothing OrElse Not (listPath.Any()) Then Return
         If Settings.Instance.SaveDocumentInDocumentArchive Then
             For iteration = 0 To listPath.Count - 1
-                Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(Sum, documentRow, documentBornDept, listPath(iteration),
+                Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(generator, documentRow, documentBornDept, listPath(iteration),
                                                            ownerWindow)
 
                 ' Results and files are paired by index, so both lists must be in the same contact
@@ -165,7 +165,7 @@ Public Class DocumentGenerator2
                 ' Each path is replaced by its copy in the file store, so the copies are what get
                 ' opened.
                 listPath(iteration) = GenerationBO.CopyFileInFS(listPath(iteration), documentId,
-                                                                Sum.ManagerID, Sum.DeptorID, Sum.ProcedureID)
+                                                                generator.ManagerID, generator.DeptorID, generator.ProcedureID)
             Next
         End If
 
@@ -179,7 +179,7 @@ Public Class DocumentGenerator2
     ''' <summary>
     ''' Генерирует многолистный документ и сохраняет его в архив документов
     ''' </summary>
-    Public Shared Sub GenerateMergedDocument(ByVal Rep As GenerationContext, ByVal Sum As BaseGenerator, ByVal procid As Guid,
+    Public Shared Sub GenerateMergedDocument(ByVal Rep As GenerationContext, ByVal generator As BaseGenerator, ByVal procid As Guid,
                                                    ByVal ods As InternalDS, ByVal contr As MailOutManager,
                                                    ByVal procedureKind As [Enum],
                                                    ByVal efrsbSettings As String, ByVal flashString As String,
@@ -199,14 +199,14 @@ Public Class DocumentGenerator2
 
         DocumentGenerationHelper.FillInternalDs(Rep, ods, isLoadAnswer, Nothing)
 
-        ' Ids are taken from Sum itself rather than from the procid argument.
-        DocumentGenerationHelper.PrepareGenerator(Rep, Sum, Sum.ManProcID, Sum.DocumentID, Sum.ProcedureID, procedureKind, efrsbSettings, "")
+        ' Ids are taken from generator itself rather than from the procid argument.
+        DocumentGenerationHelper.PrepareGenerator(Rep, generator, generator.ManProcID, generator.DocumentID, generator.ProcedureID, procedureKind, efrsbSettings, "")
 
         Dim resultsData As ActionDocumentForm.MailOutResult = Nothing
 
         If efrsbSended Then
             ' This request gets no document row or paths and runs before the merged file is built.
-            resultsData = DocumentGenerationHelper.PacketRequest(Rep, Sum, setDateSendEfrsb, ownerWindow)
+            resultsData = DocumentGenerationHelper.PacketRequest(Rep, generator, setDateSendEfrsb, ownerWindow)
         End If
 
         Dim resultPath As String = GenerationBO.GenerateMoreInSingleDocument2(
@@ -218,11 +218,11 @@ Public Class DocumentGenerator2
         If String.IsNullOrEmpty(resultPath) Then Exit Sub
 
         ' The copy is made before archiving, so the archive entry points at the stored copy.
-        If insertInDB Then resultPath = GenerationBO.CopyFileInFS(resultPath, Sum.DocumentID,
-                                                                     Sum.ManagerID,
-                                                                     Sum.DeptorID, Sum.ProcedureID)
+        If insertInDB Then resultPath = GenerationBO.CopyFileInFS(resultPath, generator.DocumentID,
+                                                                     generator.ManagerID,
+                                                                     generator.DeptorID, generator.ProcedureID)
         If Settings.Instance.SaveDocumentInDocumentArchive Then
-            Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(Sum, documentRow, procid, resultPath, ownerWindow)
+            Dim docArchiveId As Guid = DocumentGenerationHelper.ArchiveDocument(generator, documentRow, procid, resultPath, ownerWindow)
 
             ' The link is only made when a mail-out exists and the archive returned a non-empty
             ' id.
