@@ -56,11 +56,11 @@ Public Class ClaimQueueSelectionForm
         InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal Sum As Boolean)
+    Public Sub New(ByVal builderDebtor As Boolean)
         Me.New()
         ' True marks a builder debtor. Otherwise queue 4 stays hidden and disabled for the
         ' dialog's whole life.
-        IsBuilderDebtor = Sum
+        IsBuilderDebtor = builderDebtor
         If Not IsBuilderDebtor Then
             HideQueuePart4()
         End If
@@ -98,7 +98,7 @@ Public Class ClaimQueueSelectionForm
         Me.linkQ4P4.Enabled = False
     End Sub
 
-    Private Function ComputeSelectedQueue(ByVal eEfrsbSetting As LinkLabel) As Byte
+    Private Function ComputeSelectedQueue(ByVal clickedLink As LinkLabel) As Byte
         ' Prior-liquidation-quota claims always get code 50, whichever link was clicked. Only the
         ' queue 3 links stay enabled for that type.
         If GetSelectedClaimType = ClaimType.PriorLiquidationQuota Then
@@ -109,17 +109,17 @@ Public Class ClaimQueueSelectionForm
         ' Out-of-register claims map to 41–44. For example, an out-of-register claim in queue 2
         ' gives 42.
         Select Case True
-            Case eEfrsbSetting Is linkQ1P1
+            Case clickedLink Is linkQ1P1
                 Return If(GetSelectedClaimType = ClaimType.Regular, 1, 41)
-            Case eEfrsbSetting Is linkQ2P1
+            Case clickedLink Is linkQ2P1
                 Return If(GetSelectedClaimType = ClaimType.Regular, 2, 42)
-            Case eEfrsbSetting Is linkQ3P1, eEfrsbSetting Is linkQ3P2, eEfrsbSetting Is linkQ3P3, eEfrsbSetting Is linkQ3P4
+            Case clickedLink Is linkQ3P1, clickedLink Is linkQ3P2, clickedLink Is linkQ3P3, clickedLink Is linkQ3P4
                 If GetSelectedClaimType = ClaimType.Regular Then
                     Return If(IsBuilderDebtor, 10, 3)
                 Else
                     Return 43
                 End If
-            Case eEfrsbSetting Is linkQ4P1, eEfrsbSetting Is linkQ4P2, eEfrsbSetting Is linkQ4P3, eEfrsbSetting Is linkQ4P4
+            Case clickedLink Is linkQ4P1, clickedLink Is linkQ4P2, clickedLink Is linkQ4P3, clickedLink Is linkQ4P4
                 ' Queue 4 is shown only for builder debtors, so its regular code 3 never collides
                 ' with their queue 3, which uses 10.
                 Return If(GetSelectedClaimType = ClaimType.Regular, 3, 44)
@@ -128,15 +128,15 @@ Public Class ClaimQueueSelectionForm
         End Select
     End Function
 
-    Private Function ComputeSelectedPart(ByVal eEfrsbSetting As LinkLabel) As Byte
+    Private Function ComputeSelectedPart(ByVal clickedLink As LinkLabel) As Byte
         Select Case True
-            Case eEfrsbSetting Is linkQ3P1, eEfrsbSetting Is linkQ4P1
+            Case clickedLink Is linkQ3P1, clickedLink Is linkQ4P1
                 Return 1
-            Case eEfrsbSetting Is linkQ3P2, eEfrsbSetting Is linkQ4P2
+            Case clickedLink Is linkQ3P2, clickedLink Is linkQ4P2
                 Return 2
-            Case eEfrsbSetting Is linkQ3P3, eEfrsbSetting Is linkQ4P3
+            Case clickedLink Is linkQ3P3, clickedLink Is linkQ4P3
                 Return 3
-            Case eEfrsbSetting Is linkQ3P4, eEfrsbSetting Is linkQ4P4
+            Case clickedLink Is linkQ3P4, clickedLink Is linkQ4P4
                 Return 4
             Case Else
                 ' Queues 1 and 2 have a single part, so their links land here and report part 1.
@@ -158,13 +158,13 @@ Public Class ClaimQueueSelectionForm
     Private Sub cmbClaimType_SelectedValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbClaimType.SelectedValueChanged
         SetLinkQueueAndPartVisibility()
     End Sub
-    Private Sub Click_LinkLabel(ByVal eEfrsbSetting As LinkLabel, ByVal e As LinkLabelLinkClickedEventArgs) Handles linkQ1P1.LinkClicked, linkQ2P1.LinkClicked, linkQ3P1.LinkClicked, linkQ3P2.LinkClicked, linkQ3P3.LinkClicked, linkQ3P4.LinkClicked,
+    Private Sub Click_LinkLabel(ByVal sender As LinkLabel, ByVal e As LinkLabelLinkClickedEventArgs) Handles linkQ1P1.LinkClicked, linkQ2P1.LinkClicked, linkQ3P1.LinkClicked, linkQ3P2.LinkClicked, linkQ3P3.LinkClicked, linkQ3P4.LinkClicked,
     linkQ4P1.LinkClicked, linkQ4P2.LinkClicked, linkQ4P3.LinkClicked, linkQ4P4.LinkClicked
 
         ' Both values are stored before DialogResult closes the modal dialog. If the dialog is
         ' closed any other way, they stay 0.
-        m_selectedQueue = ComputeSelectedQueue(eEfrsbSetting)
-        m_selectedPart = ComputeSelectedPart(eEfrsbSetting)
+        m_selectedQueue = ComputeSelectedQueue(sender)
+        m_selectedPart = ComputeSelectedPart(sender)
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
     End Sub
