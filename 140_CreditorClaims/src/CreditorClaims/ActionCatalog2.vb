@@ -31,29 +31,29 @@ Public Class ActionCatalog2
         End Get
     End Property
 
-    Public Shared Function GetDocumentGroupValues(dificationId As String, Optional archive As Boolean = False, Optional ueInfoText As String = Nothing) As DocumentGroupValuesDS
+    Public Shared Function GetDocumentGroupValues(filterKey As String, Optional archive As Boolean = False, Optional searchText As String = Nothing) As DocumentGroupValuesDS
         ' Procedure ids return here without FilterProcedureTemplate, so picking a procedure still
         ' shows templates linked to root procedures.
-        If dificationId.IndexOf("Procedure.") = 0 Then
+        If filterKey.IndexOf("Procedure.") = 0 Then
             ' "Procedure.".Length is 10, so "Procedure.{guid}" gives Substring(10) = "{guid}".
-            Return BO.DocumentGroupValuesBO.GetTemplatesByProcedureID(OBVEVO.Common.Util.ParseGuid(dificationId.Substring("Procedure.".Length)), True, archive, True, ueInfoText)
+            Return BO.DocumentGroupValuesBO.GetTemplatesByProcedureID(OBVEVO.Common.Util.ParseGuid(filterKey.Substring("Procedure.".Length)), True, archive, True, searchText)
         End If
         Dim table As DocumentGroupValuesDS = Nothing
-        Select Case dificationId
+        Select Case filterKey
             Case FilterNames.SystemDocumentFilterKey
-                table = BO.DocumentGroupValuesBO.GetTemplatesByCustomDoc(False, archive, ueInfoText)
+                table = BO.DocumentGroupValuesBO.GetTemplatesByCustomDoc(False, archive, searchText)
             Case FilterNames.UserDocumentFilterKey
-                table = BO.DocumentGroupValuesBO.GetTemplatesByCustomDoc(True, archive, ueInfoText)
+                table = BO.DocumentGroupValuesBO.GetTemplatesByCustomDoc(True, archive, searchText)
             Case FilterNames.UnlinkedDocumentFilterKey
-                table = BO.DocumentGroupValuesBO.GetUnlinkedTemplates(archive, ueInfoText)
+                table = BO.DocumentGroupValuesBO.GetUnlinkedTemplates(archive, searchText)
             ' This branch covers AllFilterKey and every other unknown id, including FiltersKey and
             ' the assembly keys.
             Case Else
                 ' A Nothing text selects the overload without text filtering.
-                If ueInfoText Is Nothing Then
+                If searchText Is Nothing Then
                     table = BO.DocumentGroupValuesBO.GetTemplates(archive)
                 Else
-                    table = BO.DocumentGroupValuesBO.GetTemplates(ueInfoText, archive)
+                    table = BO.DocumentGroupValuesBO.GetTemplates(searchText, archive)
                 End If
         End Select
         ' Every non-procedure filter hides templates tied to root procedures.
@@ -91,13 +91,13 @@ Public Class ActionCatalog2
     ''' <summary>
     ''' Returns an empty string for ids not listed below.
     ''' </summary>
-    Public Shared Function GetActionTitle(dificationId As String) As String
-        If dificationId.IndexOf("Procedure.") = 0 Then
-            Dim procedure = OBVEVO.Data.BO.ProcedureBO.GetById(OBVEVO.Common.Util.ParseGuid(dificationId.Substring("Procedure.".Length)), Nothing)
+    Public Shared Function GetActionTitle(filterKey As String) As String
+        If filterKey.IndexOf("Procedure.") = 0 Then
+            Dim procedure = OBVEVO.Data.BO.ProcedureBO.GetById(OBVEVO.Common.Util.ParseGuid(filterKey.Substring("Procedure.".Length)), Nothing)
             ' Throws if no procedure has that id.
             Return procedure.Procedure(0).readablename
         End If
-        Select Case dificationId
+        Select Case filterKey
             Case FilterNames.FiltersKey
                 Return "Фильтры"
             Case FilterNames.SystemDocumentFilterKey
