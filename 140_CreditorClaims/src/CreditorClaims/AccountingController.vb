@@ -335,12 +335,12 @@ Public Class AccountingController
         End If
     End Sub
 
-    Private Sub DocCommandsSelectAccount2(ByVal dificationId As Guid, ByVal cal_group_title As DBCommon.AccountingTypeEnum)
+    Private Sub DocCommandsSelectAccount2(ByVal transactionGuid As Guid, ByVal accountingType As DBCommon.AccountingTypeEnum)
         Dim res As DialogResult = Windows.Forms.DialogResult.Retry
         ' The loop starts at Retry so the body runs once. A new form opens again for any result
         ' other than Cancel, OK or None.
         While (res <> Windows.Forms.DialogResult.Cancel) AndAlso Not res = Windows.Forms.DialogResult.OK AndAlso Not res = Windows.Forms.DialogResult.None
-            Using frm As New AccountTransactionForm(Me.AMAState.ManProcId, dificationId, AccountingViewState.AccountingAccount, cal_group_title, False, False, True, False, Nothing, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
+            Using frm As New AccountTransactionForm(Me.AMAState.ManProcId, transactionGuid, AccountingViewState.AccountingAccount, accountingType, False, False, True, False, Nothing, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
             res = frm.ShowDialog(Me.AMAState.MainForm)
             If res = Windows.Forms.DialogResult.OK Then
                 DoCommand("Refresh")
@@ -535,10 +535,10 @@ Public Class AccountingController
 
         DocCommandsSelectAccount4(CType(Me.AMAState.CurrentRow("transaction_id"), Guid), DBCommon.AccountingTypeEnum.None)
     End Sub
-    Private Sub DocCommandsSelectAccount4(ByVal dificationId As Guid, ByVal cal_group_title As DBCommon.AccountingTypeEnum)
+    Private Sub DocCommandsSelectAccount4(ByVal transactionGuid As Guid, ByVal accountingType As DBCommon.AccountingTypeEnum)
         ' Copy silently does nothing for an empty id or for types other than income, outcome and
         ' transfer.
-        If dificationId = Guid.Empty OrElse Not Me.IsCloned Then
+        If transactionGuid = Guid.Empty OrElse Not Me.IsCloned Then
             Exit Sub
         End If
 
@@ -557,7 +557,7 @@ Public Class AccountingController
         Dim getCreditorRegistryDS As New CreditorRegistryDS
 
         'Клонирование операции
-        Dim frm As New AccountTransactionForm(Me.AMAState.ManProcId, dificationId, AccountingViewState.AccountingAccount, cal_group_title, True, False, False, False, getCreditorRegistryDS, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
+        Dim frm As New AccountTransactionForm(Me.AMAState.ManProcId, transactionGuid, AccountingViewState.AccountingAccount, accountingType, True, False, False, False, getCreditorRegistryDS, Guid.Empty, True, Nothing, Nothing, Guid.Empty, False)
         If frm.ShowDialog(Me.AMAState.MainForm) = Windows.Forms.DialogResult.OK Then
             DoCommand("Refresh")
 
@@ -1138,8 +1138,8 @@ Public Class AccountingController
     ''' <summary>
     ''' The toolbar is notified after the refresh so radio items re-read CheckedCommand.
     ''' </summary>
-    Private Sub DocCommandsAccountAll(ByVal dificationId As Guid)
-        AccountingViewState.AccountingAccount = dificationId
+    Private Sub DocCommandsAccountAll(ByVal accountId As Guid)
+        AccountingViewState.AccountingAccount = accountId
         DoCommand("Refresh")
         Me.AccountingBaseViewState.NotifyToolbarChanged()
     End Sub
