@@ -73,12 +73,12 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Изменение записи о LORDATEC
         ''' </summary>
-        ''' <param name="eEfrsbSetting">Id Записи</param>
+        ''' <param name="teamId">Id Записи</param>
         ''' <returns>Серилизация измененной записи</returns>
-        Public Function EditManProcTeam(eEfrsbSetting As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).EditManProcTeam
+        Public Function EditManProcTeam(teamId As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).EditManProcTeam
             Dim resultSerialization As String
             ' A malformed id makes the Guid constructor throw, and nothing here catches it.
-            Using teamDetailsFormEdit As New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(eEfrsbSetting))
+            Using teamDetailsFormEdit As New ProcedureTeamPropsForm(ManProc.manproc_id, New Guid(teamId))
             Dim teamItem As New ManProcTeamItem
             teamDetailsFormEdit.ShowDialog()
             If teamDetailsFormEdit.DialogResult = DialogResult.OK Then
@@ -95,17 +95,17 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Удаление записи о LORDATEC
         ''' </summary>
-        ''' <param name="eEfrsbSetting">Id Записи</param>
+        ''' <param name="teamId">Id Записи</param>
         ''' <returns>Успешное/неуспешное удаление</returns>
-        Public Function DeleteManProcTeam(eEfrsbSetting As String) As Boolean Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).DeleteManProcTeam
+        Public Function DeleteManProcTeam(teamId As String) As Boolean Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).DeleteManProcTeam
             Dim result As Boolean
             Try
                 ' An id with no matching row returns False without asking the user anything.
-                Dim managerProcedureTeamRow As ManagerProcedureTeamDS.ManagerProcedureTeamRow = ManagerProcedureTeamBO.GetById(New Guid(eEfrsbSetting)).ManagerProcedureTeam.FirstOrDefault()
+                Dim managerProcedureTeamRow As ManagerProcedureTeamDS.ManagerProcedureTeamRow = ManagerProcedureTeamBO.GetById(New Guid(teamId)).ManagerProcedureTeam.FirstOrDefault()
                 If managerProcedureTeamRow Is Nothing Then
                     Return False
                 End If
-                Dim creditorByManProcTeamId As CreditorRegistryDS = CreditorClaimBO.GetByManProcTeamId(New Guid(eEfrsbSetting))
+                Dim creditorByManProcTeamId As CreditorRegistryDS = CreditorClaimBO.GetByManProcTeamId(New Guid(teamId))
                 ' The longer warning is shown when the row is flagged for current claims or any
                 ' claim already points to it. Those claims are kept in both cases.
                 If managerProcedureTeamRow.is_create_cur_claim OrElse creditorByManProcTeamId.CreditorClaim.Any Then
@@ -140,12 +140,12 @@ Namespace CreditorClaims
         ''' <summary>
         ''' Клонирование записи о LORDATEC
         ''' </summary>
-        ''' <param name="eEfrsbSetting">Id записи</param>
+        ''' <param name="teamId">Id записи</param>
         ''' <returns>Серилизация клонированной записи</returns>
-        Public Function CloneManProcTeam(eEfrsbSetting As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).CloneManProcTeam
+        Public Function CloneManProcTeam(teamId As String) As String Implements IManagerProcedureTeamTabExternal(Of ManProcTeamTab).CloneManProcTeam
             ' The Guid constructor throws on a malformed id before the lookup runs, and this
             ' method does not catch it.
-            Dim managerProcedureTeam = ManagerProcedureTeamBO.GetById(New Guid(eEfrsbSetting))
+            Dim managerProcedureTeam = ManagerProcedureTeamBO.GetById(New Guid(teamId))
             Dim newmanagerProcedureTeamDs As New ManagerProcedureTeamDS
             Dim newmanagerProcedureTeamRow As ManagerProcedureTeamDS.ManagerProcedureTeamRow =
                     ManagerProcedureTeamBO.NewManagerProcedureTeamRow(newmanagerProcedureTeamDs)
