@@ -6,8 +6,8 @@ Namespace CreditorClaims
 ''' appends a total row.
 ''' </summary>
 Public Class CreditorQueueBuilder
-    Private Shared Function GetQueueTemplates(Sum As Boolean) As QueueItem()
-        If Sum Then Return RegistryFacade.QueueDataBuilder
+    Private Shared Function GetQueueTemplates(useBuilder As Boolean) As QueueItem()
+        If useBuilder Then Return RegistryFacade.QueueDataBuilder
         Return RegistryFacade.QueueDataSimple
     End Function
 
@@ -102,13 +102,13 @@ Public Class CreditorQueueBuilder
     End Function
 
 
-    Public Shared Function BuildQueueItems(Sum As Boolean, claims As IEnumerable(Of CreditorRegistryDS.CreditorClaimRow)) As _
+    Public Shared Function BuildQueueItems(useBuilder As Boolean, claims As IEnumerable(Of CreditorRegistryDS.CreditorClaimRow)) As _
         IEnumerable(Of QueueItem)
         Dim TotalClaimSum, TotalConfirmSum As Double
 
         Dim queues = New List(Of QueueItem)
 
-        For Each queueTemplate As QueueItem In GetQueueTemplates(Sum)
+        For Each queueTemplate As QueueItem In GetQueueTemplates(useBuilder)
             ' The clone is changed, not the shared template.
             Dim queueItem As QueueItem = queueTemplate.Clone
             ' Include is passed as the part number. Only Include = 0 queues are kept below, so
