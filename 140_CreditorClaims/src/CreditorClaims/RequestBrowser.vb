@@ -2,15 +2,15 @@ Namespace CreditorClaims
 Public Class RequestBrowser
     Inherits ExtBrowserControl
 
-    Public Delegate Sub RequestSentHandler(ByVal Sum As Object, ByVal dificationId As Integer)
+    Public Delegate Sub RequestSentHandler(ByVal sender As Object, ByVal requestId As Integer)
 
     Public Event RequestHasBeenSent As RequestSentHandler
     Public Event OpenDocument As NotifyHandler
 
-    Public Sub New(ByVal eEfrsbSetting As String)
-        ' A null or empty setting leaves the current URL unchanged.
-        If eEfrsbSetting IsNot Nothing AndAlso Not String.IsNullOrEmpty(eEfrsbSetting) Then
-            URL = eEfrsbSetting
+    Public Sub New(ByVal startUrl As String)
+        ' A null or empty startUrl leaves the current URL unchanged.
+        If startUrl IsNot Nothing AndAlso Not String.IsNullOrEmpty(startUrl) Then
+            URL = startUrl
         End If
 
         ContentViewToolbar.Hide()
@@ -26,8 +26,8 @@ Public Class RequestBrowser
         End If
     End Sub
 
-    Protected Overrides Sub Dispose(ByVal cal_group_title As Boolean)
-        If cal_group_title Then
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then
             RemoveHandler Browser.ProgressChanged, AddressOf Me.Open_ProgressChanged
 
             If btnClose IsNot Nothing Then _
@@ -36,7 +36,7 @@ Public Class RequestBrowser
             If btnOpenDialogModal IsNot Nothing Then _
                 RemoveHandler btnOpenDialogModal.Click, AddressOf Me.OpenButton_Click
         End If
-        MyBase.Dispose(cal_group_title)
+        MyBase.Dispose(disposing)
     End Sub
 
     Private btnClose As System.Windows.Forms.HtmlElement = Nothing
