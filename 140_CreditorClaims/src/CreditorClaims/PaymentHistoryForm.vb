@@ -62,10 +62,10 @@ Public Class PaymentHistoryForm
         Me.InitializeComponent()
     End Sub
 
-    Public Sub New(ByVal registry As CreditorRegistryDS, ByVal manProcId As Guid, Optional ByVal dificationId As Guid = Nothing)
+    Public Sub New(ByVal registry As CreditorRegistryDS, ByVal manProcId As Guid, Optional ByVal historyId As Guid = Nothing)
         Me.New()
         Me.CreditorRegistryDS = registry
-        Me.dificationId = dificationId
+        Me.dificationId = historyId
         Me.manProcId = manProcId
 
         If OBVEVO.Common.Common.g_IsEnterprise Then
