@@ -26,7 +26,7 @@ Public Class CreditorClaimService2
     ''' with OK.
     ''' </summary>
     Public Shared Function PickClaimFromQueue(managerProcInfo As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow, Optional hasCurrentQueueOption As Boolean = False,
-                                    Optional dificationId As Guid = Nothing, Optional queueId As Guid = Nothing, Optional RecordGroupTitle As String = "",
+                                    Optional contactId As Guid = Nothing, Optional queueId As Guid = Nothing, Optional RecordGroupTitle As String = "",
                                     Optional CreditorRequirementSum As String = "", Optional CreditorTypeName As String = "", Optional allowMoveRollBack As Boolean = False,
                                     Optional cred_emp_name As String = "", Optional cred_ref_num As String = "", Optional cred_date As String = "",
                                     Optional responseController As CreditorClaimForm.SettingFlagsBuilder = Nothing,
@@ -34,7 +34,7 @@ Public Class CreditorClaimService2
         Using frmGoods As New ClaimQueueSelectionForm(hasCurrentQueueOption)
             If frmGoods.ShowDialog(owner) = Windows.Forms.DialogResult.OK Then
                 Return EditClaim(managerProcInfo, frmGoods.GetSelectedQueue, frmGoods.GetSelectedPart,
-                                        dificationId, queueId, RecordGroupTitle, CreditorRequirementSum,
+                                        contactId, queueId, RecordGroupTitle, CreditorRequirementSum,
                                         CreditorTypeName,
                                         allowMoveRollBack, cred_emp_name, cred_ref_num,
                                         cred_date, responseController, owner)
@@ -44,7 +44,7 @@ Public Class CreditorClaimService2
     End Function
 
     Public Shared Function EditClaim(managerProcInfo As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow, Queue As Byte, QueuePart As Byte,
-                                    Optional dificationId As Guid = Nothing, Optional queueId As Guid = Nothing, Optional RecordGroupTitle As String = "",
+                                    Optional contactId As Guid = Nothing, Optional queueId As Guid = Nothing, Optional RecordGroupTitle As String = "",
                                     Optional CreditorRequirementSum As String = "", Optional CreditorTypeName As String = "", Optional allowMoveRollBack As Boolean = False,
                                     Optional cred_emp_name As String = "", Optional cred_ref_num As String = "", Optional cred_date As String = "",
                                     Optional responseController As CreditorClaimForm.SettingFlagsBuilder = Nothing,
@@ -52,7 +52,7 @@ Public Class CreditorClaimService2
         ' The fourth argument is True only when QueuePart is 3.
         Using frmGoods As New CreditorClaimForm(managerProcInfo.manproc_id, Queue,
                                       QueuePart, QueuePart = 3,
-                                      dificationId, queueId, allowMoveRollBack,
+                                      contactId, queueId, allowMoveRollBack,
                                       cred_ref_num, cred_emp_name, RecordGroupTitle, CreditorRequirementSum, CreditorTypeName, "", cred_date)
             ' The form keeps its own Session unless a controller is passed.
             If responseController IsNot Nothing Then
@@ -80,11 +80,11 @@ Public Class CreditorClaimService2
         Return Nothing
     End Function
 
-    Public Shared Function TryShowClaimEditor(eEfrsbSetting As TabItemInfo,
+    Public Shared Function TryShowClaimEditor(item As TabItemInfo,
                                                                  Optional responseController As CreditorClaimForm.SettingFlagsBuilder = Nothing,
                                                                  Optional owner As Windows.Forms.IWin32Window = Nothing) As Boolean
 
-        Using formGoods As New CreditorClaimForm(eEfrsbSetting.Claim.ClaimId, eEfrsbSetting.ManagerProcedure.ManProcId, False, False, False, Guid.Empty)
+        Using formGoods As New CreditorClaimForm(item.Claim.ClaimId, item.ManagerProcedure.ManProcId, False, False, False, Guid.Empty)
             If responseController IsNot Nothing Then
                 formGoods.Session = responseController
             End If
