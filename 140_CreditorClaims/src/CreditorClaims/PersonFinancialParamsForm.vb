@@ -59,7 +59,7 @@ Public Class PersonFinancialParamsForm
     ''' <summary>
     ''' Инициализация формы для КУ
     ''' </summary>
-    Public Sub New(dificationId As Guid, manProcId As Guid, parentId As Guid)
+    Public Sub New(debtorId As Guid, manProcId As Guid, parentId As Guid)
 
         ' This call is required by the designer.
         InitializeComponent()
@@ -67,7 +67,7 @@ Public Class PersonFinancialParamsForm
         ' Add any initialization after the InitializeComponent() call.
         WebBrowserFinanalizPerson.ObjectForScripting = Me
 
-        Me.mLegalEntityId = dificationId
+        Me.mLegalEntityId = debtorId
         Me.mManProcId = manProcId
         Me.parentId = BO.ManagerProcedureBO.DefineParentId(parentId)
         ' This must be loaded here because the Load handler builds the link text from it before
@@ -236,7 +236,7 @@ Public Class PersonFinancialParamsForm
     ''' <summary>
     ''' A category other than 1 or 2 returns an empty string.
     ''' </summary>
-    Public Function GetLivingWageAfterChangeWorkerCategory(ueInfoText As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
+    Public Function GetLivingWageAfterChangeWorkerCategory(workerCategory As String) As String Implements IExternalPersonParamsFinanaliz.GetLivingWageAfterChangeWorkerCategory
         Dim livingWageWorkerCategoryVal = String.Empty
 
         If _LivingWageDeptor <> String.Empty Then
@@ -244,11 +244,11 @@ Public Class PersonFinancialParamsForm
 
             If livingWageDict IsNot Nothing Then
                 'Рабочий
-                If livingWageDict.ContainsKey("employable_sum") AndAlso livingWageDict("employable_sum") IsNot Nothing AndAlso ueInfoText = 2 Then
+                If livingWageDict.ContainsKey("employable_sum") AndAlso livingWageDict("employable_sum") IsNot Nothing AndAlso workerCategory = 2 Then
                     livingWageWorkerCategoryVal = livingWageDict("employable_sum").ToString()
                 End If
                 'Пенсионер
-                If livingWageDict.ContainsKey("pensioner_sum") AndAlso livingWageDict("pensioner_sum") IsNot Nothing AndAlso ueInfoText = 1 Then
+                If livingWageDict.ContainsKey("pensioner_sum") AndAlso livingWageDict("pensioner_sum") IsNot Nothing AndAlso workerCategory = 1 Then
                     livingWageWorkerCategoryVal = livingWageDict("pensioner_sum").ToString()
                 End If
             End If
