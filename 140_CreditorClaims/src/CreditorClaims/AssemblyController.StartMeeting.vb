@@ -78,7 +78,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
         ''' <returns></returns>
 
-        Public Sub GenerateAssemblyDocuments(printMembersJson As String, Optional eEfrsbSetting As Boolean = False)
+        Public Sub GenerateAssemblyDocuments(printMembersJson As String, Optional someContactInPackage As Boolean = False)
             Dim documentType = Guid.Empty
             Dim actionId = Guid.Empty
             ' Templates are chosen by the parent procedure when the manager procedure row has one.
@@ -204,8 +204,8 @@ Namespace ManagerProcedureForms
                     ' Only a True argument changes the setting. False leaves the user's saved
                     ' choice alone. The change goes to the shared Settings instance, so it stays
                     ' in force for later generations.
-                    If eEfrsbSetting Then
-                        Settings.Instance.ASomeContactInPackage = eEfrsbSetting
+                    If someContactInPackage Then
+                        Settings.Instance.ASomeContactInPackage = someContactInPackage
                     End If
                     LargerForm.ShowDialog(View)
                     End Using
@@ -379,7 +379,7 @@ Namespace ManagerProcedureForms
         ''' </summary>
 
 
-        Private Shared Sub ShowEfrsbRequirementNotice(tAssemblyType As BO.AssemblyType, Optional troller As IWin32Window = Nothing)
+        Private Shared Sub ShowEfrsbRequirementNotice(tAssemblyType As BO.AssemblyType, Optional owner As IWin32Window = Nothing)
             Dim message As String
             Select Case tAssemblyType
                 Case BO.AssemblyType.Committee
@@ -397,7 +397,7 @@ Namespace ManagerProcedureForms
                     message =
                         $"Для подачи данного сообщения на ЕФРСБ необходимо, чтобы текущее собрание имело статуc {ControlChars.Quote}Проведено{ControlChars.Quote} или {ControlChars.Quote}Не состоялось{ControlChars.Quote}"
             End Select
-            Alert.Info(troller, message)
+            Alert.Info(owner, message)
         End Sub
 
         Public Function EditResultEfrsbMessage() As DataAboutMessageEfrsbModel
