@@ -40,11 +40,11 @@ Public Class ClaimHistoryEditForm
         GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub
 
-    Public Sub New(ByVal dificationId As Guid, ByVal claimId As Guid, ByVal calculator As RegistryTotalsCalculator, _
+    Public Sub New(ByVal historyRowId As Guid, ByVal claimId As Guid, ByVal calculator As RegistryTotalsCalculator, _
                    ByVal ds As AccountDS, ByVal manProcId As Guid, Optional ByVal groupClaimsId As Guid = Nothing)
         Me.New()
 
-        _dificationId = dificationId
+        _dificationId = historyRowId
         ' Despite the field name, this holds the claim id. It becomes claim_id of new rows and is
         ' the key for the claim and history lookups.
         _historyId = claimId
@@ -294,11 +294,11 @@ Public Class ClaimHistoryEditForm
         Return GetSum().ToString("#,###,###,###,##0.00")
     End Function
 
-    Private Function GetDateOld(ByVal dificationId As Guid) As Date
+    Private Function GetDateOld(ByVal historyRowId As Guid) As Date
         Dim res As Date
 
         Dim ds As New CreditorRegistryDS
-        CreditorClaimHistoryBO.GetById(dificationId, ds, Nothing)
+        CreditorClaimHistoryBO.GetById(historyRowId, ds, Nothing)
 
         If ds.CreditorClaimHistory(0).Isdate_inNull Then
             res = Date.MaxValue
