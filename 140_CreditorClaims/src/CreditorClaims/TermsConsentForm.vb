@@ -39,9 +39,9 @@ Namespace CreditorClaims
 
 #Region "Constructors"
 
-        Public Sub New(ByVal dificationId As Guid)
+        Public Sub New(ByVal procedureId As Guid)
             InitializeComponent()
-            ProcedureGuid = dificationId
+            ProcedureGuid = procedureId
             Me.Text = "Согласие с офертой для поиска процедур"
             Me.ShowInTaskbar = True
 
@@ -145,7 +145,7 @@ Namespace CreditorClaims
 
 #Region "DllImports"
 
-        Private Declare Auto Function MoveWindow Lib "user32.dll" (ByVal dificationId As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByVal eEfrsbSetting As Integer, ByVal p4 As Integer, ByVal p5 As Boolean) As Boolean
+        Private Declare Auto Function MoveWindow Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal p1 As Integer, ByVal p2 As Integer, ByVal nWidth As Integer, ByVal p4 As Integer, ByVal p5 As Boolean) As Boolean
 
 #End Region
 
