@@ -30,10 +30,10 @@ Partial Public Class ProcedureExchangeForm
     Public ExchangeAction As ProcedureStepResult
     Public ExchangeSettings As DataExchangeSettingsExtended
 
-    Public Sub New(dificationId As Guid, Sum As String)
+    Public Sub New(managerId As Guid, caseNumber As String)
         InitializeComponent()
-        _identificationId = dificationId
-        _caseNumber = Sum
+        _identificationId = managerId
+        _caseNumber = caseNumber
         Text = "Сбор данных по процедуре"
 
         ' On working areas under 720 pixels, the height is clamped to the screen; the width
