@@ -17,10 +17,10 @@ Namespace CreditorClaims
         Private field_category As String
 
         ''' <summary>
-        ''' parent_id is stored in Field_deptor_id and dificationId in Field_parent_id. LoadData and
+        ''' parent_id is stored in Field_deptor_id and debtorManagerId in Field_parent_id. LoadData and
         ''' the created forms use them under those field names.
         ''' </summary>
-        Public Sub New(ByVal parent_id As Guid, ByVal dificationId As Guid, category As String)
+        Public Sub New(ByVal parent_id As Guid, ByVal debtorManagerId As Guid, category As String)
             ' This exact category text switches the list to that category and turns directory
             ' search off. Any other value lists every category except it.
             If category = "Физическое лицо" Then
@@ -41,7 +41,7 @@ Namespace CreditorClaims
     New ColumnInfo("city2", String.Empty, 100, True, False, GridColumnTypes.String),
     New ColumnInfo("post_index2", String.Empty, 100, True, False, GridColumnTypes.String),
     New ColumnInfo("region2", String.Empty, 100, True, False, GridColumnTypes.String)}
-            Field_parent_id = dificationId
+            Field_parent_id = debtorManagerId
             Field_deptor_id = parent_id
             MyBase.IsCreateNewObject = True
             field_category = category
