@@ -148,13 +148,13 @@ Public Class SectionCatalog
     End Sub
 
 
-    Private Shared Function BuildMassaActions(eEfrsbSetting As Boolean) As ActionSimple()
+    Private Shared Function BuildMassaActions(personalItemListFirst As Boolean) As ActionSimple()
         Dim actions As List(Of ActionSimple) = New List(Of ActionSimple)
 
         ' Both branches add the same actions. Only the position of PersonalItemListAction changes:
         ' first when True, fourth when False. OldAuctionAction is always last and is added only
         ' when IsShowOldAuction allows it.
-        If eEfrsbSetting Then
+        If personalItemListFirst Then
             actions.Add(New ActionSimple(MassaActions.MassaActionList.PersonalItemListAction))
             actions.Add(New ActionSimple(MassaActions.MassaActionList.MassaAllByGroupAction))
             actions.Add(New ActionSimple(MassaActions.MassaActionList.MassaAllByListAction))
