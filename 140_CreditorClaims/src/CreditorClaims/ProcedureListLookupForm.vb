@@ -21,9 +21,9 @@ Public Class ProcedureListLookupForm
       GoogleAnalytics.Instance().SendScreen(Text)
    End Sub
 
-   Public Sub New(ByVal eEfrsbSetting As Control)
+   Public Sub New(ByVal anchorControl As Control)
       Me.New()
-      m_eEfrsbSetting = eEfrsbSetting
+      m_eEfrsbSetting = anchorControl
    End Sub
 #Region "PROPERTIES"
    Private m_eEfrsbSetting As Control
