@@ -82,7 +82,7 @@ Public Class MaintenanceBridge
 
 #Region "Экспорт-импорт процедуры"
 
-    Public Function ExportProcedure(ByVal ManProcId As Guid, ByVal eEfrsbSetting As String, ByVal progress As Action(Of String, Integer)) As Boolean Implements IMaintenanceBridge.ExportProcedure
+    Public Function ExportProcedure(ByVal ManProcId As Guid, ByVal fileName As String, ByVal progress As Action(Of String, Integer)) As Boolean Implements IMaintenanceBridge.ExportProcedure
         ' All seven export options are enabled, so the whole procedure is exported.
         Dim ExportSetting As ExportProcedureSetting = Controllers.ExportImportProcedureController.GetExportProcedureSetting(True, True, True, True, True, True, True)
 
@@ -111,8 +111,8 @@ Public Class MaintenanceBridge
             ' well-formed document.
             xmlSettings.ConformanceLevel = System.Xml.ConformanceLevel.Fragment
 
-            Using eEfrsbSettingFileStream As System.IO.FileStream = System.IO.File.Create(eEfrsbSetting), _
-            xmlWriter As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(eEfrsbSettingFileStream, xmlSettings)
+            Using fileStream As System.IO.FileStream = System.IO.File.Create(fileName), _
+            xmlWriter As System.Xml.XmlWriter = System.Xml.XmlWriter.Create(fileStream, xmlSettings)
                 Controllers.ExportProcedureController.SetDataInFile(xmlWriter, ExportSetting, ManProcId, DeptorId, ProcType, IsBuildDeptor, DbVersion, progress)
 
                 ' Returning inside Using still disposes the writer and then the stream, which
