@@ -283,8 +283,8 @@ Public Class ExtGridControl
 
     End Sub
 
-    Public Function GetGridSettings(ueInfoText As String) As GridSettings
-        Dim result = UserSettings.Instance.GetGridSettings(ueInfoText)
+    Public Function GetGridSettings(settingsKey As String) As GridSettings
+        Dim result = UserSettings.Instance.GetGridSettings(settingsKey)
 
         If result Is Nothing Then
             result = DefaultGridSettings
