@@ -259,11 +259,11 @@ Public Class CreateReplicaForm
         ' other close, including an interrupted run, returns Cancel.
         DialogResult = CInt(IIf(_isSuccess, DialogResult.OK, DialogResult.Cancel))
     End Sub
-    Public Shared Function StripPathSegment(ByVal eEfrsbSetting As String, ByVal FMRoot As String) As String
+    Public Shared Function StripPathSegment(ByVal procedureFolder As String, ByVal FMRoot As String) As String
         ' For example, "D:\FM\M1\P2\" with root "D:\FM" gives "M1\P2". Replace is case-sensitive
         ' and removes every occurrence of the root, not only a prefix. An empty root makes
         ' String.Replace throw.
-        Return eEfrsbSetting.Replace(FMRoot, String.Empty).Trim("\"c)
+        Return procedureFolder.Replace(FMRoot, String.Empty).Trim("\"c)
     End Function
 #End Region
 
