@@ -72,9 +72,9 @@ Public Class FinanalizWebBridge
   ''' parameters go to the analysis of the list (FinanalizBO), its balances to the balance rows of
   ''' their dates (FinanalizDataBO), line "1110" to column b1110.
   ''' </summary>
-  Public Overrides Sub SaveToAMA(Sum As String) Implements IExternalWebFinanaliz.SaveJsonToDataBaseExternal
+  Public Overrides Sub SaveToAMA(analysisJson As String) Implements IExternalWebFinanaliz.SaveJsonToDataBaseExternal
     Try
-      Dim analysis = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.FA.App.АнализМодель)(Sum)
+      Dim analysis = Newtonsoft.Json.JsonConvert.DeserializeObject(Of OBVEVO.Domain.FA.App.АнализМодель)(analysisJson)
       Dim ds As OBVEVO.Data.FinanalizDS = OBVEVO.Data.BO.FA.FinanalizBO.GetById(New Guid(analysis.id))
       Dim row As OBVEVO.Data.FinanalizDS.FinanalizRow = ds.Finanaliz(0)
       If analysis.Параметры IsNot Nothing Then
