@@ -14,7 +14,7 @@ Namespace CreditorClaims
         Public Function GetRegions() As Dictionary(Of Integer, String) Implements IProcedureListBridge.GetRegions
             ' Codes become integer keys, so a duplicate code makes ToDictionary throw, as does a
             ' code Convert.ToInt32 cannot convert.
-            Return OBVEVO.Data.RegionAddressDictionary.AllAddressRegion.ToDictionary(Function(Sum) Convert.ToInt32(Sum.Code), Function(Sum) Sum.Name)
+            Return OBVEVO.Data.RegionAddressDictionary.AllAddressRegion.ToDictionary(Function(region) Convert.ToInt32(region.Code), Function(region) region.Name)
         End Function
 
         Public Function GetCurrentUserId() As Guid Implements IProcedureListBridge.GetCurrentUserId
