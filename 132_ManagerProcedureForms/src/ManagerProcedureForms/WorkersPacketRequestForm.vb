@@ -285,7 +285,6 @@ Partial Public Class WorkersPacketRequestForm
             Dim wordFilePath As String = ComBO.HtmlToWord(htmlFileName, True, False)
             'Запись логотипа АУ
             WriteLogo(managerId, htmlFolder, arrImage)
-            'STSD-195
             WriteImageManifest(arrImage, Util.ConvertLongToGuid(166), htmlFolder, htmlFolder)
 
             '19.04.2022 в каком-то случае файл заменялся. Отловить этот случай не удалось
@@ -488,7 +487,6 @@ Partial Public Class WorkersPacketRequestForm
 
             'Запись логотипа АУ
             WriteLogo(managerId, htmlFolder, arrImage)
-            'STSD-195
             WriteImageManifest(arrImage, Util.ConvertLongToGuid(166), htmlFolder, htmlFolder)
 
             Dim filePath As String = Path.Combine(GetFileStoragePath(fileNameU), $"{fileNameU}.doc")

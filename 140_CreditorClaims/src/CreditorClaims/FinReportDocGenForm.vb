@@ -30,7 +30,6 @@ Public Partial Class FinReportDocGenForm
 
 #Region " Конструктор "
 
-    ' CMCP-747
     Public Sub New(ByVal projectProPersonId As Guid, userId As Guid, Optional ByVal showManagerView As Boolean = False)
         Me.processId = projectProPersonId
         Me._generator = New ManagerProcedureForms.ProcedureDocumentCoordinator(projectProPersonId, userId, Me)

@@ -117,7 +117,6 @@ Partial Public Class RegistryCreditorContentView
         ' These handlers colour rows and put per-group totals into group titles as the grid adds
         ' rows and groups.
         MyBase.InitView()
-        ' CR-2471 2017-02-10 / Reg.No = X-198
         AddHandler ContentViewGrid.Grid.AddingDataRow, AddressOf Me.ContentViewGrid_ControlAddingDataRow
 
         ' Реализовать возможность объединения и разъединения кредиторов
@@ -145,9 +144,7 @@ Partial Public Class RegistryCreditorContentView
     End Sub
 
     Public Sub ComputeTotalValues()
-        ' CR-1086 / 2015-09-01 / Reg.No=X-35
         Dim claimDataTable As CreditorRegistryDS.CreditorClaimDataTable = Me.GetRegistryCreditorViewState.ClaimDataCache
-        ' CR-1086 / 2015-09-30 / Reg.No=X-35
         Dim sumClaim As Decimal = 0
         Dim sumPaid As Decimal = 0
 
@@ -182,7 +179,6 @@ Partial Public Class RegistryCreditorContentView
             End If
         Next
 
-        ' CR-1086 / 2015-09-01 / Reg.No=X-35
         '' дополнительная проверка перед делением и заполнением процентов
         Dim confirmed_paid_percent As Double = CDbl(If(sumClaim <> 0, sumPaid / sumClaim * 100, 0))
         ' Example: sumClaim 1000 and sumPaid 250 give 25 % repaid, a rest of 750 and 75 % not

@@ -150,7 +150,6 @@ Public Class RegistryCreditorController
         If Not CreditorRow.Isnumber_lineNull Then
             number_line = CreditorRow.number_line.ToString
         End If
-        ' CR-1086 / 2015-09-19 / Reg.No=X-35
         Using frm As New CreditorRegistryForm(CreditorRow.registry_id, _
                            CreditorRow.queue, _
                            CType(IIf(CreditorRow._isPercent = True, 3, CreditorRow.part), Byte), _
@@ -166,7 +165,6 @@ Public Class RegistryCreditorController
 
     Private Sub DeleteRegistryCreditor()
         Dim message As String
-        ' CR-1221 / 2016-02-05 / Reg.No=X-33
         Try
 
             Dim _hasRightsToDeleteEmp As Boolean
@@ -197,7 +195,6 @@ Public Class RegistryCreditorController
         ' Deletion happens only with exactly one row selected and only after the user confirms.
         If AMAState.IsSingle Then
             If Alert.YesNo(AMAState.MainForm, message) Then
-                ' CR-1086 / 2015-09-30 / Reg.No=X-35
                 Dim rows As List(Of CreditorRegistryRow) = New List(Of CreditorRegistryRow)
                 ' Selected rows of any other type are skipped.
                 For Each curRow In AMAState.SelectedRows
@@ -207,7 +204,6 @@ Public Class RegistryCreditorController
                         rows.Add(registryRow)
                     End If
                 Next
-                ' CR-1086 / 2015-09-19 / Reg.No=X-35
                 If CreditorRegistryBO.Delete(rows, _
                                              CreditorRow._isPercent, _
                                              Nothing, _
@@ -227,7 +223,6 @@ Public Class RegistryCreditorController
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub EditContactData()
-        ' CR-1221 / 2016-02-05 / Reg.No=X-33
         Try
 
             Dim _hasRightsToUpdateEmp As Boolean

@@ -21,7 +21,7 @@ namespace App.Payments
     internal class AssetReportBuilder
     {
         /// <summary>
-        /// FY-9205 Конкурсная масса.
+        /// Конкурсная масса.
         /// </summary>
         /// <param name="procedure">Procedure row of interest</param>
         /// <returns> report model</returns>
@@ -413,7 +413,7 @@ namespace App.Payments
         }
 
         /// <summary>
-        /// FY-9205 Конкурсная масса.
+        /// Конкурсная масса.
         /// </summary>
         private static IList CalculateGroupKm(ManagerReportPreviewDataBuffer oManagerReportPreviewDataBuffer, ItemListDS itemListDS)
         {
