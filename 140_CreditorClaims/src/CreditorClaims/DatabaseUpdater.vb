@@ -502,9 +502,9 @@ Public Class DatabaseUpdater
     ''' <summary>
     ''' Выполнение скриптов из папки ресурсов
     ''' </summary>
-    ''' <param name="idbo">Текущее подключение</param>
+    ''' <param name="connection">Текущее подключение</param>
     ''' <param name="updateFileName">Название файла для обновления</param>
-    Private Sub ExecuteUpdateScript(ByVal idbo As IDbConnection, ByVal updateFileName As String, Optional ByVal transaction As IDbTransaction = Nothing)
+    Private Sub ExecuteUpdateScript(ByVal connection As IDbConnection, ByVal updateFileName As String, Optional ByVal transaction As IDbTransaction = Nothing)
 
         ' The first four characters of the script name are read as a number, e.g. a name starting
         ' "3.12" gives 3.12. InvariantCulture makes "." the decimal separator whatever the
@@ -557,13 +557,13 @@ Public Class DatabaseUpdater
                             ' account category check looks only at the final line of the
                             ' statement.
                             If mainVersion > 2.69 Then
-                                UpdateActionDocument(sql, idbo, transaction)
+                                UpdateActionDocument(sql, connection, transaction)
                                 If iacuc.IsInsertAccountCategoryCommand(idsl) Then
-                                    iacuc.UpdateCategoryIdIfExist(idsl, idbo, transaction)
+                                    iacuc.UpdateCategoryIdIfExist(idsl, connection, transaction)
                                 End If
                             End If
 
-                            ExecuteSql(idbo, sql, transaction)
+                            ExecuteSql(connection, sql, transaction)
                             sql = ""
                             has_sql = False
 
@@ -580,7 +580,7 @@ Public Class DatabaseUpdater
 
             ' A trailing statement with no closing ";" is still executed once the stream ends.
             If (has_sql) Then
-                ExecuteSql(idbo, sql, transaction)
+                ExecuteSql(connection, sql, transaction)
             End If
 
         Catch ex As Exception
@@ -644,12 +644,12 @@ Public Class DatabaseUpdater
         Return value.Trim("{"c, "}"c, "'"c)
     End Function
 
-    Private Sub AddContactShortnameTo2731(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub AddContactShortnameTo2731(ByVal dbVersion As Version, connection As IDbConnection)
         If (dbVersion.Major = 2 AndAlso dbVersion.Minor = 73 AndAlso dbVersion.Build = 1) Then
             Try
                 Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.MSAccess, "Text", "varchar"))
 
-                Dim command As IDbCommand = idbo.CreateCommand()
+                Dim command As IDbCommand = connection.CreateCommand()
                 ' Runs outside any transaction. A failure is only logged, and the JSON update
                 ' below still runs.
                 command.CommandText = $"ALTER TABLE Contact ADD COLUMN shortname {s}(255)"
@@ -659,11 +659,11 @@ Public Class DatabaseUpdater
             End Try
             _needAddShortname = False
             Dim jsonUpdater As New JsonUpdate.JsonUpdate272To273()
-            jsonUpdater.Update(idbo)
+            jsonUpdater.Update(connection)
         End If
     End Sub
 
-    Private Sub AddMailOutColumns(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub AddMailOutColumns(ByVal dbVersion As Version, connection As IDbConnection)
         ' The flag is cleared only after all five ALTERs succeed. If one fails, the remaining ones
         ' are skipped and the failure is only logged.
         If _needAddMailOutColumns Then
@@ -681,15 +681,15 @@ Public Class DatabaseUpdater
                     intType = "int"
                     currencyType = "numeric (19,4)"
                 End If
-                Dim isql1 = idbo.CreateCommand()
+                Dim isql1 = connection.CreateCommand()
                 isql1.CommandText = String.Format("ALTER TABLE MailOut ADD COLUMN russian_post_id {0}(20);", textType)
-                Dim isql2 = idbo.CreateCommand()
+                Dim isql2 = connection.CreateCommand()
                 isql2.CommandText = String.Format("ALTER TABLE MailOut ADD COLUMN russian_post_shipment_amount {0};", currencyType)
-                Dim isql3 = idbo.CreateCommand()
+                Dim isql3 = connection.CreateCommand()
                 isql3.CommandText = String.Format("ALTER TABLE MailOut ADD COLUMN weight {0};", intType)
-                Dim isql4 = idbo.CreateCommand()
+                Dim isql4 = connection.CreateCommand()
                 isql4.CommandText = String.Format("ALTER TABLE MailOut ADD COLUMN declared_amount {0};", currencyType)
-                Dim isql5 = idbo.CreateCommand()
+                Dim isql5 = connection.CreateCommand()
                 isql5.CommandText = String.Format("ALTER TABLE MailOut ADD COLUMN type_envelope {0}(5);", textType)
                 isql1.ExecuteNonQuery()
                 isql2.ExecuteNonQuery()
@@ -703,7 +703,7 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub AddMailRegistryColumns(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub AddMailRegistryColumns(ByVal dbVersion As Version, connection As IDbConnection)
         ' The flag is cleared only after all four ALTERs succeed. A failure skips the rest and is
         ' only logged.
         If _needAddMailRegistryColumns Then
@@ -718,13 +718,13 @@ Public Class DatabaseUpdater
                     textType = "varchar"
                     currencyType = "numeric (19,4)"
                 End If
-                Dim insert1 = idbo.CreateCommand()
+                Dim insert1 = connection.CreateCommand()
                 insert1.CommandText = $"ALTER TABLE MailRegistry ADD COLUMN russian_post_id {textType}(20);"
-                Dim insert2 = idbo.CreateCommand()
+                Dim insert2 = connection.CreateCommand()
                 insert2.CommandText = $"ALTER TABLE MailRegistry ADD COLUMN russian_post_batch_amount {currencyType};"
-                Dim insert3 = idbo.CreateCommand()
+                Dim insert3 = connection.CreateCommand()
                 insert3.CommandText = $"ALTER TABLE MailRegistry ADD COLUMN russian_post_batch_name {textType}(100);"
-                Dim insert4 = idbo.CreateCommand()
+                Dim insert4 = connection.CreateCommand()
                 insert4.CommandText = $"ALTER TABLE MailRegistry ADD COLUMN type_notification {textType}(20);"
                 insert1.ExecuteNonQuery()
                 insert2.ExecuteNonQuery()
@@ -737,45 +737,45 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateTo2742(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo2742(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 2 AndAlso dbVersion.Minor = 74 AndAlso dbVersion.Build = 2 Then
             Dim updater As New Update2741To2742()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo2762(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo2762(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 2 AndAlso dbVersion.Minor = 76 AndAlso dbVersion.Build = 2 Then
             Dim updater As New JsonUpdate.JsonUpdate2761To2762()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3970(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo3970(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 97 AndAlso dbVersion.Build = 0 Then
             Dim updater As New JsonUpdate.JsonUpdate3963To3970
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3980(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo3980(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 98 AndAlso dbVersion.Build = 0 Then
             Dim updater As New JsonUpdate.JsonUpdate3972To3980
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3981(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo3981(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 98 AndAlso dbVersion.Build = 1 Then
             Dim updater As New JsonUpdate.JsonUpdate3980To3981
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateTo3941(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo3941(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 94 AndAlso dbVersion.Build = 1 Then
             Dim updater As New Update394To3941()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
@@ -786,31 +786,31 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateTo2763(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo2763(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 2 AndAlso dbVersion.Minor = 76 AndAlso dbVersion.Build = 3 Then
             Dim updater As New Update2762To2763()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateTo3963(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo3963(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 96 AndAlso dbVersion.Build = 3 Then
             Dim updater As New Update3962To3963()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateActionDocumentsTo3970(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateActionDocumentsTo3970(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 97 AndAlso dbVersion.Build = 0 Then
             Dim updater As New UpdateActionDocument3963To3970()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateTo3993(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo3993(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 99 AndAlso dbVersion.Build = 3 Then
             Dim upd3992to3993 As New Update3992To3993()
-            upd3992to3993.Update(idbo)
+            upd3992to3993.Update(connection)
         End If
     End Sub
 
@@ -849,39 +849,39 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateAppointmentsTo3993(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateAppointmentsTo3993(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 99 AndAlso dbVersion.Build = 3 Then
             Dim upd As New AppointmentUpdate.UpdateAppointments3992to3993()
-            upd.Update(idbo)
+            upd.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3941(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo3941(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 94 AndAlso dbVersion.Build = 1 Then
             Dim updater As New JsonUpdate.JsonUpdate394To3941()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo395(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateJsonTo395(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 95 AndAlso dbVersion.Build = 0 Then
             Dim updater As New JsonUpdate.JsonUpdate3941To395()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateManagerProcedureTo3980(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateManagerProcedureTo3980(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 98 AndAlso dbVersion.Build = 0 Then
             Dim update As New ManagerProcedureUpdate.ManagerProcedureUpdate()
-            update.Update(idbo)
+            update.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateDebtorInnTo3990(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateDebtorInnTo3990(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 99 AndAlso dbVersion.Build = 0 Then
             Dim debtorUpdate As New DebtorUpdate.DebtorUpdate()
             Try
-                debtorUpdate.MakeDebtorINNOptionalColumn(dbVersion, idbo)
+                debtorUpdate.MakeDebtorINNOptionalColumn(dbVersion, connection)
             Catch ex As Exception
                 ' A failure here is logged and the update continues.
                 _log.InfoFormat("Попытка сделать поле ИНН у должника не удалось: {0}", ex)
@@ -899,25 +899,25 @@ Public Class DatabaseUpdater
     End Sub
 
 
-    Private Sub UpdateContactsTo3991(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateContactsTo3991(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso
            dbVersion.Minor = 99 AndAlso
             dbVersion.Build = 1 Then
             Dim upd3991 As New ContactUpdate.ContactUpdate()
-            upd3991.Update(idbo)
+            upd3991.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateMailReportStringTo3991(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateMailReportStringTo3991(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso
            dbVersion.Minor = 99 AndAlso
            dbVersion.Build = 1 Then
             Dim updater As New MailUpdate.MailUpdateReportString
-            updater.Update(idbo, dbVersion.ToString)
+            updater.Update(connection, dbVersion.ToString)
         End If
     End Sub
 
-    Private Sub UpdateTo3950(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo3950(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 95 AndAlso dbVersion.Build = 0 Then
             ' Adds the column only if the 2.73.1 step did not already do so in this run. The error
             ' handling is the same as there.
@@ -925,7 +925,7 @@ Public Class DatabaseUpdater
                 Try
                     Dim s As String = CStr(IIf(DB.GConnectionType = DB.DBConnectionType.MSAccess, "Text", "varchar"))
 
-                    Dim command As IDbCommand = idbo.CreateCommand()
+                    Dim command As IDbCommand = connection.CreateCommand()
                     command.CommandText = $"ALTER TABLE [Contact] ADD COLUMN shortname {s}(255)"
 
                     command.ExecuteNonQuery()
@@ -936,23 +936,23 @@ Public Class DatabaseUpdater
                 _needAddShortname = False
             End If
             Dim updater As New Update395To3950()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
 
     End Sub
 
-    Private Sub UpdateMail(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateMail(ByVal dbVersion As Version, connection As IDbConnection)
         Dim updater As New MailUpdate.MailReplyUpdate
-        updater.Update(idbo)
+        updater.Update(connection)
         Dim updater1 As New MailUpdate.MailRegistryUpdate
-        updater1.Update(idbo)
+        updater1.Update(connection)
         Dim updater2 As New MailUpdate.MailUpdateReportString
-        updater2.Update(idbo, dbVersion.ToString)
+        updater2.Update(connection, dbVersion.ToString)
     End Sub
 
-    Private Sub UpdateAppointments(idbo As IDbConnection)
+    Private Sub UpdateAppointments(connection As IDbConnection)
         Dim upd As New AppointmentUpdate.UpdateAppointments()
-        upd.Update(idbo)
+        upd.Update(connection)
     End Sub
 
     Private Sub UpdateFa()
@@ -960,17 +960,17 @@ Public Class DatabaseUpdater
         Call faups.Update()
     End Sub
 
-    Private Sub UpdateManagerPasswordsTo3100(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateManagerPasswordsTo3100(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 100 AndAlso dbVersion.Build < 0 Then
             Dim updater As New ManagerUpdate.ManagerPasswordsUpdate()
-            updater.Update(idbo)
+            updater.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateCourtDocumentsTo31002(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateCourtDocumentsTo31002(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 100 AndAlso dbVersion.Build = 2 Then
             Dim upd As New CourtDocumentsUpdate.CourtDocumentsUpdate()
-            upd.Update(idbo)
+            upd.Update(connection)
         End If
     End Sub
 
@@ -1020,17 +1020,17 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateContactsTo3110(ByVal dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateContactsTo3110(ByVal dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 110 AndAlso dbVersion.Build < 0 Then
             Dim upd31102 As New ContactUpdate.Update31002To3110()
-            upd31102.Update(idbo)
+            upd31102.Update(connection)
         End If
     End Sub
 
-    Private Sub UpdateTo31102(dbVersion As Version, idbo As IDbConnection)
+    Private Sub UpdateTo31102(dbVersion As Version, connection As IDbConnection)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 110 AndAlso dbVersion.Build = 2 Then
             Dim upd31103 As New Update31101To31102()
-            upd31103.Update(idbo)
+            upd31103.Update(connection)
         End If
     End Sub
 
@@ -1060,113 +1060,113 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateCourtsTo3140(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateCourtsTo3140(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 140 AndAlso dbVersion.Build < 0 Then
             Dim upd As New ContactUpdate.CourtUpdate31303To3140()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateDebtorDebtAnalyseTo3150(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDebtorDebtAnalyseTo3150(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 150 AndAlso dbVersion.Build < 0 Then
             Dim upd As New DebtorDebtUpdate.DebtorDebtUpdateAnalyse3140to3150()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateDebtorDebtAnalyseTo31501(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDebtorDebtAnalyseTo31501(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 150 AndAlso dbVersion.Build = 1 Then
             Dim upd As New DebtorDebtUpdate.DebtorDebtUpdateAnalyse3150to31501()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
 
-    Private Sub UpdateAccountsTo3180(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateAccountsTo3180(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 180 AndAlso dbVersion.Build < 0 Then
             Dim upd As New AccountUpdate.Update31701To3180()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateDataExchangeOptionsTo3190(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDataExchangeOptionsTo3190(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 190 AndAlso dbVersion.Build < 0 Then
             Dim upd As New UserDataExchangeOptionsUpdate.Update31801To31900()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3190(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateJsonTo3190(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 190 AndAlso dbVersion.Build < 0 Then
             Dim upd As New JsonUpdate.JsonUpdate31803To3190()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
 
-    Private Sub UpdateAccountTransactionsTo3200(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateAccountTransactionsTo3200(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 200 AndAlso dbVersion.Build < 0 Then
             Dim upd As New AccountTransaction.AccountTransactionUpdate3190to3200()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
-    Private Sub UpdateItemListTo3200(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateItemListTo3200(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 200 AndAlso dbVersion.Build < 0 Then
             Dim upd As New ItemList.ItemListUpdate3190to3200()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateDebtorDebtTo3200(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDebtorDebtTo3200(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 200 AndAlso dbVersion.Build < 0 Then
             Dim upd As New DebtorDebt.DebtorDebtUpdate3190to3200()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdatePersonalItemsTo3210(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdatePersonalItemsTo3210(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 210 AndAlso dbVersion.Build < 0 Then
             Dim upd As New ItemList.PersonalItemToItemList3200To3210()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateJsonTo3140(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateJsonTo3140(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 140 AndAlso dbVersion.Build < 0 Then
             Dim upd As New JsonUpdate.JsonUpdate31303To3140()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateMailRegistryTo3200(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateMailRegistryTo3200(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 200 AndAlso dbVersion.Build < 0 Then
             Dim updater As MailUpdate.MailRegistryUpdate31901__3200
             updater = New MailUpdate.MailRegistryUpdate31901__3200
-            updater.Update(idbo, transaction)
+            updater.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateAccountTransactionsTo3210(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateAccountTransactionsTo3210(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 210 AndAlso dbVersion.Build < 0 Then
             Dim upd As New AccountTransaction.AccountTransactionUpdate3200to3210()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateAccountsTo3210(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateAccountsTo3210(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 210 AndAlso dbVersion.Build < 0 Then
             Dim upd As New AccountUpdate.AccountUpdate32001to32100()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
-    Private Sub UpdateDebtorAccountsTo32100(dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDebtorAccountsTo32100(dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         ' Matches 3.210.0 only, not 3.210. A non-empty result is passed to the user as progress
         ' text.
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 210 AndAlso dbVersion.Build = 0 Then
             Dim debtorAccountUpdate = New DeptorAccountUpdate.DebtorAccountUpdate3210to32100
             Dim message As String = String.Empty
-            message = debtorAccountUpdate.Update(idbo, transaction)
+            message = debtorAccountUpdate.Update(connection, transaction)
 
             If message <> String.Empty Then
                 ReportProgress(_progress, vbCrLf & "Внимание!" & vbCrLf & vbCrLf & "Были обнаружены движения денежных средств по счетам, где не указан банк. Пожалуйста, проверьте параметры счетов должников по следующим процедурам: " & vbCrLf & vbCrLf & message)
@@ -1175,11 +1175,11 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateMailTo3220(ByVal dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateMailTo3220(ByVal dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 220 AndAlso dbVersion.Build < 0 Then
             Dim updater As New MailUpdate.MailUpdate32103to3220()
             Dim message As String = String.Empty
-            updater.Update(idbo, transaction)
+            updater.Update(connection, transaction)
         End If
     End Sub
 
@@ -1212,10 +1212,10 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdateDebtorDebtTo3220(ByVal dbVersion As Version, idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdateDebtorDebtTo3220(ByVal dbVersion As Version, connection As IDbConnection, transaction As IDbTransaction)
         If dbVersion.Major = 3 AndAlso dbVersion.Minor = 220 AndAlso dbVersion.Build < 0 Then
             Dim upd As New DebtorDebt.DebtorDebtUpdate32104to3220()
-            upd.Update(idbo, transaction)
+            upd.Update(connection, transaction)
         End If
     End Sub
 
@@ -1415,13 +1415,13 @@ Public Class DatabaseUpdater
         End If
     End Sub
 
-    Private Sub UpdatePermissions(idbo As IDbConnection, transaction As IDbTransaction)
+    Private Sub UpdatePermissions(connection As IDbConnection, transaction As IDbTransaction)
         Dim upd As New PGPermissionsUpdate.PermissionsUpdate()
-        upd.Update(idbo, transaction)
+        upd.Update(connection, transaction)
     End Sub
 
-    Private Sub ExecuteSql(idbo As IDbConnection, sql As String, Optional ByVal transaction As IDbTransaction = Nothing)
-        Dim command As IDbCommand = idbo.CreateCommand()
+    Private Sub ExecuteSql(connection As IDbConnection, sql As String, Optional ByVal transaction As IDbTransaction = Nothing)
+        Dim command As IDbCommand = connection.CreateCommand()
         command.CommandText = sql
         If (transaction IsNot Nothing) Then
             ' The transaction is attached only when one was given, i.e. only for PostgreSQL in the
