@@ -72,9 +72,9 @@ Namespace CreditorClaims
         ''' True only when a row is selected, it belongs to the given expense group and it has an
         ''' item type.
         ''' </summary>
-        Default Public ReadOnly Property IsTypeItem(ByVal cal_group_title As BudgetItemExpense) As Boolean
+        Default Public ReadOnly Property IsTypeItem(ByVal expense As BudgetItemExpense) As Boolean
             Get
-                If Not CurrentRow Is Nothing AndAlso CurrentBudgetItem._expense = cal_group_title AndAlso _
+                If Not CurrentRow Is Nothing AndAlso CurrentBudgetItem._expense = expense AndAlso _
                                                         CurrentBudgetItem.itemtype_id <> Guid.Empty Then
                     Return True
                 End If
@@ -91,8 +91,8 @@ Namespace CreditorClaims
             End Get
         End Property
 
-        Private Function GetCategoryIdsByBudgetItemId(ByVal dificationId As Guid) As Guid()
-            Dim dataSource As BudgetSettingsDS = BudgetSettingsBO.GetByBudgetItemId(dificationId)
+        Private Function GetCategoryIdsByBudgetItemId(ByVal itemTypeId As Guid) As Guid()
+            Dim dataSource As BudgetSettingsDS = BudgetSettingsBO.GetByBudgetItemId(itemTypeId)
             ' Sized to the settings count, so an item with no settings yields an empty array.
             Dim _result(dataSource.BudgetSettings.Count - 1) As Guid
             Dim n As Int32 = 0
@@ -103,8 +103,8 @@ Namespace CreditorClaims
             Return _result
         End Function
 
-        Private Function GetCategoryNamesByBudgetItemId(ByVal dificationId As Guid) As String()
-            Dim dataSource As BudgetSettingsDS = BudgetSettingsBO.GetByBudgetItemId(dificationId)
+        Private Function GetCategoryNamesByBudgetItemId(ByVal itemTypeId As Guid) As String()
+            Dim dataSource As BudgetSettingsDS = BudgetSettingsBO.GetByBudgetItemId(itemTypeId)
             Dim _result(dataSource.BudgetSettings.Count - 1) As String
             Dim n As Int32 = 0
             For Each row As BudgetSettingsDS.BudgetSettingsRow In dataSource.BudgetSettings
@@ -184,8 +184,8 @@ Namespace CreditorClaims
             totalSumm.projected_expense = CType(hashItem("projected_expense_income"), Decimal) - CType(hashItem("projected_expense_outcome"), Decimal)
         End Sub
 
-        Private Function CalcTotalByCategory(ByVal dificationId As Guid, ByVal cal_group_title As BudgetItemExpense) As Decimal
-            Select Case cal_group_title
+        Private Function CalcTotalByCategory(ByVal itemTypeId As Guid, ByVal expense As BudgetItemExpense) As Decimal
+            Select Case expense
 #Region " BudgetItemExpense.Income "
                 Case BudgetItemExpense.Income
                     ' Needs ManagerProcedureCache to be set and to hold at least one row; only the
@@ -193,13 +193,13 @@ Namespace CreditorClaims
                     Dim iCalc As New AccountTransactionBO.IncomeCalculator(_managerProcedureCache.ManagerProcedure(0).manproc_id)
                     ' Actual amounts are cut off at the date in mtbDateModif.
                     Dim dateCalc As DateTime = Util.ParseDate(ParentControl.mtbDateModif.Text)
-                    Return iCalc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(dificationId))
+                    Return iCalc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(itemTypeId))
 #End Region
 #Region " BudgetItemExpense.Outcome "
                 Case BudgetItemExpense.Outcome
                     Dim o_calc As New AccountTransactionBO.OutcomeCalculator(_managerProcedureCache.ManagerProcedure(0).manproc_id)
                     Dim dateCalc As DateTime = Util.ParseDate(ParentControl.mtbDateModif.Text)
-                    Return o_calc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(dificationId))
+                    Return o_calc.CalcTotalAtDate(dateCalc, GetCategoryIdsByBudgetItemId(itemTypeId))
 #End Region
                 ' Groups other than Income and OutcomeInProcedure contribute zero.
                 Case Else
@@ -208,23 +208,23 @@ Namespace CreditorClaims
         End Function
 
 
-        Private Function CalcTotalOutsourceAndOptimizeAtCurrentDate(ByVal dificationId As Guid) As Decimal
+        Private Function CalcTotalOutsourceAndOptimizeAtCurrentDate(ByVal itemTypeId As Guid) As Decimal
             Dim managerProcedureRow As ManagerProcedureDS.ManagerProcedureRow = _managerProcedureCache.ManagerProcedure(0)
 
             Dim outsourceVolumeCalculator As New OBVEVO.Reports.OutsourceVolumeCalculator(managerProcedureRow)
             ' This total takes its report date from txtDateEnd, not from mtbDateModif.
             Dim reportDate As Date = Util.ParseDate(ParentControl.txtDateEnd.Text)
 
-            Dim sum As Decimal = outsourceVolumeCalculator.CalcTotalAtDate(Date.MaxValue, GetCategoryIdsByBudgetItemId(dificationId), reportDate, False)
+            Dim sum As Decimal = outsourceVolumeCalculator.CalcTotalAtDate(Date.MaxValue, GetCategoryIdsByBudgetItemId(itemTypeId), reportDate, False)
 
             Return sum
 
         End Function
 
-        Private Function CalcTotalDebitorDebtAtCurrentDate(ByVal dificationId As Guid) As Decimal
+        Private Function CalcTotalDebitorDebtAtCurrentDate(ByVal itemTypeId As Guid) As Decimal
             Dim cutoffDate As Date = Util.ParseDate(ParentControl.mtbDateModif.Text)
             Dim categoryNames As New Hashtable
-            Dim commitments As String() = GetCategoryNamesByBudgetItemId(dificationId)
+            Dim commitments As String() = GetCategoryNamesByBudgetItemId(itemTypeId)
             ' The check avoids the exception Hashtable.Add throws on a repeated category name.
             For i As Integer = 0 To commitments.Count - 1
                 If Not categoryNames.ContainsKey(commitments(i)) Then
@@ -254,8 +254,8 @@ Namespace CreditorClaims
 
         End Function
 
-        Private Function CalcTotalClaimForPaymentAtCurrentDate(ByVal dificationId As Guid) As Decimal
-            Dim budgetItemTypeDS As BudgetItemTypeDS = BudgetItemTypeBO.GetById(dificationId)
+        Private Function CalcTotalClaimForPaymentAtCurrentDate(ByVal itemTypeId As Guid) As Decimal
+            Dim budgetItemTypeDS As BudgetItemTypeDS = BudgetItemTypeBO.GetById(itemTypeId)
 
             ' Only the item type named for InvestorPayments gets a total; every other type returns
             ' zero.
