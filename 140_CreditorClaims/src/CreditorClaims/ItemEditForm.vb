@@ -71,9 +71,9 @@ Partial Public Class ItemEditForm
 
 #Region "Constructors"
 
-    Public Sub New(ByVal dificationId As Guid, ByVal itemGroupId As Guid, ByVal manprocId As Guid, Optional cal_group_title As String = vbNullString, Optional Sum As Boolean = False, Optional isClone As Boolean = False)
+    Public Sub New(ByVal itemId As Guid, ByVal itemGroupId As Guid, ByVal manprocId As Guid, Optional senderName As String = vbNullString, Optional Sum As Boolean = False, Optional isClone As Boolean = False)
         Me.New()
-        CollateralId = dificationId
+        CollateralId = itemId
         GroupId = itemGroupId
         EstateId = manprocId
         IsCloneMode = isClone
@@ -230,21 +230,21 @@ Partial Public Class ItemEditForm
         Return False
     End Function
 
-    Private Sub LoadItemData(ueInfoText As ItemListDS.ItemListRow)
+    Private Sub LoadItemData(itemRow As ItemListDS.ItemListRow)
 
         Dim serializer = New JavaScriptSerializer()
 
         Dim initData = New gartaro.datamart.Данные_вкладки_экспозиция_объекта_КМ
 
         'Категория
-        Dim category = CType(ueInfoText.category_id, BiddingItemCategories)
+        Dim category = CType(itemRow.category_id, BiddingItemCategories)
         initData.Категория = category.GetNameByValue()
-        Dim stage = CType(ueInfoText.bidding_stage_id, BiddingItemStages)
+        Dim stage = CType(itemRow.bidding_stage_id, BiddingItemStages)
         initData.Стадия = stage.GetNameByValue()
 
         'ФЕДРЕСУРС – классификация имущества
-        If Not String.IsNullOrEmpty(ueInfoText.fedresurs_class_json) Then
-            Dim classes = serializer.Deserialize(Of List(Of gartaro.datamart.Efrsb_property_class))(ueInfoText.fedresurs_class_json)
+        If Not String.IsNullOrEmpty(itemRow.fedresurs_class_json) Then
+            Dim classes = serializer.Deserialize(Of List(Of gartaro.datamart.Efrsb_property_class))(itemRow.fedresurs_class_json)
             initData.КлассификацияЕФРСБ = classes
         Else
             initData.КлассификацияЕФРСБ = New List(Of gartaro.datamart.Efrsb_property_class)
@@ -252,10 +252,10 @@ Partial Public Class ItemEditForm
 
         'Круг лиц с доступом к управлению лотом (объектами)
         With initData.Круг_лиц_с_доступом
-            .ToAll = ueInfoText.recepient_all
-            .ToSelectedPro = ueInfoText.recepient_pro
-            If Not String.IsNullOrEmpty(ueInfoText.recepient_pro_json) Then
-                Dim recipients = serializer.Deserialize(Of List(Of gartaro.datamart.ExposureRecipientPro))(ueInfoText.recepient_pro_json)
+            .ToAll = itemRow.recepient_all
+            .ToSelectedPro = itemRow.recepient_pro
+            If Not String.IsNullOrEmpty(itemRow.recepient_pro_json) Then
+                Dim recipients = serializer.Deserialize(Of List(Of gartaro.datamart.ExposureRecipientPro))(itemRow.recepient_pro_json)
                 .SelectedPro = recipients
                 MergeRecipients(.SelectedPro)
             Else
@@ -263,8 +263,8 @@ Partial Public Class ItemEditForm
                 .ToSelectedPro = False
             End If
 
-            If Not ueInfoText.Isregion_codeNull() Then
-                Dim regionInfo = RegionAddressHelper.RegionByCode(ueInfoText.region_code)
+            If Not itemRow.Isregion_codeNull() Then
+                Dim regionInfo = RegionAddressHelper.RegionByCode(itemRow.region_code)
                 If Not String.IsNullOrEmpty(regionInfo) Then
                     SelectRegion(regionInfo)
                 End If
