@@ -45,8 +45,8 @@ Public Class MailOrderGrid
         Get
             Return MailOrderController.MailOrderControllerInstance
         End Get
-        Set(ByVal dificationId As IController)
-            MyBase.Controller = dificationId
+        Set(ByVal value As IController)
+            MyBase.Controller = value
         End Set
     End Property
 
@@ -99,8 +99,8 @@ Public Class MailOrderGrid
     ''' The base load runs before the column lookup. has_pinned_file may be absent, and then no file
     ''' icon viewer is attached.
     ''' </summary>
-    Public Overrides Sub LoadInterface(ByVal dificationId As Boolean)
-        MyBase.LoadInterface(dificationId)
+    Public Overrides Sub LoadInterface(ByVal keepIdentification As Boolean)
+        MyBase.LoadInterface(keepIdentification)
         If Not ContentViewGrid.Grid.Columns("has_pinned_file") Is Nothing Then
             ContentViewGrid.Grid.Columns("has_pinned_file").CellViewer = New AttachedFileCellViewer
         End If
@@ -138,8 +138,8 @@ Public Class MailOrderController
         Get
             Return s_MailOrderControllerInstance
         End Get
-        Set(ByVal dificationId As MailOrderController)
-            s_MailOrderControllerInstance = dificationId
+        Set(ByVal value As MailOrderController)
+            s_MailOrderControllerInstance = value
         End Set
     End Property
 
@@ -175,9 +175,9 @@ Public Class MailOrderController
     End Function
 
     Public Overrides Function CheckedCommand(ByVal command As String) As Boolean
-        Dim fasle As Boolean
-        fasle = MyBase.CheckedCommand(command)
-        Return fasle
+        Dim isChecked As Boolean
+        isChecked = MyBase.CheckedCommand(command)
+        Return isChecked
     End Function
 
     ''' <summary>
@@ -204,9 +204,9 @@ Public Class MailOrderController
     ''' True opens the form for a new entry and needs the Create permission. False opens the current
     ''' row with no permission check.
     ''' </summary>
-    Protected Overrides Sub DoMailProps(ByVal ueInfoText As Boolean)
+    Protected Overrides Sub DoMailProps(ByVal isNew As Boolean)
         Dim mailId As Guid
-        If ueInfoText Then
+        If isNew Then
             Try
                 ' Permission is checked only in enterprise mode. If the check itself throws, the
                 ' error is logged and treated as a denial.
@@ -356,8 +356,8 @@ Public Class MailOrderState
             End If
             Return m_MailOrderDS
         End Get
-        Set(ByVal dificationId As MailOrderDS)
-            m_MailOrderDS = dificationId
+        Set(ByVal value As MailOrderDS)
+            m_MailOrderDS = value
         End Set
     End Property
 
