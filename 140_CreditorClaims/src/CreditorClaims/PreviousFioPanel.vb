@@ -52,15 +52,15 @@ Public Class PreviousFioPanel
 #End Region
 
 #Region "Methods"
-	Public Sub ValidateFields(ByVal ueInfoText As ValidationContext)
+	Public Sub ValidateFields(ByVal context As ValidationContext)
 		' If all three fields are empty, no previous name was entered, so every field is marked
 		' valid and white.
 		If String.IsNullOrEmpty(PLastName) _
 		AndAlso String.IsNullOrEmpty(PName) _
 		AndAlso String.IsNullOrEmpty(PMiddleName) Then
-			ueInfoText.MarkValid(txtPLastName)
-			ueInfoText.MarkValid(txtPName)
-			ueInfoText.MarkValid(txtPMiddleName)
+			context.MarkValid(txtPLastName)
+			context.MarkValid(txtPName)
+			context.MarkValid(txtPMiddleName)
 			SetColor(True, txtPLastName)
 			SetColor(True, txtPName)
 			SetColor(True, txtPMiddleName)
@@ -68,27 +68,27 @@ Public Class PreviousFioPanel
 		End If
 
 		' Once any field is filled, the surname is required and must be letters only.
-		SetColor(ueInfoText.ValidateRequired(txtPLastName, PLastName), txtPLastName)
-		SetColor(ueInfoText.ValidateStringOnly(txtPLastName), txtPLastName)
+		SetColor(context.ValidateRequired(txtPLastName, PLastName), txtPLastName)
+		SetColor(context.ValidateStringOnly(txtPLastName), txtPLastName)
 
 		' A first name is required whenever a first name or patronymic is given, so a patronymic
 		' alone still fails.
 		If Not String.IsNullOrEmpty(PMiddleName) Or Not String.IsNullOrEmpty(PName) Then
-			SetColor(ueInfoText.ValidateRequired(txtPName, PName), txtPName)
-			SetColor(ueInfoText.ValidateStringOnly(txtPName), txtPName)
+			SetColor(context.ValidateRequired(txtPName, PName), txtPName)
+			SetColor(context.ValidateStringOnly(txtPName), txtPName)
 		Else
 			SetColor(True, txtPName)
 			SetColor(True, txtPMiddleName)
 		End If
 		' The patronymic is optional and checked only when present.
 		If Not String.IsNullOrEmpty(PMiddleName) Then
-			SetColor(ueInfoText.ValidateStringOnly(txtPMiddleName), txtPMiddleName)
+			SetColor(context.ValidateStringOnly(txtPMiddleName), txtPMiddleName)
 		End If
 	End Sub
 
-	Private Sub SetColor(ByVal Sum As Boolean, ByVal ueInfoText As PlaceHolderTextBox)
+	Private Sub SetColor(ByVal isValid As Boolean, ByVal textBox As PlaceHolderTextBox)
 		' IIf evaluates both arguments, so GetBadValueColor is called even for valid fields.
-		ueInfoText.BackColor = IIf(Sum, Color.White, ValidationContext.GetBadValueColor)
+		textBox.BackColor = IIf(isValid, Color.White, ValidationContext.GetBadValueColor)
 	End Sub
 	Private Sub FIOChange(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
 			txtPLastName.TextChanged, txtPName.TextChanged, txtPMiddleName.TextChanged
