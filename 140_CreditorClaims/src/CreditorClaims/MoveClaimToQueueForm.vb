@@ -11,11 +11,11 @@ Public Class MoveClaimToQueueForm
     ''' <summary>
     ''' Форма Перенос требования в другую очередь
     ''' </summary>
-    Public Sub New(ByVal Sum As Byte, ByVal Bool As Byte, ByVal IsOpenProcedure As Boolean, Optional ByVal ReasonMoveText As String = "")
+    Public Sub New(ByVal queue As Byte, ByVal part As Byte, ByVal IsOpenProcedure As Boolean, Optional ByVal ReasonMoveText As String = "")
         InitializeComponent()
 
         txtReasonIncludeDate.Text = DateTime.Now.ToShortDateString
-        lblQueue.Text = CreateStringWitchQueu(Sum, Bool, IsOpenProcedure)
+        lblQueue.Text = CreateStringWitchQueu(queue, part, IsOpenProcedure)
         ' Setting the date text above already raised TextChanged and ran validation, so OK is
         ' disabled again here. A non-empty ReasonMoveText raises it once more and can re-enable
         ' OK; an empty one leaves OK disabled.
@@ -23,13 +23,13 @@ Public Class MoveClaimToQueueForm
         txtReasonMove.Text = ReasonMoveText
     End Sub
 
-    Private Function CreateStringWitchQueu(ByVal Sum As Byte, ByVal Bool As Byte, ByVal IsOpenProcedure As Boolean) As String
+    Private Function CreateStringWitchQueu(ByVal queue As Byte, ByVal part As Byte, ByVal IsOpenProcedure As Boolean) As String
         Dim Result As String = String.Empty
         ' Codes not listed here leave the result empty, so the queue label shows nothing.
-        If (Sum <> 50) Then
-            Select Case Sum
+        If (queue <> 50) Then
+            Select Case queue
                 Case 3, 10, 43, 44
-                    Select Case Sum
+                    Select Case queue
                         Case 3
                             ' Code 3 is the fourth queue for an open procedure and the third
                             ' otherwise.
@@ -39,7 +39,7 @@ Public Class MoveClaimToQueueForm
                         Case 44
                             Result = "В четвёртую очередь, "
                     End Select
-                    Select Case Bool
+                    Select Case part
                         Case 1
                             Result += "обеспеченное залогом"
                         Case 2
@@ -52,12 +52,12 @@ Public Class MoveClaimToQueueForm
                 Case 2, 42
                     Result = "Во вторую очередь"
             End Select
-            ' Codes 41 to 44 get a suffix after any collateral text, e.g. Sum 43, Bool 2 gives "В
+            ' Codes 41 to 44 get a suffix after any collateral text, e.g. queue 43, part 2 gives "В
             ' третью очередь, не обеспеченное залогом за реестром".
-            If (Sum >= 41 AndAlso Sum <= 44) Then Result += " за реестром"
+            If (queue >= 41 AndAlso queue <= 44) Then Result += " за реестром"
         Else
             Result = "В очередь предшествующую выплате ликвидационной квоты, "
-            Select Case Bool
+            Select Case part
                 Case 1
                     Result += "обеспеченное залогом"
                 Case 2
