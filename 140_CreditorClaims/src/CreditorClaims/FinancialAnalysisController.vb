@@ -175,24 +175,24 @@ Public Class FinancialAnalysisController
     ''' Guid.Empty means a new record; any other id opens that record's properties. On cancel, only
     ''' the new-record case refreshes, because a Guid compared with Nothing equals Guid.Empty.
     ''' </summary>
-    Private Sub CreateFinanaliz(ByVal dificationId As Guid)
-        Dim pf As New FinanalizPropertiesForm(dificationId, AMAState.ManProcId, WorkspaceState.CurrentUser.Id)
+    Private Sub CreateFinanaliz(ByVal finanalizId As Guid)
+        Dim pf As New FinanalizPropertiesForm(finanalizId, AMAState.ManProcId, WorkspaceState.CurrentUser.Id)
         Dim by As ManagerProcedureDS.ManagerProcedureRow = ManagerProcedureBO.GetByManProcId(AMAState.ManProcId).ManagerProcedure(0)
         pf.ResultsOfFAUserControl.Наименование_должника = by.d_name
         pf.ResultsOfFAUserControl.тип_процедуры = Результаты.По_названию(by.p_name)
         pf.ShowDialog(AMAState.MainForm)
         If Not pf.DialogResult = DialogResult.OK Then
-            If dificationId = Nothing Then
+            If finanalizId = Nothing Then
                 DoCommand("Refresh")
             End If
             Return
         End If
         ' After OK, a new record takes its id from the form, while an edit keeps the id it was
         ' given.
-        If dificationId = Guid.Empty Then
+        If finanalizId = Guid.Empty Then
             FinanalysisJsonBuilder.CurrentId = pf.FinanalizID
         Else
-            FinanalysisJsonBuilder.CurrentId = dificationId
+            FinanalysisJsonBuilder.CurrentId = finanalizId
         End If
 
         DoCommand("Refresh")
@@ -221,10 +221,10 @@ Public Class FinancialAnalysisController
         CreateFinanaliz(FinalaizID)
     End Sub
 
-    Public Sub EditFinanalizUnit(ByVal dificationId As Guid)
+    Public Sub EditFinanalizUnit(ByVal finanalizId As Guid)
 
 
-        Dim td As FinanalizDS = FinanalizBO.GetById(dificationId)
+        Dim td As FinanalizDS = FinanalizBO.GetById(finanalizId)
         Dim unit$ = String.Empty
         ' If there are several rows, the unit of the last one wins. With no rows the unit stays
         ' empty.
@@ -238,7 +238,7 @@ Public Class FinancialAnalysisController
         cd.ShowDialog(AMAState.MainForm)
 
         If cd.DialogResult = DialogResult.OK Then
-            FinanalysisJsonBuilder.CurrentId = dificationId
+            FinanalysisJsonBuilder.CurrentId = finanalizId
             DoCommand("Refresh")
         End If
     End Sub
@@ -277,7 +277,7 @@ Public Class FinancialAnalysisController
         CloneFinanaliz(FinalaizID)
     End Sub
 
-    Private Sub CloneFinanaliz(ByVal dificationId As Guid)
+    Private Sub CloneFinanaliz(ByVal finanalizId As Guid)
         Try
             ' Cloning is gated by the Create right, the same right as new records. A failing check
             ' is rethrown here as well.
@@ -292,7 +292,7 @@ Public Class FinancialAnalysisController
             Throw
         End Try
 
-        Dim pf As New FinanalizCloneForm(AMAState.ManProcId, dificationId)
+        Dim pf As New FinanalizCloneForm(AMAState.ManProcId, finanalizId)
 
 
         pf.ShowDialog(AMAState.MainForm)
