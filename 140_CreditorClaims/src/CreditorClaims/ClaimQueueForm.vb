@@ -26,12 +26,12 @@ Partial Public Class ClaimQueueForm
 
     Private eFactor As Double = 1.0
 
-    Public Sub New(ByVal dificationId As Guid, ByVal eEfrsbSetting As Boolean)
+    Public Sub New(ByVal manProcId As Guid, ByVal isPhysicalDeptor As Boolean)
         Me.New()
         Me.AutoScaleDimensions = New System.Drawing.SizeF(336.0!, 336.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-        eApplicationHandleCredClaims = dificationId
-        Me.eEfrsbSetting = eEfrsbSetting
+        eApplicationHandleCredClaims = manProcId
+        Me.eEfrsbSetting = isPhysicalDeptor
     End Sub
 
     Private Sub Init()
