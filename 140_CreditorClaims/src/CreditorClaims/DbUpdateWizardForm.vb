@@ -187,8 +187,8 @@ Public Class DbUpdateWizardForm
         SetStep(2)
     End Sub
 
-    Private Sub thread_ChangeStatus(ByVal sender As Object, ByVal dificationId As Integer)
-        ChangeImage(dificationId)
+    Private Sub thread_ChangeStatus(ByVal sender As Object, ByVal status As Integer)
+        ChangeImage(status)
     End Sub
 
     ''' <summary>
@@ -196,8 +196,8 @@ Public Class DbUpdateWizardForm
     ''' marks the stage before it as done with image 1. Id 3 finishes the last stage, and other ids
     ''' change nothing.
     ''' </summary>
-    Private Sub ChangeImage(ByVal dificationId As Integer)
-        Select Case dificationId
+    Private Sub ChangeImage(ByVal status As Integer)
+        Select Case status
             Case 0
                 PictureBox1.Image = ImageList1.Images(0)
                 Label2.Font = New Drawing.Font(Label2.Font, FontStyle.Bold)
@@ -243,15 +243,15 @@ Public Class DbUpdateWizardForm
     ''' <summary>
     ''' If the default handler fails, Internet Explorer is tried. Both failures are only logged.
     ''' </summary>
-    Private Sub OpenLink(eEfrsbSetting As String)
+    Private Sub OpenLink(link As String)
         'выбираем браузер по умолчанию
         Try
-            Process.Start(eEfrsbSetting)
+            Process.Start(link)
         Catch ex As Exception
             _log.Error("Форма обновления базы данных: Произошла ошибка при открытии ссылки в браузере по умолчанию.", ex)
             'открываем с помощью Internet explorer или напрямую
             Try
-                Process.Start("iexplore.exe", eEfrsbSetting)
+                Process.Start("iexplore.exe", link)
             Catch ex2 As Exception
                 _log.Error("Форма обновления базы данных: Произошла ошибка при открытии ссылки в браузере Internet explorer.", ex2)
             End Try
