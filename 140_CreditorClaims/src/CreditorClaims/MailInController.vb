@@ -111,8 +111,8 @@ Public Class MailInController
             ' statistic section other than the two handled below.
             If _MailMarkController Is Nothing Then
                 _MailMarkController = MailMarkFactory.GetMailInMarkController(OBVEVO.Data.DB.g_Connection,
-                    Sub(Sum As MarkStatisticSection)
-                        Select Case Sum
+                    Sub(section As MarkStatisticSection)
+                        Select Case section
                             Case MarkStatisticSection.AddNewMark
                                 DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 403)
                             Case MarkStatisticSection.ChangeColor
@@ -322,8 +322,8 @@ Public Class MailInController
     ''' Attributes are reset first so that read-only entries do not block the recursive delete. Only
     ''' the top-level entries are reset, which is enough for the flat Temp folder built above.
     ''' </summary>
-    Private Shared Sub DeleteDir(eEfrsbSetting As String)
-        Dim dirInfo As New DirectoryInfo(eEfrsbSetting)
+    Private Shared Sub DeleteDir(dirPath As String)
+        Dim dirInfo As New DirectoryInfo(dirPath)
         dirInfo.Attributes = FileAttributes.Normal
         For Each fsi As FileSystemInfo In dirInfo.GetFileSystemInfos("*")
             fsi.Attributes = FileAttributes.Normal
@@ -458,12 +458,12 @@ Public Class MailInController
         End If
     End Sub
 
-    Private Sub DoAddMark(Sum As String)
+    Private Sub DoAddMark(markId As String)
         DMStatisticSender.Instance.SendStatistic(String.Empty, String.Empty, String.Empty, 400)
         Dim cod As Short
         ' An id that does not parse as a Short, such as the "Menu" left from "AddMarkMenu", does
         ' nothing.
-        If Short.TryParse(Sum, cod) Then
+        If Short.TryParse(markId, cod) Then
             MarkController.AddMarkToMails(AMAState.SelectedRows.Cast(Of OBVEVO.Data.MailDS.MailInRow).Select(Function(z) z.mail_id), cod)
             DoCommand("Refresh")
         End If
