@@ -14,7 +14,7 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
     ''' Returns True once the deposit dialog is accepted, whatever happens in the transaction
     ''' editors after it. Returns False only when that dialog is dismissed.
     ''' </summary>
-    Public Function AddTransactionForObjectKM(manProcId As Guid, accountID As Guid, productId As Guid, doAfterSave As Boolean, infoText As String, id As String, Sum As String, deposit As Double, Optional isPosted As Boolean = False) As Boolean Implements ISaleObjectKMBridge.AddTransactionForObjectKM
+    Public Function AddTransactionForObjectKM(manProcId As Guid, accountID As Guid, productId As Guid, doAfterSave As Boolean, infoText As String, id As String, documentInfo As String, deposit As Double, Optional isPosted As Boolean = False) As Boolean Implements ISaleObjectKMBridge.AddTransactionForObjectKM
         Using depositForm As New FormWithInputForDepositField(deposit)
         depositForm.ShowDialog()
 
@@ -26,17 +26,17 @@ Public Class SaleObjectKmBridge : Implements ISaleObjectKMBridge
 
             Dim Details As String = infoText
             Dim incomeDetails As String = String.Empty
-            ' With infoText "Lot", id "5" and Sum "1000", Details becomes "Lot (5, 1000)". The
+            ' With infoText "Lot", id "5" and documentInfo "1000", Details becomes "Lot (5, 1000)". The
             ' transfer text keeps only the id, as " (5)".
-            If Not String.IsNullOrEmpty(id) OrElse Not String.IsNullOrEmpty(Sum) Then
+            If Not String.IsNullOrEmpty(id) OrElse Not String.IsNullOrEmpty(documentInfo) Then
                 Details &= " ("
                 If Not String.IsNullOrEmpty(id) Then
                     Details &= id
                     incomeDetails &= " (" & id & ")"
                 End If
 
-                If Not String.IsNullOrEmpty(Sum) Then
-                    Details &= ", " & Sum
+                If Not String.IsNullOrEmpty(documentInfo) Then
+                    Details &= ", " & documentInfo
                 End If
 
                 Details &= ")"
