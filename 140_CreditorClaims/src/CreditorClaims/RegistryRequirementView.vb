@@ -8,10 +8,10 @@ Namespace CreditorClaims
 ''' </summary>
 Public Class RegistryRequirementView
     Inherits ExtGridControl
-    Sub New(ByVal eEfrsbSetting As Boolean)
+    Sub New(ByVal showEfrsbList As Boolean)
         MyBase.New()
         IsShowInstruction = True
-        If eEfrsbSetting Then InitEfrsbList()
+        If showEfrsbList Then InitEfrsbList()
     End Sub
 #Region "ЕФРСБ"
 
@@ -20,8 +20,8 @@ Public Class RegistryRequirementView
     End Sub
 #End Region
 
-    Public Overrides Sub LoadInterface(ByVal dificationId As Boolean)
-        MyBase.LoadInterface(dificationId)
+    Public Overrides Sub LoadInterface(ByVal keepIdentification As Boolean)
+        MyBase.LoadInterface(keepIdentification)
 
         'здесь уже колонки сформированы
         For Each column As Xceed.Grid.Column In
@@ -32,7 +32,7 @@ Public Class RegistryRequirementView
             End If
         Next
 
-        ' The panel is visible only when the control was built with eEfrsbSetting.
+        ' The panel is visible only when the control was built with showEfrsbList.
         If pnlBodyBottom.Visible = True Then
             ' Clearing first stops repeated loads from adding the legend twice. The removed
             ' icons, labels and label fonts are disposed.
