@@ -30,8 +30,8 @@ Partial Public Class RegistryGridView
 
 #End Region ' Конструкторы и инициализация
 
-	Public Overrides Sub LoadInterface(dificationId As Boolean)
-		MyBase.LoadInterface(dificationId)
+	Public Overrides Sub LoadInterface(keepIdentification As Boolean)
+		MyBase.LoadInterface(keepIdentification)
 		' Runs after the base load so that anything the base places in the bottom panel is
 		' removed.
 		pnlBodyBottom.Controls.Clear()
