@@ -359,13 +359,13 @@ Namespace CreditorClaims
                 Alert.ShowErrorBox(ex)
                 Return
             End Try
-            Dim ueInfoText As ItemListDS.ItemListRow = CType(AMAState.CurrentRow, ItemListDS.ItemListRow)
+            Dim currentItem As ItemListDS.ItemListRow = CType(AMAState.CurrentRow, ItemListDS.ItemListRow)
 
             ' With no current row, the new item starts without a group.
-            If ueInfoText Is Nothing Then
+            If currentItem Is Nothing Then
                 EditItem(True, Guid.Empty, Guid.Empty)
             Else
-                EditItem(True, Guid.Empty, ueInfoText.group_id)
+                EditItem(True, Guid.Empty, currentItem.group_id)
             End If
         End Sub
 
@@ -430,8 +430,8 @@ Namespace CreditorClaims
             EditRow(AMAState.CurrentRow)
         End Sub
 
-        Public Sub EditRow(ByVal ueInfoText As System.Data.DataRow)
-            If ShowGroupEditor(AMAState.ManProcId, CType(AMAState.MainForm, Form), False, ueInfoText) Then
+        Public Sub EditRow(ByVal selectedRow As System.Data.DataRow)
+            If ShowGroupEditor(AMAState.ManProcId, CType(AMAState.MainForm, Form), False, selectedRow) Then
                 DoCommand("Refresh")
             End If
         End Sub
