@@ -79,13 +79,13 @@ Partial Friend Class SumView
    Public Sub SetContent(ByVal Text As String,
                          ByVal Sum As Decimal,
                          Optional ByVal Percent As Double = 0,
-                         Optional ByVal troller As DisplaySettings = Nothing)
+                         Optional ByVal viewSettings As DisplaySettings = Nothing)
       _sText = Text
       _cSum = Sum
       _dPercent = Percent
       ' Passing Nothing here does not clear fonts or visibility from an earlier call; see
       ' UpdateFont.
-      _ControlTroller = troller
+      _ControlTroller = viewSettings
       UpdateView()
    End Sub
 
