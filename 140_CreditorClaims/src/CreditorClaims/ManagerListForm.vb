@@ -25,14 +25,14 @@ Public Class ManagerListForm
     ''' <summary>
     ''' Passing True starts the NewManager command once the form has loaded.
     ''' </summary>
-    Public Sub New(Optional ByVal ueInfoText As Boolean = False)
+    Public Sub New(Optional ByVal createNewOnLoad As Boolean = False)
         MyBase.New()
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
 
         'Add any initialization after the InitializeComponent() call
-        MyClass._createNewOnLoad = ueInfoText
+        MyClass._createNewOnLoad = createNewOnLoad
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub
 
@@ -254,10 +254,10 @@ Public Class ManagerListForm
 
     End Sub
 
-    Private Sub SelectManager(ByVal dificationId As Guid)
+    Private Sub SelectManager(ByVal managerId As Guid)
         Dim row As Xceed.Grid.DataRow
         For Each row In Me.ManagerList.Grid.DataRows
-            If CType(CType(row.SourceObject, System.Data.DataRowView).Row, ManagerDS.ManagerRow).manager_id = dificationId Then
+            If CType(CType(row.SourceObject, System.Data.DataRowView).Row, ManagerDS.ManagerRow).manager_id = managerId Then
                 Me.ManagerList.Grid.CurrentRow = row
                 Me.ManagerList.Grid.SelectedRows.Clear()
                 Me.ManagerList.Grid.SelectedRows.Add(row)
