@@ -55,9 +55,9 @@ Public Class ItemOwnedByMortgageeEditor
 
 #Region "Form data load/save"
 
-    Public Sub LoadFromRow(ByVal eEfrsbSetting As ItemListRow)
-        txtPriceOwned.Text = StringDBValue(eEfrsbSetting, "owned_by_price", DBTypeEnum.Currency)
-        txtReasonOwned.Text = StringDBValue(eEfrsbSetting, "owned_by_reason", DBTypeEnum.String)
+    Public Sub LoadFromRow(ByVal itemRow As ItemListRow)
+        txtPriceOwned.Text = StringDBValue(itemRow, "owned_by_price", DBTypeEnum.Currency)
+        txtReasonOwned.Text = StringDBValue(itemRow, "owned_by_reason", DBTypeEnum.String)
     End Sub
 
 #End Region
