@@ -2,15 +2,15 @@ Namespace CreditorClaims
 Public Class BuildingImportDialog
 
     ''' <summary>
-    ''' Sum is the default wording shown on load and restored by the button.
+    ''' defaultReason is the default wording shown on load and restored by the button.
     ''' </summary>
-    Public Sub New(Sum As String)
+    Public Sub New(defaultReason As String)
 
         ' Этот вызов является обязательным.
         InitializeComponent()
 
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        ClaimReasonDefault = Sum
+        ClaimReasonDefault = defaultReason
 
     End Sub
 
