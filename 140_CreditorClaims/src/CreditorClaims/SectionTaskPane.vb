@@ -163,7 +163,7 @@ Partial Public Class SectionTaskPane
 			End Get
 		End Property
 		
-		Protected Overrides Function CalculateSize(ByVal troller As System.Drawing.Graphics, ByVal Font As System.Drawing.Font, ByVal format As System.Drawing.StringFormat) As System.Drawing.Size
+		Protected Overrides Function CalculateSize(ByVal graphics As System.Drawing.Graphics, ByVal Font As System.Drawing.Font, ByVal format As System.Drawing.StringFormat) As System.Drawing.Size
 			' Fixed 10x8 size. FitWidthToLayout lets the layout stretch the width.
 			Return New Size(10, 8)
 		End Function

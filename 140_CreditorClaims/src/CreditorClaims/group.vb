@@ -289,8 +289,8 @@ Public Class SectionMarkTool
 	Inherits Xceed.SmartUI.Controls.ToolBar.Tool
 	Public Sub New()
 	End Sub
-	Protected Overrides Function CalculateSize(ByVal troller As System.Drawing.Graphics, ByVal Font As System.Drawing.Font, ByVal format As System.Drawing.StringFormat) As System.Drawing.Size
-		Dim size As System.Drawing.Size = MyBase.CalculateSize(troller, Font, format)
+	Protected Overrides Function CalculateSize(ByVal graphics As System.Drawing.Graphics, ByVal Font As System.Drawing.Font, ByVal format As System.Drawing.StringFormat) As System.Drawing.Size
+		Dim size As System.Drawing.Size = MyBase.CalculateSize(graphics, Font, format)
 		If Font.Bold Then
 			Dim delta As Int32 = (size.Width - MyBase.ImageSize.Width)
 			' Bold text is narrowed by a tenth of its non-image width, then 12 px are added for
