@@ -27,14 +27,14 @@ Public Class StatedClaimForm
 
     End Sub
 
-    Public Sub New(ByRef ueInfoText As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow)
+    Public Sub New(ByRef claim As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow)
 
         ' Этот вызов является обязательным для конструктора форм Windows Forms.
         InitializeComponent()
 
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
 
-        Me.claimRow = ueInfoText
+        Me.claimRow = claim
 
     End Sub
 
