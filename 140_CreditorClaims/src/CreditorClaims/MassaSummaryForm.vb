@@ -14,11 +14,11 @@ Public Class MassaSummaryForm
     End Get
   End Property
 
-  Public Sub New(ByVal dificationId As Guid)
+  Public Sub New(ByVal manProcId As Guid)
     InitializeComponent()
     ' Set this before InitToolbar and SetToolbarImages: the first View access, in
     ' SetToolbarImages, builds the view from this id and keeps it.
-    _dificationId = dificationId
+    _dificationId = manProcId
     InitToolbar()
     SetToolbarImages()
     Analytics.GoogleAnalytics.Instance().SendScreen(Text)
