@@ -22,11 +22,11 @@ Namespace CreditorClaims
         Protected SourceId As Guid
         Protected ModificationId As Guid
 
-        Public Sub New(subjectGuid As Guid, caseGuid As Guid, sourceGuid As Guid, dificationId As Guid)
+        Public Sub New(subjectGuid As Guid, caseGuid As Guid, sourceGuid As Guid, modificationGuid As Guid)
             SubjectId = subjectGuid
             CaseId = caseGuid
             SourceId = sourceGuid
-            ModificationId = dificationId
+            ModificationId = modificationGuid
         End Sub
 
         Public Shared Property Number As Guid
