@@ -51,13 +51,13 @@ Public Class DebtorAccountForm
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Text)
     End Sub
 
-    Public Sub New(ByVal dificationId As Guid)
+    Public Sub New(ByVal procedureId As Guid)
         Me.New()
         ' Only this constructor switches to DPI scaling; the parameterless one keeps the
         ' designer's Inherit mode.
         Me.AutoScaleDimensions = New System.Drawing.SizeF(96.0!, 96.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
-        _procedureId = dificationId
+        _procedureId = procedureId
         ' At least one manager-procedure row must exist for the id, otherwise Item(0) throws.
         _manager = BO.ManagerProcedureBO.GetByManProcId(_procedureId).ManagerProcedure.Item(0)
         _debtorId = _manager.deptor_id
