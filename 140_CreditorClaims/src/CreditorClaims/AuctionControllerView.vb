@@ -145,8 +145,8 @@ Public Class AuctionContentView
 
     End Sub
 
-    Public Sub ajax(troller As Object) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.ajax
-        Dim ajaxHelper As New OBVEVO.SharpUtils.AuctionAjaxHelper(Me._browser, troller)
+    Public Sub ajax(options As Object) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.ajax
+        Dim ajaxHelper As New OBVEVO.SharpUtils.AuctionAjaxHelper(Me._browser, options)
     End Sub
 
     Public Sub messageToEfrsb(messageJson As String) Implements OBVEVO.WebForms.Interfaces.BrowsersExternal.Auction.IAuctionExternal.messageToEfrsb
