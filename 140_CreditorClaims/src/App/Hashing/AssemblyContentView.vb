@@ -396,9 +396,9 @@ Namespace App.Hashing
 
         End Sub
 
-        Public Sub GenerateNotifyPackage(val As String, eEfrsbSetting As Boolean) Implements IExternalDocuments.GenerateNotifyPackage
+        Public Sub GenerateNotifyPackage(val As String, printPack As Boolean) Implements IExternalDocuments.GenerateNotifyPackage
             Log.Warn("AssemblyContentView - начали IAssembly.GenerateNotifyPackage")
-            AssemblyController.GenerateAssemblyDocuments(val, eEfrsbSetting)
+            AssemblyController.GenerateAssemblyDocuments(val, printPack)
         End Sub
 
         Public Sub CommandNotImplemented(IsCWorkerAssembly As Boolean, IsDevelopers As Boolean) Implements IExternalDocuments.CommandNotImplemented
@@ -787,9 +787,9 @@ Namespace App.Hashing
             AssemblyController.ShowProcedureDialog()
         End Sub
 
-        Public Function GetHolidaysByDate(val As Integer, eEfrsbSetting As Integer) As String Implements IAssembly.GetHolidaysByDate
+        Public Function GetHolidaysByDate(val As Integer, month As Integer) As String Implements IAssembly.GetHolidaysByDate
             Log.Warn("AssemblyContentView - начали IAssembly.GetHolidaysByDate")
-            Return AssemblyController.GetHolidaysByDate(val, eEfrsbSetting)
+            Return AssemblyController.GetHolidaysByDate(val, month)
         End Function
 
         Public Sub UpdateMemberInfo(val As String) Implements IAssembly.UpdateMemberInfo
