@@ -1,7 +1,7 @@
 Namespace Accounting
 Friend Module NumberFormatter
-    Public Function FormatAmount(Sum As Decimal) As String
-        Return String.Format("{0:N2}", Sum)
+    Public Function FormatAmount(amount As Decimal) As String
+        Return String.Format("{0:N2}", amount)
     End Function
 
     Public Function FormatPercent(i As Double) As String

@@ -199,8 +199,8 @@ Partial Public Class ClaimsPanelBottom
     ''' <summary>
     ''' If Clipboard.SetText throws, SumCopied is not raised.
     ''' </summary>
-    Private Sub CopySum(Sum As Double)
-        Clipboard.SetText(Sum.ToString("N2"))
+    Private Sub CopySum(amount As Double)
+        Clipboard.SetText(amount.ToString("N2"))
         RaiseEvent SumCopied()
     End Sub
 
