@@ -18,22 +18,22 @@ namespace OBVEVO.DataExchange.Exceptions
         /// Status and body are stored as given; the body may be null or empty.
         /// </summary>
         public BadResponseException(string text,
-            HttpStatusCode s,
-            string b)
+            HttpStatusCode statusCode,
+            string responseBody)
             : base(text)
         {
-            status = s;
-            responce_body = b;
+            status = statusCode;
+            responce_body = responseBody;
         }
 
         /// <summary>
         /// Same as the other constructor, but keeps the underlying exception as InnerException.
         /// </summary>
-        public BadResponseException(string text, HttpStatusCode s, string b, Exception e)
+        public BadResponseException(string text, HttpStatusCode statusCode, string responseBody, Exception e)
             : base(text, e)
         {
-            status = s;
-            responce_body = b;
+            status = statusCode;
+            responce_body = responseBody;
         }
     }
 }
