@@ -235,14 +235,14 @@ namespace App.DebtorContacts
         /// Copies address, revision and prefix from the external models onto local courts with the
         /// same tax number, then saves all changes at once.
         /// </summary>
-        public void MergeCourtModels(System.Collections.Generic.IEnumerable<Court> g)
+        public void MergeCourtModels(System.Collections.Generic.IEnumerable<Court> courtModels)
         {    
             foreach (CourtDS.CourtRow courtRow in _courts.Court)
             {
-                // Picks the first model with a matching INN; duplicates beyond it are ignored. g
-                // is scanned once per court, so it should be a materialised list, not a one-shot
-                // sequence.
-                var model = g.FirstOrDefault(c => c.INN == courtRow.inn);
+                // Picks the first model with a matching INN; duplicates beyond it are ignored.
+                // courtModels is scanned once per court, so it should be a materialised list, not a
+                // one-shot sequence.
+                var model = courtModels.FirstOrDefault(c => c.INN == courtRow.inn);
                 if (model != null)
                 {
                     courtRow.a_address = model.Address;
