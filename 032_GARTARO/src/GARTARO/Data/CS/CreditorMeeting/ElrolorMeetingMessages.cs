@@ -213,10 +213,10 @@ namespace GARTARO.Data.CS.CreditorMeeting
         /// Builds one line per agenda question in the form "number title", for example "3 Election
         /// of the committee". A meeting with no questions yields an empty string.
         /// </summary>
-        private static string GetNewAgendaText(AssemblyAdapter g)
+        private static string GetNewAgendaText(AssemblyAdapter assembly)
         {
             var nag = new StringBuilder();
-            foreach (var item in g.Вопросы)
+            foreach (var item in assembly.Вопросы)
             {
                 nag.AppendLine(item.номерВсписке + " " + item.названиеВопроса);
             }
