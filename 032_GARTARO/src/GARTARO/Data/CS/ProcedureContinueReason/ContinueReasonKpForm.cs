@@ -104,7 +104,7 @@ namespace GARTARO.Data.CS.ProcedureContinueReason {
 
         protected override void SubGroupCheckedChanged(object sender,EventArgs e) => base.SubGroupCheckedChanged(sender, e);
 
-        private bool CheckNotClearGroup(CheckBox g) => g != cbNotFinishedKMActivites && g != cbNotFinishedSaleProperty && g.Checked;
+        private bool CheckNotClearGroup(CheckBox checkBox) => checkBox != cbNotFinishedKMActivites && checkBox != cbNotFinishedSaleProperty && checkBox.Checked;
 
         private void cbCustomReason_CheckedChanged(object sender, EventArgs e) {
             // The text box is editable only while the custom option is ticked. The flag is then
