@@ -17,13 +17,13 @@ namespace BankStatementImport
         /// Возвращает наименование подгруппы по объекту залогового имущества и его группы
         /// </summary>
         /// <param name="item">Объект залогового имущества</param>
-        /// <param name="g">Группа залогового имущества</param>
+        /// <param name="group">Группа залогового имущества</param>
         /// <returns>Наименование подгруппы</returns>
-        internal static string GetSubgroupName(PersonalPropertyItem item, PersonalPropertyGroup g)
+        internal static string GetSubgroupName(PersonalPropertyItem item, PersonalPropertyGroup group)
         {
             // A null group yields an empty name before ItemInfo is parsed, so an item with no
             // group never reaches the JSON step.
-            if (g == null)
+            if (group == null)
             {
                 return string.Empty;
             }
@@ -47,7 +47,7 @@ namespace BankStatementImport
 
                 // Group titles are matched exactly and case-sensitively; renaming a group title
                 // elsewhere silently sends it to the default branch and an empty name.
-                switch (g.Title)
+                switch (group.Title)
                 {
                     case "Недвижимое имущество":
                         return GetRealEstateSubGroupTitle(h);
@@ -227,9 +227,9 @@ namespace BankStatementImport
         /// Возвращает тип подгруппы по объекту залогового имущества и его группы
         /// </summary>
         /// <param name="item">Объект залогового имущества</param>
-        /// <param name="g">Группа залогового имущества</param>
+        /// <param name="group">Группа залогового имущества</param>
         /// <returns>Тип подгруппы</returns>
-        internal static int GetSubgroupType(PersonalPropertyItem item, PersonalPropertyGroup g)
+        internal static int GetSubgroupType(PersonalPropertyItem item, PersonalPropertyGroup group)
         {
             // This must stay consistent with GetSubgroupName: cash reads "vid", other groups read
             // "type". Every failure, including a null group, becomes 0.
@@ -239,7 +239,7 @@ namespace BankStatementImport
 
                 // Unlike GetSubgroupName, a null group is not checked first; it throws here and is
                 // caught, returning 0.
-                if (g.Title == "Денежные средства")
+                if (group.Title == "Денежные средства")
                 {
                     if (i.ContainsKey("vid"))
                     {
