@@ -503,24 +503,24 @@ WHERE manproc_id = @manproc_id";
         /// <summary>
         /// сравнить кредитора из сообщения ЕФРСБ с требованием в РТК
         /// </summary>
-        private bool CompareCreditors(Participant creditor, CreditorClaimRow2 c)
+        private bool CompareCreditors(Participant creditor, CreditorClaimRow2 claim)
         {
             // Identifiers are tried in order: INN, OGRN, then OGRNIP against the same OGRN field.
             // Empty values in the notice never count as a match.
-            if (!String.IsNullOrEmpty(creditor.Inn) && creditor.Inn == c.CreditorINN)
+            if (!String.IsNullOrEmpty(creditor.Inn) && creditor.Inn == claim.CreditorINN)
                 return true;
-            if (!String.IsNullOrEmpty(creditor.Ogrn) && creditor.Ogrn == c.CreditorOGRN)
+            if (!String.IsNullOrEmpty(creditor.Ogrn) && creditor.Ogrn == claim.CreditorOGRN)
                 return true;
-            if (!String.IsNullOrEmpty(creditor.Ogrnip) && creditor.Ogrnip == c.CreditorOGRN)
+            if (!String.IsNullOrEmpty(creditor.Ogrnip) && creditor.Ogrnip == claim.CreditorOGRN)
                 return true;
 
             // The name is the last resort and applies only to persons. It is an exact,
             // case-sensitive match on the string formed the same way as in LoadClaims.
-            if (creditor.Fio != null && c.IsPerson)
+            if (creditor.Fio != null && claim.IsPerson)
             {
                 var fio = creditor.Fio;
                 string fioStr = ParseName(fio.LastName, fio.FirstName, fio.MiddleName);
-                if (fioStr == c.CreditorName)
+                if (fioStr == claim.CreditorName)
                     return true;
             }
 
