@@ -2,24 +2,24 @@ Imports OBVEVO
 
 Namespace CreditorClaims
 Partial Public Class AccountTransactionImportForm
-    Private _dificationId As Guid
+    Private _manProcId As Guid
 
     Public Sub New(ByVal manProcId As Guid)
         ' Этот вызов является обязательным для конструктора форм Windows Form.
         InitializeComponent()
         ' Добавьте все инициализирующие действия после вызова InitializeComponent().
-        _dificationId = manProcId
+        _manProcId = manProcId
         OBVEVO.Analytics.GoogleAnalytics.Instance().SendScreen(Me.Text)
     End Sub
 
 #Region "ComboBox-events"
     Private Sub FormAccountTransactionImport1C_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Fill AMA / Bank account
-        DataUtils.FillAccountCombo(ComboBoxAccountAMA, _dificationId)
-        DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(ComboBoxAccountAMA, _dificationId, GARTARO.Domain.AccountingGroupsEnum.NotDefined)
+        DataUtils.FillAccountCombo(ComboBoxAccountAMA, _manProcId)
+        DataUtils.ExcludeAccountComboItemsByDeptorAccountGroups(ComboBoxAccountAMA, _manProcId, GARTARO.Domain.AccountingGroupsEnum.NotDefined)
 
         ' Assumes the procedure id returns at least one row; an empty result fails here.
-        Dim managerProcedureRow As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_dificationId).ManagerProcedure(0)
+        Dim managerProcedureRow As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow = OBVEVO.Data.BO.ManagerProcedureBO.GetByManProcId(_manProcId).ManagerProcedure(0)
         DataUtils.FillDeptorAccountCombo(ComboBoxBankAccount, True, managerProcedureRow.deptor_id, Guid.Empty)
 
         ' Handlers fire only on change, so OK starts disabled until the required fields are
