@@ -9,7 +9,7 @@ Public Class MassaSummaryForm
   Private Overloads ReadOnly Property View As AssetsView
     Get
       ' Built once on first use and then reused, so the toolbar and the table share one view.
-      If _view Is Nothing Then _view = New AssetsView(_dificationId, _webBrowser)
+      If _view Is Nothing Then _view = New AssetsView(_manProcId, _webBrowser)
       Return _view
     End Get
   End Property
@@ -18,7 +18,7 @@ Public Class MassaSummaryForm
     InitializeComponent()
     ' Set this before InitToolbar and SetToolbarImages: the first View access, in
     ' SetToolbarImages, builds the view from this id and keeps it.
-    _dificationId = manProcId
+    _manProcId = manProcId
     InitToolbar()
     SetToolbarImages()
     Analytics.GoogleAnalytics.Instance().SendScreen(Text)
@@ -29,7 +29,7 @@ Public Class MassaSummaryForm
   End Sub
 
   Private _view As AssetsView
-  Private _dificationId As Guid
+  Private _manProcId As Guid
 
   Private Sub InitToolbar()
     pnlBody.SuspendLayout()
