@@ -13,7 +13,7 @@ Imports OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization
 
 Namespace CreditorClaims
 Public Class NewVehicleDialog
-    Private controlDificationId As Guid = Guid.Empty
+    Private _manProcId As Guid = Guid.Empty
     Private amaSection As OBVEVO.UI.AMASection
     Private amaController As OBVEVO.UIBase.IController
 
@@ -26,7 +26,7 @@ Public Class NewVehicleDialog
         Me.New()
         AutoScaleDimensions = New SizeF(96.0!, 96.0!)
         AutoScaleMode = Windows.Forms.AutoScaleMode.Dpi
-        controlDificationId = manProcId
+        _manProcId = manProcId
     End Sub
     Private ReadOnly Property AMAState() As WorkspaceState
         Get
@@ -51,7 +51,7 @@ Public Class NewVehicleDialog
         If (AMAState.IsPhysicalDeptor = False) Then
             ' Suggests the next free item number, e.g. a last number of 12 gives 13. Private
             ' debtors get no number, so the field is hidden for them.
-            txtVehicleNumber.Text = CStr(ItemListBO.GetLastNumber(controlDificationId, Nothing) + 1)
+            txtVehicleNumber.Text = CStr(ItemListBO.GetLastNumber(_manProcId, Nothing) + 1)
             txtVehicleNumber.Select()
         Else
             txtVehicleNumber.Visible = False
@@ -104,13 +104,13 @@ Public Class NewVehicleDialog
         Dim ds As ItemListDS = New ItemListDS
         Dim dr As ItemListDS.ItemListRow = BO.ItemListBO.NewItemListRow(ds)
 
-        dr.manproc_id = controlDificationId
+        dr.manproc_id = _manProcId
         dr.group_id = Guid.Empty
         ' The row is added to the table first. The SetDbValue calls below then write the stored
         ' values, including the vehicle group id in place of the empty one.
         ds.ItemList.AddItemListRow(dr)
 
-        DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(controlDificationId), DBCommon.DBTypeEnum.Guid)
+        DBCommon.SetDbValue(dr, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
         DBCommon.SetDbValue(dr, "group_id", Util.FormatGuid(groupId), DBCommon.DBTypeEnum.Guid)
 
         DBCommon.SetDbValue(dr, "item_number", txtVehicleNumber.Text, DBCommon.DBTypeEnum.String)
@@ -211,7 +211,7 @@ Public Class NewVehicleDialog
 
         Cursor = Cursors.WaitCursor
 
-        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
+        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
         Dim deptor As DeptorDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
 
         If DeptorBO.IsPhysical(deptor.Deptor(0)) Then
@@ -219,7 +219,7 @@ Public Class NewVehicleDialog
             Dim PropertyItem As MovableItem = CreateMovableItem()
 
             Dim controller As IPersonalPropertyController = New PersonalPropertyController(DB.g_Connection, Nothing)
-            controller.CreateMovableObject(controlDificationId, PropertyItem)
+            controller.CreateMovableObject(_manProcId, PropertyItem)
 
             Alert.Info(Me, "Объекты были добавлены в группу ""Транспортные средства"" раздела ""Конкурсная масса - Имущество гражданина""")
 
@@ -244,7 +244,7 @@ Public Class NewVehicleDialog
 
     Private Sub btnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnContinue.Click
 
-        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(controlDificationId)
+        Dim manproc As ManagerProcedureDS = ManagerProcedureBO.GetByManProcId(_manProcId)
         Dim deptor As DeptorDS = DeptorBO.GetById(manproc.ManagerProcedure(0).deptor_id)
 
         ' The branch depends on the debtor record loaded from the database. It does not use
@@ -253,7 +253,7 @@ Public Class NewVehicleDialog
             Dim PropertyItem As MovableItem = CreateMovableItem()
 
             Dim controller As IPersonalPropertyController = New PersonalPropertyController(DB.g_Connection, Nothing)
-            controller.CreateMovableObject(controlDificationId, PropertyItem)
+            controller.CreateMovableObject(_manProcId, PropertyItem)
 
 
         Else
@@ -281,7 +281,7 @@ Public Class NewVehicleDialog
 
         ' Refills the number after the save, so it follows the item just stored.
         If (AMAState.IsPhysicalDeptor = False) Then
-            txtVehicleNumber.Text = CStr(ItemListBO.GetLastNumber(controlDificationId, Nothing) + 1)
+            txtVehicleNumber.Text = CStr(ItemListBO.GetLastNumber(_manProcId, Nothing) + 1)
             txtVehicleNumber.Select()
         End If
 
