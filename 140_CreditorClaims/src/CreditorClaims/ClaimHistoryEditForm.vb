@@ -13,7 +13,7 @@ Public Class ClaimHistoryEditForm
     Private Shared log As log4net.ILog = log4net.LogManager.GetLogger(GetType(ClaimHistoryEditForm))
 
     Private _historyId As Guid = Guid.Empty
-    Private _dificationId As Guid = Guid.Empty
+    Private _historyRowId As Guid = Guid.Empty
     Private _groupClaimsId As Guid = Guid.Empty
     Private _lstClaim As List(Of CreditorRegistryDS.CreditorClaimRow)
     Private _lstHist As New List(Of CreditorRegistryDS.CreditorClaimHistoryRow)
@@ -44,7 +44,7 @@ Public Class ClaimHistoryEditForm
                    ByVal ds As AccountDS, ByVal manProcId As Guid, Optional ByVal groupClaimsId As Guid = Nothing)
         Me.New()
 
-        _dificationId = historyRowId
+        _historyRowId = historyRowId
         ' Despite the field name, this holds the claim id. It becomes claim_id of new rows and is
         ' the key for the claim and history lookups.
         _historyId = claimId
@@ -76,13 +76,13 @@ Public Class ClaimHistoryEditForm
     Public ReadOnly Property IsNew() As Boolean
         Get
             ' New rows have no history id until Create returns one.
-            Return _dificationId = Guid.Empty
+            Return _historyRowId = Guid.Empty
         End Get
     End Property
 
     Public ReadOnly Property HistoryId() As Guid
         Get
-            Return _dificationId
+            Return _historyRowId
         End Get
     End Property
 
@@ -165,8 +165,8 @@ Public Class ClaimHistoryEditForm
             ' more than once per load would duplicate rows.
             txtNumberLineNext_TextChanged()
         Else
-            CreditorClaimHistoryBO.GetById(_dificationId, _CreditorRegistryDSNew, Nothing)
-            CreditorClaimHistoryBO.GetById(_dificationId, _CreditorRegistryDSOld, Nothing)
+            CreditorClaimHistoryBO.GetById(_historyRowId, _CreditorRegistryDSNew, Nothing)
+            CreditorClaimHistoryBO.GetById(_historyRowId, _CreditorRegistryDSOld, Nothing)
             Dim itemHist As CreditorRegistryDS.CreditorClaimHistoryRow = _CreditorRegistryDSNew.CreditorClaimHistory(0)
 
             ' Only a current entry (its own root) loads the history list. For archived change
@@ -554,7 +554,7 @@ Public Class ClaimHistoryEditForm
 
             If IsNew Then
                 ' After this, HistoryId returns the new row's id.
-                _dificationId = CreditorClaimHistoryBO.Create(_CreditorRegistryDSNew, Nothing)
+                _historyRowId = CreditorClaimHistoryBO.Create(_CreditorRegistryDSNew, Nothing)
 
                 ' The expense row is only added to the caller's dataset. This form makes no save
                 ' call for it.
