@@ -16,7 +16,7 @@ Partial Public Class ClaimQueueForm
     Private elmBindingSelectCurQueue As New Integration.ElementHost
     Private fCurClaimQueueCtrl As OBVEVO.UI.FormSelectCurClaimQueueUI
     Private eApplicationHandleCredClaims As Guid
-    Private eEfrsbSetting As Boolean
+    Private _isPhysicalDeptor As Boolean
     Private eAMABaseController As MainController = OBVEVO.UIBase.AMABaseController.Instance
     Public ReadOnly Property AMAState As WorkspaceState
         Get
@@ -31,12 +31,12 @@ Partial Public Class ClaimQueueForm
         Me.AutoScaleDimensions = New System.Drawing.SizeF(336.0!, 336.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         eApplicationHandleCredClaims = manProcId
-        Me.eEfrsbSetting = isPhysicalDeptor
+        Me._isPhysicalDeptor = isPhysicalDeptor
     End Sub
 
     Private Sub Init()
 
-        fCurClaimQueueCtrl = New OBVEVO.UI.FormSelectCurClaimQueueUI(eEfrsbSetting)
+        fCurClaimQueueCtrl = New OBVEVO.UI.FormSelectCurClaimQueueUI(_isPhysicalDeptor)
         AddHandler fCurClaimQueueCtrl.Close, AddressOf Me.Close
         AddHandler fCurClaimQueueCtrl.RegisterClaim, AddressOf Me.RegisterClaim
         elmBindingSelectCurQueue.Child = fCurClaimQueueCtrl
@@ -44,15 +44,15 @@ Partial Public Class ClaimQueueForm
 
         Me.Controls.Clear()
         Me.Controls.Add(elmBindingSelectCurQueue)
-        If eEfrsbSetting Then
+        If _isPhysicalDeptor Then
             Me.ClientSize = New System.Drawing.Size(253, 118)
         End If
         Me.AutoScaleDimensions = New System.Drawing.SizeF(336.0!, 336.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
         ' 336 / 96 gives 3.5, so 251 x 135 becomes 878.5 x 472.5 before rounding to whole pixels.
         eFactor = Me.AutoScaleDimensions.Height / 96
-        Dim w As Integer = IIf(eEfrsbSetting, 253, 251)
-        Dim h As Integer = IIf(eEfrsbSetting, 118, 135)
+        Dim w As Integer = IIf(_isPhysicalDeptor, 253, 251)
+        Dim h As Integer = IIf(_isPhysicalDeptor, 118, 135)
         Me.ClientSize = New System.Drawing.Size(w * eFactor, h * eFactor)
 
     End Sub
