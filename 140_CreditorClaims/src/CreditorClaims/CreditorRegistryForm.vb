@@ -20,7 +20,7 @@ Public Class CreditorRegistryForm
     Private _seedIncluded As Boolean
     Private _isSubsidiary As Boolean
     Private _lastMovedDate As Date = Date.MaxValue
-    Private _cal_group_title As String = String.Empty
+    Private _numberLine As String = String.Empty
 #End Region
 
     Private ManagerProcedure As OBVEVO.Data.ManagerProcedureDS.ManagerProcedureRow
@@ -52,7 +52,7 @@ Public Class CreditorRegistryForm
         _manprocContactID = manproc_contact_id
         _SumID = queue
         _ByID = [by]
-        _cal_group_title = numberLine
+        _numberLine = numberLine
 
 
         ' Assumes the procedure exists. An empty result fails here, before InitializeComponent.
@@ -124,7 +124,7 @@ Public Class CreditorRegistryForm
             ' rebuilds through EditNote already includes the date.
             mtbSaveChangedDate.Text = DateTime.Now.ToShortDateString()
             txtNumberLineNext.Text = OBVEVO.Data.BO.CreditorRegistryBO.GetNextNumberLine(row.manproc_id, _SumID, _ByID, Guid.Empty, Nothing).ToString
-            txtNumberLine.Text = _cal_group_title.ToString
+            txtNumberLine.Text = _numberLine.ToString
         Else
             mtbDateIn.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "date_in", OBVEVO.Data.DBCommon.DBTypeEnum.Date)
             mtbSaveChangedDate.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "save_changed_date", OBVEVO.Data.DBCommon.DBTypeEnum.Date)
@@ -387,7 +387,7 @@ Public Class CreditorRegistryForm
         txtQueue.Text = OBVEVO.Common.StringUtils.CreditorQueueName2(table(0).queue, table(0).part, OBVEVO.Data.BO.DeptorBO.IsBuilder(ManagerProcedure.deptor_id, Nothing), OBVEVO.Domain.Declension.Padezh.Nominative)
         txtCreditor.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "_name", OBVEVO.Data.DBCommon.DBTypeEnum.String)
         ' The entry number is shown from the caller's group title, not from the row.
-        txtNumberLine.Text = _cal_group_title.ToString()
+        txtNumberLine.Text = _numberLine.ToString()
         txtCreditorNo.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "creditor_no", OBVEVO.Data.DBCommon.DBTypeEnum.String)
         mtbDateIn.Text = OBVEVO.Data.DBCommon.StringDBValue(row, "date_in", OBVEVO.Data.DBCommon.DBTypeEnum.Date)
         Dim strings As IList(Of String) = OBVEVO.Data.BO.CreditorBO.GetCreditorInfo(row)
