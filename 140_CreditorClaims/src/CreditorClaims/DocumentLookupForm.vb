@@ -42,12 +42,12 @@ Partial Public Class DocumentLookupForm
         Me.New()
         mParentActionID = actionID
         mDesignationId = mode
-        mEfrsbSetting = anchorControl
+        mAnchorControl = anchorControl
     End Sub
 
     Private mParentActionID As System.Guid
     Private mDesignationId As TemplateListControl.DocumentMode = TemplateListControl.DocumentMode.DocumentAdd
-    Private mEfrsbSetting As System.Windows.Forms.Control
+    Private mAnchorControl As System.Windows.Forms.Control
     Private Sub fmTemplateLookupForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' The size must be set before positioning, because SetLocation reads Height, Right and
@@ -62,7 +62,7 @@ Partial Public Class DocumentLookupForm
     ''' Задает положение окна
     ''' </summary>
     Private Sub SetLocation()
-        If mEfrsbSetting Is Nothing Then
+        If mAnchorControl Is Nothing Then
             Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Else
             Select Case mDesignationId
@@ -70,11 +70,11 @@ Partial Public Class DocumentLookupForm
                     ' The anchor is two control-heights right of the control's left edge, at its
                     ' bottom; the form's bottom edge is aligned to that point, so the form opens
                     ' above it. Example: height 24 gives offset (48, 24).
-                    Dim locationPoint As System.Drawing.Point = mEfrsbSetting.PointToScreen(New System.Drawing.Point(mEfrsbSetting.Height * 2, mEfrsbSetting.Height))
+                    Dim locationPoint As System.Drawing.Point = mAnchorControl.PointToScreen(New System.Drawing.Point(mAnchorControl.Height * 2, mAnchorControl.Height))
 
                     Me.DesktopLocation = New System.Drawing.Point(locationPoint.X, locationPoint.Y - Me.Height)
                 Case TemplateListControl.DocumentMode.DocumentOpen, TemplateListControl.DocumentMode.DocumentOpenBuilder
-                    Me.DesktopLocation = mEfrsbSetting.PointToScreen(New System.Drawing.Point(300, 0))
+                    Me.DesktopLocation = mAnchorControl.PointToScreen(New System.Drawing.Point(300, 0))
             End Select
         End If
         ' The form shrinks into the remaining width. Windows Forms keeps the width at MinimumSize,
