@@ -5,10 +5,10 @@ Namespace CreditorClaims
 Public Class TransferWarningForm
 
     Private _Type As ReportWarningDialogs.WarningKind
-    Private _eEfrsbSetting As Boolean
+    Private _showSettingsLink As Boolean
 
     ''' <summary>
-    ''' With this constructor _eEfrsbSetting stays False, so the settings link is hidden.
+    ''' With this constructor _showSettingsLink stays False, so the settings link is hidden.
     ''' </summary>
     Public Sub New()
         InitializeComponent()
@@ -16,7 +16,7 @@ Public Class TransferWarningForm
 
     Public Sub New(ByVal Type As ReportWarningDialogs.WarningKind, Optional ByVal showSettingsLink As Boolean = True)
         Me._Type = Type
-        Me._eEfrsbSetting = showSettingsLink
+        Me._showSettingsLink = showSettingsLink
         InitializeComponent()
     End Sub
     Private Sub ShowMessage()
@@ -48,7 +48,7 @@ Public Class TransferWarningForm
         ' The checkbox shows the inverse of the stored Show flag. For any other warning kind it
         ' starts unchecked.
         Me.cbDoNotShowAgain.Checked = DoNotShowAgain()
-        Me.linkFormProperties.Visible = _eEfrsbSetting
+        Me.linkFormProperties.Visible = _showSettingsLink
         Me.Text = Application.ProductName
 
         ' This replaces the designer text. For kinds other than Transfer and Saldo, the designer
