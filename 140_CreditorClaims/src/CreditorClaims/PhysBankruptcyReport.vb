@@ -54,7 +54,7 @@ Namespace CreditorClaims
 
         Private _owner As IWin32Window = Nothing
 
-        Private _sum As String
+        Private _paramsJson As String
 
         Public Sub New(manProcId As Guid, managerId As Guid, debtorId As Guid, userId As Guid, forComparison As Boolean, paramsJson As String, Optional owner As IWin32Window = Nothing)
             _manProcId = manProcId
@@ -62,7 +62,7 @@ Namespace CreditorClaims
             _debtorId = debtorId
             _dificationId = userId
             _forComparison = forComparison
-            _sum = paramsJson
+            _paramsJson = paramsJson
             _owner = owner
         End Sub
 
@@ -396,8 +396,8 @@ Namespace CreditorClaims
                     model.PersonData = personData
                 End If
 
-                If Not String.IsNullOrEmpty(_sum) Then
-                    Dim tester As DebtorPersonParamsFAModel = JsonConvert.DeserializeObject(Of DebtorPersonParamsFAModel)(_sum)
+                If Not String.IsNullOrEmpty(_paramsJson) Then
+                    Dim tester As DebtorPersonParamsFAModel = JsonConvert.DeserializeObject(Of DebtorPersonParamsFAModel)(_paramsJson)
 
                     model.PersonParamsFAData = tester
                 End If
