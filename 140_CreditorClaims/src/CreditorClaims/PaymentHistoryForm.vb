@@ -18,7 +18,7 @@ Public Class PaymentHistoryForm
     Private ReadOnly projectGroup As GARTARO.Domain.ProjectGroup
 
     Private ReadOnly manProcId As Guid
-    Private ReadOnly dificationId As Guid
+    Private ReadOnly _historyId As Guid
 
     Private ReadOnly CreditorRegistryDS As CreditorRegistryDS = New CreditorRegistryDS
 
@@ -34,8 +34,8 @@ Public Class PaymentHistoryForm
 
     Private ReadOnly Property IsNew() As Boolean
         Get
-            ' An omitted dificationId defaults to Guid.Empty, which means a new entry.
-            Return (Me.dificationId = Guid.Empty)
+            ' An omitted historyId defaults to Guid.Empty, which means a new entry.
+            Return (Me._historyId = Guid.Empty)
         End Get
     End Property
 
@@ -65,7 +65,7 @@ Public Class PaymentHistoryForm
     Public Sub New(ByVal registry As CreditorRegistryDS, ByVal manProcId As Guid, Optional ByVal historyId As Guid = Nothing)
         Me.New()
         Me.CreditorRegistryDS = registry
-        Me.dificationId = historyId
+        Me._historyId = historyId
         Me.manProcId = manProcId
 
         If OBVEVO.Common.Common.g_IsEnterprise Then
@@ -189,7 +189,7 @@ Public Class PaymentHistoryForm
             Me.rest = (Me.ClaimRow.claim_sum - sum)
             Me.CreditorRegistryDS.CreditorClaimHistory.AddCreditorClaimHistoryRow(Me.HistRow)
         Else
-            Me.historyRow = Me.CreditorRegistryDS.CreditorClaimHistory.FindByhist_id(Me.dificationId)
+            Me.historyRow = Me.CreditorRegistryDS.CreditorClaimHistory.FindByhist_id(Me._historyId)
             ' The sum already includes this row's own payment, so it is added back to give the
             ' limit for editing it. Example: a claim of 1000,00 with 300,00 paid, 100,00 of it
             ' this row, gives 800,00.
