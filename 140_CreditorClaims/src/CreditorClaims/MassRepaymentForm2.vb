@@ -12,7 +12,7 @@ Namespace CreditorClaims
         Private _controller As MainController
         Private ReadOnly _procId As Guid
         Private ReadOnly _procedureId As Guid
-        Private ReadOnly _dificationId As Guid
+        Private ReadOnly _debtorId As Guid
         Private ReadOnly _massPaymentBO As GARTARO.Data.CS.MassPaymentBO
 #End Region
 
@@ -34,12 +34,12 @@ Namespace CreditorClaims
 #Region "Конструкторы"
         Public Sub New(ByVal procId As Guid,
                        ByVal ProcedureID As Guid,
-                       ByVal DificationId As Guid)
+                       ByVal debtorId As Guid)
             InitializeComponent()
 
             Me._procId = procId
             Me._procedureId = ProcedureID
-            Me._dificationId = DificationId
+            Me._debtorId = debtorId
             ' The business object is created once per form, is bound to _procId and uses the
             ' shared connection.
             Me._massPaymentBO = New GARTARO.Data.CS.MassPaymentBO(OBVEVO.Data.DB.g_Connection, _procId)
@@ -215,10 +215,10 @@ Namespace CreditorClaims
         End Function
 
         Public Function GetAccountModel() As String Implements OBVEVO.WebForms.Interfaces.IMassPaymentExternal.GetAccountModel
-            Return Newtonsoft.Json.JsonConvert.SerializeObject(Addresses.MassPaymentAccounts.BuildAccountModel(_procId, Me._dificationId))
+            Return Newtonsoft.Json.JsonConvert.SerializeObject(Addresses.MassPaymentAccounts.BuildAccountModel(_procId, Me._debtorId))
         End Function
         Public Function OpenAddingAccountForm(isAddingBuilderInfo As Boolean) As String Implements OBVEVO.WebForms.Interfaces.IMassPaymentExternal.OpenAddingAccountForm
-            Return Addresses.MassPaymentAccounts.ShowDebtorAccountDialog(_procId, Me._dificationId, isAddingBuilderInfo)
+            Return Addresses.MassPaymentAccounts.ShowDebtorAccountDialog(_procId, Me._debtorId, isAddingBuilderInfo)
         End Function
 
 
