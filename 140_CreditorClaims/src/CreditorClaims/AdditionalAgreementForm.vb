@@ -35,11 +35,11 @@ Public Class AdditionalAgreementForm
     ''' only until btnOK_Click starts assigning. For a new entry the passed values serve only as
     ''' defaults, and a fresh object receives the result.
     ''' </summary>
-    Sub New(contractInfo As AdditionalContractInfo, efrsbSetting As Boolean, manProcId As Guid, contactId As Guid, contactName As String, registryManagerSpecialistDS As ManagerProcedureTeamDS, partType As Integer, numberGroupTitle As String, Optional showInfoText As Boolean = True)
+    Sub New(contractInfo As AdditionalContractInfo, createCurrentClaims As Boolean, manProcId As Guid, contactId As Guid, contactName As String, registryManagerSpecialistDS As ManagerProcedureTeamDS, partType As Integer, numberGroupTitle As String, Optional showInfoText As Boolean = True)
         InitializeComponent()
         cmbRegularity.DataSource = DBCommon.ContractRegularityNames()
         cmbPaymentType.DataSource = DBCommon.PaymentTypeNames()
-        _eEfrsbSetting = efrsbSetting
+        _createCurrentClaims = createCurrentClaims
         _manProcId = manProcId
         _contactId = contactId
         _contactName = contactName
@@ -98,7 +98,7 @@ Public Class AdditionalAgreementForm
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
         Try
-            If _showInfoText = False AndAlso _eEfrsbSetting = True Then
+            If _showInfoText = False AndAlso _createCurrentClaims = True Then
                 ' This comparison must run before the fields below are written, since _unzip may
                 ' be the same object as _editedContractInfo.
                 If Not _unzip.Amount = txtSalary.Text.Trim Then
@@ -132,7 +132,7 @@ Public Class AdditionalAgreementForm
 
             ' Claims are created only for a new entry with a fixed sum. With the setting off, the
             ' user is told to create the claim by hand.
-            If _eEfrsbSetting = True AndAlso cmbPaymentType.SelectedItem.ToString.Equals("Фиксированная сумма") AndAlso _showInfoText = True Then
+            If _createCurrentClaims = True AndAlso cmbPaymentType.SelectedItem.ToString.Equals("Фиксированная сумма") AndAlso _showInfoText = True Then
                 CreateCreditorClaim()
             ElseIf cmbPaymentType.SelectedItem.ToString.Equals("Фиксированная сумма") AndAlso _showInfoText = True Then
                 Alert.Info(Me, "Для данного соглашения необходимо вручную создать текущее требование в разделе """"Денежные операции"""".")
@@ -150,7 +150,7 @@ Public Class AdditionalAgreementForm
     ''' type. The selection is restored from _lastSelectedIndexPaymentType and a warning is shown.
     ''' </summary>
     Private Sub cmbPaymentType_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbPaymentType.SelectionChangeCommitted
-        If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
+        If _showInfoText = False AndAlso _createCurrentClaims = True AndAlso
             cmbPaymentType.SelectedIndex <> 0 AndAlso
             Not cmbPaymentType.Text.ToLower.Equals("фиксированная сумма") AndAlso
             _editedContractInfo.PaymentType.ToLower.Equals("фиксированная сумма") Then
@@ -170,7 +170,7 @@ Public Class AdditionalAgreementForm
     ''' which then finds it equal to _unzip and stops.
     ''' </summary>
     Private Sub mtbDateStart_TextChanged(sender As Object, e As EventArgs) Handles mtbDateStart.TextChanged
-        If _showInfoText = False AndAlso _eEfrsbSetting = True Then
+        If _showInfoText = False AndAlso _createCurrentClaims = True Then
             If Not mtbDateStart.Text = _unzip.DateStart AndAlso
                 cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
                 Alert.Warning(Me, "Данное изменение внести невозможно, при необходимости изменения срока действия, потребуется удалить запись дополнительного соглашения и создать повторно")
@@ -180,7 +180,7 @@ Public Class AdditionalAgreementForm
     End Sub
 
     Private Sub mtbDateFinish_TextChanged(sender As Object, e As EventArgs) Handles mtbDateFinish.TextChanged
-        If _showInfoText = False AndAlso _eEfrsbSetting = True Then
+        If _showInfoText = False AndAlso _createCurrentClaims = True Then
             If Not mtbDateFinish.Text = _unzip.DateFinish AndAlso
                 cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
                 Alert.Warning(Me, "Данное изменение внести невозможно, при необходимости изменения срока действия, потребуется удалить запись дополнительного соглашения и создать повторно")
@@ -194,7 +194,7 @@ Public Class AdditionalAgreementForm
     ''' because claims already exist for it.
     ''' </summary>
     Private Sub cmbRegularity_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbRegularity.SelectionChangeCommitted
-        If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
+        If _showInfoText = False AndAlso _createCurrentClaims = True AndAlso
             cmbRegularity.SelectedIndex <> 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
             cmbRegularity.SelectedIndex = _lastRegularityIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
@@ -204,7 +204,7 @@ Public Class AdditionalAgreementForm
     End Sub
 
     Private Sub cmbHolidayPay_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbHolidayPay.SelectionChangeCommitted
-        If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
+        If _showInfoText = False AndAlso _createCurrentClaims = True AndAlso
             cmbHolidayPay.SelectedIndex <> 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
             cmbHolidayPay.SelectedIndex = _lastHolidayPayIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
@@ -219,7 +219,7 @@ Public Class AdditionalAgreementForm
     End Sub
 
     Private Sub cmbInfoPayment_SelectionChangeCommitted(sender As Object, e As EventArgs) Handles cmbInfoPayment.SelectionChangeCommitted
-        If _showInfoText = False AndAlso _eEfrsbSetting = True AndAlso
+        If _showInfoText = False AndAlso _createCurrentClaims = True AndAlso
             Not cmbInfoPayment.SelectedIndex = 0 AndAlso cmbPaymentType.Text.ToLower().Equals("фиксированная сумма") Then
             cmbInfoPayment.SelectedIndex = _lastInfoPaymentIndex
             Alert.Warning(Me, "По соглашению созданы текущие требования, при необходимости изменения периодичности оплаты, потребуется удалить запись дополнительного соглашения и создать повторно")
@@ -239,7 +239,7 @@ Public Class AdditionalAgreementForm
     ''' Read by the caller after the dialog closes.
     ''' </summary>
     Public _editedContractInfo As AdditionalContractInfo = New AdditionalContractInfo
-    Private _eEfrsbSetting As Boolean
+    Private _createCurrentClaims As Boolean
     Private _manProcId As Guid = Guid.Empty
     Private _contactId As Guid = Guid.Empty
     Private _contactName As String = String.Empty
