@@ -93,14 +93,14 @@ Public Class MailPropertiesForm
                 ' files in its folder become pending attachments of the new row.
                 _mailId = _row.mail_id
             End If
-            ' Only types 3, 4 and 5 get a number. Any other type leaves nextNumber at 0, which is
+            ' Only MailAgreement, MailOrder and MailOther get a number. Any other type leaves nextNumber at 0, which is
             ' stored as the number.
             Select Case _mailType
-                Case 3
+                Case DBCommon.MailTypeEnum.MailAgreement
                     nextNumber = BO.Mail.MailAgreementBO.GetNextMailNumber(_manProcId)
-                Case 4
+                Case DBCommon.MailTypeEnum.MailOrder
                     nextNumber = BO.MailOrderBO.GetNextMailNumber(_manProcId)
-                Case 5
+                Case DBCommon.MailTypeEnum.MailOther
                     nextNumber = BO.MailOtherBO.GetNextMailNumber(_manProcId)
             End Select
             DBCommon.SetDbValue(_row, "manproc_id", Util.FormatGuid(_manProcId), DBCommon.DBTypeEnum.Guid)
@@ -140,7 +140,7 @@ Public Class MailPropertiesForm
         Select Case _mailType
 
             '   Договор
-            Case 3
+            Case DBCommon.MailTypeEnum.MailAgreement
                 Text = "Регистрация договора"
 
                 lblDogovorSumma.Visible = True
@@ -152,7 +152,7 @@ Public Class MailPropertiesForm
                 '
                 '   Приказ
                 '
-            Case 4
+            Case DBCommon.MailTypeEnum.MailOrder
                 Text = "Регистрация приказа"
 
                 linkRecipient.Visible = False
@@ -161,7 +161,7 @@ Public Class MailPropertiesForm
                 lblDocumentName.Text = "Наименование:"
 
                 AlignTop(lblSendDate, lblContact)
-                ' Types 4 and 5 hide the recipient row, so the date moves up into its place. This
+                ' MailOrder and MailOther hide the recipient row, so the date moves up into its place. This
                 ' reads linkRecipient.Top, so it must run before linkRecipient is moved below.
                 ' With the designer values the date label and box go to 67 and 64, and the picker
                 ' button to 66.
@@ -178,7 +178,7 @@ Public Class MailPropertiesForm
                 ' its old position.
                 linkRecipient.Top = 104
 
-            Case 5
+            Case DBCommon.MailTypeEnum.MailOther
                 Text = "Прочие документы"
 
                 linkRecipient.Visible = False
@@ -265,12 +265,12 @@ Public Class MailPropertiesForm
             ' open for that type.
             Case 6
                 Throw New Exception("Устарело")
-            Case 3
+            Case DBCommon.MailTypeEnum.MailAgreement
                 ' Contracts need an amount of at least 0.01.
                 context.ValidateCurrency(txtAmount, 0.01, Double.MaxValue)
                 context.ValidateRequired(txtDocumentName, -1, False)
                 context.ValidateDate(mtbSendDate, False)
-            Case 4, 5
+            Case DBCommon.MailTypeEnum.MailOrder, DBCommon.MailTypeEnum.MailOther
                 context.ValidateRequired(txtDocumentName, -1, False)
                 context.ValidateDate(mtbSendDate, False)
             Case 1
@@ -528,10 +528,10 @@ Public Class MailPropertiesForm
         Dim typeText As String = String.Empty
         Dim nameText As String = "изменено наименование"
 
-        If _mailType = 3 Then
+        If _mailType = DBCommon.MailTypeEnum.MailAgreement Then
             typeText = "договора "
             nameText = "изменен предмет договора"
-        ElseIf _mailType = 4 Then
+        ElseIf _mailType = DBCommon.MailTypeEnum.MailOrder Then
             typeText = "приказа "
         End If
 
@@ -602,11 +602,11 @@ Public Class MailPropertiesForm
         _hasChanges = True
         Dim typeText As String = String.Empty
         Dim nameText As String = "наименование"
-        If _mailType = 3 Then
+        If _mailType = DBCommon.MailTypeEnum.MailAgreement Then
             typeText = "договора "
             nameText = "предмет договора"
 
-        ElseIf _mailType = 4 Then
+        ElseIf _mailType = DBCommon.MailTypeEnum.MailOrder Then
             typeText = "приказа "
         End If
 
