@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.IO;
+using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters;
 using System.Windows.Forms;
 using AmaCore;
@@ -26,6 +27,23 @@ public class SettingsStore
     private static Form owner = null;
 
     private delegate void ErrorDelegate();
+
+    // Читает только то, что пишет Serialize2: классы программы, Hashtable и ArrayList с ними и простые значения
+    private sealed class EntriesBinder : SerializationBinder
+    {
+        public override Type BindToType(string assemblyName, string typeName)
+        {
+            var type = Type.GetType(typeName + ", " + assemblyName);
+            var element = type != null && type.IsArray ? type.GetElementType() : type;
+
+            if (element != null && (element.Assembly == typeof(SettingsStore).Assembly || element == typeof(Hashtable) || element == typeof(ArrayList) || element == typeof(object) || element == typeof(string) || element == typeof(DateTime) || element == typeof(decimal) || element.IsPrimitive))
+            {
+                return type;
+            }
+
+            throw new SerializationException(typeName);
+        }
+    }
 
     private Hashtable entries;
 
@@ -259,6 +277,7 @@ public class SettingsStore
                 var formatter = new System.Runtime.Serialization.Formatters.Soap.SoapFormatter();
 
                 formatter.AssemblyFormat = FormatterAssemblyStyle.Simple;
+                formatter.Binder = new EntriesBinder();
 
                 entries = (Hashtable)formatter.Deserialize(stream);
 
