@@ -224,7 +224,10 @@ namespace DataSync
 
                 service.DataAdapter.SelectCommand = service.SecondaryCommand;
                 if (!string.IsNullOrEmpty(nameRecord))
-                    service.DataAdapter.SelectCommand.CommandText = service.DataAdapter.SelectCommand.CommandText + StringTable.NameFilterSql() + nameRecord;
+                {
+                    service.DataAdapter.SelectCommand.CommandText = service.DataAdapter.SelectCommand.CommandText + StringTable.NameFilterSql() + StringTable.mv();
+                    DbAdapterHelper.AddValueParameter(service.DataAdapter.SelectCommand, StringTable.NameParameter(), nameRecord);
+                }
                 service.DataAdapter.Fill(Prototype);
 
                 return ApplyPeriods(Prototype, default(Guid), null);
