@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 using System.Text;
 using log4net;
 using Newtonsoft.Json;
@@ -95,7 +96,7 @@ namespace PersonalPropertyReports
                         var info = JsonConvert.DeserializeObject<Dictionary<string, object>>(item.ItemInfo);
 
                         rows.Append(StringTable.BoU());
-                        rows.Append(StringTable.BPC()).Append(item.Name).Append(StringTable.BoV());
+                        rows.Append(StringTable.BPC()).Append(WebUtility.HtmlEncode(item.Name)).Append(StringTable.BoV());
                         rows.Append(StringTable.BPC()).Append(BuildDetails(info)).Append(StringTable.BoV());
                         rows.Append(BuildMortgageeCell(info));
                         rows.Append(StringTable.BoY());
@@ -122,14 +123,14 @@ namespace PersonalPropertyReports
                 string second = PersonalPropertyExtensions.GetNestedJsonString(info, StringTable.Bpb(), StringTable.LY());
                 if (!string.IsNullOrEmpty(first))
                 {
-                    result = StringTable.BpC() + first;
+                    result = StringTable.BpC() + WebUtility.HtmlEncode(first);
                 }
 
                 if (!string.IsNullOrEmpty(second))
                 {
                     // The prefix depends on whether the first part is present. With both present,
                     // the second is joined with a separator instead of repeating a prefix.
-                    result = (string.IsNullOrEmpty(result) ? StringTable.BpD() : result + StringTable.Bpc()) + second;
+                    result = (string.IsNullOrEmpty(result) ? StringTable.BpD() : result + StringTable.Bpc()) + WebUtility.HtmlEncode(second);
                 }
             }
             catch (Exception ex)

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Net;
 using System.Text;
 using log4net;
 using Newtonsoft.Json;
@@ -71,8 +72,8 @@ namespace PersonalPropertyReports
                         ? info.GetString(StringTable.BQG()) : item.Name;
                     builder.Append(StringTable.BoU()); // строитель: начало строки
                     builder.Append(StringTable.BPC()).Append(rowNumber).Append(StringTable.BoV()); // Номер п.п.
-                    builder.Append(StringTable.BPC()).Append(name).Append(StringTable.BoV()); // Наименование
-                    builder.Append(StringTable.BPC()).Append(GetIndividualFeatures(info)).Append(StringTable.BoV()); // Индивидуальные признаки
+                    builder.Append(StringTable.BPC()).Append(WebUtility.HtmlEncode(name)).Append(StringTable.BoV()); // Наименование
+                    builder.Append(StringTable.BPC()).Append(WebUtility.HtmlEncode(GetIndividualFeatures(info))).Append(StringTable.BoV()); // Индивидуальные признаки
                     // A zero book value gives an empty cell. The format string here is a different
                     // one from the movable-property table's.
                     builder.Append(StringTable.BPe()).Append(balanceValue == 0 ? string.Empty : string.Format(StringTable.CachedString973(), balanceValue)).Append(StringTable.BoV()); // Балансовая стоимость
