@@ -16,7 +16,7 @@ using Xunit;
 public class DatamartAnswersTests
 {
     /// <summary>Answers each request by the first key its path ends with, else {"ok":true}; records "path?query".</summary>
-    static HttpListener Serve(Dictionary<string, string> answers, List<string> asked, out string apiUrl)
+    internal static HttpListener Serve(Dictionary<string, string> answers, List<string> asked, out string apiUrl)
     {
         var probe = new TcpListener(IPAddress.Loopback, 0);
         probe.Start(); int port = ((IPEndPoint)probe.LocalEndpoint).Port; probe.Stop();

@@ -10,7 +10,7 @@ namespace gartaro.valvinia.rbnk
 		/// </summary>
 		Кредитная_организация[] Найти_банки_по_строке_поиска(string query_text, int limit = 0);
 		Кредитная_организация[] Получить_список_крупных_банков_РФ();
-		Кредитная_организация[] Найти_филиалы_банка_по_строке_поиска(string inn, string query_text, int limit = 0);
+		Кредитная_организация[] Найти_филиалы_банка_по_строке_поиска(string query_text, string inn, int limit = 0);
 		Dictionary<string, Кредитная_организация_с_филиалом> Найти_банки_по_наименованиям(string[] наименования_банков);
 		/// <summary>
 		/// Saves a creditor bank's account details; debtor INN and test time are optional.
