@@ -250,6 +250,25 @@ Public Class ManagersUsersAndProceduresTests
         Assert.Equal(2, ManagerProcedureBO.FindByDebtorName(query).Count)
     End Sub
 
+    <Fact>
+    Public Sub TheUsersSavedFiltersReadBackAndFiltersHoldingAnotherTypeAreRefused()
+        GARTARO.Filters.Core.UserFilter.IsUserDirectory = True
+        GARTARO.Filters.Core.UserFilter.UserFilterTypeEnum = GetType(AMAFilterTypes)
+        Dim filters = GARTARO.Filters.Core.UserFilter.Instance
+        Dim key = AMAFilterTypes.RegistryClaim.ToString()
+        filters.FillStreamFromBytes(Nothing)
+        FilterStorageBO.SaveFilters()
+        Assert.Empty(MessageBoxes.Closed(Sub() FilterStorageBO.InitFilters()))
+        Assert.Empty(filters.GetNamedCustomDBFilters(key))
+
+        Dim other As New MemoryStream()
+        Call New System.Runtime.Serialization.Formatters.Soap.SoapFormatter().Serialize(other, New Collections.Hashtable From {{key, New Collections.ArrayList From {New Uri("http://localhost/")}}})
+        Dim read As Boolean
+        Assert.Single(MessageBoxes.Closed(Sub() read = filters.FillStreamFromBytes(other.ToArray())))
+        Assert.False(read)
+        Assert.Empty(filters.GetNamedCustomDBFilters(key))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         _database.Dispose()
         If Directory.Exists(_folder) Then Directory.Delete(_folder, True)

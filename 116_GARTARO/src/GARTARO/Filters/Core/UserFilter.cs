@@ -1,7 +1,9 @@
 using System;
 using System.Collections;
 using System.IO;
+using System.Reflection;
 using System.Windows.Forms;
+using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters;
 using System.Runtime.Serialization.Formatters.Soap;
 using System.IO.Compression;
@@ -257,6 +259,7 @@ namespace GARTARO.Filters.Core
 					_stream.Position = 0;
 					SoapFormatter sf = new SoapFormatter();
 					sf.AssemblyFormat = FormatterAssemblyStyle.Simple;
+					sf.Binder = new UserFilterTypesBinder();
 					UserFilterTypes = (Hashtable) sf.Deserialize(_stream);
 					return true;
 				}
@@ -449,5 +452,22 @@ namespace GARTARO.Filters.Core
 				SaveUserFilterFile();
 		}
 		private delegate void OnInitFilter();
+
+		/// <summary>
+		/// Пропускает только типы, которые пишет Serialize: таблицу и списки фильтров, сами фильтры
+		/// с их спецификациями и описания таблиц и полей, на которые они ссылаются.
+		/// </summary>
+		private sealed class UserFilterTypesBinder : SerializationBinder
+		{
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				string assembly = new AssemblyName(assemblyName).Name;
+				if (assembly == typeof(UserFilter).Assembly.GetName().Name
+					|| assembly == typeof(OBVEVO.Common.CS.DataMap.UFieldD).Assembly.GetName().Name && typeName.StartsWith(typeof(OBVEVO.Common.CS.DataMap.UFieldD).Namespace + ".")
+					|| assembly == typeof(Hashtable).Assembly.GetName().Name && (typeName == typeof(Hashtable).FullName || typeName == typeof(ArrayList).FullName))
+					return null;
+				throw new SerializationException("Тип " + typeName + " не относится к пользовательским фильтрам.");
+			}
+		}
 	}
 }
