@@ -189,9 +189,9 @@ Public Class FinanalizWebBridge
 
   Public Function IsOperationAvailable(operation As String) As Boolean Implements OBVEVO.WebForms.IUserPermissionChecker.IsOperationAvailable
     If Not OBVEVO.Common.Common.g_IsEnterprise Then Return True
-    ' Outside the enterprise edition everything is allowed; otherwise the operation argument is
-    ' ignored and Create rights of CommonEmployer are checked.
-    Dim _operation = AppCommands.CommonEmployer.Create
+    ' Outside the enterprise edition everything is allowed; otherwise the current user's right to
+    ' the named operation in the project group is checked.
+    Dim _operation = operation
     Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, _operation)
   End Function
 
