@@ -44,4 +44,20 @@ Public Class PagePermissionTests
             WorkspaceState.CurrentUser = Nothing
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ThePlanningPageIsAnsweredForTheOperationItNames()
+        Dim instance = GetType(AMABaseController).GetField("m_Inst", BindingFlags.NonPublic Or BindingFlags.Static)
+        instance.SetValue(Nothing, NewController(Of MainController)())
+        OBVEVO.Common.Common.g_IsProPlus = True
+        Try
+            Dim page As IUserPermissionChecker = New BackgroundTasks.SchedulerView()
+            Assert.True(page.IsOperationAvailable(AppCommands.CommonEmployer.Delete))
+            Assert.False(page.IsOperationAvailable(AppCommands.CommonLeader.Delete))
+        Finally
+            OBVEVO.Common.Common.g_IsProPlus = False
+            instance.SetValue(Nothing, Nothing)
+            WorkspaceState.CurrentUser = Nothing
+        End Try
+    End Sub
 End Class

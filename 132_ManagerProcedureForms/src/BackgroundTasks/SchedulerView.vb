@@ -946,13 +946,12 @@ Namespace BackgroundTasks
         ''' Проверка прав пользователя на редактирование задач в календарике
         ''' </summary>
         Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
-            ' Outside ProPlus every operation is allowed. In ProPlus operationName is not used,
-            ' and each call checks the CommonEmployer.Create operation for the current project
-            ' group.
+            ' Outside ProPlus every operation is allowed. In ProPlus the named operation is
+            ' checked for the current project group.
             If Not OBVEVO.Common.Common.g_IsProPlus Then
                 Return True
             Else
-                Dim operationId As String = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
+                Dim operationId As String = operationName
                 Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, Me.AppState.ProjectGroup, operationId)
             End If
         End Function

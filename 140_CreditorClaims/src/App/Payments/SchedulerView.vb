@@ -924,7 +924,7 @@ Namespace App.Payments
             ' Outside enterprise mode every operation is allowed. In enterprise mode the check
             ' uses the current project group.
             If Not Common.g_IsEnterprise Then Return True
-            Dim operation = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
+            Dim operation = operationName
             Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, operation)
         End Function
 
