@@ -99,8 +99,7 @@ Namespace ManagerProcedureForms
 #Region "Command Handlers"
 
         ''' <summary>
-        ''' If the access check itself throws, the error is only logged and the group is still
-        ''' created.
+        ''' If the access check itself throws, the error is logged and no group is created.
         ''' </summary>
         Protected Sub AddGroup()
             Try
@@ -110,6 +109,7 @@ Namespace ManagerProcedureForms
                 End If
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
+                Exit Sub
             End Try
 
             ' The view is refreshed whatever the dialog returns. AddItem refreshes only on True.
@@ -131,6 +131,7 @@ Namespace ManagerProcedureForms
                 End If
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
+                Exit Sub
             End Try
 
             If (EstateController.ShowItemDialog(True, Guid.Empty, Guid.Empty, CurState.ItemGroupId, Nothing)) Then
@@ -152,6 +153,7 @@ Namespace ManagerProcedureForms
                 End If
             Catch ex As Exception
                 _log.ErrorFormat("Ошибка при проверке уровня доступа: {0}", ex)
+                Exit Sub
             End Try
 
             ' Builds the report again from current data and passes the stylesheet separately,
