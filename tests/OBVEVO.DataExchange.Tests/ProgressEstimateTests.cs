@@ -4,6 +4,7 @@ using Xunit;
 /// <summary>
 /// The transfer window's progress of a one-stage check (085 RequirementsAcceptProgressEstimator): the stage's
 /// "N) ..." messages give the share of procedures done and the time left; its closing message ends it.
+/// The announcements download (026 AnnouncementsEstimate) counts each sub-stage when its end message comes.
 /// </summary>
 public class ProgressEstimateTests
 {
@@ -23,5 +24,18 @@ public class ProgressEstimateTests
         estimate("Завершили добавление параметров опубликованного сообщения о включении заявленных требований кредитора");
         Assert.Equal(100, read("Progress"));
         Assert.Equal(0L, read("RemainTime"));
+    }
+
+    [Fact]
+    public void EachEndOfAnnouncementLoadingCountsItsOwnSubStage()
+    {
+        var type = typeof(OBVEVO.DataExchange.DataTransferForm.DataTransferStageTimer).Assembly.GetType("ProgressReporting.AnnouncementsEstimate");
+        var estimator = Activator.CreateInstance(type, 2);
+        Action<string> estimate = message => type.GetMethod("EstimateProgress").Invoke(estimator, new object[] { message });
+
+        estimate("..Загрузка объявлений ЕФРСБ по должникам успешно завершена.");
+        Assert.Equal(50, type.GetProperty("Progress").GetValue(estimator));
+        estimate("..Загрузка объявлений ЕФРСБ по должникам успешно завершена.");
+        Assert.Equal(100, type.GetProperty("Progress").GetValue(estimator));
     }
 }

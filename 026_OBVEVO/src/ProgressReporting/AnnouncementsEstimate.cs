@@ -66,10 +66,10 @@ namespace ProgressReporting
             else if (message == AdsLoadingEndedStrt)
             {
                 StopTimer();
-                // Progress is computed before the increment, so it reflects the stages finished
-                // before this one. Example: 4 sub-stages, first end gives 0%, second gives 25%.
-                UpdateProgress();
+                // Progress is computed after the increment, so it counts this stage as finished.
+                // Example: 4 sub-stages, first end gives 25%, fourth gives 100%.
                 ++CompletedCount;
+                UpdateProgress();
             }
         }
     }
