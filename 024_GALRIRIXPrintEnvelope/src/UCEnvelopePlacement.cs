@@ -144,11 +144,12 @@ namespace GALRIRIX.PrintEnvelope
             // AlignY. DataSave applies the inverse, so both methods must change together.
             AlignX = Settings.Revert( settings.AEnvAligmnentV );
             AlignY = settings.AEnvAligmnentH;
+            // Reverse order is loaded before duplex, since its change handler sets the duplex box.
+            PrintReversed = settings.APrintReversed;
             EvenOdd = settings.AEvenOdd;
             Transpose = settings.ATranspose;
             // PrintSomeEnv is never loaded or saved here, so it keeps whatever value the control
             // already holds.
-            PrintReversed = settings.APrintReversed;
         }
 
         public void DataSave()
