@@ -161,6 +161,7 @@ namespace GALRIRIX.KmImport
                     // Created once and then reused for every item.
                     if (_refCurrency == null)
                         _refCurrency = new Reference(Server1C);
+                    _refCurrency.Update(_itogi.Currency);
 
                     currentItem.Valuta = _refCurrency.Description;
                     // Exchange rate and multiplicity are periodic values read on the totals date.

@@ -103,12 +103,12 @@ namespace GALRIRIX.KmImport
                 // / multiplier; 100 at rate 90, multiplier 1 gives 9000.
                 if (_itogi.SelectCurrencies())
                     if (_itogi.GetCurrency()) { 
-                        // The wrapper is created but never pointed at a currency, so the fields
-                        // below read from an unpositioned reference.
+                        // The wrapper is created once and pointed at the row's currency each time.
                         if (_valutaRef == null) { 
                         
                             _valutaRef = new Interop.Application1C.Objects.Reference(_server1C);
                         }
+                        _valutaRef.Update(_itogi.Currency);
 
                         bankImp.Valuta = _valutaRef.Description;
                         

@@ -107,6 +107,7 @@ namespace GALRIRIX.Interop.Application1C.Import.Km.Money
 								// multiplicity are read as of the import date.
 								reference_valuta = new Reference(Server1C);
 							}
+							((IUpdate)reference_valuta).Update(_itogi.Currency);
 
 							Kmitem.Valuta =   reference_valuta.Description;
 
