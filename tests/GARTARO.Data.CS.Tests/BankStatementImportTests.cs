@@ -72,4 +72,37 @@ public class BankStatementImportTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+    [Fact]
+    public void A_confirmed_row_splitting_part_of_a_claim_payment_gives_the_old_history_row_the_moved_sum_back()
+    {
+        Guid procedure = Guid.NewGuid(), account = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid(),
+            outcome = Guid.NewGuid(), hist = Guid.NewGuid();
+        _db.Insert("Account", ("account_id", account), ("manproc_id", procedure), ("account_group", 1), ("account_name", "Основной счёт"));
+        _db.Insert("CreditorRegistry", ("registry_id", registry), ("manproc_id", procedure), ("queue", 11));
+        _db.Insert("CreditorClaim", ("claim_id", claim), ("registry_id", registry), ("claim_sum", 1000m), ("transaction_id", outcome));
+        _db.Insert("AccountTransaction", ("transaction_id", outcome), ("account_id", account), ("amount", -500m),
+            ("transaction_type", 2), ("cur_claim_id", claim));
+        // The expense of 500 pays the claim of 1000, leaving 500.
+        _db.Insert("CreditorClaimHistory", ("hist_id", hist), ("claim_id", claim), ("outcome_id", outcome), ("sum_paid", 500m), ("sum_rest", 500m));
+        var row = new App.Contacts.BankStatementRow
+        {
+            Sum = 200m, PaymentDate = new DateTime(2024, 3, 11), DocDate = new DateTime(2024, 3, 10), Number = "16",
+            SelectedAction = OperationActions.Confirmed, ConnectedOutcomeId = outcome, CurClaimId = claim, Category = "Текущие"
+        };
+
+        using (var conn = _db.Open())
+            new StatementOperationImporter(conn, procedure, Guid.NewGuid(), false).ImportOperations(new[] { row }, new BankAccountInfo { AccountId = account });
+
+        using (var conn = _db.Open())
+        using (var cmd = new NpgsqlCommand("SELECT sum_paid, sum_rest FROM CreditorClaimHistory WHERE hist_id = @h", conn))
+        {
+            cmd.Parameters.AddWithValue("h", hist);
+            using (var r = cmd.ExecuteReader())
+            {
+                Assert.True(r.Read());
+                // 300 of the 500 stay on the old row, so 700 of the claim is left after it.
+                Assert.Equal((300m, 700m), (r.GetDecimal(0), r.GetDecimal(1)));
+            }
+        }
+    }
 }

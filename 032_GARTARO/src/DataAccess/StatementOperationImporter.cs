@@ -479,10 +479,9 @@ namespace DataAccess
 
                     oldHist.SumPaid -= statementRow.Sum;
                     // The old history row is reduced by the part now recorded on the new history
-                    // row, and its rest grows by what it still pays; for example SumPaid 300,
-                    // SumRest 0 and a row sum of -100 give SumPaid 400 and SumRest 400, so the
-                    // arithmetic depends on the sign of the row sum.
-                    oldHist.SumRest += oldHist.SumPaid;
+                    // row, and its rest grows by that same part; for example SumPaid 500, SumRest
+                    // 500 and a row sum of 200 give SumPaid 300 and SumRest 700.
+                    oldHist.SumRest += statementRow.Sum;
                     this._da.UpdateHistorySums(oldHist.SumPaid, oldHist.SumRest, oldHist.HistId, transaction);
 
                     // The claim's rest is recomputed from its history after the old row changes.
