@@ -47,4 +47,30 @@ public class ManagerReportReceivablesTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+    [Fact]
+    public void The_unpaid_debt_after_completed_enforcement_is_less_the_repaid_and_exacted_sums()
+    {
+        Guid deptor = Guid.NewGuid(), manproc = Guid.NewGuid();
+        _db.Insert("Deptor", ("deptor_id", deptor), ("name", "ООО Должник"));
+        _db.Insert("ManagerProcedure", ("manproc_id", manproc), ("deptor_id", deptor), ("manager_id", Guid.NewGuid()),
+            ("procedure_id", DBCommon.GetGuid(DBCommon.ManagerProcedureType.CompetitiveProceedingsNew)));
+        _db.Insert("DeptorsDebt", ("ID", Guid.NewGuid()), ("manproc_id", manproc), ("DebitorName", "ООО Дебитор"), ("in_report", true),
+            ("Summ", 1000.0), ("sum_repaid_debtor", 200.0), ("ExactSumm", 300m),
+            ("debt_executive_documents", "{\"IsEnforcementProceedingsCompleted\":true,\"EndReason\":\"п. 1\"}"));
+        using (var conn = _db.Open())
+        {
+            DB.g_Connection = conn;
+            try
+            {
+                var procedure = ManagerProcedureBO.GetByManProcId(manproc).ManagerProcedure[0];
+                var debt = Assert.Single(DebtReportBuilder.BuildDebtorReport(procedure).Дебиторка);
+
+                Assert.Contains("непогашенной задолженности 500 ", debt.Примечание.Replace("<br/>", " "));
+            }
+            finally
+            {
+                DB.g_Connection = null;
+            }
+        }
+    }
 }

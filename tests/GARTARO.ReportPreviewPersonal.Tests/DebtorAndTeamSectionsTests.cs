@@ -1,12 +1,15 @@
 using System;
+using GARTARO.ReportPreviewPersonal.Controllers;
+using GARTARO.ReportPreviewPersonal.Models;
 using GARTARO.ReportPreviewPersonal.Report.DataCollect;
+using Newtonsoft.Json.Linq;
 using OBVEVO.Data;
 using OBVEVO.Data.BO;
 using Xunit;
 
 /// <summary>
-/// The debtor's and the team's sections of the personal manager's report for rows the cards leave
-/// partly empty.
+/// The debtor's, the team's and the receivables sections of the personal manager's report for rows
+/// the cards leave partly empty.
 /// </summary>
 public class DebtorAndTeamSectionsTests : IClassFixture<SchemaDatabase>
 {
@@ -45,5 +48,18 @@ public class DebtorAndTeamSectionsTests : IClassFixture<SchemaDatabase>
             }
             finally { DB.g_Connection = null; }
         }
+    }
+    [Fact]
+    public void The_unpaid_debt_after_completed_enforcement_is_less_the_repaid_and_exacted_sums()
+    {
+        _db.WriteSettings();
+        var manproc = _db.Procedure(Guid.NewGuid(), "Иванов Иван Иванович", 10);
+        _db.Insert("DeptorsDebt", ("ID", Guid.NewGuid()), ("manproc_id", manproc), ("DebitorName", "ООО Дебитор"), ("in_report", true),
+            ("Summ", 1000.0), ("sum_repaid_debtor", 200.0), ("ExactSumm", 300m),
+            ("debt_executive_documents", "{\"IsEnforcementProceedingsCompleted\":true,\"EndReason\":\"п. 1\"}"));
+
+        var section = JObject.FromObject(DataReportRenderController.Сведения_о_дебиторке(new ManagerReportPreviewDataBuffer(manproc)));
+        var note = (string)section.SelectToken("Сведения_о_процедуре.Процедура_РИ.Сведения_о_дебиторке.Дебиторка[0].Примечание");
+        Assert.Contains("непогашенной задолженности 500 ", note.Replace("<br/>", " "));
     }
 }

@@ -651,9 +651,9 @@ namespace DebtorAccountsData
                 deductModelTotal = deductModel.TotalAmount;
             }
 
-            // The result is Summ - TotalAmount + repaid - exact. For example, 1000 - (100 - 200 +
-            // 50) gives 1050. The value is not divided by divisor.
-            return (debtorSumm - (deductModelTotal - sum + exact)).ToString();
+            // The result is Summ - TotalAmount - repaid - exact. For example, 1000 - (100 + 200 +
+            // 50) gives 650. The value is not divided by divisor.
+            return (debtorSumm - (deductModelTotal + sum + exact)).ToString();
         }
 
         private static string GetDeductCommentAndSummAsString(DeptorsDebtRow drDeptorsDebt)

@@ -770,9 +770,9 @@ namespace Reports2
             if (!debt.IsSourceNull()) 
                 deducted = JsonConvert.DeserializeObject<DeductionSummary>(debt.Source).TotalAmount;
             
-            // Computed as balance − deducted + ceiling − interest, with null columns as 0. For
-            // example, balance 1000, deducted 300, ceiling 100 and interest 50 give 750.
-            return (balance - (deducted - ceiling + interest)).ToString();
+            // Computed as balance − deducted − ceiling − interest, with null columns as 0. For
+            // example, balance 1000, deducted 300, ceiling 100 and interest 50 give 550.
+            return (balance - (deducted + ceiling + interest)).ToString();
         }
 
         private static string DescribeDeductions(DebtorsDataSet.DebtorsRow debt)
