@@ -44,5 +44,22 @@ namespace GALRIRIX.Economic.Subjects.Tests
             }
             finally { File.Delete(file); }
         }
+
+        [Fact]
+        public void AFixedWidthFileIsCutIntoColumnsOfTheSetWidth()
+        {
+            string file = Path.GetTempFileName();
+            File.WriteAllLines(file, new[] { "Код Имя ", "1   Иван", "2   Петр" }, Encoding.UTF8);
+            try
+            {
+                using (var reader = new CSVReader(file, new CSVProperties { Delimiter = ';', EndString = '"', Encoding = "utf-8", WidthColumn = 4 }))
+                {
+                    Assert.Equal(2, reader.GetColumnNames().Cast<object>().Count());
+                    var rows = reader.GetExactRows(1).Cast<ISourceRow>().Select(r => r.GetColumnValue(0) + "|" + r.GetColumnValue(1)).ToArray();
+                    Assert.Equal(new[] { "1|Иван", "2|Петр" }, rows);
+                }
+            }
+            finally { File.Delete(file); }
+        }
     }
 }

@@ -94,9 +94,10 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             this.FloodDelimiter = properties.FloodDelimiter;
             this.LimiterString = properties.EndString;
             this.Delimiter = properties.Delimiter;
+            this.WidthColumn = properties.WidthColumn;
             // Fixed at 1 here, so the header row is the file's first line; GetExactRows changes it
-            // later. properties.StartWithLineNumber and properties.WidthColumn are not read, so
-            // WidthColumn stays 0 and every line is split by delimiter.
+            // later. properties.StartWithLineNumber is not read: the wizard applies it as its
+            // first line and reads from there with GetExactRows.
             this.StartWithLineNumber = 1;
 
             // Only the header line is read here. Rewinding the base stream alone is not enough,

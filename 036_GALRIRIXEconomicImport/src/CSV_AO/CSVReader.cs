@@ -194,6 +194,7 @@ namespace GALRIRIX.Economic.Import.CSV_AO
             FloodDelimiter = properties.FloodDelimiter;
             LimiterString = properties.EndString;
             Delimiter = properties.Delimiter;
+            WidthColumn = properties.WidthColumn;
             StartWithLineNumber = 1;
             m_headers = ParseLine(m_file.ReadLine() ?? string.Empty);
             
