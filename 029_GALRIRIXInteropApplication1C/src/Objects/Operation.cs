@@ -153,7 +153,7 @@ namespace GALRIRIX.Interop.Application1C.Objects
 		}
 		public bool ComplexEntry()
 		{
-			return TypesUtils.DoubleToBool(InvokeMethod("CorrespondenceNumber"));
+			return TypesUtils.DoubleToBool(InvokeMethod("ComplexEntry"));
 		}
 		public int DocLineNum()
 		{
