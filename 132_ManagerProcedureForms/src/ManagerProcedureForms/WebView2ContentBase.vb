@@ -336,14 +336,13 @@ Namespace ManagerProcedureForms
         Public Overrides Sub SaveSettings()
         End Sub
 
-        Public Function IsOperationAvailable(debtorInn As String) As Boolean Implements OBVEVO.WebForms.IUserPermissionChecker.IsOperationAvailable
-            ' Standard edition allows everything. Pro Plus checks the CommonEmployer.Create
-            ' command for the current manager and project group.
+        Public Function IsOperationAvailable(operationName As String) As Boolean Implements OBVEVO.WebForms.IUserPermissionChecker.IsOperationAvailable
+            ' Standard edition allows everything. Pro Plus checks the named operation for the
+            ' current manager and project group.
             If Not OBVEVO.Common.Common.g_IsProPlus Then
                 'Для Стандарт версии не требуется разграничение прав доступа
                 Return True
             End If
-            Dim operationName = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
             Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(Global.CreditorClaims.WorkspaceState.CurrentUser, AMAState.ProjectGroup, operationName)
         End Function
 

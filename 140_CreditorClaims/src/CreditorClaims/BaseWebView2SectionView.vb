@@ -276,13 +276,13 @@ Public MustInherit Class BaseWebView2SectionView
     Public Function IsOperationAvailable(ByVal operationName As String) As Boolean Implements OBVEVO.WebForms.IUserPermissionChecker.IsOperationAvailable
 
         ' Non-enterprise editions allow every operation. Enterprise answers with the user's right
-        ' to CommonEmployer.Create in the current project group.
+        ' to the named operation in the current project group.
         If Not OBVEVO.Common.Common.g_IsEnterprise Then Return True
 
         Dim commandName As String
         Dim isAvailable As Boolean
 
-        commandName = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
+        commandName = operationName
 
         isAvailable = GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser,
                                                                                 AMAState.ProjectGroup,

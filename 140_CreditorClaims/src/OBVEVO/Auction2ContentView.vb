@@ -501,10 +501,8 @@ Namespace OBVEVO
             If (Not Common.g_IsEnterprise) Then
                 Return True
             End If
-            ' In enterprise mode the check is made for the current user and project group against
-            ' this author name.
-            Dim authorName = AppCommands.CommonEmployer.Create
-            Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, authorName)
+            ' In enterprise mode the named operation is checked for the current user and project group.
+            Return PermissionChecker.IsOperationAvailable(WorkspaceState.CurrentUser, AMAState.ProjectGroup, operationName)
         End Function
 
 

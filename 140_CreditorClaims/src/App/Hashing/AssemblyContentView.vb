@@ -1097,15 +1097,15 @@ Namespace App.Hashing
         End Sub
 
         ''' <summary>
-        ''' Outside Enterprise every operation is allowed. Under Enterprise the check always uses
-        ''' CommonEmployer.Create for the current project group, and val is not consulted.
+        ''' Outside Enterprise every operation is allowed. Under Enterprise the check uses the
+        ''' operation named by val for the current project group.
         ''' </summary>
         Public Function IsOperationAvailable(val As String) As Boolean Implements IUserPermissionChecker.IsOperationAvailable
             If Not Common.g_IsEnterprise Then
                 Return True
             End If
 
-            Dim appCommand = GARTARO.Common.CS.AppCommands.CommonEmployer.Create
+            Dim appCommand = val
             Return GARTARO.UserPermission.PermissionChecker.IsOperationAvailable(
                 WorkspaceState.CurrentUser, Me.AMAState.ProjectGroup, appCommand)
         End Function
