@@ -1,7 +1,7 @@
 // Stand-in for 1C:Enterprise 7.7 (see Application.cs): the operation object ("Операция") over the
 // infobase's entries. The stand-in keeps one entry per operation: SelectOpers picks the entries of a
-// period in date order, GetOper moves to the next one, SelectEntries/GetEntry walk its single entry
-// (one correspondence, never complex); Debit and Credit give the entry's accounts.
+// period in date order, GetOper moves to the next one, SelectEntries/GetEntry walk its single entry;
+// Debit and Credit give the entry's accounts.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -45,10 +45,6 @@ namespace V1CEnterprise
             _entryRead = true;
             return 1d;
         }
-
-        /// <summary>Each entry has a single correspondence, number 1, so no entry is complex.</summary>
-        public double CorrespondenceNumber() { return Current == null ? 0d : 1d; }
-        public double ComplexEntry() { return 0d; }
 
         public object OperDate { get { return Current == null ? InfoBase.EmptyDate : Current.Date; } }
         public object Sum { get { return Current == null ? 0d : Current.Sum; } }

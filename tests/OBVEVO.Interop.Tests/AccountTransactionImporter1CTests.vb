@@ -58,16 +58,6 @@ Public Class AccountTransactionImporter1CTests
         Assert.Contains("Импорт из 1С успешно закончен.", File.ReadAllText(importer.LogFileName))
     End Sub
 
-    <Fact>
-    Public Sub AnEntryWithOneCorrespondenceIsNotComplex()
-        Using server As New GALRIRIX.Interop.Application1C.Objects.Server1C()
-            Assert.True(server.Initialize(False))
-            Dim oper = server.CreateOperation()
-            Assert.True(oper.SelectOpers(#3/1/2024#, #3/31/2024#) AndAlso oper.GetOper() AndAlso oper.SelectEntries() AndAlso oper.GetEntry())
-            Assert.False(oper.ComplexEntry())
-        End Using
-    End Sub
-
     Public Sub Dispose() Implements IDisposable.Dispose
         _infobase.Dispose()
         _database.Dispose()
