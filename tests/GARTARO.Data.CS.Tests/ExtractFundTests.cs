@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using GARTARO.Data.CS.BuildingDeveloper;
 using GARTARO.Data.CS.BuildingDeveloper.Document;
 using OBVEVO.Data;
 using Xunit;
@@ -84,5 +85,17 @@ public class ExtractFundTests : IClassFixture<SchemaDatabase>
                 DB.g_Connection = null;
             }
         }
+    }
+
+    [Fact]
+    public void A_flat_claim_is_extracted_as_a_claim_for_a_residential_premise()
+    {
+        var claim = new CreditorRegistryDS().CreditorClaim.NewCreditorClaimRow();
+        claim.building_premise_info = "{\"premiseType\": 1}";
+        claim.building_sum = 100m;
+        claim.building_rest = 100m;
+        claim.claim = "Договор № 5";
+
+        Assert.Equal("Требование о передаче жилого помещения", claim.ToExtractFundBuildingClaim(null).Kind);
     }
 }

@@ -34,8 +34,8 @@ namespace GARTARO.Data.CS.BuildingDeveloper
             // Any premise type not listed, including unset values, falls to the default text.
             switch (claim.PremiseType)
             {
-                case PremiseTypeEnum.Flat:
                 case PremiseTypeEnum.NonResidential:
+                case PremiseTypeEnum.Storeroom:
                     kind = "Требование о передаче нежилого помещения";
                     break;
                 case PremiseTypeEnum.ParkingSpace:
