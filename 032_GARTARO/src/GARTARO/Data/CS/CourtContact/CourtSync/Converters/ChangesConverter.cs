@@ -31,6 +31,9 @@ namespace GARTARO.Data.CS.CourtContact.CourtSync.Converters
             if (changes.HasFlag(Changes.INN))
                 changesList.Add("ИНН");
 
+            if (changes.HasFlag(Changes.NumberPrefix))
+                changesList.Add("префикс номера дела");
+
             return $"Изменены поля: {string.Join(", ", changesList)}";
         }
 
