@@ -61,4 +61,19 @@ public class ImportDebtorAccountsTests : IClassFixture<SchemaDatabase>
             }
         }
     }
+
+    [Fact]
+    public void A_liquidated_bank_account_without_a_close_date_is_imported_as_closed()
+    {
+        var accounts = new ImportAccountsFromBufferExcel().Import("ПАО Банк Тест\t40817810000000000005\t01.02.2020\t\tТекущий\tв ликвидированном банке\r\n").ToArray();
+        accounts[0].MainBank.ContactId = Guid.NewGuid().ToString();
+        var sorted = new DebtorAccountSortedByValidationCollection(new DeptorAccountDS(), accounts);
+        Assert.Equal(accounts, sorted[ValidationStatus.CloseDateIsMissing]);
+
+        DebtorAccountValidationHelper.PrepareLiquidatedBankStatuses(sorted);
+        sorted.UpdateStatuses();
+        var account = Assert.Single(sorted[ValidationStatus.Valid]);
+        Assert.Equal("Закрыт", account.BankAccountStatus);
+        Assert.Equal("в ликвидированном банке", account.Notes);
+    }
 }

@@ -67,6 +67,13 @@ namespace GARTARO.Data.CS.ImportBankAccount
                 valid = ValidationStatus.Valid;
             }
 
+            // A missing close date only marks the account, so it is still imported, and one in a
+            // liquidated bank is recorded as closed by PrepareLiquidatedBankStatuses.
+            if (!DebtorAccountValidationHelper.ValidateCloseDate(model))
+            {
+                valid |= ValidationStatus.CloseDateIsMissing;
+            }
+
             return valid;
         }
     }
