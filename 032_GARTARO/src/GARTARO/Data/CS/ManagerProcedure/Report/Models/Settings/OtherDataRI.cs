@@ -19,11 +19,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings
         private bool _showExcludedFromKMSection = false;
         private bool _showMailsSection = false;
 
-        /// <summary>
-        /// The checkbox names here and on ShowCompleteMeetingsSection are swapped relative to the
-        /// property names; whatever is bound by name follows the attribute, not the property.
-        /// </summary>
-        [CheckboxAttribute("cbRIMeetings")]
+        [CheckboxAttribute("cbRICurrent")]
         [JsonProperty("Текущие_требования")]
         public bool ShowCurrentClaimsSection
         {
@@ -39,7 +35,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings
             set { _showActionReportSection = value; }
         }
 
-        [CheckboxAttribute("cbRICurrent")]
+        [CheckboxAttribute("cbRIMeetings")]
         [JsonProperty("Проведенные_собрания")]
         public bool ShowCompleteMeetingsSection
         {

@@ -20,11 +20,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings
         private bool _showExcludedFromKMSection = false;
         private bool _showMailsSection = false;
 
-        /// <summary>
-        /// Like OtherDataRI, the current-claims and meetings checkbox names are swapped relative to
-        /// the properties.
-        /// </summary>
-        [CheckboxAttribute("cbRIMeetings")]
+        [CheckboxAttribute("cbRICurrent")]
         [JsonProperty("Текущие_требования")]
         public bool ShowCurrentClaimsSection
         {
@@ -40,7 +36,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.Report.Models.Settings
             set { _showActionReportSection = value; }
         }
 
-        [CheckboxAttribute("cbRICurrent")]
+        [CheckboxAttribute("cbRIMeetings")]
         [JsonProperty("Проведенные_собрания")]
         public bool ShowCompleteMeetingsSection
         {
