@@ -58,7 +58,7 @@ namespace GARTARO.Data.CS.ManagerProcedure.SuggestionsVU.Forms
         /// <summary> Сформировать json с описанием выделенного предложения для добавления в форму Редктировать процедру </summary>
         public string GetSelectedItem()
         {
-            return JsonConvert.SerializeObject(Controllers.SuggestionController.GetSelectedSuggestion(_manProcId));
+            return Controllers.SuggestionController.GetSelectedSuggestion(_manProcId);
         }
 
         /// <summary> Возвращает выбранное предложение </summary>
