@@ -12,13 +12,13 @@ public class LivingWageRepaymentTests : IClassFixture<SchemaDatabase>
 
     public LivingWageRepaymentTests(SchemaDatabase db) { _db = db; }
 
-    Guid Debtor(string fullname, Guid manager)
+    Guid Debtor(string fullname, Guid manager, string procedure = "0000000A-0000-0000-0000-000000000000")
     {
         Guid debtor = Guid.NewGuid(), manproc = Guid.NewGuid();
         _db.Insert("Deptor", ("deptor_id", debtor), ("fullname", fullname), ("category", "Физическое лицо"),
             ("is_receive_living_wage", true));
         _db.Insert("ManagerProcedure", ("manproc_id", manproc), ("manager_id", manager), ("deptor_id", debtor), ("closed", false),
-            ("procedure_id", new Guid("0000000A-0000-0000-0000-000000000000")), ("procedure_finish", new DateTime(2025, 12, 31)));
+            ("procedure_id", new Guid(procedure)), ("procedure_finish", new DateTime(2025, 12, 31)));
         _db.Insert("Account", ("account_id", debtor), ("manproc_id", manproc));
         return debtor;
     }
@@ -42,6 +42,23 @@ public class LivingWageRepaymentTests : IClassFixture<SchemaDatabase>
             Assert.Equal(unpaid, page.Deptor[0].deptor_id);
             Assert.Equal(1, dao.GetResultCount(null, manager, start, end));
             Assert.Equal(0, dao.GetResultCount("Петров", manager, start, end));
+        }
+    }
+
+    [Fact]
+    public void A_debtor_paid_under_another_procedure_type_is_neither_listed_nor_counted()
+    {
+        var manager = Guid.NewGuid();
+        var paid = Debtor("Сидоров Сидор Сидорович", manager, "00000001-0000-0000-0000-000000000000");
+        _db.Insert("AccountTransaction", ("transaction_id", Guid.NewGuid()), ("account_id", paid),
+            ("category", "Выплата прожиточного минимума"), ("payment_date", new DateTime(2025, 3, 10)));
+        DateTime start = new DateTime(2025, 3, 1), end = new DateTime(2025, 3, 31);
+
+        using (var conn = _db.Open())
+        {
+            var dao = MassiveLivingWageRepaymentDAOFactory.Create(conn);
+            Assert.Empty(dao.GetDebtorsWithoutLivingWageRepayments(10, 1, null, manager, start, end).Deptor);
+            Assert.Equal(0, dao.GetResultCount(null, manager, start, end));
         }
     }
 }

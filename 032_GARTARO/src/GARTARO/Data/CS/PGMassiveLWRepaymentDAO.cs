@@ -121,10 +121,9 @@ namespace GARTARO.Data.CS
 			/// </summary>
 			public int GetResultCount(string query, Guid? managerId, DateTime? dateStart, DateTime? dateEnd)
 			{
-				// Unlike the list query, the payment subquery here only counts payments under the
-				// procedure_id values 00000009 and 0000000A. A debtor paid under a different
-				// procedure is excluded from the list but still counted here.
-				string cmdText = "SELECT COUNT(*) FROM " + "(SELECT DISTINCT D.deptor_id FROM Deptor as D" + " INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id WHERE " + "MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND D.is_receive_living_wage = true AND " + "D.category = 'Физическое лицо' AND MP.deptor_id " + "NOT IN (SELECT DISTINCT MP.deptor_id FROM AccountTransaction as AСT " + "INNER JOIN Account as A ON A.account_id = AСT.account_id INNER JOIN ManagerProcedure as MP " + "ON MP.manproc_id = A.manproc_id WHERE MP.closed = false AND " + "(MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND (MP.procedure_id = '00000009-0000-0000-0000-000000000000' OR " + "MP.procedure_id = '0000000A-0000-0000-0000-000000000000') AND AСT.category = 'Выплата прожиточного минимума' AND " + "AСT.payment_date BETWEEN @date_start AND @date_end)";
+				// The payment subquery matches the list query's, so a debtor paid under any open
+				// procedure is neither listed nor counted.
+				string cmdText = "SELECT COUNT(*) FROM " + "(SELECT DISTINCT D.deptor_id FROM Deptor as D" + " INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id WHERE " + "MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND D.is_receive_living_wage = true AND " + "D.category = 'Физическое лицо' AND MP.deptor_id " + "NOT IN (SELECT DISTINCT MP.deptor_id FROM AccountTransaction as AСT " + "INNER JOIN Account as A ON A.account_id = AСT.account_id INNER JOIN ManagerProcedure as MP " + "ON MP.manproc_id = A.manproc_id WHERE MP.closed = false AND " + "(MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND AСT.category = 'Выплата прожиточного минимума' AND " + "AСT.payment_date BETWEEN @date_start AND @date_end)";
 				if (managerId.HasValue)
 				{
 					cmdText += " AND MP.manager_id = @manager_id";
