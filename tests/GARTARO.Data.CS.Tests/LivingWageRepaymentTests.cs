@@ -61,4 +61,23 @@ public class LivingWageRepaymentTests : IClassFixture<SchemaDatabase>
             Assert.Equal(0, dao.GetResultCount(null, manager, start, end));
         }
     }
+
+    [Fact]
+    public void A_debtor_with_two_open_procedures_takes_one_place_on_a_page()
+    {
+        var manager = Guid.NewGuid();
+        var twice = Debtor("Алексеев Алексей Алексеевич", manager);
+        var once = Debtor("Борисов Борис Борисович", manager);
+        _db.Execute("UPDATE ManagerProcedure SET procedure_finish = '2025-06-30' WHERE deptor_id = @p0", once);
+        _db.Insert("ManagerProcedure", ("manproc_id", Guid.NewGuid()), ("manager_id", manager), ("deptor_id", twice), ("closed", false),
+            ("procedure_id", new Guid("00000009-0000-0000-0000-000000000000")), ("procedure_finish", new DateTime(2026, 1, 31)));
+        DateTime start = new DateTime(2025, 3, 1), end = new DateTime(2025, 3, 31);
+
+        using (var conn = _db.Open())
+        {
+            var dao = MassiveLivingWageRepaymentDAOFactory.Create(conn);
+            Assert.Equal(2, dao.GetResultCount(null, manager, start, end));
+            Assert.Equal(2, dao.GetDebtorsWithoutLivingWageRepayments(2, 1, null, manager, start, end).Deptor.Count);
+        }
+    }
 }

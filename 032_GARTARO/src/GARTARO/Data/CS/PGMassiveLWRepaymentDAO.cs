@@ -35,7 +35,7 @@ namespace GARTARO.Data.CS
 			{
 				// The outer filter repeats the open-procedure conditions from OpenProcedureCondition, so changing one
 				// copy without the other makes the list disagree with the count.
-				string cmdText = "SELECT DISTINCT D.*, MP.manproc_id as _manproc_id, " + "MP.procedure_continue, MP.procedure_finish " + "FROM Deptor as D" + " INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id " + "WHERE MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND D.is_receive_living_wage = true AND " + "D.category = 'Физическое лицо' AND MP.deptor_id " + "NOT IN (SELECT DISTINCT MP.deptor_id FROM AccountTransaction as AСT " + "INNER JOIN Account as A ON A.account_id = AСT.account_id INNER JOIN ManagerProcedure as MP " + "ON MP.manproc_id = A.manproc_id WHERE MP.closed = false AND " + "(MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND AСT.category = 'Выплата прожиточного минимума' AND " + "AСT.payment_date BETWEEN @date_start AND @date_end)";
+				string cmdText = "SELECT * FROM (SELECT DISTINCT ON (D.deptor_id) D.*, MP.manproc_id as _manproc_id, " + "MP.procedure_continue, MP.procedure_finish " + "FROM Deptor as D" + " INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id " + "WHERE MP.closed = false AND (MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND D.is_receive_living_wage = true AND " + "D.category = 'Физическое лицо' AND MP.deptor_id " + "NOT IN (SELECT DISTINCT MP.deptor_id FROM AccountTransaction as AСT " + "INNER JOIN Account as A ON A.account_id = AСT.account_id INNER JOIN ManagerProcedure as MP " + "ON MP.manproc_id = A.manproc_id WHERE MP.closed = false AND " + "(MP.procedure_finish >= @date1 OR " + "MP.procedure_continue >= @date2) AND MP.procedure_id <> " + "'0000000B-0000-0000-0000-000000000000' AND AСT.category = 'Выплата прожиточного минимума' AND " + "AСT.payment_date BETWEEN @date_start AND @date_end)";
 				if (managerId.HasValue)
 				{
 					cmdText += " AND MP.manager_id = @manager_id";
@@ -44,7 +44,9 @@ namespace GARTARO.Data.CS
 				{
 					cmdText += " AND D.fullname ILIKE @query";
 				}
-				cmdText += " ORDER BY MP.procedure_continue DESC, MP.procedure_finish DESC ";
+				// DISTINCT ON keeps one row per debtor, the first in the procedure order, before the
+				// page is cut, so a debtor with several procedures takes one place on a page.
+				cmdText += " ORDER BY D.deptor_id, MP.procedure_continue DESC, MP.procedure_finish DESC) as D1 ORDER BY procedure_continue DESC, procedure_finish DESC ";
 				// Limit and page are concatenated into the SQL text; page 1 gives OFFSET 0, so
 				// limit 20 and page 3 give OFFSET 40. A page below 1 gives a negative offset.
 				cmdText = cmdText + " LIMIT " + (limit).ToString() + " OFFSET " + ((page - 1) * limit).ToString() + ";";
@@ -61,8 +63,7 @@ namespace GARTARO.Data.CS
 				}
 				DeptorDS result = new DeptorDS();
 				// Constraints are off because the joined columns _manproc_id, procedure_continue
-				// and procedure_finish are not part of the Deptor table, and a debtor can appear
-				// once per procedure.
+				// and procedure_finish are not part of the Deptor table.
 				result.EnforceConstraints = false;
 				try
 				{
@@ -91,9 +92,8 @@ namespace GARTARO.Data.CS
 						DeptorDS fullResult = new DeptorDS();
 						IEnumerable<DeptorDS.DeptorRow> deptorRows = deptorDS.Deptor;
 						Func<DeptorDS.DeptorRow, Guid> keySelector = (DeptorDS.DeptorRow x) => x.deptor_id;
-						// DISTINCT cannot collapse a debtor with several procedures because the
-						// procedure columns differ, so rows are grouped by deptor_id and the first
-						// row, which follows the ORDER BY, is kept.
+						// The query already returns one row per debtor; grouping by deptor_id keeps
+						// the first row of each group, which follows the ORDER BY.
 						IEnumerable<IGrouping<Guid, DeptorDS.DeptorRow>> deptorRowGroups = deptorRows.GroupBy(keySelector);
 						foreach (IGrouping<Guid, DeptorDS.DeptorRow> item in deptorRowGroups)
 						{
