@@ -44,10 +44,10 @@ namespace OBVEVO.Data.CS
 			{
 				if ((form as Form).ShowDialog(this) == DialogResult.OK)
 				{
-					// Subscribers run before the new value is assigned, so reading PremiseFormInfo
-					// inside the handler still gives the old data.
-					OnChange?.Invoke();
+					// Subscribers run after the new value is assigned, so reading PremiseFormInfo
+					// inside the handler gives the new data.
 					PremiseFormInfo = form.PremiseFormInfo;
+					OnChange?.Invoke();
 				}
 			}
 		}
