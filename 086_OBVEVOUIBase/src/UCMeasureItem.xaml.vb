@@ -50,7 +50,7 @@ Public Class UCMeasureItem
             MeasureDate = String.Empty
         End If
         MeasureType = measure.ВидМеры
-        MeasureText = IIf(
+        MeasureText = If(
                        String.IsNullOrEmpty(measure.ПринятаяМера),
                        String.Empty,
                        measure.ПринятаяМера.Trim())
