@@ -169,13 +169,8 @@ namespace OBVEVO.Analytics.GoogleCalendarAPI
             {
                 var response = GetCalendarEventsList(calendarId, showDeleted);
                 // Ordinal, case-sensitive match over all pages of this user's events. Returns null
-                // when nothing matches.
+                // when nothing matches. The list has already prepared each event's dates.
                 var gEvent = response.FirstOrDefault(gev => string.Equals(gev.iCalUID, iCalUID));
-
-                if (gEvent != null)
-                {
-                    PrepareEventReceived(gEvent);
-                }
                 return gEvent;
             }
             catch (BadResponseException ex)
