@@ -29,7 +29,7 @@ namespace GALRIRIX.Economic.Objects.Import.Massa
       /// The char id must be unique within this predefined set, because ColumnFormat finds parsers
       /// by this id alone.
       /// </summary>
-      public AmountFormat() : base('c', "Сумма", "MassaObject") { }
+      public AmountFormat() : base('c', "Сумма", "MassaCash") { }
       /// <summary>
       /// em must implement IMassaCash; any other item makes the cast yield null and the assignment
       /// throw.
