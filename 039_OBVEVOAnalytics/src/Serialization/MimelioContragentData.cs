@@ -7,15 +7,11 @@ namespace OBVEVO.Analytics.Serialization {
 	/// </summary>
 	[DataContract]
 	public class MimelioContragentData {
-		/// <summary>
-		/// Id is read from "title", Inn from "stitle" and Ogrn from "address"; the property name
-		/// does not match the source key.
-		/// </summary>
-		[DataMember(Name = "title")]
+		[DataMember(Name = "id")]
 		public string Id{ set; get; }
-		[DataMember(Name = "stitle")]
+		[DataMember(Name = "inn")]
 		public string Inn{ set; get; }
-		[DataMember(Name = "address")]
+		[DataMember(Name = "ogrn")]
 		public string Ogrn{ set; get; }
 		[DataMember(Name = "selected_name")]
 		public string SelectedName{ set; get; }

@@ -2,30 +2,26 @@ using System.Runtime.Serialization;
 
 namespace OBVEVO.Analytics.Serialization
 {
-  /// <summary>
-  /// The DataMember names do not match the property names. For example, Id reads the JSON key
-  /// "title" and Ogrn reads "address". Renaming a key changes which value each property receives.
-  /// </summary>
   [DataContract]
   public class MimelioContragentData
   {
     /// <summary>
     /// Идентификатор в базе данных Mimelio
     /// </summary>
-    [DataMember(Name = "title")]
+    [DataMember(Name = "id")]
     public string Id { get; set; }
 
 
     /// <summary>
     /// ИНН
     /// </summary>
-    [DataMember(Name = "stitle")]
+    [DataMember(Name = "inn")]
     public string Inn { get; set; }
 
     /// <summary>
     /// ОГРН
     /// </summary>
-    [DataMember(Name = "address")]
+    [DataMember(Name = "ogrn")]
     public string Ogrn { get; set; }
 
     /// <summary>
