@@ -205,7 +205,8 @@ namespace OBVEVO.Model.Auction
 
         public AuctionAdapter() {
 			__DS = new ManagerProcedureDS();
-            SetJson(__DS.ManagerProcedure[0].json_biddings);
+            if (__DS.ManagerProcedure.Count > 0)
+                SetJson(__DS.ManagerProcedure[0].json_biddings);
         }
 
         /// <summary>
