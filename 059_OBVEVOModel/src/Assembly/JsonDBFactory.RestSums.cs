@@ -313,7 +313,7 @@ namespace OBVEVO.Model.Assembly
                 // the parent procedure is a pretrial settlement.
                 var ct = CalculateCreditorRestSum(procId, row, currentDate, calcType, creditorRegistryDS, parentProcIsPretrialSettlement);
 
-                var votCommonGuid = claims.Where(x => x.votcommon_guid == row.contact_id).Select(x => x.claim_guid).ToArray();
+                var votCommonGuid = claims.Where(x => !x.Isvotcommon_guidNull() && x.votcommon_guid == row.contact_id).Select(x => x.claim_guid).ToArray();
 
                 // The contact is kept when a sum is nonzero, the NotAllVote flag is set, or the
                 // contact is the votcommon_guid of some claim.
