@@ -1,5 +1,6 @@
 using System;
 using System.Globalization;
+using System.Linq;
 using System.Threading;
 using Newtonsoft.Json;
 using OBVEVO.Data;
@@ -43,6 +44,30 @@ namespace OBVEVO.Model.Tests
             var manager = ManagerBO.GetById(managerId).Manager[0];
             Assert.Equal(new TimeSpan(9, 30, 0), manager.reception_time_begin.TimeOfDay);
             Assert.Equal(new TimeSpan(17, 0, 0), manager.reception_time_end.TimeOfDay);
+        }
+
+        private Guid Participant(Guid manproc, string name, decimal buildingSum)
+        {
+            Guid contact = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid();
+            _db.Insert("Contact", ("contact_id", contact), ("lastname", name), ("firstname", ""), ("middlename", ""), ("inn", "500100732259"),
+                ("post_index", ""), ("region1", ""), ("city", ""), ("a_address", ""));
+            _db.Insert("CreditorRegistry", ("registry_id", registry), ("contact_id", contact), ("manproc_id", manproc), ("queue", (short)100), ("part", (short)1));
+            _db.Insert("CreditorClaim", ("claim_id", claim), ("root_id", claim), ("registry_id", registry), ("date_in", new DateTime(2024, 4, 1)),
+                ("include", true), ("is_archive", false), ("building_sum", buildingSum));
+            return contact;
+        }
+
+        [Fact]
+        public void EachParticipantOfConstructionGetsTheSumOfItsOwnClaims()
+        {
+            var manproc = _db.Procedure(Guid.NewGuid(), "ООО Застройщик", 2);
+            var first = Participant(manproc, "Иванов", 100m);
+            var second = Participant(manproc, "Петров", 250m);
+
+            var members = JsonDBFactory.GetCreditorsBuildersForMembers(manproc, new DateTime(2024, 6, 1));
+
+            Assert.Equal(100m, members.Single(m => m.Id == first).ClaimSum.NotDeposit);
+            Assert.Equal(250m, members.Single(m => m.Id == second).ClaimSum.NotDeposit);
         }
     }
 }

@@ -26,8 +26,8 @@ namespace OBVEVO.Model.Assembly
             // calcType 100 takes only the registries flagged for the current operation. Any other
             // calcType takes the registries whose to_calculation is null.
             var registries = calcType == 100 
-                ? creditorRegistryDS.CreditorRegistry.Where(r => r._selected_for_operation).ToList() 
-                : creditorRegistryDS.CreditorRegistry.Where(r => r.IsToCalculationNull()).ToList();
+                ? creditorRegistryDS.CreditorRegistry.Where(r => r.contact_id == contactRow.contact_id && r._selected_for_operation).ToList() 
+                : creditorRegistryDS.CreditorRegistry.Where(r => r.contact_id == contactRow.contact_id && r.IsToCalculationNull()).ToList();
             var claims = new List<CreditorRegistryDS.CreditorClaimRow>();
             if (registries.Count == 0) //В реестрах нет включенных и не историчных в расчет требований
             {
