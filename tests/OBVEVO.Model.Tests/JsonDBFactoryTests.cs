@@ -46,6 +46,19 @@ namespace OBVEVO.Model.Tests
             Assert.Equal(new TimeSpan(17, 0, 0), manager.reception_time_end.TimeOfDay);
         }
 
+        [Fact]
+        public void EditingAMeetingPrefillsTheAddressOfTheLatestEarlierMeeting()
+        {
+            var manproc = Guid.NewGuid();
+            foreach (var (day, street) in new[] { (1, "Первая"), (10, "Вторая"), (20, "Текущая") })
+                _db.Insert("Assembly", ("assembly_id", Guid.NewGuid()), ("manproc_id", manproc), ("type", (int)AssemblyType.Creditors),
+                    ("assembly_date", new DateTime(2024, 5, day)), ("json", "{\"адресСобрания\":{\"полныйАдрес\":\"" + street + "\"}}"));
+
+            var address = JsonDBFactory.LastMeetingAddress(manproc, AssemblyType.Creditors, "2024-05-20", true);
+
+            Assert.Equal("Вторая", address.AddressString);
+        }
+
         private Guid Participant(Guid manproc, string name, decimal buildingSum)
         {
             Guid contact = Guid.NewGuid(), registry = Guid.NewGuid(), claim = Guid.NewGuid();

@@ -82,7 +82,7 @@ namespace OBVEVO.Model.Assembly
 				{
 					var lastAssemblyPrev = listAssembly
 						.Where(n => n.assembly_date < currentMeetingDate)
-						.OrderBy(n => n.assembly_date)
+						.OrderByDescending(n => n.assembly_date)
 						.FirstOrDefault();
 					if (lastAssemblyPrev != null)
 					{
