@@ -103,7 +103,6 @@ namespace GALRIRIX.KmImport
                 // / multiplier; 100 at rate 90, multiplier 1 gives 9000.
                 if (_itogi.SelectCurrencies())
                     if (_itogi.GetCurrency()) { 
-                        // The wrapper is created once and pointed at the row's currency each time.
                         if (_valutaRef == null) { 
                         
                             _valutaRef = new Interop.Application1C.Objects.Reference(_server1C);

@@ -11,7 +11,7 @@ using Xunit;
 namespace OBVEVO.DataExchange.Tests
 {
     /// <summary>
-    /// 039's clients of the calendar and of the analytics server, against a local server that gives one fixed answer.
+    /// 039's calendar client, against a local server that gives one fixed answer.
     /// </summary>
     public class AnalyticsClientTests
     {

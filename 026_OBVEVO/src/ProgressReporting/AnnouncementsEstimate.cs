@@ -66,8 +66,6 @@ namespace ProgressReporting
             else if (message == AdsLoadingEndedStrt)
             {
                 StopTimer();
-                // Progress is computed after the increment, so it counts this stage as finished.
-                // Example: 4 sub-stages, first end gives 25%, fourth gives 100%.
                 ++CompletedCount;
                 UpdateProgress();
             }

@@ -44,8 +44,6 @@ namespace OBVEVO.Data.CS
 			{
 				if ((form as Form).ShowDialog(this) == DialogResult.OK)
 				{
-					// Subscribers run after the new value is assigned, so reading PremiseFormInfo
-					// inside the handler gives the new data.
 					PremiseFormInfo = form.PremiseFormInfo;
 					OnChange?.Invoke();
 				}
