@@ -8,6 +8,7 @@ using OBVEVO.Domain.BackgroundTasks.Operation;
 using OBVEVO.Domain.BackgroundTasks.Tabs;
 using OBVEVO.Domain.CreditorMeetings;
 using OBVEVO.Domain.FA;
+using OBVEVO.Domain.PacketRequest.Settings;
 using OBVEVO.Domain.PersonalProperty.PropertyItemsSerialization;
 using OBVEVO.Domain.Procedures;
 using Xunit;
@@ -142,6 +143,25 @@ namespace OBVEVO.Domain.Tests
             Assert.Equal(AccountsReceivableStatuses.Sold, item.AccountsReceivableStatus);
             Assert.Equal("Дебиторская задолженность в размере 1500 руб., дебитор: ООО Вектор, ИНН: 7701234567", item.GetReportString());
             Assert.Equal("3", (string)JObject.Parse(JsonConvert.SerializeObject(item))["accounts_receivable_status"]);
+        }
+
+        // Spouse and union packet settings come from the page's JSON; the attachment code reads
+        // them through the base settings type and must see what the user chose.
+        [Fact]
+        public void PacketSettingsFromJsonReadTheSameThroughBaseType()
+        {
+            var json = "{\"isAttachSpousesPassportData\":true,\"isAttachMarrigeDivorceCertificate\":false,"
+                + "\"isAttachChildPassportData\":true,\"isAttachChildCertificate\":false}";
+
+            foreach (PacketRequestSettings settings in new PacketRequestSettings[] {
+                JsonConvert.DeserializeObject<DebtorSpouseRequestSettings>(json), JsonConvert.DeserializeObject<UnionPacketRequestSettings>(json) })
+            {
+                Assert.True(settings.IsAttachSpousesPassportData);
+                Assert.False(settings.IsAttachMarrigeDivorceCertificate);
+            }
+            var union = (PacketRequestSettings)JsonConvert.DeserializeObject<UnionPacketRequestSettings>(json);
+            Assert.True(union.IsAttachChildPassportData);
+            Assert.False(union.IsAttachChildCertificate);
         }
     }
 }

@@ -16,13 +16,13 @@ namespace OBVEVO.Domain.PacketRequest.Settings
         [JsonProperty("isAttachSpousesPassportCopy")]
         public bool IsAttachSpousesPassportCopy { get; set; }
         [JsonProperty("isAttachSpousesPassportData")]
-        public bool IsAttachSpousesPassportData { get; set; }
+        public virtual bool IsAttachSpousesPassportData { get; set; }
         [JsonProperty("isAttachMarrigeDivorceCertificate")]
-        public bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
+        public virtual bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
         [JsonProperty("isAttachChildPassportData")]
-        public bool IsAttachChildPassportData { get; set; }
+        public virtual bool IsAttachChildPassportData { get; set; }
         [JsonProperty("isAttachChildCertificate")]
-        public bool IsAttachChildCertificate { get; set; } = true;
+        public virtual bool IsAttachChildCertificate { get; set; } = true;
         [JsonProperty("useJuridicalAddress")]
         public bool UseJuridicalAddress { get; set; } = true;
         [JsonProperty("usePostAddress")]

@@ -11,25 +11,25 @@ namespace OBVEVO.Domain.PacketRequest.Settings
         /// 是否附加户主配偶信息
         /// </summary>
         [Newtonsoft.Json.JsonProperty("isAttachSpousesPassportData")]
-        public bool IsAttachSpousesPassportData { get; set; } = false;
+        public override bool IsAttachSpousesPassportData { get; set; } = false;
 
         /// <summary>
         /// 是否附加结婚证
         /// </summary>
         [Newtonsoft.Json.JsonProperty("isAttachMarrigeDivorceCertificate")]
-        public bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
+        public override bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
 
         /// <summary>
         /// 是否附加儿童身份信息
         /// </summary>
         [Newtonsoft.Json.JsonProperty("isAttachChildPassportData")]
-        public bool IsAttachChildPassportData { get; set; } = false;
+        public override bool IsAttachChildPassportData { get; set; } = false;
 
         /// <summary>
         /// 是否附加身产证或者出生照片
         /// </summary>
         [Newtonsoft.Json.JsonProperty("isAttachChildCertificate")]
-        public bool IsAttachChildCertificate { get; set; } = true;
+        public override bool IsAttachChildCertificate { get; set; } = true;
 
     }
 }

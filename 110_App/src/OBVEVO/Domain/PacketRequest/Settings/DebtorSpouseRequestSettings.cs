@@ -12,13 +12,13 @@ namespace OBVEVO.Domain.PacketRequest.Settings
         /// Прикладывать паспортные данные супругов
         /// </summary>
         [JsonProperty("isAttachSpousesPassportData")]
-        public bool IsAttachSpousesPassportData { get; set; }
+        public override bool IsAttachSpousesPassportData { get; set; }
 
         /// <summary>
         /// Прикладывать свидетельство о регистрации/расторжении брака
         /// </summary>
         [JsonProperty("isAttachMarrigeDivorceCertificate")]
-        public bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
+        public override bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
 
     }
 }

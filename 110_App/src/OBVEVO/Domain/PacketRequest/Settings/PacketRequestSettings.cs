@@ -17,20 +17,20 @@ namespace OBVEVO.Domain.PacketRequest.Settings
         public bool IsAttachSpousesPassportCopy { get; set; }
 
         [JsonProperty("isAttachSpousesPassportData")]
-        public bool IsAttachSpousesPassportData { get; set; }
+        public virtual bool IsAttachSpousesPassportData { get; set; }
 
         [JsonProperty("isAttachChildPassportData")]
-        public bool IsAttachChildPassportData { get; set; }
+        public virtual bool IsAttachChildPassportData { get; set; }
 
         /// <summary>
         /// The JSON key keeps its spelling; renaming it would drop the value from already stored
         /// settings.
         /// </summary>
         [JsonProperty("isAttachMarrigeDivorceCertificate")]
-        public bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
+        public virtual bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
 
         [JsonProperty("isAttachChildCertificate")]
-        public bool IsAttachChildCertificate { get; set; } = true;
+        public virtual bool IsAttachChildCertificate { get; set; } = true;
 
         /// <summary>
         /// Juridical and post address options are separate flags, so both can be set or cleared at

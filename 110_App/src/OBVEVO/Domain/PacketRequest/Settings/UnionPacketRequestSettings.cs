@@ -9,15 +9,15 @@ namespace OBVEVO.Domain.PacketRequest.Settings
     public class UnionPacketRequestSettings : PacketRequestSettings
     {
         [JsonProperty("isAttachSpousesPassportData")]
-        public bool IsAttachSpousesPassportData { get; set; }
+        public override bool IsAttachSpousesPassportData { get; set; }
 
         [JsonProperty("isAttachChildPassportData")]
-        public bool IsAttachChildPassportData { get; set; }
+        public override bool IsAttachChildPassportData { get; set; }
 
         [JsonProperty("isAttachMarrigeDivorceCertificate")]
-        public bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
+        public override bool IsAttachMarrigeDivorceCertificate { get; set; } = true;
 
         [JsonProperty("isAttachChildCertificate")]
-        public bool IsAttachChildCertificate { get; set; } = true;
+        public override bool IsAttachChildCertificate { get; set; } = true;
     }
 }
