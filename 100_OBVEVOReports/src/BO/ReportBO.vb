@@ -802,8 +802,8 @@ Namespace BO
             ' Only assemblies dated from this moment on count, with the time of day included. An
             ' assembly earlier today is already excluded.
             Dim LastAssemblys = as_y.Assembly _
-              .Where(Function(a) Not a.Isassembly_dateNull And _
-                                 a.manproc_id = rowsRow.manproc_id And _
+              .Where(Function(a) Not a.Isassembly_dateNull AndAlso _
+                                 a.manproc_id = rowsRow.manproc_id AndAlso _
                                  a.assembly_date >= Date.Now)
             ' The earliest upcoming assembly is printed, for example "05.03.2024 10:00, собрание
             ' кредиторов (очное)".
