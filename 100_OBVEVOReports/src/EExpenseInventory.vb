@@ -420,7 +420,7 @@ Public Class CFinanaliz
     ''' by codename, so every codename must exist on FinanalizDataNbRow.
     ''' </summary>
     Private Function FormatValue(ByVal codename As String, ByVal startDate As Boolean) As String
-        Return CDbl(CDbl(Data.DBCommon.SafeDBValue(IIf(startDate, b1, b2), codename, Data.DBCommon.DBTypeEnum.Decimal)).ToString(pattern))
+        Return CDbl(Data.DBCommon.SafeDBValue(IIf(startDate, b1, b2), codename, Data.DBCommon.DBTypeEnum.Decimal)).ToString(pattern)
     End Function
 End Class
 
