@@ -99,25 +99,24 @@ namespace App.DebtorData2
                     dateTo = new System.DateTime(y, m, d);
                 }
 
-                string commandText = "SELECT MP.procedure_id FROM BMy.MANPROC MP WHERE MP.closed = false" +
-                    " AND MP.procedure_finish >= @date1 AND MP.procedure_continue >= @date2 " +
+                string commandText = "SELECT D.*, MP.manproc_id as _manproc_id FROM Deptor as D INNER JOIN ManagerProcedure as MP ON MP.deptor_id = D.deptor_id WHERE MP.closed = false" +
+                    " AND (MP.procedure_finish >= @date1 OR MP.procedure_continue >= @date2) " +
                     " AND MP.procedure_id <> {0000000B-0000-0000-0000-000000000000}" +
-                    " AND MP.procedure_type <> {0000000b-0000-0000-0000-000000000000}" +
-                    " AND MP.procedure_type <> {F9C6274F-A7A4-41ED-AABE-50E7B87CDD43}";
+                    " AND D.is_receive_living_wage = true AND D.category = 'Физическое лицо'";
 
                 // Each condition is appended only together with its parameter, so the SQL and the
                 // parameter list stay matched.
                 if (managerId != null)
                 {
-                    commandText += " AND MP.sro_manager_id = @id";
+                    commandText += " AND MP.manager_id = @id";
                 }
 
                 if (!string.IsNullOrEmpty(filter))
                 {
-                    commandText += " AND BMy.NORMSTRING(CONCAT(D.srname, D.name, D.Patron)) LIKE @filter";
+                    commandText += " AND D.fullname LIKE @filter";
                 }
 
-                commandText += " ORDER BY DBD.srname, DBD.name, DBD.patron) ";
+                commandText += " ORDER BY IIF(MP.procedure_continue IS NOT NULL, MP.procedure_continue, MP.procedure_finish) DESC";
 
                 IDbCommand selectCommand;
                 this.adapter.SelectCommand = selectCommand = this.connection.CreateCommand();
@@ -156,19 +155,18 @@ namespace App.DebtorData2
                     }
                 }
 
-                // Procedures returned by this second query are removed from the cache by the GUID
-                // in their first column. It uses the same dates and manager filter as the first
-                // query.
-                commandText = "SELECT MP.id procedure_id FROM ed.IPDOCUMENT MP WHERE MP.ig_deleted = false AND MP.moved = true" +
-                    " AND MP.procedure_finish >= @date1 AND MP.procedure_continue >= @date2 " +
+                // Debtors paid a living wage in the period, returned by this second query, are
+                // removed from the cache by the GUID in their first column. It uses the same dates
+                // and manager filter as the first query.
+                commandText = "SELECT DISTINCT MP.deptor_id FROM (AccountTransaction as ACT INNER JOIN Account as A ON A.account_id = ACT.account_id)" +
+                    " INNER JOIN ManagerProcedure as MP ON MP.manproc_id = A.manproc_id WHERE MP.closed = false" +
+                    " AND (MP.procedure_finish >= @date1 OR MP.procedure_continue >= @date2) " +
                     " AND MP.procedure_id <> {0000000B-0000-0000-0000-000000000000}" +
-                    " AND MP.procedure_type <> {0000000b-0000-0000-0000-000000000000}" +
-                    " AND MP.procedure_type <> {F9C6274F-A7A4-41ED-AABE-50E7B87CDD43}" +
-                    " AND MP.numdate <= @date3 AND MP.close_date >= @date4";
+                    " AND ACT.category = 'Выплата прожиточного минимума' AND ACT.payment_date BETWEEN @date3 AND @date4";
 
                 if (managerId != null)
                 {
-                    commandText += " AND MP.sro_manager_id = @id";
+                    commandText += " AND MP.manager_id = @id";
                 }
 
                 using (IDbCommand command = this.connection.CreateCommand())
@@ -188,8 +186,8 @@ namespace App.DebtorData2
                     {
                         while (reader.Read())
                         {
-                            var ManProcId = reader.GetGuid(0);
-                            this.debtors.Remove(ManProcId);
+                            var debtorId = reader.GetGuid(0);
+                            this.debtors.Remove(debtorId);
                         }
                     }
                 }
