@@ -186,9 +186,9 @@ namespace App.Builders
 			return new FormatExpression(this){Flag=flag};
 		}
 
-		public EqualsExpression CreatePredicate(bool flag, string alias){
+		public FormatExpression CreatePredicate(bool flag, string alias){
 			this.SetAlias(alias);
-			return new EqualsExpression(this){Flag=flag};
+			return new FormatExpression(this){Flag=flag};
 		}
 
 		// Panel
