@@ -165,11 +165,7 @@ public class EnforcementOptions : global::Reports2.SectionOptions
 		}
 	}
 
-	/// <summary>
-	/// This property is tied to "cbUDCurrent" while saved under the held-meetings key; changing
-	/// either side alters which checkbox fills which saved value.
-	/// </summary>
-	[global::Reports2.CheckboxAttribute("cbUDCurrent")]
+	[global::Reports2.CheckboxAttribute("cbUDMeetings")]
 	[JsonProperty("Проведенные_собрания")]
 	public bool HeldMeetings
 	{

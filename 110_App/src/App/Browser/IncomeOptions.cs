@@ -165,10 +165,7 @@ public class IncomeOptions : global::Reports2.SectionOptions
 		}
 	}
 
-	/// <summary>
-	/// Tied to "cbRICurrent" while saved under the held-meetings key.
-	/// </summary>
-	[global::Reports2.CheckboxAttribute("cbRICurrent")]
+	[global::Reports2.CheckboxAttribute("cbRIMeetings")]
 	[JsonProperty("Проведенные_собрания")]
 	public bool HeldMeetings
 	{

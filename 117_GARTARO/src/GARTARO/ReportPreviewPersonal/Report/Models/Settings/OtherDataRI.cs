@@ -35,10 +35,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Models.Settings
         [JsonProperty(PropertyName = "Отчет_по_мероприятиям")]
         public bool ShowActionReportSection { get; set; }
 
-        /// <summary>
-        /// The checkbox name says current, but it drives the meetings switch.
-        /// </summary>
-        [CheckboxName("cbRICurrent")]
+        [CheckboxName("cbRIMeetings")]
         [JsonProperty(PropertyName = "Проведенные_собрания")]
         public bool ShowCompleteMeetingsSection { get; set; }
 

@@ -35,11 +35,7 @@ namespace GARTARO.ReportPreviewPersonal.Report.Models.Settings
         [JsonProperty(PropertyName = "Отчет_по_мероприятиям")]
         public bool ShowActionReportSection { get; set; }
 
-        /// <summary>
-        /// The checkbox is named for current claims, but it drives the meetings switch. It must
-        /// keep matching the control as it stands.
-        /// </summary>
-        [CheckboxName("cbUDCurrent")]
+        [CheckboxName("cbUDMeetings")]
         [JsonProperty(PropertyName = "Проведенные_собрания")]
         public bool ShowCompleteMeetingsSection { get; set; }
 
