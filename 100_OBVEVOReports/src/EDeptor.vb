@@ -60,7 +60,7 @@ Public Class EDeptor : Inherits AMAElement
     ''' <summary>
     ''' Every id here also appears on an AMAAttribute field of this class.
     ''' </summary>
-    Protected Shared _ParamIdentities As Long() = {295, 28, 296, 107, 108, 473, 687, 652, 688, 493, 494, 495, 496, 581, 620, 686}
+    Protected Shared _ParamIdentities As Long() = {295, 28, 296, 107, 108, 473, 687, 652, 688, 493, 494, 495, 496, 581, 620, 686, 756}
     <OfficeAddin.Action("Наименование")> _
     <AMAAttribute(28, "Наименование", "____________")> _
     Protected shortName As Attribute

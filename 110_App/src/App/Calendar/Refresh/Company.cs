@@ -18,9 +18,9 @@ namespace App.Calendar.Refresh;
 [ComVisible(true)]
 public class Company : BaseForm
 {
-	protected static long[] CompanyCodes = new long[16]
+	protected static long[] CompanyCodes = new long[17]
 	{295L, 28L, 296L, 107L, 108L, 473L, 687L, 652L, 688L, 493L,
-	494L, 495L, 496L, 581L, 620L, 686L};
+	494L, 495L, 496L, 581L, 620L, 686L, 756L};
 
 	[FormField(28L, "Наименование", "____________")]
 	[Caption("Наименование")]
