@@ -779,19 +779,19 @@ Public Class PersonalItemTable
         End If
         ' The item's object_not_in_KM flag decides which pair of totals receives its costs.
         If item("object_not_in_KM") Then
-            If Not String.IsNullOrEmpty(item(costAppraiserKey)) OrElse _
+            If Not String.IsNullOrEmpty(item(costAppraiserKey)) AndAlso _
                 (Not item(costAppraiserKey).Equals("-")) Then
                 _allHasMortgageBalanceSum += CDDBL(item(costAppraiserKey))
             End If
-            If Not String.IsNullOrEmpty(item(costFUKey)) OrElse (Not item(costFUKey).Equals("-")) Then
+            If Not String.IsNullOrEmpty(item(costFUKey)) AndAlso (Not item(costFUKey).Equals("-")) Then
                 _allHasMortgageBaseSum += CDDBL(item(costFUKey))
             End If
 
         Else
-            If Not String.IsNullOrEmpty(item(costAppraiserKey)) OrElse (Not item(costAppraiserKey).Equals("-")) Then
+            If Not String.IsNullOrEmpty(item(costAppraiserKey)) AndAlso (Not item(costAppraiserKey).Equals("-")) Then
                 _allBalanceSum += CDDBL(item(costAppraiserKey))
             End If
-            If Not String.IsNullOrEmpty(item(costFUKey)) OrElse (Not item(costFUKey).Equals("-")) Then
+            If Not String.IsNullOrEmpty(item(costFUKey)) AndAlso (Not item(costFUKey).Equals("-")) Then
                 _allBaseSum += CDDBL(item(costFUKey))
             End If
         End If
