@@ -315,8 +315,8 @@ Public Class OutOfRegistryGenerator
 		End If
 
 		' Ungrouped claims and the one row per group are sorted together, by line number and
-		' then by entry date.
-		Dim sortClaims As List(Of CreditorRegistryDS.CreditorClaimRow) = claimInClaimGroup.OrderBy(Function(cc) cc.number_line).ThenBy(Function(cc) cc.date_in).ToList()
+		' then by entry date, a missing one sorting first.
+		Dim sortClaims As List(Of CreditorRegistryDS.CreditorClaimRow) = claimInClaimGroup.OrderBy(Function(cc) If(cc.Isnumber_lineNull, Nothing, CType(cc.number_line, Long?))).ThenBy(Function(cc) If(cc.Isdate_inNull, Nothing, CType(cc.date_in, Date?))).ToList()
 
 		For Each claim As OBVEVO.Data.CreditorRegistryDS.CreditorClaimRow In sortClaims
 			sb.Append("<row>")

@@ -251,9 +251,8 @@ Public Class PriorLiquidationQuotaRegistryGenerator
             row0._creditor_numbers = creditorNumbers
             newList.Add(row0)
         End If
-        ' The sort reads number_line and date_in directly. A typed row throws on a null
-        ' column, so every merged row needs both values set.
-        Dim namedCreditorList As List(Of CreditorRegistryDS.CreditorClaimRow) = newList.OrderBy(Of Long)(Function(x) x.number_line).ThenBy(Of Date)(Function(m) m.date_in).ToList
+        ' Sorted by line number, then by entry date, a missing one sorting first.
+        Dim namedCreditorList As List(Of CreditorRegistryDS.CreditorClaimRow) = newList.OrderBy(Of Long?)(Function(x) If(x.Isnumber_lineNull, Nothing, CType(x.number_line, Long?))).ThenBy(Of Date?)(Function(m) If(m.Isdate_inNull, Nothing, CType(m.date_in, Date?))).ToList
 
         '-----
         '----- Binding
