@@ -11,10 +11,9 @@ Partial Public Class InventoryTable
     Public InventorySubjectsCount As Integer
 
     ''' <summary>
-    ''' Shared as well, so constructing another InventoryTable replaces the letter for every
-    ''' existing instance.
+    ''' The letter this table lists, one per instance.
     ''' </summary>
-    Private Shared outLetter As OBVEVO.Data.MailOutDS.MailOutRow
+    Private outLetter As OBVEVO.Data.MailOutDS.MailOutRow
 
     Public Sub New(ByVal mailOutRow As OBVEVO.Data.MailOutDS.MailOutRow)
         outLetter = mailOutRow
