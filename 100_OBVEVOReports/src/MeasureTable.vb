@@ -338,7 +338,7 @@ Public Class MeasureTable
 						If mailIn.Isreport_stringNull OrElse String.IsNullOrEmpty(mailIn.report_string) Then
 							resultStr.AppendFormat("Получен ответ от {0}" & vbCrLf, senderString)
 						Else
-							resultStr.Append(XmlUtils.EscapeTags(mailIn.report_string).Trim())
+							resultStr.Append(mailIn.report_string.Trim())
 						End If
 					Else
 						' Only null is checked here, so an empty report string with a receipt
@@ -354,15 +354,13 @@ Public Class MeasureTable
 								' The pattern checks only digits and dots, so "99.99.9999" is
 								' stripped too.
 								Dim datePrefixRegex As Regex = New Regex("^\d\d\.\d\d\.\d\d\d\d")
-								Dim report_string As String = XmlUtils.EscapeTags(mailIn.report_string)
-								' The match is tested on the raw text, but the replacement
-								' runs on the encoded text.
+								Dim report_string As String = mailIn.report_string
 								If datePrefixRegex.Match(mailIn.report_string).Success Then
 									report_string = datePrefixRegex.Replace(report_string, "").Trim()
 								End If
 								itemString = report_string
 							Else
-								itemString = XmlUtils.EscapeTags(mailIn.report_string)
+								itemString = mailIn.report_string
 							End If
 							resultStr.AppendFormat("{0} {1}", mailIn.receipt_date.ToShortDateString, itemString.Trim())
 						End If
