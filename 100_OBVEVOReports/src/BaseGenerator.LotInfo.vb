@@ -14,10 +14,10 @@ Partial Public MustInherit Class BaseGenerator
         If lot_components IsNot Nothing Then
             ' lot_components is late-bound. It is read as a dictionary keyed by these field names,
             ' and each date entry is itself a dictionary with "дата" and "время".
-            Dim b_t_auction As Dictionary(Of String, Object) = IIf(lot_components.ContainsKey("Начало_приёма_заявок"), lot_components("Начало_приёма_заявок"), Nothing)
-            Dim e_t_auction As Dictionary(Of String, Object) = IIf(lot_components.ContainsKey("Окончание_приёма_заявок"), lot_components("Окончание_приёма_заявок"), Nothing)
-            Dim d_a_auction As Dictionary(Of String, Object) = IIf(lot_components.ContainsKey("Начало_торгов"), lot_components("Начало_торгов"), Nothing)
-            Dim etp As Dictionary(Of String, Object) = IIf(lot_components.ContainsKey("ЭТП"), lot_components("ЭТП"), Nothing)
+            Dim b_t_auction As Dictionary(Of String, Object) = If(lot_components.ContainsKey("Начало_приёма_заявок"), lot_components("Начало_приёма_заявок"), Nothing)
+            Dim e_t_auction As Dictionary(Of String, Object) = If(lot_components.ContainsKey("Окончание_приёма_заявок"), lot_components("Окончание_приёма_заявок"), Nothing)
+            Dim d_a_auction As Dictionary(Of String, Object) = If(lot_components.ContainsKey("Начало_торгов"), lot_components("Начало_торгов"), Nothing)
+            Dim etp As Dictionary(Of String, Object) = If(lot_components.ContainsKey("ЭТП"), lot_components("ЭТП"), Nothing)
             ' "Лоты" is required and is used as an array of dictionaries. Every lot must carry
             ' Наименование, Начальная_цена, the deposit and step values with their units,
             ' Точный_адрес, Порядок_ознакомления and Объект_конкурсной_массы.
@@ -68,11 +68,11 @@ Partial Public MustInherit Class BaseGenerator
             ' Each date and time starts as a blank pattern. It is replaced only when its key is
             ' present and the value is non-empty.
             Dim b_t_auction_date = "__.__._____"
-            If d_a_auction.ContainsKey("дата") AndAlso Not d_a_auction("дата").Equals(String.Empty) Then
+            If d_a_auction IsNot Nothing AndAlso d_a_auction.ContainsKey("дата") AndAlso Not d_a_auction("дата").Equals(String.Empty) Then
                 b_t_auction_date = d_a_auction("дата")
             End If
             Dim b_t_auction_time = "__:__"
-            If d_a_auction.ContainsKey("время") AndAlso Not d_a_auction("время").Equals(String.Empty) Then
+            If d_a_auction IsNot Nothing AndAlso d_a_auction.ContainsKey("время") AndAlso Not d_a_auction("время").Equals(String.Empty) Then
                 b_t_auction_time = d_a_auction("время")
             End If
             ' The bidding start comes from the "Начало_торгов" entry (d_a_auction). The
@@ -80,20 +80,20 @@ Partial Public MustInherit Class BaseGenerator
             pre_sales_info &= String.Format("Дата и время начала представления предложений о цене: {0} в {1} (здесь и далее по тексту – время московское). ", b_t_auction_date, b_t_auction_time)
             pre_sales_info &= "Заявка на участие в торгах направляется с помощью программно-аппаратных средств сайта электронной площадки, в форме электронного сообщения, подписанного квалифицированной электронной подписью заявителя. "
             Dim b_t_application_date = "__.__._____"
-            If b_t_auction.ContainsKey("дата") AndAlso Not b_t_auction("дата").Equals(String.Empty) Then
+            If b_t_auction IsNot Nothing AndAlso b_t_auction.ContainsKey("дата") AndAlso Not b_t_auction("дата").Equals(String.Empty) Then
                 b_t_application_date = b_t_auction("дата")
             End If
             Dim b_t_application_time = "__:__"
-            If b_t_auction.ContainsKey("время") AndAlso Not b_t_auction("время").Equals(String.Empty) Then
+            If b_t_auction IsNot Nothing AndAlso b_t_auction.ContainsKey("время") AndAlso Not b_t_auction("время").Equals(String.Empty) Then
                 b_t_application_time = b_t_auction("время")
             End If
 
             Dim e_t_application_date = "__.__._____"
-            If e_t_auction.ContainsKey("дата") AndAlso Not e_t_auction("дата").Equals(String.Empty) Then
+            If e_t_auction IsNot Nothing AndAlso e_t_auction.ContainsKey("дата") AndAlso Not e_t_auction("дата").Equals(String.Empty) Then
                 e_t_application_date = e_t_auction("дата")
             End If
             Dim e_t_application_time = "__:__"
-            If e_t_auction.ContainsKey("время") AndAlso Not e_t_auction("время").Equals(String.Empty) Then
+            If e_t_auction IsNot Nothing AndAlso e_t_auction.ContainsKey("время") AndAlso Not e_t_auction("время").Equals(String.Empty) Then
                 e_t_application_time = e_t_auction("время")
             End If
 
