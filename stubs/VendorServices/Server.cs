@@ -3,12 +3,12 @@
 // answers each request from what the request carries; it keeps no recorded answers.
 using System;
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Text;
 using System.Threading;
-using System.Web;
 using Newtonsoft.Json;
 
 namespace VendorServices
@@ -24,12 +24,16 @@ namespace VendorServices
 
         public string BaseUrl { get; }
 
-        public Server()
+        /// <summary>Listens on the given port, or on a free one when it is 0.</summary>
+        public Server(int port = 0)
         {
-            var probe = new TcpListener(IPAddress.Loopback, 0);
-            probe.Start();
-            var port = ((IPEndPoint)probe.LocalEndpoint).Port;
-            probe.Stop();
+            if (port == 0)
+            {
+                var probe = new TcpListener(IPAddress.Loopback, 0);
+                probe.Start();
+                port = ((IPEndPoint)probe.LocalEndpoint).Port;
+                probe.Stop();
+            }
             BaseUrl = "http://localhost:" + port;
             m_listener.Prefixes.Add(BaseUrl + "/");
             m_listener.Start();
@@ -53,8 +57,14 @@ namespace VendorServices
         {
             var request = context.Request;
             var path = request.Url.AbsolutePath.TrimEnd('/');
-            // the query is read as UTF-8 whatever the client escaped it with
-            var query = HttpUtility.ParseQueryString(request.Url.Query, Encoding.UTF8);
+            // the query is read as UTF-8 whatever the client escaped it with; not by System.Web,
+            // which under Mono swaps the host process's settings for web ones
+            var query = new NameValueCollection();
+            foreach (var pair in request.Url.Query.TrimStart('?').Split(new[] { '&' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                var parts = pair.Split(new[] { '=' }, 2);
+                query.Add(WebUtility.UrlDecode(parts[0]), parts.Length > 1 ? WebUtility.UrlDecode(parts[1]) : "");
+            }
             lock (Requests) Requests.Add(request.HttpMethod + " " + path + request.Url.Query);
 
             switch (path)
@@ -63,6 +73,12 @@ namespace VendorServices
                     var found = Addresses.Parse(query["search"]);
                     Write(context.Response, 200, "application/json", JsonConvert.SerializeObject(found == null ? new object[0] : new[] { found }));
                     return;
+            }
+            if (path.StartsWith("/create/"))
+            {
+                // The control-person register: the stand-in holds no organizations, so none is found.
+                Write(context.Response, 404, "application/json", JsonConvert.SerializeObject(new { statusid = 3, error = "Организация не найдена" }));
+                return;
             }
             Write(context.Response, 404, "text/plain", "no such method: " + path);
         }

@@ -570,9 +570,9 @@ namespace Interop.Mimelio.Subsidiary
             try
             {
                 Stream stream = response.GetResponseStream();
-                // An HTTP response stream is usually not seekable, in which case this returns an
-                // empty string without reading anything.
-                if (stream.CanRead && stream.CanSeek && sourceEncoding != null)
+                // An HTTP response stream is usually not seekable; it is then read once, and later
+                // readers find it at its end.
+                if (stream.CanRead && sourceEncoding != null)
                 {
                     int bufferLength = 1024;
                     byte[] content = new byte[bufferLength];
@@ -605,7 +605,8 @@ namespace Interop.Mimelio.Subsidiary
                     }
 
                     // нужно вернуть в стрим позицию начала, иначе будет пустое тело ответа
-                    stream.Position = 0;
+                    if (stream.CanSeek)
+                        stream.Position = 0;
                     return result.ToString();
                 }
                 else

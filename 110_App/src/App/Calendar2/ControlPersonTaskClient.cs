@@ -572,9 +572,9 @@ namespace App.Calendar2
             try
             {
                 Stream stream = response.GetResponseStream();
-                // The body is read only from a seekable stream. Otherwise an empty string is
-                // returned, and ParseTaskData then deserializes an empty string.
-                if (stream.CanRead && stream.CanSeek && inputEncoding != null)
+                // A network stream is usually not seekable; it is then read once, and later readers
+                // find it at its end.
+                if (stream.CanRead && inputEncoding != null)
                 {
                     int bufferSize = 1024;
                     byte[] buffer = new byte[bufferSize];
@@ -597,7 +597,8 @@ namespace App.Calendar2
                         }
                     }
                     // The position is rewound so the same response body can be read again later.
-                    stream.Position = 0;
+                    if (stream.CanSeek)
+                        stream.Position = 0;
                     return builder.ToString();
                 }
                 return String.Empty;
