@@ -80,6 +80,12 @@ namespace VendorServices
                 Write(context.Response, 404, "application/json", JsonConvert.SerializeObject(new { statusid = 3, error = "Организация не найдена" }));
                 return;
             }
+            if (path.StartsWith("/status/"))
+            {
+                // It holds no tasks either, so each task asked about has ended with an error.
+                Write(context.Response, 200, "application/json", JsonConvert.SerializeObject(new { statusid = 3, error = "Задача не найдена" }));
+                return;
+            }
             Write(context.Response, 404, "text/plain", "no such method: " + path);
         }
 

@@ -8,8 +8,8 @@ using Xunit;
 namespace Interop.Mimelio.Tests
 {
     /// <summary>
-    /// Collecting control persons: the register server (here the local stand-in) answers an error
-    /// code with a JSON body, which the client hands its callers as the task exception they act on.
+    /// Collecting control persons: the register server (here the local stand-in) answers with task
+    /// data, which the client hands its callers as the task exception they act on.
     /// </summary>
     public class ControlPersonAPITests
     {
@@ -29,6 +29,17 @@ namespace Interop.Mimelio.Tests
                 var error = Assert.Throws<ControlPersonTaskDataException>(() => api.Create("1027700132195", "7707083893"));
 
                 Assert.True(api.IsOrganizationNotFoundError(error.TaskData));
+            }
+        }
+
+        [Fact]
+        public void Task_ended_with_error_reaches_the_caller_with_its_status()
+        {
+            using (StartRegister())
+            {
+                var error = Assert.Throws<ControlPersonTaskDataException>(() => new ControlPersonAPI("token").GetTaskStatus(7));
+
+                Assert.Equal(ControlPersonTaskStatuses.Error, error.TaskData.StatusId);
             }
         }
     }

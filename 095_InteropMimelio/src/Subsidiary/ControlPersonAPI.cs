@@ -146,13 +146,16 @@ namespace Interop.Mimelio.Subsidiary
                         taskData.Error = "Внутренняя ошибка сервера";
                     }
 
-                    // This exception is thrown inside the try, so the catch below wraps it in a
-                    // generic Exception; callers see ControlPersonTaskDataException only as the
-                    // InnerException.
+                    // Callers act on the task data of this exception, so it passes the format
+                    // catch below unwrapped.
                     throw new ControlPersonTaskDataException(taskData, "Внутренняя ошибка сервера");
                 }
 
                 return taskData;
+            }
+            catch (ControlPersonTaskDataException)
+            {
+                throw;
             }
             catch (Exception ex)
             {

@@ -141,11 +141,15 @@ namespace App.Calendar2
                     {
                         result.Error = StringTable.LocalText472();
                     }
-                    // This exception is raised inside the try, so the catch below wraps it into a
-                    // generic Exception. Callers see it only as the InnerException.
+                    // Callers act on the task data of this exception, so it passes the format
+                    // catch below unwrapped.
                     throw new ControlPersonTaskDataException(result, StringTable.LocalText472());
                 }
                 return result;
+            }
+            catch (ControlPersonTaskDataException)
+            {
+                throw;
             }
             catch (Exception exc)
             {
