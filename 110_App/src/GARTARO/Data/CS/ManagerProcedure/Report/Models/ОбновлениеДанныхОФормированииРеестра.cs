@@ -262,12 +262,11 @@ namespace App.Views2
     }
 
     /// <summary>
-    /// The checkbox names for current requirements and meetings are crossed relative to the JSON
-    /// keys. RecoveryOptions repeats the same pairing, so change both together.
+    /// RecoveryOptions repeats the same keys and checkbox pairing, so change both together.
     /// </summary>
     public class RecoveryReportOptions : ReportSectionOptions
     {
-        [Checkbox("cbRIMeetings")]
+        [Checkbox("cbRICurrent")]
         [JsonProperty("Текущие_требования")]
         public bool CurrentRequirements { get; set; }
 
@@ -275,7 +274,7 @@ namespace App.Views2
         [JsonProperty("Отчет_по_мероприятиям")]
         public bool ReportOnMeasures { get; set; }
 
-        [Checkbox("cbRICurrent")]
+        [Checkbox("cbRIMeetings")]
         [JsonProperty("Проведенные_собрания")]
         public bool MeetingsHeld { get; set; }
 
@@ -300,7 +299,7 @@ namespace App.Views2
     /// </summary>
     public class RecoveryOptions : ReportSectionOptions
     {
-        [Checkbox("cbRIMeetings")]
+        [Checkbox("cbRICurrent")]
         [JsonProperty("Текущие_требования")]
         public bool CurrentRequirements { get; set; }
 
@@ -308,7 +307,7 @@ namespace App.Views2
         [JsonProperty("Отчет_по_мероприятиям")]
         public bool ReportOnMeasures { get; set; }
 
-        [Checkbox("cbRICurrent")]
+        [Checkbox("cbRIMeetings")]
         [JsonProperty("Проведенные_собрания")]
         public bool MeetingsHeld { get; set; }
 
