@@ -330,9 +330,9 @@ Namespace OBVEVO.Interop
 
                 Loop
             Finally
-                ' Runs on normal end, cancel and exception alike, so the state always ends
-                ' Terminated.
-                ProcArgs.State = OBVEVO.Common.CS.Sys.State.EndProcess
+                ' Runs on normal end, cancel and exception alike. A confirmed cancel keeps its
+                ' state, so the caller still sees it after the progress dialog closes.
+                If ProcArgs.State <> State.CancelProcess Then ProcArgs.State = OBVEVO.Common.CS.Sys.State.EndProcess
             End Try
         End Sub
         ''' <summary>
