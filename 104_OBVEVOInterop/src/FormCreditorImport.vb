@@ -112,8 +112,8 @@ Public Class FormCreditorImport
             e.Cancel = True
         End If
 
-        ' The dialog result is set only on the last step. It is OK only when the Cancel or Error
-        ' branch of ThreadProc_Changed has set _canBreak first.
+        ' The dialog result is set only on the last step. It is OK only when the Cancel, Error or
+        ' End branch of ThreadProc_Changed has set _canBreak first.
         If Me._CurrentStep = Me._StepPanels.Count - 1 Then
 
             If Me._canBreak Then
@@ -311,6 +311,9 @@ Public Class FormCreditorImport
                 Me.Close()
             Case Sys.State.EndProcess
                 _importCreditor = Nothing
+                Me.btnCancel.Enabled = True
+                Me.btnNext.Enabled = True
+                _canBreak = True
                 Me.Close()
         End Select
     End Sub

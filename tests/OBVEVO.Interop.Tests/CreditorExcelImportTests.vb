@@ -73,6 +73,32 @@ Public Class CreditorExcelImportTests
         Assert.Contains("Кредитор «Сидорова Анна Ивановна» с номером 2 добавлен в реестр", report)
     End Sub
 
+    <Fact>
+    Public Sub TheImportFormClosesWithOkWhenTheImportEnds()
+        ExcelSheet.Write(_file,
+            New Object() {"Реестр требований кредиторов"},
+            New Object() {"Таблица 1"},
+            New Object() {"№п/п", "Дата внесения записи о кредиторе", "№ кредитора по реестру", "Ф.И.О. кредитора", "Паспортные данные", "Адрес для направления почтовых уведомлений", "Банковские реквизиты", "Отметка о внесении изменений"},
+            New Object() {1, 2, 3, 4, 5, 6, 7, 8},
+            New Object() {1, "01.02.2020", 1, "Петров Петр Петрович", Nothing, Nothing, Nothing, Nothing},
+            New Object() {"Итого"})
+
+        ' The register of queue 1, part 1, in the dry run, started with Next as the user does.
+        Using form As New FormCreditorImport(Guid.NewGuid(), 1, 1, False)
+            form.Show()
+            form.Controls.Find("TextBoxPathExcel", True)(0).Text = _file
+            DirectCast(form.Controls.Find("chbSafeMode", True)(0), Windows.Forms.CheckBox).Checked = True
+            DirectCast(form.Controls.Find("btnNext", True)(0), Windows.Forms.Button).PerformClick()
+            Dim deadline = Date.Now.AddSeconds(60)
+            Do While form.Visible AndAlso Date.Now < deadline
+                Windows.Forms.Application.DoEvents()
+                Thread.Sleep(50)
+            Loop
+            Assert.False(form.Visible, "the form stayed open")
+            Assert.Equal(Windows.Forms.DialogResult.OK, form.DialogResult)
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If File.Exists(_file) Then File.Delete(_file)
         _database.Dispose()
