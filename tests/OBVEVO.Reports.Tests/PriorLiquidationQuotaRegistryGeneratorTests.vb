@@ -1,3 +1,4 @@
+Imports System.IO
 Imports OBVEVO.Data
 Imports OBVEVO.Reports
 
@@ -40,6 +41,10 @@ Public Class PriorLiquidationQuotaRegistryGeneratorTests
         Next
         Dim documentId = Guid.NewGuid()
         SchemaDatabase.Execute("INSERT INTO Document (document_id, name, template, extend, type, custom, onblank) VALUES (@p0, 'Реестр', 'registry.xslt', 'html', 1, false, false)", documentId)
+        ' The generator's template must exist, else it shows a warning box and waits for an answer.
+        Directory.CreateDirectory(Path.Combine(AppContext.BaseDirectory, "xslt"))
+        File.WriteAllText(Path.Combine(AppContext.BaseDirectory, "xslt", "registry.xslt"),
+            "<xsl:stylesheet version=""1.0"" xmlns:xsl=""http://www.w3.org/1999/XSL/Transform""><xsl:template match=""/parameters""/></xsl:stylesheet>")
         Dim gen As New PriorLiquidationQuotaRegistryGenerator(LongMgrProcID.Create(_manProcId, _managerId, _procedureId, _deptorId), {New Date(2024, 6, 1)}, "", 0, "", documentId)
 
         Dim xml = gen.PrepareRegistryNewQueueClaim("REGISTRYNEW.THIRDQUEUECLAIMP1", _managerId, _procedureId, _deptorId, New Date(2024, 6, 1))
