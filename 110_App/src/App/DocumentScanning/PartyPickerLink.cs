@@ -62,10 +62,8 @@ namespace App.DocumentScanning {
 		protected override void OnClick(EventArgs e) {
 			using (ResultForm dialog = new ResultForm(GetParty())) {
 				if (dialog.ShowDialog(this) == DialogResult.OK) {
-					// Listeners run before the new party is applied, so they still see the
-					// previous value through GetParty.
-					clicked?.Invoke();
 					SetParty(dialog.HookContextMenu());
+					clicked?.Invoke();
 				}
 			}
 		}
