@@ -69,9 +69,7 @@ namespace App.Efrsb.CreditorReport {
 		private static ProcedureRecord CreateRecord (CreditorSelectForEfrsbInfo info) {
 			ProcedureRecord record = new ProcedureRecord ();
 			record.SetProcedureId(info.Claim.ClaimId);
-			// The receipt date is stored through SetDiscount here, while elsewhere GetDiscount is
-			// read as the claimed amount.
-			record.SetDiscount(info.Claim.ClaimReceiptDate);
+			record.SetModifiedAt(info.Claim.ClaimReceiptDate);
 			record.SetTotal(info.Claim.ClaimSum);
 			record.SetSummary(info.Claim.ClaimCommitment);
 			record.SetCode(info.Claim.ClaimBasisOfOccurrence);
