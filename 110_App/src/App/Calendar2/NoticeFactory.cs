@@ -79,7 +79,7 @@ namespace App.Calendar2
                 if (!claim.IsVersionNull())
                     record.SetTotal(claim.Balance2);
                 if (!claim.IsColumn51Null())
-                    record.SetDiscount(claim.CreatedDate);
+                    record.SetModifiedAt(claim.CreatedDate);
                 if (!claim.IsLevelNull())
                     record.SetCode(claim.Address);
                 if (!claim.IsKindNull())

@@ -242,9 +242,7 @@ namespace App.Storage
             contact.N = claim.CreditorOgrn;
             ProcedureRecord record = new ProcedureRecord();
             record.SetProcedureId(claim.Id);
-            // SetDiscount is called twice, first with the receipt date and then with the stated
-            // amount. Its overloads decide which field each call fills.
-            record.SetDiscount(new DateTime?(claim.ReceiptDate));
+            record.SetModifiedAt(new DateTime?(claim.ReceiptDate));
             record.SetTotal(claim.ClaimSum);
             record.SetDiscount(new decimal?(claim.StatedClaimAmount));
             record.SetCode(claim.ReasonDocName);
