@@ -359,7 +359,7 @@ namespace App.Exposure
                     // A locked item passes only when it has a Reference.
                     if (!item.is_debtor_debt || !string.IsNullOrEmpty(item.debitor_inn))
                     {
-                        if (Родители.ContainsKey(item.group_id))
+                        if (!item.Isgroup_idNull() && Родители.ContainsKey(item.group_id))
                         {
                             Guid Parent = Родители[item.group_id];
                             // Categories are compared through their parent group, so subcategories
