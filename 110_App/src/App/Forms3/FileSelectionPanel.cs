@@ -201,8 +201,8 @@ namespace App.Forms3 {
             oofd.Filter = sb.ToString();
             oofd.FilterIndex = filterIndex;
             // Starts in the folder of the current path, or in the Personal folder when the path
-            // equals StringTable.ao().
-            oofd.InitialDirectory = pathTextBox.Text == StringTable.ao() ? Environment.GetFolderPath(Environment.SpecialFolder.Personal) : Path.GetDirectoryName(pathTextBox.Text);
+            // equals StringTable.ao() or holds a character not allowed in a path.
+            oofd.InitialDirectory = pathTextBox.Text == StringTable.ao() || pathTextBox.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? Environment.GetFolderPath(Environment.SpecialFolder.Personal) : Path.GetDirectoryName(pathTextBox.Text);
             oofd.Title = StringTable.BsB() ;
             oofd.RestoreDirectory = true;
             oofd.Multiselect = false;
@@ -220,7 +220,7 @@ namespace App.Forms3 {
             int index = 1;
             // The extension is uppercased without its dot to match FileType.Extension, for example
             // "data.csv" gives "CSV".
-            string extension = pathTextBox.Text == StringTable.ao() ? StringTable.ao() : Path.GetExtension(pathTextBox.Text).TrimStart('.').ToUpper();
+            string extension = pathTextBox.Text == StringTable.ao() || pathTextBox.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? StringTable.ao() : Path.GetExtension(pathTextBox.Text).TrimStart('.').ToUpper();
             foreach (FileType fileType in fileTypes) {
                 filter.AppendFormat(StringTable.Bsb(), fileType.Description, fileType.Extension.ToLower());
                 if (extension == fileType.Extension)
@@ -247,7 +247,7 @@ namespace App.Forms3 {
 		/// </summary>
         private void OnPathChanged(object sender, EventArgs e) {
             // An extension that matches no type leaves the current selection as it is.
-            string extension = pathTextBox.Text == StringTable.ao() ? StringTable.ao() : Path.GetExtension(pathTextBox.Text).TrimStart('.').ToUpper();
+            string extension = pathTextBox.Text == StringTable.ao() || pathTextBox.Text.IndexOfAny(Path.GetInvalidPathChars()) >= 0 ? StringTable.ao() : Path.GetExtension(pathTextBox.Text).TrimStart('.').ToUpper();
             foreach (FileType fileType in fileTypes) {
                 if (extension == fileType.Extension) {
                     fileTypeComboBox.SelectedItem = fileType;
