@@ -124,7 +124,15 @@ namespace App.CreditorDemands
             }
             catch (Exception ex)
             {
-                transaction?.Rollback();
+                try
+                {
+                    transaction?.Rollback();
+                }
+                catch (Exception rollbackEx)
+                {
+                    // The connection is already disposed here, which ends the open transaction.
+                    Log.Warn(rollbackEx.Message, rollbackEx);
+                }
                 var message = StringTable.CachedString769();
                 onExceptionOccuredHandler(message);
                 Log.Error(message, ex);
