@@ -6,6 +6,7 @@ using System.Text;
 using System.Threading;
 using System.Xml.Linq;
 using OBVEVO.Data;
+using OBVEVO.DataExchange;
 using OBVEVO.DataExchange.DatamartExport;
 using OBVEVO.DataExchange.Exceptions;
 using OBVEVO.DataExchange.Xml;
@@ -109,6 +110,19 @@ public class DatamartExportTests : IDisposable
             ("contact_id", _creditorId), ("queue", queue), ("part", (short)0), ("number_line", 1));
         _db.Insert("CreditorClaim", ("claim_id", claimId), ("registry_id", registryId), ("claim_sum", 1000m), ("number_line", 1));
         return claimId;
+    }
+
+    /// <summary>
+    /// The archive built again for a procedure whose sections have not changed hashes as the last one did, so
+    /// nothing is built for upload (null).
+    /// </summary>
+    [Fact]
+    public void ArchiveOfUnchangedSectionsIsNotBuiltAgain()
+    {
+        var procedure = new DataTransferProcedureInfo { ManProcID = _manProcId, AllowSendRttToDatamart = true };
+
+        Assert.NotNull(ExportDataPrepare.TryBuildDataMartArchieve(new DataTransferManagerInfo(), procedure, procedure.DebtorInfo));
+        Assert.Null(ExportDataPrepare.TryBuildDataMartArchieve(new DataTransferManagerInfo(), procedure, procedure.DebtorInfo));
     }
 
     [Fact]

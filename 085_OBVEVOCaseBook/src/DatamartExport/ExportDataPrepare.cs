@@ -170,6 +170,11 @@ namespace OBVEVO.CaseBook.DatamartExport
                         }
                     }
 
+                    // Every entry gets one fixed time, so unchanged sections give the same bytes and
+                    // hash as the last archive did.
+                    var entryTime = new DateTime(1980, 1, 1);
+                    foreach (var entry in zip.Entries)
+                        entry.SetEntryTimes(entryTime, entryTime, entryTime);
                     zip.Save();
                 }
 

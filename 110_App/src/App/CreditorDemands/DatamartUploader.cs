@@ -146,6 +146,12 @@ namespace App.CreditorDemands
                         }
                     }
 
+                    // Every entry gets one fixed time, so unchanged sections give the same bytes and
+                    // hash as the last archive did.
+                    var entryTime = new DateTime(1980, 1, 1);
+                    foreach (var entry in zipFile.Entries)
+                        entry.SetEntryTimes(entryTime, entryTime, entryTime);
+
                     // The file must be saved and disposed before ReadAllBytes below, or the read
                     // would see an incomplete archive.
                     zipFile.Save();

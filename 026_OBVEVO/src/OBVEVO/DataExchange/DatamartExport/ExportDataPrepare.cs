@@ -166,6 +166,11 @@ namespace OBVEVO.DataExchange.DatamartExport {
                                 exception);
                         }
                     }
+                    // Every entry gets one fixed time, so unchanged sections give the same bytes and
+                    // hash as the last archive did.
+                    var entryTime = new DateTime(1980, 1, 1);
+                    foreach (var entry in zipFile.Entries)
+                        entry.SetEntryTimes(entryTime, entryTime, entryTime);
                     // The archive must be saved and disposed before the bytes are read back from
                     // disk.
                     zipFile.Save();
