@@ -33,7 +33,7 @@ namespace OBVEVO.CaseBook
                     throw new BadResponseException(string.Empty, default(HttpStatusCode), exception.Message);
                 }
                 var answerText = ReadResponse(response);
-                throw new BadResponseException(answerText, response.StatusCode, exception.Message);
+                throw new BadResponseException(exception.Message, response.StatusCode, answerText);
             }
         }
         public static string ReadResponse(HttpWebResponse response)

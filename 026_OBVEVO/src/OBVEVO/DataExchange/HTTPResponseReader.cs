@@ -34,7 +34,7 @@ namespace OBVEVO.DataExchange
                 var responseMessage = ReadResponse(webResponse);
                 // The body is read before throwing, so callers get the server's error text along
                 // with the status code.
-                throw new BadResponseException(responseMessage, webResponse.StatusCode, ex.Message);
+                throw new BadResponseException(ex.Message, webResponse.StatusCode, responseMessage);
             }
 
             

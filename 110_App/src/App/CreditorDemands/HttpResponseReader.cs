@@ -23,7 +23,7 @@ namespace App.CreditorDemands
 				var errorResponse = e.Response as HttpWebResponse;
 				if (errorResponse == null)
 					throw;
-				throw new HttpStatusException (errorResponse.GetResponseStr (), errorResponse.StatusCode, e.Message);
+				throw new HttpStatusException (e.Message, errorResponse.StatusCode, errorResponse.GetResponseStr ());
 			}
 		}
 
