@@ -44,14 +44,13 @@ namespace OBVEVO.Common.CS.Sys
         public static void ShowHelp(int contextID)
         {
             if (!(FileExist())) return;
-            // Navigator value 15 is passed together with the context ID.
-            Help.ShowHelp(HelpSystem.MainForm, HelpSystem.g_HelpFilePath, (HelpNavigator)15, contextID);
+            Help.ShowHelp(HelpSystem.MainForm, HelpSystem.g_HelpFilePath, HelpNavigator.TopicId, contextID.ToString());
         }
 
         public static void ShowHelp(Control parent, int contextID)
         {
             if (!(FileExist())) return;
-            Help.ShowHelp(parent, HelpSystem.g_HelpFilePath, (HelpNavigator)15, contextID);
+            Help.ShowHelp(parent, HelpSystem.g_HelpFilePath, HelpNavigator.TopicId, contextID.ToString());
         }
 
 

@@ -16,7 +16,7 @@ namespace App.Core2 {
     /// <summary>
     /// Команда HtmlHelp для показа раздела по его идентификатору (HH_HELP_CONTEXT)
     /// </summary>
-    private const HelpNavigator HelpContextCommand = (HelpNavigator)15;
+    private const HelpNavigator HelpContextCommand = HelpNavigator.TopicId;
 
 		#region [Приватный конструктор]
 
@@ -79,7 +79,7 @@ namespace App.Core2 {
 			{
 				return;
 			}
-			Help.ShowHelp( MainWindow, HelpFilePath, HelpContextCommand, topicID );
+			Help.ShowHelp( MainWindow, HelpFilePath, HelpContextCommand, topicID.ToString() );
 		}
 
 		/// <param name="control"></param>
@@ -90,7 +90,7 @@ namespace App.Core2 {
 			{
 				return;
 			}
-			Help.ShowHelp( control, HelpFilePath, HelpContextCommand, topic );
+			Help.ShowHelp( control, HelpFilePath, HelpContextCommand, topic.ToString() );
 		}
 		#endregion
 	}
