@@ -198,9 +198,9 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 
 		public SimpleNumber( string pattern ): base(pattern) 
 		{
-			// Without Load the first issued number is 2, because the getter increments before
+			// Without Load the first issued number is 1, because the getter increments before
 			// formatting.
-			Number = 1;
+			Number = 0;
 		}
 	}
 

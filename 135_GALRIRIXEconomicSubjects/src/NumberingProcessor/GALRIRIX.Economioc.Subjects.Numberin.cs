@@ -159,8 +159,8 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 		{
 			get 
 			{
-				// Each read of this getter advances the counter. With the constructor's 1 and no
-				// Load, the first number issued is 2.
+				// Each read of this getter advances the counter. With the constructor's 0 and no
+				// Load, the first number issued is 1.
 				BuildNextNumber();
 				string ret = Number.ToString();
 				m_Changed = true;
@@ -175,7 +175,7 @@ namespace GALRIRIX.Economic.Subjects.NumberingProcessor
 
 		public SimpleNumber(string pattern):base(pattern) 
 		{
-			Number = 1;
+			Number = 0;
 		}
 	}
 	/// <summary>

@@ -4,8 +4,8 @@ using App.Controls;
 namespace App.Calendar.Services
 {
 	/// <summary>
-	/// Counter that replaces its pattern with a running number; the count starts at 1 and is
-	/// advanced before each use, so the first replacement yields 2.
+	/// Counter that replaces its pattern with a running number; the count starts at 0 and is
+	/// advanced before each use, so the first replacement yields 1.
 	/// </summary>
 	public class RunCounter : Replacer
 	{
@@ -53,7 +53,7 @@ namespace App.Calendar.Services
         public RunCounter(string pattern)
           : base(pattern)
         {
-          this.Count = 1;
+          this.Count = 0;
         }
 	}
 }
