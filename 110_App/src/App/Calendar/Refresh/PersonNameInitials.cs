@@ -12,7 +12,7 @@ namespace App.Calendar.Refresh;
 [ComVisible(true)]
 public class PersonNameInitials : BaseForm
 {
-	protected internal static long[] PersonCodes = new long[2] { 19L, 49L };
+	protected internal static long[] PersonCodes = new long[2] { 19L, 40L };
 
 	[FormField(19L, "ИО_Фамилия", "____________")]
 	[Caption("И.О. Фамилия")]
