@@ -270,7 +270,7 @@ Public Class EAssembly
     <OfficeAddin.Action("Адрес ознакомления с принятыми решениями")>
     Protected AssemblyDesicionsMadeFamiliarizationAddress As Attribute
 
-    Protected Shared _ParamIdentities() As Long = New Long() {481, 459, 385, 399, 400, 421, 387, 386, 514, 515, 617, 695, 740, 714, 715, 716, 717, _
+    Protected Shared _ParamIdentities() As Long = New Long() {481, 459, 385, 399, 400, 421, 387, 386, 514, 515, 570, 617, 695, 740, 714, 715, 716, 717, _
                     683}
 
     Public Overrides ReadOnly Property ParamIdentities() As Long()

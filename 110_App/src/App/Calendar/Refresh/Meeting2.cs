@@ -134,7 +134,7 @@ namespace App.Calendar.Refresh
 
         protected static long[] FieldIds = new long[]
         {
-            481L, 459L, 385L, 399L, 400L, 421L, 387L, 386L, 514L, 515L, 617L, 695L, 740L, 714L, 715L, 716L, 717L, 683L
+            481L, 459L, 385L, 399L, 400L, 421L, 387L, 386L, 514L, 515L, 570L, 617L, 695L, 740L, 714L, 715L, 716L, 717L, 683L
         };
     }
 }
